@@ -1,0 +1,61 @@
+Public Class DeliveryPanel
+	Inherits ListPanelBase
+	Private _requestId As Integer
+
+	Private Sub RedrawSummary(Optional ByVal mode As Integer = 0)
+		Using g As Graphics = dwx(True, 50)
+
+		End Using
+
+		Refresh()
+	End Sub
+
+	Public Sub StartDelivery()
+		grf()
+
+		RedrawSummary()
+
+		Dim clTitle As ArrayList = GameData2.TradeRoutes.enw()
+
+		If clTitle.Count > 0 Then
+			grg(clTitle, GameData2.qe.aat(gqt))
+		End If
+	End Sub
+
+	Public Sub New(ByVal picture As PictureBox)
+		MyBase.New(picture, "", "")
+
+		gqt = "納品依頼リスト"
+
+		With hyg
+			.Text = "納品する"
+			.Visible = True
+			.Enabled = False
+		End With
+
+		Popup.si(dwc, "納品依頼", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+		Popup.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+	End Sub
+
+	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
+		_requestId = 0
+
+		hyg.Enabled = False
+
+		If iov(index) Then
+			_requestId = CInt(iov.ahr(index, ""))
+
+			hyg.Enabled = GameData2.TradeRoutes.enx(_requestId)
+		End If
+	End Sub
+
+	Private Sub OnDeliver() Handles Me.hyk
+		Dim str As String = GameData2.TradeRoutes.eny(_requestId)
+
+		dxa(str, False, "はい", False)
+
+		ResetScreen()
+
+		dwt()
+	End Sub
+End Class

@@ -1,0 +1,157 @@
+Public Class DisposalPanel
+	Inherits ListPanelBase
+	Private _selectedRow As Integer
+
+	Private Sub RedrawSummary(Optional ByVal mode As Integer = 0)
+		Using g As Graphics = dwx(True, 50)
+			Dim total As Integer = 0
+			Dim count As Integer = 0
+			Dim row As Integer
+			Dim amount As Integer
+
+			For row = 0 To iov.hla
+				amount = CInt(iov.ahr(row, ""))
+				If amount > 0 Then
+					count += amount
+					total += amount * CInt(iov.ahr(row, ""))
+				End If
+			Next
+
+			TextRenderer.xa(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.tw, New RectangleF(CSng(iow), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+
+			If count > 0 Then
+				hyg.Enabled = True
+			Else
+				hyg.Enabled = False
+			End If
+		End Using
+
+		Refresh()
+	End Sub
+
+	Public Sub StartDisposal()
+		_selectedRow = 0
+
+		grf()
+
+		Using g As Graphics = dwx(True, 50)
+
+		End Using
+
+		Dim clTitle As ArrayList = GameData2.TradeRoutes.ema()
+
+		If clTitle.Count > 0 Then
+			grg(clTitle, GameData2.qe.aat(gqt))
+		Else
+			Popup.si(dwc, "処分できる商品がありません", -10000, "", "", iow, iox, 300, 20, StringAlignment.Near, UiTheme.ua, "")
+		End If
+
+		RedrawSummary()
+	End Sub
+
+	Public Sub New(ByVal picture As PictureBox)
+		MyBase.New(picture, "", "")
+
+		gqt = "在庫リスト"
+
+		With hyg
+			.Text = "売却する"
+			.Visible = True
+			.Enabled = False
+		End With
+
+		Popup.si(dwc, "在庫調整", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+		Popup.si(dwc, "在庫を価格の半分の値段で処分します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Popup.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+	End Sub
+
+	Private Sub OnDispose() Handles Me.hyk
+		If Not GameData2.Ledger.esp() Then
+			dxa("命令書が足りません", False, "はい", False)
+			Exit Sub
+		End If
+
+		Dim cash As Integer = 0
+		Dim num As Integer = 0
+		Dim price As Integer
+		Dim count As Integer
+		Dim str As String
+
+		For i As Integer = 0 To iov.hla
+			count = CInt(iov.ahr(i, ""))
+
+			If count > 0 Then
+				price = GameData2.TradeRoutes.elz(CInt(iov.ahr(i, "")), count)
+
+				cash += price
+				num += count
+			End If
+		Next
+
+		str = num & "個を処分しました(売却価格" & cash & "エニス)"
+
+		dxa(str, False, "はい", False)
+
+		GameData2.Ledger.epm(cash)
+		GameData2.Ledger.eqa(1)
+
+		ResetScreen()
+
+		dwt()
+	End Sub
+
+	Private Sub OnRowEvent(ByVal index As Integer, ByVal button As Integer) Handles Me.ioy
+	End Sub
+
+	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
+		Dim add As Integer = 0
+		Dim stockCount As Integer = CInt(iov.ahr(index, ""))
+		Dim disposeCount As Integer = CInt(iov.ahr(index, ""))
+
+		Select Case button
+			Case 9, 10
+				If button = 9 Then
+					add = 10
+				ElseIf button = 10 Then
+					add = 1
+				End If
+
+				If stockCount < add Then
+					add = stockCount
+				End If
+
+				If add > 0 Then
+					iov.ahk()
+
+					iov.aho(index, "在庫", "処分数", add)
+
+					iov.ahl()
+
+					RedrawSummary()
+				End If
+			Case 11, 12
+				If button = 11 Then
+					add = 1
+				ElseIf button = 12 Then
+					add = 10
+				End If
+
+				If disposeCount < add Then
+					add = disposeCount
+				End If
+
+				If add > 0 Then
+					iov.ahk()
+
+					iov.aho(index, "処分数", "在庫", add)
+
+					iov.ahl()
+
+					RedrawSummary()
+				End If
+		End Select
+	End Sub
+
+	Private Sub OnListEvent() Handles Me.ipa
+	End Sub
+End Class

@@ -1,0 +1,356 @@
+#Region "店舗陳列物"
+Public Class ShopPanel
+    Inherits ScreenBase
+    Private WithEvents cPanel As SlotGrid
+
+    Private WithEvents fShopList As ShopListView
+    Private currentshopkey As Facility
+    Private currentCategory As GameEnums.ShopMode
+    ''' <summary>
+    ''' These are the slot width and height given to SlotGrid. The info row position assumes 80
+    ''' pixel rows.
+    ''' </summary>
+    Const cW As Integer = 260
+    Const cH As Integer = 80
+
+#Region "draw"
+    Private Sub drawInfo(Optional ByVal n As Integer = 0)
+        Using g2 As Graphics = GetGraphics(True, 50)
+            Dim max As Integer = Game.TradeRoutes.GetMaxCost(currentCategory, currentlist_maxnum)
+            Dim x As Integer = 0
+            Dim l_Fix As Integer = 250
+            ' The grid has 4 rows of 80 pixels, so 320 plus a 20 pixel gap puts this line just
+            ' below the grid. The right-click hint uses the same row.
+            Dim t_Fix As Integer = cPanel.Top + 320 + 20
+            Dim num3 As Integer = 0
+            ' The cost rule depends on the mode. In sale mode each filled slot costs 1. In
+            ' raw-material mode a slot costs ItemInfo.ReqFood. In purchase mode it costs Food
+            ' times the quantity, so Food 2 with Value 3 costs 6. Slots with Number 0 or less
+            ' count nothing.
+            For Each cp As ShopEntry In currentlist
+                If cp.Number > 0 Then
+                    Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
+                    Select Case currentCategory
+                        Case GameEnums.ShopMode.店の状態_売却
+                            If cp.Number > 0 Then
+                                x += 1
+                                num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True)
+                            End If
+                        Case GameEnums.ShopMode.店の状態_原料
+                            x += it.ReqFood '総食料
+                            num3 += Game.TradeRoutes.GetItemReqValue(cp.Number)
+                        Case GameEnums.ShopMode.店の状態_仕入
+                            x += it.Food * cp.Value '総食料
+                            num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True) * cp.Value
+                        ' In any other mode nothing is added, so the total stays 0 and the
+                        ' empty-shop branch below disables OK.
+                        Case Else
+
+                    End Select
+                End If
+            Next
+            Dim s As String = "コスト　" & x & "/" & max
+            Dice.DrawString(g2, s, UiTheme.LabelFont, 0, l_Fix, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+            If currentCategory = GameEnums.ShopMode.店の状態_原料 Then
+                Dice.DrawString(g2, "原料費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+            Else
+                Dice.DrawString(g2, "仕入費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+            End If
+
+            ' OK is disabled when the total is over the limit or is zero. It is enabled only after
+            ' an edit. Within the limit with no edit, its state is left as it was.
+            If x > max Then
+
+                Dice.DrawString(g2, "最大コストを超えています", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Me.btOK.Enabled = False
+            ElseIf x = 0 Then
+                Dice.DrawString(g2, "店に何もありません", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Me.btOK.Enabled = False
+            Else
+                If changed Then
+                    btOK.Enabled = True
+                End If
+            End If
+        End Using
+        MyBase.Refresh()
+    End Sub
+#End Region
+
+    Private currentlist As Collection '現在入っているアイテムのコレクション
+    Private changed As Boolean
+
+    '更新処理
+    Public Sub LoadDay(ByVal shopid As Integer, ByVal facenumber As Integer)
+        currentshopkey = Game.Facilities.GetFacility(shopid, facenumber)
+        changed = False
+
+        Dim k_data As Building = Game.Catalog.GetBuilding(currentshopkey.ShopID)
+
+        currentCategory = CType(k_data.Category, GameEnums.ShopMode)
+        currentlist_maxnum = currentshopkey.ItemNumber
+        ' When the facility has a Command, the count passed to GetMaxCost is one lower.
+        If currentshopkey.Command > 0 Then
+            currentlist_maxnum -= 1
+        End If
+
+        draw_init()
+        Notifier.AddLine(textList, Game.ItemNames.GetModeName(currentCategory), -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
+        Using GetGraphics(True, 50)
+        End Using
+        currentlist.Clear()
+        Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentshopkey.X, currentshopkey.Y)
+        ' Slots are numbered from 1. When max is 0 the array is empty, no slots are shown and
+        ' drawInfo is skipped.
+        Dim ls4(max - 1) As Integer
+        Dim ls5(ls4.Count - 1) As Integer
+        For i As Integer = 1 To max
+            Dim k_work2 As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.X, currentshopkey.Y, i)
+            ' Each stored entry is copied into a new ShopEntry, so picks and removals edit only
+            ' these copies until Commit writes them back.
+            Dim k_work3 As New ShopEntry("僕は王国行政官")
+            k_work3.ShopNumber = k_work2.ShopNumber
+            k_work3.Number = k_work2.Number
+            k_work3.Value = k_work2.Value
+            currentlist.Add(k_work3)
+            ls4(i - 1) = i
+            ls5(i - 1) = i
+        Next
+        cPanel.SetItem(ls4)
+        If currentlist.Count > 0 Then
+            drawInfo()
+        End If
+        lbAllDelete.Reset()
+    End Sub
+
+    '店のアイテムの数値の総数の上限
+    Private currentlist_maxnum As Integer
+
+    Private WithEvents lbAllDelete As ActionButton
+
+
+    Public Sub New(ByVal thisPic As PictureBox)
+        MyBase.New(thisPic, "", "")
+
+        currentlist = New Collection
+        changed = False
+
+        btOK.Visible = True
+        btOK.Text = "確定"
+
+        fShopList = New ShopListView(Me)
+
+        ' This is a 4 by 4 grid of slots, each cW by cH (260 by 80).
+        cPanel = New SlotGrid(4, 4, cW, cH)
+        With cPanel
+            .SlotSpacing = 0
+            .Location = New Point(20, 80)
+            .AllowRemove = True
+            .AllowSelect = True
+        End With
+        Me.Controls.Add(cPanel)
+        Notifier.AddLine(textList, "右クリックで削除します", -10000, "", "", cPanel.Left, cPanel.Top + 320 + 20, 300, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
+
+        lbAllDelete = New ActionButton
+        With lbAllDelete
+            .Text = "全削除"
+            .Size = New Size(120, 20)
+            ' This centers the button on a 1280 pixel width: (1280 - 120) \ 2 = 580.
+            .Location = New Point((1280 - .Width) \ 2, 690)
+            .Font = UiTheme.LabelFont
+            .TextAlign = ContentAlignment.TopLeft
+            .BackColor = Color.Transparent
+            .ForeColor = Color.White
+        End With
+        Me.Controls.Add(lbAllDelete)
+
+    End Sub
+
+    ''' <summary>
+    ''' The frame is always drawn. An empty slot (Number 0 or less) gets only the frame.
+    ''' </summary>
+    Private Sub draw_Panel(ByRef g As Graphics, ByVal n As Integer, ByVal pic As Integer, ByVal selected As Boolean, ByVal left As Integer, ByVal top As Integer, ByVal width As Integer, ByVal height As Integer) Handles cPanel.DrawSlot
+        g.DrawImage(Game.Pictures.GetPictureCache("枠船アイテム"), left, top, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+        For Each cp As ShopEntry In currentlist
+            If cp.ShopNumber = n Then
+                If cp.Number <= 0 Then
+                    Return
+                End If
+                Dim item As ItemInfo = Game.Catalog.GetItem(cp.Number)
+                g.DrawImage(Game.Pictures.GetPictureCache(Game.TradeRoutes.GetPicFileName(cp.Number)), left + 3, top + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                Dice.DrawString(g, item.Name, UiTheme.ItemFont, 0, left + 60, top + 1, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dim price As String = ""
+                Select Case currentCategory
+                    Case GameEnums.ShopMode.店の状態_仕入
+                        price = "売値" & item.Value
+                    Case GameEnums.ShopMode.店の状態_原料
+                        price = "売値" & item.Value
+                    Case GameEnums.ShopMode.店の状態_売却
+                        price = "売値" & Game.TradeRoutes.GetSellPrice(item.Value, CType(item.CharaType, GameEnums.CustomerType))
+                End Select
+                Dice.DrawString(g, price, UiTheme.DetailFont, 0, left + 60, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+
+                Dim price2 As String = ""
+                Select Case currentCategory
+                    Case GameEnums.ShopMode.店の状態_売却
+                        ' In sale mode every filled slot counts as a cost of 1, matching the total
+                        ' in drawInfo.
+                        price2 = "コスト" & 1
+                    Case GameEnums.ShopMode.店の状態_原料
+                        price2 = "コスト" & item.ReqFood
+                    Case GameEnums.ShopMode.店の状態_仕入
+                        price2 = "コスト" & item.Food & "*" & cp.Value
+                End Select
+                Dice.DrawString(g, price2, UiTheme.DetailFont, 0, left + 60, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+
+                Dim price3 As String = ""
+                Select Case currentCategory
+                    Case GameEnums.ShopMode.店の状態_原料
+                        price3 = "原料費" & Game.TradeRoutes.GetItemReqValue(item.ID)
+                    Case GameEnums.ShopMode.店の状態_売却
+                        price3 = "仕入費" & Game.TradeRoutes.GetPurchasePrice(item.ID, True)
+                    Case GameEnums.ShopMode.店の状態_仕入
+                        price3 = "仕入費" & Game.TradeRoutes.GetPurchasePrice(item.ID, True)
+                End Select
+                If price3 <> "" Then
+                    Dice.DrawString(g, price3, UiTheme.DetailFont, 0, left + 60, top + 61, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                End If
+
+                Dice.DrawString(g, "客層 " & Game.ItemNames.GetCustomerTypeName(CType(item.CharaType, GameEnums.CustomerType)), UiTheme.DetailFont, 0, left + 160, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "売却数 " & Game.TradeRoutes.GetSoldCount(item.ID), UiTheme.DetailFont, 0, left + 160, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dim price4 As String = ""
+
+                Select Case currentCategory
+                    Case GameEnums.ShopMode.店の状態_売却
+                        price4 = "提供人数" & Game.TradeRoutes.GetCustomerCount(CType(item.CharaType, GameEnums.CustomerType))
+                    Case GameEnums.ShopMode.店の状態_原料
+                        price4 = "提供人数" & item.CharaNumber
+                    Case GameEnums.ShopMode.店の状態_仕入
+                        price4 = "人気" & Game.TradeRoutes.GetPopularity(item.ID)
+                End Select
+                ' Modes without a fourth line stop here, after the other details are drawn.
+                If price4 = "" Then
+                    Exit For
+                End If
+                Dice.DrawString(g, price4, UiTheme.DetailFont, 0, left + 160, top + 61, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Return
+            End If
+        Next
+    End Sub
+
+    Private clickedID As Integer
+    ''' <summary>
+    ''' This writes into clickedID, which panel_click sets before the list opens, so it relies on a
+    ''' click having come first.
+    ''' </summary>
+    Private Sub panel_change(ByVal new_item As Integer, ByVal new_value As Integer) Handles fShopList.ApplyChange
+        For Each cp As ShopEntry In currentlist
+            If cp.ShopNumber = clickedID Then
+                cp.Number = new_item
+                cp.Value = new_value
+                Me.changed = True
+                Exit For
+            End If
+        Next
+        cPanel.UnCheck(clickedID, 0)
+        drawInfo()
+    End Sub
+
+    Private Sub panel_click(ByVal n As Integer, ByVal checked As Boolean) Handles cPanel.SelectSlot
+
+        clickedID = n
+
+        ' The clicked slot's own cost is left out, so the list gets the budget left if that slot
+        ' is replaced. Example: max 10 and the other slots cost 3 and 4, so 3 is offered.
+        Dim max As Integer = Game.TradeRoutes.GetMaxCost(currentCategory, currentlist_maxnum)
+        Dim num As Integer = 0
+        For Each cp As ShopEntry In currentlist
+            If cp.Number > 0 AndAlso cp.ShopNumber <> n Then
+                Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
+                Select Case currentCategory
+                    Case GameEnums.ShopMode.店の状態_売却
+                        If cp.Number > 0 Then
+                            num += 1
+                        End If
+                    Case GameEnums.ShopMode.店の状態_原料
+                        num += it.ReqFood
+                    Case GameEnums.ShopMode.店の状態_仕入
+                        num += it.Food * cp.Value
+                    Case Else
+
+                End Select
+            End If
+        Next
+        fShopList.Start(currentCategory, max - num, currentlist, currentshopkey.X, currentshopkey.Y, clickedID)
+
+    End Sub
+
+
+    Private Sub panel_release(ByVal n As Integer, ByVal checked As Boolean) Handles cPanel.RemoveSlot
+        ' A confirmation is queued only when the slot holds an item. An empty slot shows no popup
+        ' and changes nothing.
+        popupList.Clear()
+        For Each cp As ShopEntry In Me.currentlist
+            If cp.ShopNumber = n Then
+                If cp.Number <= 0 Then
+                    Exit For
+                End If
+                Notifier.AddLine(popupList, Game.TradeRoutes.GetItemName(cp.Number) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+                Exit For
+            End If
+        Next
+        ' The slot is cleared only when the player confirms.
+        If popupList.Count > 0 AndAlso ShowPopup(popupList, True, "はい") = DialogResult.OK Then
+            For Each cp As ShopEntry In Me.currentlist
+                If cp.ShopNumber = n Then
+                    cp.Number = 0
+                    cp.Value = 0
+                    Me.changed = True
+                    Exit For
+                End If
+            Next
+            cPanel.UnCheck(n, 0)
+            drawInfo()
+        End If
+    End Sub
+
+    Private Sub Refresh_ExecuteButtonClick() Handles MyBase.Commit
+        For Each cp As ShopEntry In Me.currentlist
+            Dim kp As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.X, currentshopkey.Y, cp.ShopNumber)
+            ' The item number is compared before being overwritten. SellType is reset to 0 only
+            ' where the slot now holds a different item than the stored entry, so slots whose item
+            ' stays the same keep their SellType.
+            Dim changed As Boolean = False
+            If kp.Number = cp.Number Then
+                changed = True
+            End If
+            kp.Number = cp.Number
+            kp.Value = cp.Value
+            If changed = False Then
+                kp.SellType = 0
+            End If
+        Next
+        Game.Ledger.Update(1)
+        Refresh_Menu()
+
+    End Sub
+
+    Private Sub panel_refresh() Handles cPanel.RefreshRequested
+        Refresh_Menu()
+    End Sub
+
+    ''' <summary>
+    ''' 店の商品をすべて削除する
+    ''' </summary>
+    Private Sub lbAllDelete_Click(sender As Object, e As EventArgs) Handles lbAllDelete.Click
+        ' Every slot is emptied and unchecked. The total then becomes 0, so drawInfo disables OK.
+        For Each cp As ShopEntry In Me.currentlist
+            cp.Number = 0
+            cp.Value = 0
+            cPanel.UnCheck(cp.ShopNumber, 0)
+        Next
+        Me.changed = True
+
+        drawInfo()
+    End Sub
+End Class
+#End Region
