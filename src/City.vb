@@ -17,10 +17,10 @@ Public Class City
     Private pointCounter As New Counter("僕は王国行政官", 0, "")
     Public Property Points() As Integer
         Get
-            Points = CInt(pointCounter.yt)
+            Points = CInt(pointCounter.GetValue())
         End Get
         Set(ByVal value As Integer)
-            pointCounter.yu(value)
+            pointCounter.SetValue(value)
         End Set
     End Property
 
@@ -28,7 +28,7 @@ Public Class City
         cardList.Clear()
         facilityList.Clear()
         policyList.Clear()
-        pointCounter.yu(0)
+        pointCounter.SetValue(0)
     End Sub
     '================================================================================
     '　説　明：都市リストを保存用に書き出す
@@ -60,7 +60,7 @@ Public Class City
         ari(2) = TextRenderer.wd(ari(2))
 
         'ポイント
-        ari(3) = pointCounter.yt
+        ari(3) = pointCounter.GetValue()
         Serialize = Join(ari, "/")
     End Function
 
@@ -106,7 +106,7 @@ Public Class City
 
         'ポイント
         If UBound(tosi) >= 3 Then
-            pointCounter.yu(CInt(tosi(3)))
+            pointCounter.SetValue(CInt(tosi(3)))
         End If
     End Sub
     '================================================================================
@@ -116,9 +116,9 @@ Public Class City
     '--------------------------------------------------------------------------------
     Public Sub ApplyPrisonBonus(ByRef list As Collection)
         '刑務所があるならば
-        If Game.qk.icd = 1 Then
+        If Game.qk.CurrentMonth = 1 AndAlso GetMaxLevel(GameData.BuildingKind.prison) > 0 Then
             Dim number As Integer = GetMaxLevel(GameData.BuildingKind.prison)
-            Game.qk.eqe(number * 10)
+            Game.qk.AddKnowledge(number * 10)
             Game.qv(list, "prisonbonus", number * 10, "刑務所があるため" & number * 10 & "王国ポイントをもらいました", False, 0, "ffff00")
         End If
 
@@ -255,10 +255,10 @@ Public Class City
 
         '所持アイテムによる数値を検索
         Dim plus As Integer = 0
-        If Game.qk.eth(GameData.ItemKind.assembly) Then plus += 2 '集会所
-        If Game.qk.eth(GameData.ItemKind.mirror_of_dimensions) Then plus += 4 '次元の鏡
-        If Game.qk.eth(GameData.ItemKind.famous_philosopher) Then plus += 3 '高名な哲学者
-        If Game.qk.eth(GameData.ItemKind.master_architect) Then plus += 5
+        If Game.qk.HasProject(GameData.ItemKind.assembly) Then plus += 2 '集会所
+        If Game.qk.HasProject(GameData.ItemKind.mirror_of_dimensions) Then plus += 4 '次元の鏡
+        If Game.qk.HasProject(GameData.ItemKind.famous_philosopher) Then plus += 3 '高名な哲学者
+        If Game.qk.HasProject(GameData.ItemKind.master_architect) Then plus += 5
 
         '使用可能数から引き算
         For i = 1 To CInt(c.Count - 1)
@@ -464,7 +464,7 @@ Public Class City
             '地区が一致したならば
             If td.hrd = ID Then
                 td.hrg = now_id
-                td.hrf = Game.qk.ibn
+                td.hrf = Game.qk.Turn
                 td.hre = True
                 td.hrh = point
 
@@ -489,7 +489,7 @@ Public Class City
                 If no_cost = True Then
                     t = 0
                 Else
-                    Game.qk.epr(shisetsu.igj)
+                    Game.qk.SpendMaterials(shisetsu.igj)
                 End If
 
                 '空き地作製
@@ -521,7 +521,7 @@ Public Class City
             Dim last_bango As Integer = CountDistrictPlots(c_id) '最後の番地を指定
 
             '資源を減らす
-            Game.qk.epr(zen_kosuu)
+            Game.qk.SpendMaterials(zen_kosuu)
             si.hrg = c_id
 
             For i As Integer = 1 To c_bango
@@ -673,10 +673,10 @@ Public Class City
         If HasPendingUpgrade() Then
             BuildWarnings = TextRenderer.wf(BuildWarnings, "改修命令書が残っています")
         End If
-        If Game.qk.esp = False Then
+        If Game.qk.CanHireWorker() = False Then
             BuildWarnings = TextRenderer.wf(BuildWarnings, "行動力が0です")
         End If
-        If type = Phase.Running AndAlso CountActiveCards() >= Game.qk.iao(GameData.df.total_guard_branch) + 1 Then
+        If type = Phase.Running AndAlso CountActiveCards() >= Game.qk(GameData.df.total_guard_branch) + 1 Then
             BuildWarnings = TextRenderer.wf(BuildWarnings, "駐在所の数が最大値に達しています")
         End If
     End Function
@@ -751,7 +751,7 @@ Public Class City
                 .hiu(1) = ti.igi
 
                 '所持資源が必要数より小さいならば
-                If Game.qk.ibm < ti.igj Then
+                If Game.qk.Materials < ti.igj Then
                     .hiv(2) = "ff0000"
                 End If
                 .hiu(2) = ti.igj
@@ -813,7 +813,7 @@ Public Class City
     Public Function CanAffordProject(ByVal ID As Integer) As Boolean
         CanAffordProject = False
         Try
-            If Game.qj.bsl(ID).igj <= Game.qk.ibm Then
+            If Game.qj.bsl(ID).igj <= Game.qk.Materials Then
                 CanAffordProject = True
             End If
         Catch ex As Exception
@@ -1111,7 +1111,7 @@ Public Class City
     Public Function GetActionMessage(ByVal x As GameData.ActionKind, ByVal shisetsu As Integer, ByVal banchi As Integer) As String
         GetActionMessage = ""
 
-        If Game.qk.esp = True Then
+        If Game.qk.CanHireWorker() = True Then
             Dim si As Facility = GetFacilityAt(shisetsu, banchi)
             Select Case x
                 Case GameData.ActionKind.build
@@ -1151,7 +1151,7 @@ Public Class City
                     Next i
 
                     '資源が足りないならば
-                    If d.hyx > Game.qk.ibm Then
+                    If d.hyx > Game.qk.Materials Then
                         ok = False
                     End If
 
@@ -1160,7 +1160,7 @@ Public Class City
                         Exit Function
                     Else
                         GetActionMessage = "改修に必要なものが足りません"
-                        If d.hyx > Game.qk.ibm Then
+                        If d.hyx > Game.qk.Materials Then
                             '資源が足りないならば
                             GetActionMessage = TextRenderer.wf(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
                         Else
@@ -1186,7 +1186,7 @@ Public Class City
 
                     Dim ok As Boolean = False
                     '資源とお金が足りているならば
-                    If Game.qk.ibm >= honkin AndAlso Game.qk.ibl >= gold Then
+                    If Game.qk.Materials >= honkin AndAlso Game.qk.Money >= gold Then
                         ok = True
                     End If
 
@@ -1414,7 +1414,7 @@ Jump:
         With ta
             Dim id As Integer = GetDistrictOf(ta.hrj)
             Dim p As UpgradeRule = FindUpgradeRule(id, ta.hrk)
-            If ta.hrl > 0 AndAlso ta.hrq = 0 AndAlso ta.hro = 0 AndAlso ta.hrn < 4 Then
+            If ta.hrl > 0 AndAlso ta.hrq = 0 AndAlso ta.hro = 0 AndAlso ta.hrn < 4 AndAlso FindBuilding(Game.qj.bsj(ta.hrl).hzg, ta.hrn + 1).hyv > 0 Then
                 '改修上限に達していないならば
                 If ta.hrn < p.hyr OrElse p.hyr = 0 Then
                     Dim t As Building = Game.qj.bsj(ta.hrl)
@@ -1472,7 +1472,7 @@ Jump:
         '条件を満たすならば改修可能
         Dim ok As Boolean = True
         '資源が足りないならば
-        If d.hyx > Game.qk.ibm Then
+        If d.hyx > Game.qk.Materials Then
             ok = False
         End If
 
@@ -1492,7 +1492,7 @@ Jump:
         '改修可能ならば
         If ok = True Then
             '資源，所持アイテムを減らす
-            Game.qk.epr(d.hyx)
+            Game.qk.SpendMaterials(d.hyx)
             For i As Integer = 1 To 3
                 If GetRequirementSlot(d.hyv, CInt(i), fuyo_id, f_kosuu) Then
                     Game.qo.eln(fuyo_id, f_kosuu)
@@ -1509,7 +1509,7 @@ Jump:
             cc.hrn += 1
             cc.hrl = d.hyv
             '行動力カードを減らす
-            Game.qk.eqa(1)
+            Game.qk.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -1651,9 +1651,9 @@ Jump:
         CalculateScore = 1
 
         '所持アイテムから数値を取得
-        If Game.qk.eth(GameData.ItemKind.imported_business) Then CalculateScore += 2
-        If Game.qk.eth(GameData.ItemKind.revolutionary_dissertation) Then CalculateScore += 1
-        If Game.qk.eth(GameData.ItemKind.government_committee) Then CalculateScore += 2
+        If Game.qk.HasProject(GameData.ItemKind.imported_business) Then CalculateScore += 2
+        If Game.qk.HasProject(GameData.ItemKind.revolutionary_dissertation) Then CalculateScore += 1
+        If Game.qk.HasProject(GameData.ItemKind.government_committee) Then CalculateScore += 2
         '使用中の施設から数値を加算
         For Each ta As Facility In facilityList
             If ta.hrl > 0 Then
@@ -1932,7 +1932,7 @@ Jump:
                         .hiu(1) = Game.qi.bcx(shisetsu.hzg)
                         .hiu(2) = Game.qi.bcy(build.hzr)
                         .hiu(3) = shisetsu.hze
-                        If Game.qk.ibm < shisetsu.hyx Then
+                        If Game.qk.Materials < shisetsu.hyx Then
                             .hiv(4) = "ff0000"
                         End If
                         .hiu(4) = shisetsu.hyx
@@ -2082,7 +2082,7 @@ Jump:
         Dim j As Integer = 0 '次の位置
         With d
             '所有資源が消費資源より少ないならば
-            If .hyx > Game.qk.ibm Then
+            If .hyx > Game.qk.Materials Then
                 CheckBuildRequirements = False
                 Popup.si(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
@@ -2121,7 +2121,7 @@ Jump:
         With dd
             '必要な物が足りずかつコストを発生させるならば失敗
             If no_cost = False Then
-                If .hyx > Game.qk.ibm Then
+                If .hyx > Game.qk.Materials Then
                     ok = False
                 End If
                 If .hyy > 0 AndAlso .hyz > Game.qo.elo(.hyy) Then
@@ -2139,23 +2139,22 @@ Jump:
             rank = .hzg
         End With
 
-        Select Case rank
-            Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
-                For i As Integer = 1 To Game.qo.ekv(rank, 1)
-                    Game.qo.ekr(ri, ban, i)
-                Next
-        End Select
-
         If ok Then
+            Select Case rank
+                Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
+                    For i As Integer = 1 To Game.qo.ekv(rank, 1)
+                        Game.qo.ekr(ri, ban, i)
+                    Next
+            End Select
             With dd
                 '必要な量を減らす
                 If no_cost = False Then
-                    Game.qk.epr(.hyx)
+                    Game.qk.SpendMaterials(.hyx)
                     If .hyy > 0 Then Game.qo.eln(.hyy, .hyz)
                     If .hza > 0 Then Game.qo.eln(.hza, .hzb)
                     If .hzc > 0 Then Game.qo.eln(.hzc, .hzd)
                     '行動力を一減らす
-                    Game.qk.eqa(1)
+                    Game.qk.AddWorkers(1)
                 End If
             End With
 
@@ -2212,7 +2211,7 @@ Jump:
 
         '行動力を一減らす
         If no_cost = False Then
-            Game.qk.eqa(1)
+            Game.qk.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -2257,14 +2256,14 @@ Jump:
         GetRepairCost(total, honkin, kin)
 
         '所持量が足りているならば
-        If Game.qk.ibm >= honkin AndAlso Game.qk.ibl >= kin Then
+        If Game.qk.Materials >= honkin AndAlso Game.qk.Money >= kin Then
             '所持量を消費
-            Game.qk.epr(honkin)
-            Game.qk.epn(kin)
+            Game.qk.SpendMaterials(honkin)
+            Game.qk.SpendMoney(kin)
             '修理処理
             total.hro = 0
             '行動力を一減らす
-            Game.qk.eqa(1)
+            Game.qk.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -2508,4 +2507,32 @@ Jump:
             End If
         Next
     End Sub
+    '================================================================================
+    '　説　明：造成中の番地が命令書を一枚使うかどうか
+    '　引　数：なし()
+    '　戻り値：造成中の番地があるかどうか(Boolean)
+    '--------------------------------------------------------------------------------
+    Public Function HasExtraWorker() As Boolean
+        Return HasPendingUpgrade()
+    End Function
+    '================================================================================
+    '　説　明：観光客の来訪率への加算(観光値)
+    '--------------------------------------------------------------------------------
+    Public ReadOnly Property EncounterBonus As Integer
+        Get
+            Return Points
+        End Get
+    End Property
+    '================================================================================
+    '　説　明：食料の保管上限(行政府のレベルから)
+    '--------------------------------------------------------------------------------
+    Public Function MaxFoodStock() As Integer
+        Return GetMaxLevel(GameData.BuildingKind.hq) * 500
+    End Function
+    '================================================================================
+    '　説　明：資源の保管上限(行政府のレベルから)
+    '--------------------------------------------------------------------------------
+    Public Function MaxMaterialStock() As Integer
+        Return GetMaxLevel(GameData.BuildingKind.hq) * 500
+    End Function
 End Class

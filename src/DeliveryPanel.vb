@@ -43,7 +43,7 @@ Public Class DeliveryPanel
 		hyg.Enabled = False
 
 		If iov(index) Then
-			_requestId = CInt(iov.ahr(index, ""))
+			_requestId = CInt(iov.ahr(index, "ID"))
 
 			hyg.Enabled = GameData2.TradeRoutes.enx(_requestId)
 		End If

@@ -10,10 +10,10 @@ Public Class DisposalPanel
 			Dim amount As Integer
 
 			For row = 0 To iov.hla
-				amount = CInt(iov.ahr(row, ""))
+				amount = CInt(iov.ahr(row, "処分数"))
 				If amount > 0 Then
 					count += amount
-					total += amount * CInt(iov.ahr(row, ""))
+					total += amount * CInt(iov.ahr(row, "値段"))
 				End If
 			Next
 
@@ -78,10 +78,10 @@ Public Class DisposalPanel
 		Dim str As String
 
 		For i As Integer = 0 To iov.hla
-			count = CInt(iov.ahr(i, ""))
+			count = CInt(iov.ahr(i, "処分数"))
 
 			If count > 0 Then
-				price = GameData2.TradeRoutes.elz(CInt(iov.ahr(i, "")), count)
+				price = GameData2.TradeRoutes.elz(CInt(iov.ahr(i, "ID")), count)
 
 				cash += price
 				num += count
@@ -105,8 +105,8 @@ Public Class DisposalPanel
 
 	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
 		Dim add As Integer = 0
-		Dim stockCount As Integer = CInt(iov.ahr(index, ""))
-		Dim disposeCount As Integer = CInt(iov.ahr(index, ""))
+		Dim stockCount As Integer = CInt(iov.ahr(index, "在庫"))
+		Dim disposeCount As Integer = CInt(iov.ahr(index, "処分数"))
 
 		Select Case button
 			Case 9, 10

@@ -157,17 +157,17 @@ Partial Public Class GameState
                     End If
                     high = high + data.Size \ 300
                     low = low + w.Size \ 25 * 1
-                    high = high + w.Size \ 25 * 3
+                    high = high + (w.Size \ 25) * 3
                     Dim baseincome As Integer = 10
                     Dim incomerate As Double = 1 + data.Size / 200 + data.Level / 5
                     Dim incomemet As Boolean = False
-                    If Math.Ceiling(baseincome * incomerate) >= w.Income Then
+                    If w.Income >= Math.Ceiling(baseincome * incomerate) Then
                         incomemet = True
                     End If
                     Dim defensemet As Boolean = False
                     Dim basedefense As Integer = 4
                     Dim defenserate As Double = 1 + data.Size / 300 + data.Level / 4
-                    If Math.Ceiling(basedefense * defenserate) >= w.Defense Then
+                    If w.Defense >= Math.Ceiling(basedefense * defenserate) Then
                         defensemet = True
                     End If
                     If Not incomemet AndAlso Not defensemet Then
@@ -246,18 +246,18 @@ Partial Public Class GameState
     End Sub
 
     Public Function TotalUpkeep() As Integer
-        Dim value As Integer = GameData2.Staff.Upkeep() + GameData2.Land.Upkeep() + ProjectUpkeepTotal() + GameData2.Populace.Upkeep() + GameData2.Facilities.Upkeep() + GameData2.TradeRoutes.Upkeep()
+        Dim value As Integer = GameData2.Staff.Upkeep() + GameData2.Land.Upkeep() + ProjectUpkeepTotal() + GameData2.Populace.Upkeep() + GameData2.Facilities.TotalProduction() + GameData2.TradeRoutes.Upkeep()
         Return value
     End Function
 
     Public Function BaseUpkeep() As Integer
-        Dim value As Integer = GameData2.Town.SeasonUpkeep() + GameData2.Land.SeasonUpkeep()
+        Dim value As Integer = GameData2.Town.GetSeasonCost() + GameData2.Land.SeasonUpkeep()
         Return value
     End Function
 
     Public Sub SpawnEncounters(ByRef eve As Collection, ByRef popups As Collection)
         Dim cities As Collection = GameData2.World.GetCities()
-        Dim bonus As Integer = GameData2.Town.GetBuildingLevel(GameData.BuildingKind.Barracks)
+        Dim bonus As Integer = GameData2.Town.GetMaxLevel(GameData.BuildingKind.Barracks)
         For Each c As CityData In cities
             With c
                 Dim encountercount As Integer = .Size \ 100
@@ -569,25 +569,25 @@ Partial Public Class GameState
             Case GameData.ItemKind.Healthcare
                 value = GameData2.Populace.Total() * 4
             Case GameData.ItemKind.Patrol
-                value = GameData2.Town.CountBuildings(GameData.BuildingKind.Housing, True) * 10
+                value = GameData2.Town.CountBuildingsOfKind(GameData.BuildingKind.Housing, True) * 10
             Case GameData.ItemKind.TourismBoard
-                value = GameData2.Town.CountCategory(GameData.BuildingCategory.Tourism) * 10
+                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Tourism) * 10
             Case GameData.ItemKind.TradeTax
                 value = 100
             Case GameData.ItemKind.Guards
-                value = GameData2.Town.DistrictCount() * 15
+                value = GameData2.Town.CountActiveCards() * 15
             Case GameData.ItemKind.CraftGuild
-                value = GameData2.Town.BuildingCount() * 5
+                value = GameData2.Town.CountOccupiedFacilities() * 5
             Case GameData.ItemKind.NobleSupport
-                value = GameData2.Town.CountZone(GameData.ZoningRule.Noble) * 500
+                value = GameData2.Town.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
             Case GameData.ItemKind.Reclamation
                 value = GameData2.Land.ImprovementCount() * 2
             Case GameData.ItemKind.CasinoBan
                 value = GameData2.Populace.Total() * 2
             Case GameData.ItemKind.CommerceSupport
-                value = GameData2.Town.CountCategory(GameData.BuildingCategory.Commercial) * 10
+                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Commercial) * 10
             Case GameData.ItemKind.IndustrySupport
-                value = GameData2.Town.CountCategory(GameData.BuildingCategory.Industrial) * 10
+                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Industrial) * 10
             Case GameData.ItemKind.FarmSupport
                 value = GameData2.Land.ImprovementCount() * 2
             Case GameData.ItemKind.Foraging
@@ -597,15 +597,15 @@ Partial Public Class GameState
             Case GameData.ItemKind.MonsterHunt
                 value = GameData2.Land.DiscoveryCostHigh()
             Case GameData.ItemKind.Festival
-                value = GameData2.Town.DistrictCount() * 25
+                value = GameData2.Town.CountActiveCards() * 25
             Case GameData.ItemKind.Carrier
-                value = GameData2.Town.ConstructionCount() * 30
+                value = GameData2.Town.CountRenovatedFacilities() * 30
             Case GameData.ItemKind.PestControl
                 value = (GameData2.Land.CountFields(GameData.LandKind.Farm) + GameData2.Land.CountFields(GameData.LandKind.Ranch) + GameData2.Land.CountFields(GameData.LandKind.Orchard)) * 4
             Case GameData.ItemKind.MineSafety
                 value = GameData2.Land.CountFields(GameData.LandKind.Mine) * 4
             Case GameData.ItemKind.Walls
-                value = GameData2.Town.DistrictCount() * 20
+                value = GameData2.Town.CountActiveCards() * 20
         End Select
         Return value
     End Function
@@ -662,13 +662,13 @@ Partial Public Class GameState
         Dim bl As Boolean = True
         Select Case kari
             Case GameData.ItemKind.NobleSupport
-                If GameData2.Town.CountZone(GameData.ZoningRule.Noble) = 0 Then bl = False
+                If GameData2.Town.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then bl = False
             Case GameData.ItemKind.CasinoBan
-                If GameData2.Town.CountBuildings(GameData.BuildingKind.Casino, True) > 0 Then bl = False
+                If GameData2.Town.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then bl = False
             Case GameData.ItemKind.Festival
-                If GameData2.Town.DistrictCount() = 1 Then bl = False
+                If GameData2.Town.CountActiveCards() = 1 Then bl = False
             Case GameData.ItemKind.Healthcare
-                If GameData2.Town.GetBuildingLevel(GameData.BuildingKind.Hospital) < 1 Then bl = False
+                If GameData2.Town.GetMaxLevel(GameData.BuildingKind.Hospital) < 1 Then bl = False
             Case GameData.ItemKind.Carrier
             Case GameData.ItemKind.PestControl
             Case GameData.ItemKind.MineSafety

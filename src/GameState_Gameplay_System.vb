@@ -27,7 +27,7 @@ Partial Public Class GameState
 
     Public Function BuildReport() As String
         Dim str As String = Join(New String() {CStr(Turn), CStr(GameData2.Populace.Total()), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Noble)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Merchant)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Artisan)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Farmer)), _
-                                               CStr(Money), CStr(GameData2.Town.DistrictCount()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
+                                               CStr(Money), CStr(GameData2.Town.CountActiveCards()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
         lap = Now
         Return str
     End Function

@@ -19,18 +19,18 @@ Public Class PartyState
 
     Public Property Rations As Integer
         Get
-            Return rationsCounter.yt
+            Return rationsCounter.GetValue
         End Get
         Set(value As Integer)
-            rationsCounter.yu(value)
+            rationsCounter.SetValue(value)
         End Set
     End Property
     Public Property Supplies As Integer
         Get
-            Return suppliesCounter.yt
+            Return suppliesCounter.GetValue
         End Get
         Set(value As Integer)
-            suppliesCounter.yu(value)
+            suppliesCounter.SetValue(value)
         End Set
     End Property
 
@@ -42,26 +42,26 @@ Public Class PartyState
         Get
             Dim result As Integer = 0
             If index < 20 Then
-                result = stats(index).yt
+                result = stats(index).GetValue
             End If
             Return result
         End Get
         Set(value As Integer)
             If index < 20 Then
-                stats(index).yu(value)
+                stats(index).SetValue(value)
             End If
         End Set
     End Property
 
     Public Sub IncreaseStat(index As Integer, amount As Integer)
         If index < 20 Then
-            stats(index).yr(amount)
+            stats(index).Plus(amount)
         End If
     End Sub
 
     Public Sub DecreaseStat(index As Integer, amount As Integer)
         If index < 20 Then
-            stats(index).ys(amount)
+            stats(index).Minus(amount)
         End If
     End Sub
 
@@ -102,34 +102,34 @@ Public Class PartyState
         allies.Clear()
         items.Clear()
 
-        rationsCounter.yu(2)
-        suppliesCounter.yu(2)
+        rationsCounter.SetValue(2)
+        suppliesCounter.SetValue(2)
 
         treasures.Clear()
         landmarks.Clear()
         trials.Clear()
         perks.Clear()
 
-        stats(0).yu(0)
-        stats(1).yu(0)
-        stats(2).yu(0)
-        stats(3).yu(0)
-        stats(4).yu(0)
-        stats(5).yu(0)
-        stats(6).yu(0)
-        stats(7).yu(0)
-        stats(8).yu(0)
-        stats(9).yu(0)
-        stats(10).yu(0)
-        stats(11).yu(0)
-        stats(12).yu(0)
-        stats(13).yu(0)
-        stats(14).yu(0)
-        stats(15).yu(0)
-        stats(16).yu(0)
-        stats(17).yu(0)
-        stats(18).yu(0)
-        stats(19).yu(0)
+        stats(0).SetValue(0)
+        stats(1).SetValue(0)
+        stats(2).SetValue(0)
+        stats(3).SetValue(0)
+        stats(4).SetValue(0)
+        stats(5).SetValue(0)
+        stats(6).SetValue(0)
+        stats(7).SetValue(0)
+        stats(8).SetValue(0)
+        stats(9).SetValue(0)
+        stats(10).SetValue(0)
+        stats(11).SetValue(0)
+        stats(12).SetValue(0)
+        stats(13).SetValue(0)
+        stats(14).SetValue(0)
+        stats(15).SetValue(0)
+        stats(16).SetValue(0)
+        stats(17).SetValue(0)
+        stats(18).SetValue(0)
+        stats(19).SetValue(0)
     End Sub
     ''' <summary>
     ''' Writes 30 fields joined by "/". Fields 0-3 are units, level records, allies and items; 4 is
@@ -162,8 +162,8 @@ Public Class PartyState
         Next
         Condition(3) = Dice.wd(Condition(3))
 
-        Condition(4) = rationsCounter.yt
-        Condition(5) = suppliesCounter.yt
+        Condition(4) = rationsCounter.GetValue
+        Condition(5) = suppliesCounter.GetValue
 
         For Each p As TreasureState In treasures
             Condition(6) &= p.fcs & ":"
@@ -185,26 +185,26 @@ Public Class PartyState
         Next
         Condition(9) = Dice.wd(Condition(9))
 
-        Condition(10) = stats(0).yt
-        Condition(11) = stats(1).yt
-        Condition(12) = stats(2).yt
-        Condition(13) = stats(3).yt
-        Condition(14) = stats(4).yt
-        Condition(15) = stats(5).yt
-        Condition(16) = stats(6).yt
-        Condition(17) = stats(7).yt
-        Condition(18) = stats(8).yt
-        Condition(19) = stats(9).yt
-        Condition(20) = stats(10).yt
-        Condition(21) = stats(11).yt
-        Condition(22) = stats(12).yt
-        Condition(23) = stats(13).yt
-        Condition(24) = stats(14).yt
-        Condition(25) = stats(15).yt
-        Condition(26) = stats(16).yt
-        Condition(27) = stats(17).yt
-        Condition(28) = stats(18).yt
-        Condition(29) = stats(19).yt
+        Condition(10) = stats(0).GetValue
+        Condition(11) = stats(1).GetValue
+        Condition(12) = stats(2).GetValue
+        Condition(13) = stats(3).GetValue
+        Condition(14) = stats(4).GetValue
+        Condition(15) = stats(5).GetValue
+        Condition(16) = stats(6).GetValue
+        Condition(17) = stats(7).GetValue
+        Condition(18) = stats(8).GetValue
+        Condition(19) = stats(9).GetValue
+        Condition(20) = stats(10).GetValue
+        Condition(21) = stats(11).GetValue
+        Condition(22) = stats(12).GetValue
+        Condition(23) = stats(13).GetValue
+        Condition(24) = stats(14).GetValue
+        Condition(25) = stats(15).GetValue
+        Condition(26) = stats(16).GetValue
+        Condition(27) = stats(17).GetValue
+        Condition(28) = stats(18).GetValue
+        Condition(29) = stats(19).GetValue
 
         Return Join(Condition, "/")
     End Function
@@ -262,11 +262,11 @@ Public Class PartyState
         End If
 
         If UBound(parts) >= 4 Then
-            rationsCounter.yu(CInt(parts(4)))
+            rationsCounter.SetValue(CInt(parts(4)))
         End If
 
         If UBound(parts) >= 5 Then
-            suppliesCounter.yu(CInt(parts(5)))
+            suppliesCounter.SetValue(CInt(parts(5)))
         End If
 
         If UBound(parts) >= 6 Then
@@ -310,64 +310,64 @@ Public Class PartyState
         End If
 
         If UBound(parts) >= 10 Then
-            stats(0).yu(CInt(parts(10)))
+            stats(0).SetValue(CInt(parts(10)))
         End If
         If UBound(parts) >= 11 Then
-            stats(1).yu(CInt(parts(11)))
+            stats(1).SetValue(CInt(parts(11)))
         End If
         If UBound(parts) >= 12 Then
-            stats(2).yu(CInt(parts(12)))
+            stats(2).SetValue(CInt(parts(12)))
         End If
         If UBound(parts) >= 13 Then
-            stats(3).yu(CInt(parts(13)))
+            stats(3).SetValue(CInt(parts(13)))
         End If
         If UBound(parts) >= 14 Then
-            stats(4).yu(CInt(parts(14)))
+            stats(4).SetValue(CInt(parts(14)))
         End If
         If UBound(parts) >= 15 Then
-            stats(5).yu(CInt(parts(15)))
+            stats(5).SetValue(CInt(parts(15)))
         End If
         If UBound(parts) >= 16 Then
-            stats(6).yu(CInt(parts(16)))
+            stats(6).SetValue(CInt(parts(16)))
         End If
         If UBound(parts) >= 17 Then
-            stats(7).yu(CInt(parts(17)))
+            stats(7).SetValue(CInt(parts(17)))
         End If
         If UBound(parts) >= 18 Then
-            stats(8).yu(CInt(parts(18)))
+            stats(8).SetValue(CInt(parts(18)))
         End If
         If UBound(parts) >= 19 Then
-            stats(9).yu(CInt(parts(19)))
+            stats(9).SetValue(CInt(parts(19)))
         End If
         If UBound(parts) >= 20 Then
-            stats(10).yu(CInt(parts(20)))
+            stats(10).SetValue(CInt(parts(20)))
         End If
         If UBound(parts) >= 21 Then
-            stats(11).yu(CInt(parts(21)))
+            stats(11).SetValue(CInt(parts(21)))
         End If
         If UBound(parts) >= 22 Then
-            stats(12).yu(CInt(parts(22)))
+            stats(12).SetValue(CInt(parts(22)))
         End If
         If UBound(parts) >= 23 Then
-            stats(13).yu(CInt(parts(23)))
+            stats(13).SetValue(CInt(parts(23)))
         End If
         If UBound(parts) >= 24 Then
-            stats(14).yu(CInt(parts(24)))
+            stats(14).SetValue(CInt(parts(24)))
         End If
         If UBound(parts) >= 25 Then
-            stats(15).yu(CInt(parts(25)))
+            stats(15).SetValue(CInt(parts(25)))
         End If
         If UBound(parts) >= 26 Then
-            stats(16).yu(CInt(parts(26)))
+            stats(16).SetValue(CInt(parts(26)))
         End If
         If UBound(parts) >= 27 Then
-            stats(17).yu(CInt(parts(27)))
+            stats(17).SetValue(CInt(parts(27)))
         End If
         If UBound(parts) >= 28 Then
-            stats(18).yu(CInt(parts(28)))
+            stats(18).SetValue(CInt(parts(28)))
         End If
         If UBound(parts) >= 29 Then
-            stats(19).yu(CInt(parts(29)))
+            stats(19).SetValue(CInt(parts(29)))
         End If
 
     End Sub
@@ -566,12 +566,12 @@ Public Class PartyState
                     Dim cost As Integer
                     cost = p.hou
 
-                    ' The unit's hou is handed to Game.qk.epq and Game.qk.erj. Its formation slot
+                    ' The unit's hou is handed to Game.qk.AddMaterials and Game.qk.AddRenown. Its formation slot
                     ' is then set to 0 and its items are removed before the unit itself. This
                     ' keeps items from pointing at an owner id that FindFreeUnitId may later
                     ' reuse.
-                    Game.qk.epq(cost)
-                    Game.qk.erj(cost)
+                    Game.qk.AddMaterials(cost)
+                    Game.qk.AddRenown(cost)
 
                     Dim formation As Integer
                     Dim slot As Integer
@@ -786,11 +786,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.Resource2
-                        If Game.qk.iby >= 2000 Then
+                        If Game.qk.Renown >= 2000 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Resource5
-                        If GetPerkCount(GameData.PerkId.Resource2) >= 50 AndAlso Game.qk.iby >= 20000 Then
+                        If GetPerkCount(GameData.PerkId.Resource2) >= 50 AndAlso Game.qk.Renown >= 20000 Then
                             earned = True
                         End If
                     Case GameData.PerkId.FoodFind1
@@ -850,11 +850,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.HorseFind3
-                        If Game.qk.ibz >= 50 Then
+                        If Game.qk.Culture >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.HorseFind10
-                        If GetPerkCount(GameData.PerkId.HorseFind3) >= 50 AndAlso Game.qk.ibz >= 250 Then
+                        If GetPerkCount(GameData.PerkId.HorseFind3) >= 50 AndAlso Game.qk.Culture >= 250 Then
                             earned = True
                         End If
                     Case GameData.PerkId.ForestSearch1
@@ -904,12 +904,12 @@ Public Class PartyState
                     Case GameData.PerkId.Accuracy20
                         ' Any one of the three buildings at the level is enough: level 2 for
                         ' Accuracy20, level 4 for Accuracy40.
-                        If Game.qm.ebo(GameData.BuildingKind.Barracks) >= 2 OrElse Game.qm.ebo(GameData.BuildingKind.TrainingGround) >= 2 OrElse Game.qm.ebo(GameData.BuildingKind.Armory) >= 2 Then
+                        If Game.qm.GetMaxLevel(GameData.BuildingKind.Barracks) >= 2 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 2 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.Armory) >= 2 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Accuracy40
                         If GetPerkCount(GameData.PerkId.Accuracy20) >= 50 Then
-                            If Game.qm.ebo(GameData.BuildingKind.Barracks) >= 4 OrElse Game.qm.ebo(GameData.BuildingKind.TrainingGround) >= 4 OrElse Game.qm.ebo(GameData.BuildingKind.Armory) >= 4 Then
+                            If Game.qm.GetMaxLevel(GameData.BuildingKind.Barracks) >= 4 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 4 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.Armory) >= 4 Then
                                 earned = True
                             End If
                         End If
@@ -1009,7 +1009,7 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Pays iks through Game.qk.epn before building anything, and passes hon to Game.qk.eqn. It
+    ''' Pays iks through Game.qk.SpendMoney before building anything, and passes hon to Game.qk.RemoveFood. It
     ''' then creates ikj items in slots 1 to ikj. The unit is added last, so FindFreeUnitId does not
     ''' yet see its own id while its items are made.
     ''' </summary>
@@ -1022,7 +1022,7 @@ Public Class PartyState
         level = GetLevelOfUnit(defId)
         unitDef = Game.qj.bsp(defId)
 
-        Game.qk.epn(unitDef.iks)
+        Game.qk.SpendMoney(unitDef.iks)
 
         With newUnit
             .hof = FindFreeUnitId()
@@ -1032,7 +1032,7 @@ Public Class PartyState
             .hoj = CalculateStat(defId, GameData.UnitStatKind.Stamina, level)
             .hon = .hoj
 
-            Game.qk.eqn(.hon)
+            Game.qk.RemoveFood(.hon)
 
             .hoi = CalculateStat(defId, GameData.UnitStatKind.Hp, level)
             .hom = .hoi
@@ -1152,10 +1152,10 @@ Public Class PartyState
         Dim level As Integer = GetLevelOfUnit(defId)
         Dim unitDef As UnitDefinition = Game.qj.bsp(defId)
 
-        ' power is the Attack stat at the definition's level plus Game.qk.etc. Durability is power
+        ' power is the Attack stat at the definition's level plus Game.qk.GetLevelFromElapsed(). Durability is power
         ' * 10. Every indexed value from 0 to Game.qi.bgd() starts at power, and then index 4 is
         ' set to 80.
-        Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.qk.etc
+        Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.qk.GetLevelFromElapsed()
 
         Dim bonds As Collection = Game.qj.brk
         Dim assignments As Collection = Game.qj.brj
@@ -1190,13 +1190,13 @@ Public Class PartyState
                 Dim baseRate As Double = level / 10 * (unitDef.iky / 5)
                 Dim rate As Double = baseRate * (Dice.vv(10 + level, 40 + level) / 20)
 
-                Dim powerBonus As Integer = Fix(power * rate) + SumPerkBonus(GameData.TreasureKind.Power)
+                Dim powerBonus As Integer = Fix(power * rate)
 
                 newItem(0) += powerBonus
 
                 rate = baseRate * (Dice.vv(10 + level, 40 + level) / 20)
 
-                Dim guardBonus As Integer = Fix(power * rate) + SumPerkBonus(GameData.TreasureKind.Guard)
+                Dim guardBonus As Integer = Fix(power * rate)
 
                 newItem(1) += guardBonus
 
@@ -1458,16 +1458,16 @@ Public Class PartyState
                         row.hiu = p.iki
                         row.hiu = p.ikj
 
-                        ' Marks the row in "ff0000" when the cost is above Game.qk.ibl. The
-                        ' stamina check below uses the same color for stamina above Game.qk.ibs.
-                        If p.iks > Game.qk.ibl Then row.hiv = "ff0000"
+                        ' Marks the row in "ff0000" when the cost is above Game.qk.Money. The
+                        ' stamina check below uses the same color for stamina above Game.qk.Food.
+                        If p.iks > Game.qk.Money Then row.hiv = "ff0000"
                         row.hiu = p.iks
 
                         row.hiu = GetLevelOfUnit(p.ikh)
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
 
-                        If CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) > Game.qk.ibs Then
+                        If CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) > Game.qk.Food Then
                             row.hiv = "ff0000"
                         End If
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
@@ -1521,7 +1521,7 @@ Public Class PartyState
 
     ''' <summary>
     ''' Adds the unit, places it in the slot Game.ql.ewu gives for that formation, and calls
-    ''' Game.qk.eqa(1). It then makes the new unit current, so the next ChooseFormation starts after
+    ''' Game.qk.AddWorkers(1). It then makes the new unit current, so the next ChooseFormation starts after
     ''' it.
     ''' </summary>
     Public Function AssignFormationUnit(defId As Integer, formation As Integer) As Integer
@@ -1532,7 +1532,7 @@ Public Class PartyState
 
         Game.ql.ewo(formation, slot, newId)
 
-        Game.qk.eqa(1)
+        Game.qk.AddWorkers(1)
 
         result = newId
 
@@ -1625,7 +1625,7 @@ Public Class PartyState
                 result = unitDef.ikp + (unitDef.iku * level \ divisor)
 
                 If unitDef.ikx > 0 Then
-                    result += Game.qm.ebo(unitDef.ikx) * unitDef.iky
+                    result += Game.qm.GetMaxLevel(unitDef.ikx) * unitDef.iky
                 End If
             Case GameData.UnitStatKind.Stamina
                 result = unitDef.iko + (unitDef.ikt * level \ divisor)
@@ -2099,7 +2099,7 @@ Public Class PartyState
 
     ''' <summary>
     ''' Returns the combo id when this treasure completes a set, and 0 otherwise. The landmark check
-    ''' means each combo completes once, so a Resources combo pays through Game.qk.eqi only once. A
+    ''' means each combo completes once, so a Resources combo pays through Game.qk.AddPrestige only once. A
     ''' treasure already held goes to Dice.xi and changes nothing.
     ''' </summary>
     Public Function AcquireTreasure(treasureId As Integer) As Integer
@@ -2128,7 +2128,7 @@ Public Class PartyState
 
                 Dim comboInfo As Combo = Game.qj.bsu(treasureInfo.ilq)
                 If comboInfo.ilt = GameData.TreasureKind.Resources Then
-                    Game.qk.eqi(comboInfo.ilu)
+                    Game.qk.AddPrestige(comboInfo.ilu)
                 End If
             End If
         Else

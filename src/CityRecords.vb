@@ -1,0 +1,166 @@
+' The records of the town (City.vb): the saved state of district cards, plots and the policy list,
+' and the static rows of the catalog (buildings, building types, districts, plot layouts, draft cards,
+' plans and unlock requirements). Saved records write their fields joined with "," (never ":" or "/",
+' which City.Serialize uses between records and lists).
+
+' State of one district card (地区情報), kept under "ID" & hrc.
+Public Class Card
+    Private ReadOnly key As String
+    Public hrc As Integer      ' hex id (地区ID)
+    Public hrd As Integer      ' section 1..9 (施設ID)
+    Public hre As Boolean      ' opened (整備済み)
+    Public hrf As Integer      ' turn it was opened
+    Public hrg As Integer      ' current plan id
+    Public hrh As Integer      ' zoning rule (ZoningRule)
+
+    Public Sub New(ByVal key As String)
+        Me.key = key
+    End Sub
+    Public Sub New(ByVal key As String, ByVal data As String)
+        Me.key = key
+        Dim v() As String = data.Split(","c)
+        hrc = CInt(v(0))
+        hrd = CInt(v(1))
+        hre = (v(2) = "1")
+        hrf = CInt(v(3))
+        hrg = CInt(v(4))
+        hrh = CInt(v(5))
+    End Sub
+    Public ReadOnly Property bwg As String
+        Get
+            Return Join(New String() {CStr(hrc), CStr(hrd), If(hre, "1", "0"), CStr(hrf), CStr(hrg), CStr(hrh)}, ",")
+        End Get
+    End Property
+End Class
+
+' One plot (施設) of a section, kept under "ID" & hri.
+Public Class Facility
+    Private ReadOnly key As String
+    Public hri As Integer      ' facility id
+    Public hrj As Integer      ' section
+    Public hrk As Integer      ' plot no. (番地)
+    Public hrl As Integer      ' building id, 0 = empty
+    Public hrm As Integer      ' experience
+    Public hrn As Integer      ' level
+    Public hro As Integer      ' damage
+    Public hrp As Integer      ' turns of the current build/renovation
+    Public hrq As Integer      ' turns left of the build/renovation
+    Public hrr As Integer      ' turns left of the plot development (造成)
+    Public hrs As Integer      ' crime rate
+    Public hrt As Integer
+    Public hru As Integer
+    Public PlotLevel As Integer
+
+    Public Sub New(ByVal key As String)
+        Me.key = key
+    End Sub
+    Public Sub New(ByVal key As String, ByVal data As String)
+        Me.key = key
+        Dim v() As String = data.Split(","c)
+        hri = CInt(v(0))
+        hrj = CInt(v(1))
+        hrk = CInt(v(2))
+        hrl = CInt(v(3))
+        hrm = CInt(v(4))
+        hrn = CInt(v(5))
+        hro = CInt(v(6))
+        hrp = CInt(v(7))
+        hrq = CInt(v(8))
+        hrr = CInt(v(9))
+        hrs = CInt(v(10))
+        hrt = CInt(v(11))
+        hru = CInt(v(12))
+        PlotLevel = CInt(v(13))
+    End Sub
+    Public Function Serialize() As String
+        Return Join(New String() {CStr(hri), CStr(hrj), CStr(hrk), CStr(hrl), CStr(hrm), CStr(hrn), CStr(hro), _
+                                  CStr(hrp), CStr(hrq), CStr(hrr), CStr(hrs), CStr(hrt), CStr(hru), CStr(PlotLevel)}, ",")
+    End Function
+End Class
+
+' One entry of the policy list (適用リスト), kept under "ID" & ifl.
+Public Class Policy
+    Private ReadOnly key As String
+    Public ifl As Integer      ' building id
+    Public ifm As Boolean      ' chosen
+
+    Public Sub New(ByVal key As String)
+        Me.key = key
+    End Sub
+    Public Sub New(ByVal key As String, ByVal data As String)
+        Me.key = key
+        Dim v() As String = data.Split(","c)
+        ifl = CInt(v(0))
+        ifm = (v(1) = "1")
+    End Sub
+    Public ReadOnly Property fmi As String
+        Get
+            Return CStr(ifl) & "," & If(ifm, "1", "0")
+        End Get
+    End Property
+End Class
+
+' One building at one level (Data/buildings.txt).
+Public Class Building
+    Public hyv As Integer                      ' building id
+    Public hyx As Integer                      ' materials cost
+    Public hyy As Integer, hyz As Integer      ' required item 1: id, count
+    Public hza As Integer, hzb As Integer      ' required item 2
+    Public hzc As Integer, hzd As Integer      ' required item 3
+    Public hze As Integer                      ' upkeep
+    Public hzf As Integer                      ' build/renovation turns
+    Public hzg As GameData.BuildingKind        ' kind
+    Public hzi As Integer                      ' staff/resident capacity
+    Public hzj As Integer                      ' level
+    Public ActionBonus As Integer              ' crime modifier
+End Class
+
+' Rules of one building kind (Data/buildingtypes.txt, keyed by hzp).
+Public Class BuildingType
+    Public hzp As GameData.BuildingKind        ' kind
+    Public hzr As GameData.BuildingCategory    ' category
+    Public hzs As Boolean                      ' only one allowed
+    Public hzt As Boolean                      ' upgrade needs experience
+    Public hzu As Boolean                      ' a caretaker may be assigned
+End Class
+
+' One section of the 3x3 town (Data/districts.txt, keyed by hzl).
+Public Class District
+    Public hzl As Integer                      ' section 1..9
+    Public hzm As String = ""                  ' name
+End Class
+
+' One plot of a plan's layout (Data/upgraderules.txt).
+Public Class UpgradeRule
+    Public hyo As Integer                      ' plan id
+    Public hyp As Integer                      ' plot no.
+    Public hyr As Integer                      ' max building level (0 = 4)
+    Public hys As Integer                      ' growth rate
+    Public hyt As Integer                      ' crime modifier
+    Public hyu As Integer                      ' → Facility.PlotLevel
+    Public Column As Integer                   ' drawing position inside the section (4 = one plot)
+    Public Row As Integer
+End Class
+
+' The card of one section at the start (Data/draftcards.txt, keyed by ige).
+Public Class DraftCard
+    Public ige As Integer                      ' hex id
+    Public igf As Integer                      ' image number of the locked cell ("mp" & igf)
+    Public igg As Integer                      ' section
+End Class
+
+' A district plan (計画; Data/projects.txt, keyed by igh).
+Public Class Project
+    Public igh As Integer                      ' plan id
+    Public igi As String = ""                  ' name
+    Public igj As Integer                      ' materials cost
+    Public igk As Integer                      ' development turns
+    Public igl As Integer                      ' plan it follows (0 = none)
+End Class
+
+' Items needed to open a card (Data/unlocks.txt).
+Public Class Unlock
+    Public ign As Integer                      ' hex id
+    Public igo As Integer                      ' item id
+    Public igp As Integer                      ' count
+End Class

@@ -1,0 +1,48 @@
+' The column layouts of the list tables, declared by ColumnLayoutBuilder.BuildAllColumns at start and
+' looked up by name (Game.Columns = GameData2.qe).
+Public Class ColumnLayouts
+    Public Class Column
+        Public Title As String
+        Public Width As Integer
+        Public Align As StringAlignment
+        Public IsCheck As Boolean
+        Public Hidden As Boolean
+    End Class
+    Public Class Layout
+        Public Name As String
+        Public Columns As New List(Of Column)
+        ' The index of the column titled name, or -1.
+        Public Function IndexOf(ByVal name As String) As Integer
+            Return Columns.FindIndex(Function(c) c.Title = name)
+        End Function
+    End Class
+
+    Private ReadOnly layouts As New Dictionary(Of String, Layout)
+    Private current As Layout
+    Public CheckImage As Bitmap
+    Public CheckWidth As Integer
+
+    Public Sub SetCheckImage(ByVal image As Bitmap, ByVal width As Integer)
+        CheckImage = image
+        CheckWidth = width
+    End Sub
+    Public Sub BeginLayout(ByVal name As String)
+        current = New Layout With {.Name = name}
+        layouts(name) = current
+    End Sub
+    Public Sub AddCheckColumn()
+        current.Columns.Add(New Column With {.Title = "", .Width = CheckWidth, .Align = StringAlignment.Center, .IsCheck = True})
+    End Sub
+    Public Sub AddColumn(ByVal title As String, ByVal width As Integer, ByVal align As StringAlignment)
+        current.Columns.Add(New Column With {.Title = title, .Width = width, .Align = align})
+    End Sub
+    Public Sub AddHiddenColumn(ByVal title As String)
+        current.Columns.Add(New Column With {.Title = title, .Hidden = True})
+    End Sub
+    ' The layout declared under name, or Nothing.
+    Public Function aat(ByVal name As String) As Layout
+        Dim l As Layout = Nothing
+        layouts.TryGetValue(name, l)
+        Return l
+    End Function
+End Class

@@ -1,0 +1,7 @@
+Public Class ExchangePanel
+    Inherits ScreenBase
+
+    Public Sub New(ByVal canvas As PictureBox)
+        MyBase.New(canvas, "", "")
+    End Sub
+End Class

@@ -1,0 +1,7 @@
+Public Class InformationPanel
+    Inherits ScreenBase
+
+    Public Sub New(ByVal canvas As PictureBox)
+        MyBase.New(canvas, "", "")
+    End Sub
+End Class

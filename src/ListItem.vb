@@ -1,0 +1,71 @@
+' One row of a list: its cells in order (the first is the check state where the layout has a check column)
+' and a colour for each cell.
+Public Class ListItem
+    Private ReadOnly cells As New List(Of String)
+    Private ReadOnly colors As New List(Of String)
+    Private nextColor As String = ""
+    Public Checked As Boolean
+
+    Public Sub New(ByVal columns As Integer, ByVal flag As Boolean)
+        cells.Capacity = Math.Max(columns, 1)
+        Checked = flag
+    End Sub
+
+    ' hiu = x appends the next cell; hiu(i) = x sets cell i.
+    Public Property hiu(Optional ByVal index As Integer = -1) As String
+        Get
+            If index < 0 Then index = cells.Count - 1
+            Return If(index >= 0 AndAlso index < cells.Count, cells(index), "")
+        End Get
+        Set(ByVal v As String)
+            If index < 0 Then index = cells.Count
+            While cells.Count <= index
+                cells.Add("")
+                colors.Add(nextColor)
+            End While
+            cells(index) = v
+            colors(index) = nextColor
+            nextColor = ""
+        End Set
+    End Property
+    ' hiv = c colours the next cell appended; hiv(i) = c colours cell i.
+    Public Property hiv(Optional ByVal index As Integer = -1) As String
+        Get
+            Return If(index >= 0 AndAlso index < colors.Count, colors(index), nextColor)
+        End Get
+        Set(ByVal v As String)
+            If index < 0 OrElse index >= colors.Count Then
+                nextColor = v
+            Else
+                colors(index) = v
+            End If
+        End Set
+    End Property
+    Public Property Text As String
+        Get
+            Return hiu()
+        End Get
+        Set(ByVal v As String)
+            hiu() = v
+        End Set
+    End Property
+    Public Property Color As String
+        Get
+            Return hiv()
+        End Get
+        Set(ByVal v As String)
+            hiv() = v
+        End Set
+    End Property
+    Public Sub uy(ByVal index As Integer, ByVal v As Object)
+        hiu(index) = CStr(v)
+    End Sub
+    Public Function Value(ByVal index As Integer) As String
+        Return hiu(index)
+    End Function
+    Public ReadOnly Property Count As Integer
+        Get
+            Return cells.Count
+        End Get
+    End Property
+End Class

@@ -1,0 +1,3 @@
+' The stable: the carriage horses of the town.
+Public Class Stable
+End Class

@@ -1,0 +1,119 @@
+' Trade and stock: the goods the town holds, the item names (Data/items.txt) and the shelf slots of
+' the shops (shop, restaurant, bar plots). There are no trade routes yet, so their volume and upkeep are 0.
+Public Class TradeRoutes
+    Private ReadOnly items As Collection = Catalog.LoadTable(Of ItemInfo)("items", "ID")
+    Private stock As New Dictionary(Of Integer, Integer)          ' item id → count held
+    Private slots As New SortedDictionary(Of String, ShopEntry)   ' SlotKey(sec, plot, i) → shelf entry
+
+    Private Shared Function SlotKey(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer) As String
+        Return sec.ToString("00") & "," & plot.ToString("00") & "," & i.ToString("00")
+    End Function
+
+    ' Empties the stock and the shelves (new game).
+    Public Sub Initialize()
+        stock.Clear()
+        slots.Clear()
+    End Sub
+
+    ' The number of an item held.
+    Public Function elo(ByVal item As Integer) As Integer
+        If stock.ContainsKey(item) Then Return stock(item)
+        Return 0
+    End Function
+    ' The name of an item.
+    Public Function elp(ByVal item As Integer) As String
+        Return Catalog.Find(Of ItemInfo)(items, item).Name
+    End Function
+    ' Uses n of an item.
+    Public Sub eln(ByVal item As Integer, ByVal n As Integer)
+        stock(item) = elo(item) - n
+    End Sub
+
+    ' The number of shelf slots of a shop kind at a level.
+    Public Function ekv(ByVal kind As GameData.BuildingKind, ByVal level As Integer) As Integer
+        Select Case kind
+            Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
+                Return level + 1
+        End Select
+        Return 0
+    End Function
+    ' Creates shelf slot i of a plot (an empty one; a slot already there is kept).
+    Public Sub ekr(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer)
+        Dim key As String = SlotKey(sec, plot, i)
+        If Not slots.ContainsKey(key) Then slots.Add(key, New ShopEntry("僕は王国行政官"))
+    End Sub
+    ' Sets the number of shelf slots of a plot to n (0: removes them all).
+    Public Sub eku(ByVal sec As Integer, ByVal plot As Integer, Optional ByVal n As Integer = 0)
+        Dim prefix As String = SlotKey(sec, plot, 0).Substring(0, 6)
+        For Each key As String In slots.Keys.ToList()
+            If key.StartsWith(prefix) AndAlso CInt(key.Substring(6)) > n Then slots.Remove(key)
+        Next
+        For i As Integer = 1 To n
+            ekr(sec, plot, i)
+        Next
+    End Sub
+
+    ' Goods carried on the routes to (Inbound) or from (Outbound) a city.
+    Public Function GetVolume(ByVal cityId As Integer, ByVal side As GameData.RouteSide) As Integer
+        Return 0
+    End Function
+    ' The running cost of the routes.
+    Public Function Upkeep() As Integer
+        Return 0
+    End Function
+
+    ' "id,count:…/sec,plot,i,entry:…"
+    Public Function Serialize() As String
+        Dim s As New List(Of String)
+        For Each p As KeyValuePair(Of Integer, Integer) In stock
+            s.Add(p.Key & "," & p.Value)
+        Next
+        Dim t As New List(Of String)
+        For Each p As KeyValuePair(Of String, ShopEntry) In slots
+            t.Add(p.Key & "," & p.Value.Serialize())
+        Next
+        Return String.Join(":", s) & "/" & String.Join(":", t)
+    End Function
+    Public Sub Deserialize(ByVal data As String)
+        Initialize()
+        Dim parts() As String = data.Split("/"c)
+        If parts(0) <> "" Then
+            For Each e As String In parts(0).Split(":"c)
+                Dim v() As String = e.Split(","c)
+                stock(CInt(v(0))) = CInt(v(1))
+            Next
+        End If
+        If parts.Length > 1 AndAlso parts(1) <> "" Then
+            For Each e As String In parts(1).Split(":"c)
+                Dim v() As String = e.Split(New Char() {","c}, 4)
+                slots(SlotKey(CInt(v(0)), CInt(v(1)), CInt(v(2)))) = New ShopEntry("僕は王国行政官", v(3))
+            Next
+        End If
+    End Sub
+End Class
+
+' One item (Data/items.txt, keyed by ID).
+Public Class ItemInfo
+    Public ID As Integer
+    Public Name As String = ""
+End Class
+
+' One shelf slot of a shop: the item on it (0 = none) and its amount.
+Public Class ShopEntry
+    Private ReadOnly key As String
+    Public ItemId As Integer
+    Public Amount As Integer
+
+    Public Sub New(ByVal key As String)
+        Me.key = key
+    End Sub
+    Public Sub New(ByVal key As String, ByVal data As String)
+        Me.key = key
+        Dim v() As String = data.Split(","c)
+        ItemId = CInt(v(0))
+        Amount = CInt(v(1))
+    End Sub
+    Public Function Serialize() As String
+        Return ItemId & "," & Amount
+    End Function
+End Class

@@ -1,0 +1,9 @@
+Public Class TransportPanel
+    Inherits ListPanelBase
+
+    Public Sub New(ByVal canvas As PictureBox)
+        MyBase.New(canvas, "", "")
+    End Sub
+    Public Sub haj()
+    End Sub
+End Class

@@ -1,0 +1,275 @@
+' GameState (Game.Ledger) through the parts Game creates: save and load, turn processing, laws,
+' cities and the kingdom exchange; and the residents (Game.Populace).
+Public Class GameStateTests
+
+    ' A new game: one HQ and one house (10 places) in the town, so 10 residents.
+    Private Shared Sub NewGame(Optional ByVal seed As Integer = 1)
+        Game.Ledger.StartGame(seed)
+        Game.CityMap.StartNewGame()
+        Game.TradeRoutes.Initialize()
+        Game.Populace.Initialize()
+        Game.Land.Initialize()
+        Game.Staff.Initialize()
+    End Sub
+
+    Private Shared Function Cell(ByVal row As Object, ByVal i As Integer) As String
+        Return CType(row, ListItem).Value(i)
+    End Function
+
+    Private Shared Sub AdvanceTurns(ByVal n As Integer)
+        For i As Integer = 1 To n
+            Game.Ledger.AdvanceTurn(New Collection)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SerializeThenDeserialize_GivesBackTheSameState()
+        NewGame(42)
+        Game.Ledger.Ordinances = 2
+        Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
+        Game.Ledger.AddProject(2, GameData.ItemKind.None)
+        Game.Ledger.SetCounter(GameData.OptionKind.License)
+        Game.Ledger.TryUpgradeCity(1)
+        Game.Ledger.SetCityLevel(2, 30)
+        Game.Ledger.RecordStat(GameData.StatType.Food, 7)
+        Dim saved As String = Game.Ledger.Serialize()
+
+        Dim loaded As New GameState
+        loaded.Deserialize(saved)
+
+        Assert.Equal(saved, loaded.Serialize())
+        Assert.Equal(GameData.ItemKind.Patrol, CType(loaded.GetProjectLevel(1), GameData.ItemKind))
+        Assert.Equal(1, loaded(GameData.OptionKind.License))
+        Assert.Equal(30, loaded.GetCityCapacity(2))
+        Assert.Equal(7, loaded.GetStat(GameData.StatKind.Total)(GameData.StatType.Food))
+        Assert.Equal(42, loaded.Seed)
+    End Sub
+
+    <Fact>
+    Public Sub BuildReport_GivesTheSlotSummary()
+        NewGame()
+        Game.Ledger.StartTimer()
+
+        Dim fields() As String = Game.Ledger.BuildReport().Split("\"c)
+
+        Assert.Equal(14, fields.Length)
+        Assert.Equal({"0", "10", "0", "4", "3", "3", "5000"}, fields.Take(7).ToArray())
+        Assert.Equal("0:00:00", fields(10))
+        Assert.Equal("ieok", fields(13))
+        Assert.Equal("1年目春1turn", Game.Ledger.FormatTurnLabel(fields(0)))
+    End Sub
+
+    <Fact>
+    Public Sub PayUpkeep_PaysTheTurnAndAtSeasonEndTheSeasonCostAndAdvertises()
+        NewGame()
+        Dim perTurn As Integer = Game.Ledger.TotalUpkeep()
+        Game.Ledger.TryUpgradeCity(1)
+        Dim money As Integer = Game.Ledger.Money
+        Dim eve As New Collection
+
+        Game.Ledger.PayUpkeep(eve)
+
+        Assert.Equal(10 + 11, perTurn) ' 10 residents; HQ 10 and house 1
+        Assert.Equal(money - perTurn, Game.Ledger.Money)
+        Assert.InRange(Game.Ledger.GetCitySize(1), 5, 42)
+        Assert.Equal(1, CType(eve("advertise"), ReportLine).Value)
+
+        Game.Ledger.Turn = 11
+        Game.Ledger.PayUpkeep(New Collection)
+        Assert.Equal(money - perTurn * 2 - 100, Game.Ledger.Money) ' HQ level 1: 100 a season
+    End Sub
+
+    <Fact>
+    Public Sub FeedPopulation_EatsOrGoesHungry()
+        NewGame()
+        Dim eve As New Collection
+
+        Game.Ledger.FeedPopulation(eve)
+        Assert.Equal(50 - 10, Game.Ledger.Food)
+        Assert.Equal(0, Game.Ledger.Hunger)
+
+        Game.Ledger.Food = 5
+        Game.Ledger.FeedPopulation(eve)
+        Assert.Equal(0, Game.Ledger.Food)
+        Assert.Equal(1, Game.Ledger.Hunger)
+        Assert.True(eve.Contains("nofood"))
+    End Sub
+
+    <Fact>
+    Public Sub AdvanceTurn_CountsTurnsGivesPopulationBonusAndStartsSeasons()
+        NewGame()
+        Game.Ledger.AddWorkers(1)
+        Game.Ledger.SetCityLevel(2, 30)
+        Dim eve As New Collection
+
+        Game.Ledger.AdvanceTurn(eve)
+
+        Assert.Equal(1, Game.Ledger.Turn)
+        Assert.Equal(0, Game.Ledger.Workers)
+        Assert.Equal(2, Game.Ledger.Prestige) ' population 10 reached: one more order
+        Assert.Equal(1, Game.Ledger.Cursor)
+        Assert.Equal(1, CType(eve("popbonus"), ReportLine).Value)
+
+        AdvanceTurns(11)
+        Assert.Equal(2, Game.Ledger.CurrentSeason)
+        Assert.Equal(1, Game.Ledger.CurrentMonth)
+        Assert.Equal(0, Game.Ledger.GetCityIncome(2))
+        Assert.Equal(30, Game.Ledger.GetCityCapacity(2))
+        Assert.Equal(2, Game.Ledger.Prestige)
+    End Sub
+
+    <Fact>
+    Public Sub SeasonStart_FameGrowsWhenSalesAndTouristsMeetTheQuota()
+        NewGame()
+        Game.Ledger.GrowCity(1, 100)
+        Game.Ledger.SetCityLevel(1, 30) ' city 1: quota 22 sales, 8 tourists
+        Game.Ledger.SetCityCount(1, 10)
+
+        AdvanceTurns(12)
+
+        Assert.Equal(101, Game.Ledger.GetCitySize(1))
+    End Sub
+
+    <Fact>
+    Public Sub SeasonStart_FameShrinksWhenNeitherQuotaIsMet()
+        NewGame()
+        For id As Integer = 1 To 3
+            Game.Ledger.GrowCity(id, 200)
+        Next
+
+        AdvanceTurns(12)
+
+        ' fame 200: from 200\25 = 8 up to 3 + (200\25)*3 = 27 lost, plus the city's bonus
+        Dim lost As New List(Of Integer)
+        For id As Integer = 1 To 3
+            lost.Add(200 - Game.Ledger.GetCitySize(id))
+        Next
+        Assert.All(lost, Sub(n) Assert.InRange(n, 8, 27 + 2 + 4))
+        Assert.Contains(lost, Function(n) n > 11)
+    End Sub
+
+    <Fact>
+    Public Sub BuildEvents_BringsNewcomersFromFamousCitiesButNoneWhenHungry()
+        NewGame()
+        For id As Integer = 1 To 3
+            Game.Ledger.GrowCity(id, 999)
+        Next
+        Dice.Reseed(2, 1, 100, 5)
+
+        Dim incidents As Collection = Game.Ledger.BuildEvents()
+
+        Assert.NotEmpty(incidents.Cast(Of Incident)())
+        Assert.All(incidents.Cast(Of Incident)(), Sub(i) Assert.InRange(i.Kind, 1, 4))
+        Game.Ledger.Hunger = 1
+        Assert.Equal(0, Game.Ledger.BuildEvents().Count)
+    End Sub
+
+    <Fact>
+    Public Sub SpawnEncounters_SendsVisitorsFromKnownCities()
+        NewGame()
+        Game.Ledger.GrowCity(1, 999)
+        Dim encounters As New Collection
+        Dim popups As New Collection
+
+        Game.Ledger.SpawnEncounters(encounters, popups)
+
+        ' city 1 (population 200) sends 2 parties; cities 2 and 3 are far and unknown
+        Assert.Equal(2, encounters.Count)
+        Dim e As Encounter = CType(encounters(1), Encounter)
+        Assert.Equal(1, e.CityId)
+        Assert.InRange(e.Level, 2, 4)
+        Assert.Equal("リーベル", popups(1))
+    End Sub
+
+    <Fact>
+    Public Sub ResetLimits_ClearsTheAidCountersOnly()
+        NewGame()
+        Game.Ledger.Knowledge = 100
+        Game.Ledger.TryPurchase(GameData.OptionKind.FoodAid, 0)
+        Game.Ledger.TryPurchase(GameData.OptionKind.License, 0)
+
+        Game.Ledger.ResetLimits()
+
+        Assert.Equal(0, Game.Ledger(GameData.OptionKind.FoodAid))
+        Assert.Equal(1, Game.Ledger(GameData.OptionKind.License))
+    End Sub
+
+    <Fact>
+    Public Sub Laws_ListAddCostAndClear()
+        NewGame()
+        Game.Ledger.Ordinances = 1
+
+        Dim options As ArrayList = Game.Ledger.GetProjectOptions(New Integer() {GameData.ItemKind.TradeTax})
+        Dim ids As List(Of String) = options.Cast(Of Object)().Select(Function(r) Cell(r, 4)).ToList()
+        Assert.DoesNotContain("1", ids) ' 無料診断 needs a doctor
+        Assert.DoesNotContain("4", ids) ' already in use
+        Dim patrol As Object = options(ids.IndexOf("2"))
+        Assert.Equal("夜間巡回", Cell(patrol, 1))
+        Assert.Equal("10", Cell(patrol, 3)) ' one house ×10
+
+        Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
+        Assert.True(Game.Ledger.HasProject(GameData.ItemKind.Patrol))
+        Assert.Equal(GameData.ItemKind.Patrol, CType(Game.Ledger.GetProjectLevel(1), GameData.ItemKind))
+        Assert.Equal(10, Game.Ledger.ProjectUpkeepTotal())
+        Assert.StartsWith("費用　一般住宅地*10", Game.Ledger.GetProjectText(GameData.ItemKind.Patrol))
+
+        Game.Ledger.ClearProjects()
+        Assert.False(Game.Ledger.HasProject(GameData.ItemKind.Patrol))
+    End Sub
+
+    <Fact>
+    Public Sub Cities_AdvertiseWhenMoneyIsEnoughAndListTheCities()
+        NewGame()
+        Assert.Equal(3500, Game.Ledger.GetUpgradeCost(1))
+
+        Game.Ledger.TryUpgradeCity(1)
+        Game.Ledger.TryUpgradeCity(3) ' 35000: too dear now
+        Assert.Equal(1500, Game.Ledger.Money)
+        Assert.Equal({"2", "3"}, Game.Ledger.GetCityInfoList().Cast(Of Object)().Select(Function(r) Cell(r, 19)).ToArray())
+
+        Game.Ledger.SetCityCount(2, 6)
+        Dim rows As ArrayList = Game.Ledger.GetCityRows(2, 1, 1)
+        Dim row As ListItem = CType(rows(1), ListItem)
+        Assert.Equal({"1", "ヴァレン", "ff0000", "ff0000", "二級(2)", "6", "6"}, {row.Value(0), row.Value(1), row.hiv(3), row.hiv(6), row.Value(6), row.Value(16), row.Value(17)})
+    End Sub
+
+    <Fact>
+    Public Sub Exchange_PurchaseNeedsEnoughPoints()
+        NewGame()
+        Assert.Equal(18, Game.Ledger.GetAvailableOptions().Count)
+
+        Game.Ledger.TryPurchase(GameData.OptionKind.DecreeCard, 0)
+        Assert.Equal(1, Game.Ledger.Prestige)
+
+        Game.Ledger.Knowledge = 30
+        Game.Ledger.TryPurchase(GameData.OptionKind.DecreeCard, 0)
+        Assert.Equal(2, Game.Ledger.Prestige)
+        Assert.Equal(10, Game.Ledger.Knowledge)
+        Assert.Equal(1, Game.Ledger.Workers)
+        Dim decree As Object = Game.Ledger.GetAvailableOptions().Cast(Of Object)().First(Function(r) Cell(r, 3) = CStr(GameData.OptionKind.DecreeCard))
+        Assert.Equal({"命令書を1枚増加", "40"}, {Cell(decree, 1), Cell(decree, 2)})
+    End Sub
+
+    <Fact>
+    Public Sub Populace_HousesTheNewcomersWhereThereIsRoomAndSaves()
+        NewGame()
+        Dim house As Integer = Game.CityMap.GetFacilityAt(5, 2).hri
+        Dim newcomers As New Collection
+        For i As Integer = 1 To 3
+            newcomers.Add(New Incident("僕は王国行政官") With {.Kind = GameData.CitySide.Merchant})
+        Next
+
+        Game.Populace.ProcessTurn(newcomers, New Collection)
+        Assert.Equal(10, Game.Populace.Residents(house)) ' full
+
+        Game.Populace.Evict(house)
+        Game.Populace.ProcessTurn(newcomers, New Collection)
+        Assert.Equal(3, Game.Populace.Total())
+        Assert.Equal(3, Game.Populace.ClassCount(GameData.CitySide.Merchant))
+
+        Dim saved As String = Game.Populace.Serialize()
+        Game.Populace.Initialize()
+        Game.Populace.Deserialize(saved)
+        Assert.Equal(3, Game.Populace.Residents(house))
+    End Sub
+End Class

@@ -1,0 +1,2 @@
+' The game's parts live in one global module, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
