@@ -2535,4 +2535,42 @@ Jump:
     Public Function MaxMaterialStock() As Integer
         Return GetMaxLevel(GameData.BuildingKind.hq) * 500
     End Function
+    '================================================================================
+    '　説　明：ホットキーで移る番地を探す(前回の番地の次から、一巡する)
+    '--------------------------------------------------------------------------------
+    Public Property CurrentSection As Integer = 5
+    Private nextCursor As Integer = 0
+
+    Private Function FindNext(ByRef sec As Integer, ByRef plot As Integer, ByVal match As Func(Of Facility, Boolean)) As Boolean
+        For n As Integer = 1 To facilityList.Count
+            Dim f As Facility = facilityList((nextCursor + n - 1) Mod facilityList.Count + 1)
+            If match(f) Then
+                nextCursor = (nextCursor + n) Mod facilityList.Count
+                sec = f.hrj
+                plot = f.hrk
+                CurrentSection = sec
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+    ' An empty plot ready for a building.
+    Public Function NextBuildable(ByRef sec As Integer, ByRef plot As Integer) As Boolean
+        Return FindNext(sec, plot, Function(f) f.hrl = 0 AndAlso f.hrr = 0)
+    End Function
+    ' A damaged building.
+    Public Function NextDamaged(ByRef sec As Integer, ByRef plot As Integer) As Boolean
+        Return FindNext(sec, plot, Function(f) f.hrl > 0 AndAlso f.hro > 0)
+    End Function
+    ' A finished building with staff places that nobody works in.
+    Public Function NextIdle(ByRef sec As Integer, ByRef plot As Integer) As Boolean
+        Return FindNext(sec, plot, Function(f) f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.qj.bsj(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.qj.bsj(f.hrl).hzi > 0 AndAlso Game.Residents.ejf(f.hri) = 0)
+    End Function
+    ' Some building can be renovated (改修) now.
+    Public Function HasNewPolicy() As Boolean
+        For Each f As Facility In facilityList
+            If f.hrl > 0 AndAlso f.hrq = 0 AndAlso CanUpgradeFacility(f) Then Return True
+        Next
+        Return False
+    End Function
 End Class

@@ -113,6 +113,13 @@ Public Class Building
     Public hzi As Integer                      ' staff/resident capacity
     Public hzj As Integer                      ' level
     Public ActionBonus As Integer              ' crime modifier
+
+    ' What a shop of this building does with its shelf (a GameEnums.ShopMode: its kind).
+    Public ReadOnly Property Category As Integer
+        Get
+            Return hzg
+        End Get
+    End Property
 End Class
 
 ' Rules of one building kind (Data/buildingtypes.txt, keyed by hzp).

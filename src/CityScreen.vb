@@ -142,7 +142,7 @@ Public Class CityScreen
                 Call _section_Pos(i, posX, posY)
                 Dim hex_point As Point() = Me.SectionPosToLinePoint(posX, posY)
 
-                If Game.CityMap.IsOpen(i) = False AndAlso i > 9 AndAlso Game.CityMap.IsOpen(i - 9) Then
+                If Game.CityMap.IsCardActive(i) = False AndAlso i > 9 AndAlso Game.CityMap.IsCardActive(i - 9) Then
                     g.DrawImage(Game.Images.GetImage("塔"), hex_point(0).X - 20, hex_point(0).Y - 68, New Rectangle(0, 0, 40, 80), GraphicsUnit.Pixel)
                 End If
 
@@ -152,15 +152,15 @@ Public Class CityScreen
                     Dim col As Boolean = False
                     Dim row As Boolean = False
 
-                    If Game.CityMap.IsOpen(i) Then
+                    If Game.CityMap.IsCardActive(i) Then
                         col = True
                         row = True
                     Else
-                        If Game.CityMap.IsOpen(i - 5) Then
+                        If Game.CityMap.IsCardActive(i - 5) Then
                             col = True
                         End If
 
-                        If Game.CityMap.IsOpen(i - 4) Then
+                        If Game.CityMap.IsCardActive(i - 4) Then
                             row = True
                         End If
                     End If
@@ -178,24 +178,24 @@ Public Class CityScreen
                     End If
                 End If
 
-                If Game.CityMap.IsOpen(i) = False Then
+                If Game.CityMap.IsCardActive(i) = False Then
                     'ブロック壁を表示させる
-                    g.DrawImage(Game.Images.GetImage("mp" & Game.CityMap.LockImage(i)), posX - 320 - 20, posY - 160 - 20, New Rectangle(0, 0, 660, 340), GraphicsUnit.Pixel)
+                    g.DrawImage(Game.Images.GetImage("mp" & Game.CityMap.GetProjectLevel(i)), posX - 320 - 20, posY - 160 - 20, New Rectangle(0, 0, 660, 340), GraphicsUnit.Pixel)
                 Else
                     '地区を表示
                     g.DrawImage(Game.Images.GetImage("地区"), posX - 320, posY - 160, New Rectangle(0, 0, 640, 320), GraphicsUnit.Pixel)
                 End If
 
-                If Game.CityMap.IsOpen(i) Then
+                If Game.CityMap.IsCardActive(i) Then
                     'ブロックを作る＝＝＝＝＝＝＝＝
                     '地区番号を取得
-                    Dim eaiNum As Integer = Game.CityMap.SectionAt(i)
-                    Dim fwNum As Integer = Game.CityMap.DistrictOf(eaiNum)
+                    Dim eaiNum As Integer = Game.CityMap.GetCardSlot(i)
+                    Dim fwNum As Integer = Game.CityMap.GetDistrictOf(eaiNum)
 
                     If fwNum > 0 Then
-                        For iBlockNo As Integer = 1 To Game.CityMap.BlockCount(fwNum)
-                            Dim blockValue As Facility = Game.CityMap.BlockAt(eaiNum, iBlockNo)
-                            Dim factoryValue As UpgradeRule = Game.CityMap.Layout(fwNum, blockValue.Slot)
+                        For iBlockNo As Integer = 1 To Game.CityMap.CountDistrictPlots(fwNum)
+                            Dim blockValue As Facility = Game.CityMap.GetFacilityAt(eaiNum, iBlockNo)
+                            Dim factoryValue As UpgradeRule = Game.CityMap.FindUpgradeRule(fwNum, blockValue.hrk)
 
                             Dim newPosX As Integer = 240 + 20 * factoryValue.Column - factoryValue.Row * 20 + posX - 320
                             Dim newPosY As Integer = (factoryValue.Column * 10) + (factoryValue.Row * 10) + posY - 160
@@ -213,13 +213,13 @@ Public Class CityScreen
                             Call Color.FromArgb(255, 255, 255, 255)
                             g.DrawPolygon(Pens.White, block_Point)
 
-                            If blockValue.BuildingId > 0 Then
+                            If blockValue.hrl > 0 Then
 
                                 newPosY = newPosY - 160
 
-                                Dim factoryType As Building = Game.Catalog.GetBuilding(blockValue.BuildingId)
+                                Dim factoryType As Building = Game.Catalog.bsj(blockValue.hrl)
 
-                                g.DrawImage(Game.Images.GetImage(factoryType.Kind & "_" & blockValue.Level), _
+                                g.DrawImage(Game.Images.GetImage(factoryType.hzg & "_" & blockValue.hrn), _
                                             newPosX, _
                                             newPosY, _
                                             New Rectangle(0, 0, 160, 240), _
@@ -249,8 +249,8 @@ Public Class CityScreen
 
             Dice.FillPanel(Dialoggrafic, New Point(0, Disp.Height - DIALOG_HEIGHT), New Size(DIALOG_WIDTH, DIALOG_HEIGHT), Color.Black, 50)
 
-            Dim preBlock As Facility = Game.CityMap.GetBlock(iSelectedSectionNumber, iSelectedBlockNum)
-            Dim preFactory As District = Game.Catalog.GetDistrict(iSelectedSectionNumber)
+            Dim preBlock As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
+            Dim preFactory As District = Game.Catalog.brz(iSelectedSectionNumber)
 
             Dim _temp As Collection = New Collection
 
@@ -264,40 +264,40 @@ Public Class CityScreen
             Dim salesText As String = ""
             Dim OperCost As String = ""
 
-            Call Notifier.AddLine(_temp, preFactory.Name & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
+            Call Notifier.AddLine(_temp, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
 
-            If preBlock.BuildingId > 0 Then
-                Dim ifw As Building = Game.Catalog.GetBuilding(preBlock.BuildingId)
-                Dim itg As BuildingType = Game.Catalog.GetBuildingType(ifw.Kind)
+            If preBlock.hrl > 0 Then
+                Dim ifw As Building = Game.Catalog.bsj(preBlock.hrl)
+                Dim itg As BuildingType = Game.Catalog.bsk(ifw.hzg)
 
-                If itg.Category = GameEnums.BuildingCategory.Unique Then
-                    tyoum = itg.Name
+                If itg.hzr = GameEnums.BuildingCategory.Unique Then
+                    tyoum = Game.qi.bcx(itg.hzp)
                 Else
-                    tyoum = itg.Name
+                    tyoum = Game.qi.bcx(itg.hzp)
                 End If
 
-                Dim lv As Integer = preBlock.Level
-                If preBlock.BuildTurns > 0 Then
+                Dim lv As Integer = preBlock.hrn
+                If preBlock.hrq > 0 Then
                     lv = lv - 1
                 End If
 
                 tyoum = tyoum
-                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.MaxLevel(preBlock.Section, preBlock.Slot)
+                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
 
-                If preBlock.BuildTurns > 0 AndAlso preBlock.Level = 1 Then
-                    stateCenterText = stateCenterText & " 建設中" & preBlock.BuildTurns & "Turn"
-                ElseIf preBlock.BuildTurns > 0 AndAlso preBlock.Level > 1 Then
-                    stateCenterText = stateCenterText & " 改修中" & preBlock.BuildTurns & "Turn"
+                If preBlock.hrq > 0 AndAlso preBlock.hrn = 1 Then
+                    stateCenterText = stateCenterText & " 建設中" & preBlock.hrq & "Turn"
+                ElseIf preBlock.hrq > 0 AndAlso preBlock.hrn > 1 Then
+                    stateCenterText = stateCenterText & " 改修中" & preBlock.hrq & "Turn"
                 End If
 
                 '-------------------------------------------
                 '領域研究値
-                If itg.HasExp Then
+                If itg.hzt Then
 
                     tyoum = tyoum
-                    reflevel = "経験値 " & preBlock.Exp & "/" & Game.CityMap.NextExp(CType(itg.Category, GameEnums.BuildingCategory), preBlock.Level)
+                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(CType(itg.hzr, GameEnums.BuildingCategory), preBlock.hrn)
 
-                    Dim grouth As Integer = Game.CityMap.GrowthRate(preBlock.Section, preBlock.Slot)
+                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
 
                     reflevel = reflevel & "(成長率" & grouth & ")"
 
@@ -307,25 +307,25 @@ Public Class CityScreen
                 '-------------------------------------
                 '売上
 
-                Select Case itg.Category
+                Select Case itg.hzr
 
                     Case GameEnums.BuildingCategory.Shop, GameEnums.BuildingCategory.Tavern
-                        sellCentertext = "客" & preBlock.Guests & "人"
+                        sellCentertext = "客" & preBlock.hrt & "人"
                     Case GameEnums.BuildingCategory.Inn
-                        sellCentertext = "宿泊客" & preBlock.Guests & "/" & Game.CityMap.GuestCapacity(ifw.Kind, lv) & "人"
+                        sellCentertext = "宿泊客" & preBlock.hrt & "/" & Game.CityMap.GetTourismValue(ifw.hzg, lv) & "人"
                 End Select
 
 
-                If ifw.Staff > 0 AndAlso lv > 0 Then
-                    Dim blockInfomation As Building = Game.CityMap.Spec(ifw.Kind, lv)
-                    If ifw.Kind = GameEnums.ShopMode.Inn OrElse ifw.Kind = GameEnums.ShopMode.Lodge Then
-                        refpop = "居住者 " & Game.Population.Residents(preBlock.Id) & " / " & blockInfomation.Staff & "人"
+                If ifw.hzi > 0 AndAlso lv > 0 Then
+                    Dim blockInfomation As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
+                    If ifw.hzg = GameEnums.ShopMode.Inn OrElse ifw.hzg = GameEnums.ShopMode.Lodge Then
+                        refpop = "居住者 " & Game.Population.Residents(preBlock.hri) & " / " & blockInfomation.hzi & "人"
                     Else
-                        refpop = "労働者 " & Game.Population.Workers(preBlock.Id) & " / " & blockInfomation.Staff & "人"
+                        refpop = "労働者 " & Game.Population.Workers(preBlock.hri) & " / " & blockInfomation.hzi & "人"
                     End If
                 End If
 
-                Dim blockPlusPrice As Integer = Game.CityMap.TourismValue(ifw.Kind, lv)
+                Dim blockPlusPrice As Integer = Game.CityMap.GetBuildingScore(ifw.hzg, lv)
                 If blockPlusPrice > 0 Then
                     refInvest = "観光値" & blockPlusPrice
                 End If
@@ -333,7 +333,7 @@ Public Class CityScreen
                 Dim slotWidth As Integer = 220
                 Dim py As Integer = 240
                 If lv > 0 Then
-                    Select Case ifw.Kind
+                    Select Case ifw.hzg
                         Case GameEnums.ShopMode.GeneralStore, GameEnums.ShopMode.Workshop, GameEnums.ShopMode.Wholesaler
                             For iCount As Integer = 1 To 1 + (lv - 1) \ 2
                                 Call Dice.FillPanel(Dialoggrafic, _
@@ -345,48 +345,48 @@ Public Class CityScreen
 
                     Dim objPosX As Integer = 0
                     Dim objPosY As Integer = 0
-                    Select Case ifw.Kind
+                    Select Case ifw.hzg
                         Case GameEnums.ShopMode.GeneralStore, GameEnums.ShopMode.Workshop, GameEnums.ShopMode.Wholesaler
 
-                            salesText = "売上" & preBlock.Sales
+                            salesText = "売上" & preBlock.hru
 
 
                             Dim total As Integer = 0
-                            For objNum As Integer = 1 To Game.TradeRoutes.SlotCount(ifw.Kind, lv)
+                            For objNum As Integer = 1 To Game.TradeRoutes.ekv(ifw.hzg, lv)
 
 
                                 objPosX = 240 + ((objNum - 1) \ 4) * slotWidth
                                 objPosY = 720 - py + ((objNum - 1) Mod 4) * 60
                                 Call Dialoggrafic.DrawImage(Game.Images.GetImage("枠船アイテム"), objPosX, objPosY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                                Dim objPosSale As ShopEntry = Game.TradeRoutes.Slot(preBlock.Section, preBlock.Slot, objNum)
-                                If objPosSale.ItemId > 0 Then
+                                Dim objPosSale As ShopEntry = Game.TradeRoutes.GetShopEntry(preBlock.hrj, preBlock.hrk, objNum)
+                                If objPosSale.Number > 0 Then
 
                                     Call Dialoggrafic.DrawImage( _
-                                        Game.Images.GetImage("t" & objPosSale.ItemId.ToString("000")), objPosX + 3, objPosY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                                        Game.Images.GetImage("t" & objPosSale.Number.ToString("000")), objPosX + 3, objPosY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
-                                    Dim tr As ItemInfo = Game.Catalog.GetItem(objPosSale.ItemId)
+                                    Dim tr As ItemInfo = Game.Catalog.GetItem(objPosSale.Number)
                                     Dim wareCenterText As String = tr.Name
-                                    Dim itemCount As Integer = objPosSale.Stock
+                                    Dim itemCount As Integer = objPosSale.Value
 
-                                    If ifw.Kind = GameEnums.ShopMode.Wholesaler Then
-                                        wareCenterText = Game.TradeRoutes.CustomerLabel(tr.Name, CType(tr.CustomerType, GameEnums.CustomerType)) _
-                                                        & "/仕入値" & Game.TradeRoutes.Price(tr.Code, True)
+                                    If ifw.hzg = GameEnums.ShopMode.Wholesaler Then
+                                        wareCenterText = Game.TradeRoutes.CustomerLabel(tr.Name, CType(tr.CharaType, GameEnums.CustomerType)) _
+                                                        & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
-                                        itemCount = Game.TradeRoutes.Demand(CType(tr.CustomerType, GameEnums.CustomerType))
+                                        itemCount = Game.TradeRoutes.GetCustomerCount(CType(tr.CharaType, GameEnums.CustomerType))
 
-                                        total = total + Game.TradeRoutes.Price(tr.Code, True)
+                                        total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
-                                    ElseIf ifw.Kind = GameEnums.ShopMode.Workshop Then
-                                        itemCount = tr.MaterialAmount
-                                        wareCenterText = wareCenterText & "/原料費 " & Game.TradeRoutes.MaterialCost(tr.Code)
-                                        total = total + Game.TradeRoutes.MaterialCost(tr.Code)
+                                    ElseIf ifw.hzg = GameEnums.ShopMode.Workshop Then
+                                        itemCount = tr.CharaNumber
+                                        wareCenterText = wareCenterText & "/原料費 " & Game.TradeRoutes.GetItemReqValue(tr.ID)
+                                        total = total + Game.TradeRoutes.GetItemReqValue(tr.ID)
 
-                                    ElseIf ifw.Kind = GameEnums.ShopMode.GeneralStore Then
-                                        wareCenterText = wareCenterText & "/仕入値" & Game.TradeRoutes.Price(tr.Code, True)
+                                    ElseIf ifw.hzg = GameEnums.ShopMode.GeneralStore Then
+                                        wareCenterText = wareCenterText & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
                                         If tr.IsBulk = False Then
-                                            total = total + Game.TradeRoutes.Price(tr.Code, True) * objPosSale.Sold
+                                            total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True) * objPosSale.Sold
                                         Else
-                                            total = total + Game.TradeRoutes.Price(tr.Code, True) * objPosSale.Stock
+                                            total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True) * objPosSale.Value
                                         End If
                                     End If
 
@@ -399,41 +399,41 @@ Public Class CityScreen
                                 End If
                             Next
 
-                            If ifw.Kind = GameEnums.ShopMode.Workshop Then
+                            If ifw.hzg = GameEnums.ShopMode.Workshop Then
                                 salesText = salesText & "/原料費" & total
                             Else
                                 salesText = salesText & "/仕入値" & total
                             End If
 
                     End Select
-                    If itg.Category = GameEnums.BuildingCategory.Tavern OrElse itg.Category = GameEnums.BuildingCategory.Inn Then
-                        salesText = "売上" & preBlock.Sales
+                    If itg.hzr = GameEnums.BuildingCategory.Tavern OrElse itg.hzr = GameEnums.BuildingCategory.Inn Then
+                        salesText = "売上" & preBlock.hru
                     End If
                 End If
 
                 If lv > 0 Then
-                    Dim rt As Building = Game.CityMap.Spec(ifw.Kind, lv)
-                    OperCost = "維持費" & rt.Upkeep
+                    Dim rt As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
+                    OperCost = "維持費" & rt.hze
                 End If
 
             Else
 
-                If preBlock.DevelopTurns > 0 Then
-                    tyoum = "造成中 あと" & preBlock.DevelopTurns & "turn"
-                    stateCenterText = "最大Lv" & Game.CityMap.MaxLevel(preBlock.Section, preBlock.Slot)
+                If preBlock.hrr > 0 Then
+                    tyoum = "造成中 あと" & preBlock.hrr & "turn"
+                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
                 Else
-                    stateCenterText = "最大Lv" & Game.CityMap.MaxLevel(preBlock.Section, preBlock.Slot)
+                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
 
-                    Dim grouth As Integer = Game.CityMap.GrowthRate(preBlock.Section, preBlock.Slot)
+                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
 
                     reflevel = reflevel & "成長率" & grouth & ""
                 End If
             End If
 
-            tyoum = tyoum & "(" & Game.ItemNames.TerrainName(Game.CityMap.Terrain(preBlock.Section)) & ")"
+            tyoum = tyoum & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.hrj)) & ")"
 
             Call Notifier.AddLine(_temp, tyoum, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            Call Notifier.AddLine(_temp, "犯罪発生率" & preBlock.CrimeRate, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            Call Notifier.AddLine(_temp, "犯罪発生率" & preBlock.hrs, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If stateCenterText <> "" Then Call Notifier.AddLine(_temp, stateCenterText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If reflevel <> "" Then Call Notifier.AddLine(_temp, reflevel, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If sellCentertext <> "" Then Call Notifier.AddLine(_temp, sellCentertext, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
@@ -492,15 +492,15 @@ Public Class CityScreen
     Private fMouseDownDispBgmCursol As Point = New Point(0, 0)
 
     Public Sub StartGame()
-        Game.Ledger.SetSeed(Dice.Roll(1, 1000000))
+        Game.Ledger.Seed = Dice.Roll(1, 1000000)
 
-        Game.Units.Initialize()
+        Game.Units.ImportAllies()
 
-        Game.City.Initialize(Game.Ledger.Seed)
+        Game.Ledger.StartGame(Game.Ledger.Seed)
 
         Game.TradeRoutes.Initialize()
 
-        Game.CityMap.Initialize()
+        Game.CityMap.StartNewGame()
 
         Game.Population.Initialize()
 
@@ -697,14 +697,14 @@ Public Class CityScreen
     Private Sub DisplayMouseUnion(ByVal iSectionLockNo As Integer, ByVal iSeclarocId As Integer)
         Call DispZoneStart()
 
-        Dim workshopList As Collection = Game.CityMap.Commands(iSectionLockNo, iSeclarocId)
+        Dim workshopList As Collection = Game.CityMap.GetAvailableActions(iSectionLockNo, iSeclarocId)
 
         If workshopList.Count <= 0 Then Exit Sub
 
         If SceneEscape = True Then Exit Sub
 
-        Dim bayori_row As Integer = Game.CityMap.DistrictOf(iSectionLockNo)
-        Dim bayori_col As Integer = Game.CityMap.HexIndex(iSectionLockNo)
+        Dim bayori_row As Integer = Game.CityMap.GetDistrictOf(iSectionLockNo)
+        Dim bayori_col As Integer = Game.CityMap.GetCardId(iSectionLockNo)
 
         Dim positionx As Integer = 0
         Dim positiony As Integer = 0
@@ -715,7 +715,7 @@ Public Class CityScreen
 
             Dim databox As ListItem = workshopList.Item(scf + 1)
             areaLockNo(scf) = databox.Value(1)
-            Dim obacPos As UpgradeRule = Game.CityMap.Layout(bayori_row, iSeclarocId)
+            Dim obacPos As UpgradeRule = Game.CityMap.FindUpgradeRule(bayori_row, iSeclarocId)
 
             Dim octable1Poscsuu_0 As Integer = 240 + (20 * obacPos.Column) - (obacPos.Row * 20) + positionx - 320 - Me.iDisplayPosX + 25 + (scf * 40)
             Dim octable1Poscsuu_1 As Integer = ((obacPos.Column * 10) + (obacPos.Row * 10)) + positiony - 160 - Me.iDisplayPosY + 45
@@ -771,7 +771,7 @@ Public Class CityScreen
 
                             Dim controlbgmSectionNum As Integer = 0
                             Dim controlbgmBlockNum As Integer = 0
-                            controlbgmSectionNum = Game.Units.NextVacant(controlbgmBlockNum)
+                            controlbgmSectionNum = Game.Units.ChooseFormation(controlbgmBlockNum)
 
                             If controlbgmSectionNum <= 0 Then Exit Sub
 
@@ -780,7 +780,7 @@ Public Class CityScreen
                             Dim controlbgmSectionNum As Integer = 0
                             Dim controlbgmBlockNum As Integer = 0
 
-                            If Game.City.NextBuildable(controlbgmSectionNum, controlbgmBlockNum) = False Then
+                            If Game.CityMap.NextBuildable(controlbgmSectionNum, controlbgmBlockNum) = False Then
                                 Exit Sub
                             End If
                             '移動した数値を返す
@@ -788,7 +788,7 @@ Public Class CityScreen
                         Case Keys.J
                             Dim controlbgmSectionNum As Integer = 0
                             Dim controlbgmBlockNum As Integer = 0
-                            If Game.City.NextDamaged(controlbgmSectionNum, controlbgmBlockNum) = False Then
+                            If Game.CityMap.NextDamaged(controlbgmSectionNum, controlbgmBlockNum) = False Then
                                 Exit Sub
                             End If
                             '移動した数値を返す
@@ -796,7 +796,7 @@ Public Class CityScreen
                         Case Keys.H
                             Dim controlbgmSectionNum As Integer = 0
                             Dim controlbgmBlockNum As Integer = 0
-                            If Game.City.NextIdle(controlbgmSectionNum, controlbgmBlockNum) = False Then
+                            If Game.CityMap.NextIdle(controlbgmSectionNum, controlbgmBlockNum) = False Then
                                 Exit Sub
                             End If
                             '移動した数値を返す
@@ -922,7 +922,7 @@ Public Class CityScreen
                 Call DispZoneStart()
             End If
 
-            Dim sectionID As Integer = Game.CityMap.DistrictOf(iSelectedSectionNumber)
+            Dim sectionID As Integer = Game.CityMap.GetDistrictOf(iSelectedSectionNumber)
             If sectionID > 0 Then
 
                 Dim lockArray As Bitmap = Game.Images.GetImage("masksection" & sectionID)
@@ -985,12 +985,12 @@ Public Class CityScreen
 
                 Dim AlertMessage As String = ""
                 If Game.Settings("alertmoney") = "0" Then
-                    If Not Game.Ledger.HasEnoughMoney() Then
+                    If Not Game.Ledger.CanAffordUpkeep() Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "お金が足りません")
                     End If
                 End If
                 If Game.Settings("alertorder") = "0" Then
-                    If Game.Ledger.HasOrders() = True Then
+                    If Game.Ledger.CanHireWorker() = True Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "仕入物があります")
                     End If
                 End If
@@ -1005,17 +1005,17 @@ Public Class CityScreen
                     End If
                 End If
                 If Game.Settings("alertunit") = "0" Then
-                    If Game.Units.IdleCount() > 0 Then
+                    If Game.Units.CountAvailableUnits() > 0 Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "雇用原石があります")
                     End If
                 End If
                 If Game.Settings("alertimprovement") = "0" Then
-                    If Game.City.HasNewPolicy() Then
+                    If Game.CityMap.HasNewPolicy() Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "策定可能な政策があります")
                     End If
                 End If
                 If Game.Settings("alertfood") = "0" Then
-                    If Game.City.Food < Game.Population.FoodNeeded() Then
+                    If Game.Ledger.Food < Game.Population.FoodNeeded() Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "食料がありません")
                     End If
                 End If
@@ -1032,7 +1032,7 @@ Public Class CityScreen
 
                 '------------------------------
             Case GameEnums.MenuCommand.Exchange
-                If Game.Ledger.HasOrders() Then
+                If Game.Ledger.CanHireWorker() Then
                     Call fExchange.Open()
                 Else
                     Call dlg("", False, 0)
@@ -1139,7 +1139,7 @@ Public Class CityScreen
 
         Dim cancelFalg As Boolean = False
 
-        Dim stateCenterText As String = Game.CityMap.CheckCommand(cp, iSelectedSectionNumber, iSelectedBlockNum)
+        Dim stateCenterText As String = Game.CityMap.GetActionMessage(cp, iSelectedSectionNumber, iSelectedBlockNum)
 
         ' コマンドの内容を見定める
 
@@ -1154,12 +1154,12 @@ Public Class CityScreen
 
                 Case GameEnums.BlockAction.Demolish
 
-                    Dim fbgInt As Facility = Game.CityMap.GetBlock(iSelectedSectionNumber, iSelectedBlockNum)
+                    Dim fbgInt As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
                     Dim comand As String
 
-                    comand = Game.CityMap.BuildingName(fbgInt.BuildingId) & " Lv" & fbgInt.Level & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
+                    comand = Game.CityMap.GetBuildingName(fbgInt.hrl) & " Lv" & fbgInt.hrn & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
                     If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
-                        Call Game.CityMap.Demolish(iSelectedSectionNumber, iSelectedBlockNum, False)
+                        Call Game.CityMap.DemolishFacility(iSelectedSectionNumber, iSelectedBlockNum, False)
 
                         Call Disp_BgmSectionCreate()
                         Call ReturnToCity()
@@ -1169,10 +1169,10 @@ Public Class CityScreen
 
                 Case GameEnums.BlockAction.Develop
                     '造成中　ブロック作成
-                    Dim comand As String = Game.CityMap.DevelopPrompt(iSelectedSectionNumber, iSelectedBlockNum)
+                    Dim comand As String = Game.CityMap.BuildUpgradeMessage(iSelectedSectionNumber, iSelectedBlockNum)
 
                     If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
-                        Call Game.CityMap.Develop(iSelectedSectionNumber, iSelectedBlockNum)
+                        Call Game.CityMap.UpgradeFacilityLevel(iSelectedSectionNumber, iSelectedBlockNum)
 
                         Call Game.Sound.Play("建設")
                         Call Disp_BgmSectionCreate()
@@ -1182,15 +1182,15 @@ Public Class CityScreen
                     End If
 
                 Case GameEnums.BlockAction.Repair
-                    Dim fbgInt As Facility = Game.CityMap.GetBlock(iSelectedSectionNumber, iSelectedBlockNum)
+                    Dim fbgInt As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
                     Dim _big As Integer = 0
                     Dim _small As Integer = 0
-                    Call Game.CityMap.RepairCost(fbgInt, _big, _small)
+                    Call Game.CityMap.GetRepairCost(fbgInt, _big, _small)
 
                     Dim comand As String = "お金" & _small & "と資源" & _big & "を消費して修理しますか?" & vbCrLf & "実行には命令書を一枚消費します"
 
                     If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
-                        Call Game.CityMap.Repair(iSelectedSectionNumber, iSelectedBlockNum)
+                        Call Game.CityMap.RepairFacility(iSelectedSectionNumber, iSelectedBlockNum)
                         Call ReturnToCity()
                     Else
                         cancelFalg = True
@@ -1221,7 +1221,7 @@ Public Class CityScreen
 
 
         If Section_Id = 0 Then
-            Call fArea.Open(Game.City.CurrentSection, BlockNumber)
+            Call fArea.Open(Game.CityMap.CurrentSection, BlockNumber)
         Else
             Call fArea.Open(Section_Id, BlockNumber)
         End If

@@ -66,7 +66,7 @@ Public Class DisposalPanel
 	End Sub
 
 	Private Sub OnDispose() Handles Me.hyk
-		If Not GameData2.Ledger.esp() Then
+		If Not GameData2.Ledger.CanHireWorker() Then
 			dxa("命令書が足りません", False, "はい", False)
 			Exit Sub
 		End If
@@ -92,8 +92,8 @@ Public Class DisposalPanel
 
 		dxa(str, False, "はい", False)
 
-		GameData2.Ledger.epm(cash)
-		GameData2.Ledger.eqa(1)
+		GameData2.Ledger.AddMoney(cash)
+		GameData2.Ledger.AddWorkers(1)
 
 		ResetScreen()
 

@@ -392,6 +392,9 @@ Public Class GameData
         Wholesaler = BuildingKind.bar
         Inn = BuildingKind.hotel
         Lodge = BuildingKind.lodge
+        店の状態_仕入 = GeneralStore
+        店の状態_原料 = Workshop
+        店の状態_売却 = Wholesaler
     End Enum
 
 End Class

@@ -66,7 +66,14 @@ Public Class ImageStore
         Dim shade As Integer = If(hover, 80, 0)
         Dim color As Color = Color.FromArgb(Math.Min(255, 60 + (hash And &H7F) + shade), Math.Min(255, 60 + ((hash >> 8) And &H7F) + shade), Math.Min(255, 60 + ((hash >> 16) And &H7F) + shade))
         Using g As Graphics = Graphics.FromImage(bmp)
-            g.Clear(color)
+            If w = 2 * h - 20 OrElse w = 2 * h Then
+                ' a map tile: a diamond
+                Using b As New SolidBrush(color)
+                    g.FillPolygon(b, New Point() {New Point(w \ 2, 0), New Point(0, h \ 2), New Point(w \ 2, h), New Point(w, h \ 2)})
+                End Using
+            Else
+                g.Clear(color)
+            End If
         End Using
         Return bmp
     End Function

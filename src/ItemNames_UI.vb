@@ -12,4 +12,18 @@ Partial Public Class ItemNames
     Public Function TerrainName(ByVal zoning As Integer) As String
         Return bdn(zoning)
     End Function
+    Public Function GetModeName(ByVal mode As GameEnums.ShopMode) As String
+        Select Case mode
+            Case GameEnums.ShopMode.店の状態_仕入
+                Return "商店の陳列"
+            Case GameEnums.ShopMode.店の状態_原料
+                Return "食堂の献立"
+            Case GameEnums.ShopMode.店の状態_売却
+                Return "酒場の品書き"
+        End Select
+        Return ""
+    End Function
+    Public Function GetCustomerTypeName(ByVal type As GameEnums.CustomerType) As String
+        Return {"", "富裕層", "中間層", "貧困層"}(type)
+    End Function
 End Class

@@ -1,9 +1,8 @@
 ' Trade and stock: the goods the town holds, the item names (Data/items.txt) and the shelf slots of
 ' the shops (shop, restaurant, bar plots). There are no trade routes yet, so their volume and upkeep are 0.
-Public Class TradeRoutes
-    Private ReadOnly items As Collection = Catalog.LoadTable(Of ItemInfo)("items", "ID")
+Partial Public Class TradeRoutes
     Private stock As New Dictionary(Of Integer, Integer)          ' item id → count held
-    Private slots As New SortedDictionary(Of String, ShopEntry)   ' SlotKey(sec, plot, i) → shelf entry
+    Private ReadOnly slots As New SortedDictionary(Of String, ShopEntry)   ' SlotKey(sec, plot, i) → shelf entry
 
     Private Shared Function SlotKey(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer) As String
         Return sec.ToString("00") & "," & plot.ToString("00") & "," & i.ToString("00")
@@ -22,7 +21,7 @@ Public Class TradeRoutes
     End Function
     ' The name of an item.
     Public Function elp(ByVal item As Integer) As String
-        Return Catalog.Find(Of ItemInfo)(items, item).Name
+        Return Game.qj.GetItem(item).Name
     End Function
     ' Uses n of an item.
     Public Sub eln(ByVal item As Integer, ByVal n As Integer)
@@ -40,7 +39,7 @@ Public Class TradeRoutes
     ' Creates shelf slot i of a plot (an empty one; a slot already there is kept).
     Public Sub ekr(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer)
         Dim key As String = SlotKey(sec, plot, i)
-        If Not slots.ContainsKey(key) Then slots.Add(key, New ShopEntry("僕は王国行政官"))
+        If Not slots.ContainsKey(key) Then slots.Add(key, New ShopEntry("僕は王国行政官") With {.ShopNumber = i})
     End Sub
     ' Sets the number of shelf slots of a plot to n (0: removes them all).
     Public Sub eku(ByVal sec As Integer, ByVal plot As Integer, Optional ByVal n As Integer = 0)
@@ -90,30 +89,4 @@ Public Class TradeRoutes
             Next
         End If
     End Sub
-End Class
-
-' One item (Data/items.txt, keyed by ID).
-Public Class ItemInfo
-    Public ID As Integer
-    Public Name As String = ""
-End Class
-
-' One shelf slot of a shop: the item on it (0 = none) and its amount.
-Public Class ShopEntry
-    Private ReadOnly key As String
-    Public ItemId As Integer
-    Public Amount As Integer
-
-    Public Sub New(ByVal key As String)
-        Me.key = key
-    End Sub
-    Public Sub New(ByVal key As String, ByVal data As String)
-        Me.key = key
-        Dim v() As String = data.Split(","c)
-        ItemId = CInt(v(0))
-        Amount = CInt(v(1))
-    End Sub
-    Public Function Serialize() As String
-        Return ItemId & "," & Amount
-    End Function
 End Class

@@ -14,12 +14,12 @@ Public Class LawPanel
         hoverIndex = 0
         ' lawCount can be below the ten slots; drawing and hit-testing use only the first
         ' lawCount, and zero shows the cannot-enact message instead.
-        lawCount = GameData2.Ledger.ibt
+        lawCount = GameData2.Ledger.Ordinances
         dwu()
         For i As Integer = 0 To selectedLaws.Count - 1
             ' Ledger positions are 1-based while the arrays are 0-based. A value of 0 means the
             ' slot has no law.
-            selectedLaws(i) = GameData2.Ledger.etj(i + 1)
+            selectedLaws(i) = GameData2.Ledger.GetProjectLevel(i + 1)
             ' The starting values are kept so DrawLaws can tell whether anything changed.
             initialLaws(i) = selectedLaws(i)
         Next
@@ -42,8 +42,8 @@ Public Class LawPanel
                         TextRenderer.wz(g, "条例" & (i + 1), Resources.tw, 0, .hrz + 0, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         If selectedLaws(i) > 0 Then
                             TextRenderer.wz(g, GameData2.ItemNames.bdi(selectedLaws(i)), Resources.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            TextRenderer.wz(g, "費用 " & GameData2.Ledger.ete(selectedLaws(i)), Resources.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            TextRenderer.wz(g, GameData2.Ledger.etf(selectedLaws(i)), Resources.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            TextRenderer.wz(g, "費用 " & GameData2.Ledger.GetProjectCost(selectedLaws(i)), Resources.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            TextRenderer.wz(g, GameData2.Ledger.GetProjectText(selectedLaws(i)), Resources.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         Else
                             TextRenderer.wz(g, "未制定", Resources.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         End If
@@ -161,14 +161,14 @@ Public Class LawPanel
     Private Sub OnCommit() Handles Me.hyk
         ' Nothing is written unless esp is true; otherwise only the no-order-document message is
         ' shown.
-        If GameData2.Ledger.esp Then
-            GameData2.Ledger.eti()
+        If GameData2.Ledger.CanHireWorker() Then
+            GameData2.Ledger.ClearProjects()
             ' Only the first lawCount slots are stored, using 1-based law positions to match how
             ' LoadState reads them.
             For i = 0 To lawCount - 1
-                GameData2.Ledger.eqq(i + 1, selectedLaws(i))
+                GameData2.Ledger.AddProject(i + 1, selectedLaws(i))
             Next
-            GameData2.Ledger.eqa(1)
+            GameData2.Ledger.AddWorkers(1)
             dwt()
         Else
             dwd.Clear()
@@ -215,13 +215,13 @@ Partial Public Class HorseCommandPanel
                     ' Renaming is the only command that does not check esp first.
                     fChangeName.gvy()
                 Case 2 'HorseRemove
-                    If GameData2.Ledger.esp Then
+                    If GameData2.Ledger.CanHireWorker() Then
                         fHorseRemove.gxm()
                     Else
                         dxa("命令書がありません", False, "はい", False)
                     End If
                 Case 3 'Mating
-                    If GameData2.Ledger.esp Then
+                    If GameData2.Ledger.CanHireWorker() Then
                         fMating.dbb()
                     Else
                         dwd.Clear()
@@ -231,10 +231,10 @@ Partial Public Class HorseCommandPanel
                 Case 4 'Trade
                     ' Trade needs both esp and emx; when either is false, esp is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
-                    If GameData2.Ledger.esp AndAlso GameData2.TradeRoutes.emx Then
+                    If GameData2.Ledger.CanHireWorker() AndAlso GameData2.TradeRoutes.emx Then
                         fSellTrade.gyx()
                     Else
-                        If Not GameData2.Ledger.esp Then
+                        If Not GameData2.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
                         ElseIf GameData2.TradeRoutes.emx Then
 
@@ -243,10 +243,10 @@ Partial Public Class HorseCommandPanel
                         End If
                     End If
                 Case 5 'Transport
-                    If GameData2.Ledger.esp AndAlso GameData2.TradeRoutes.emx Then
+                    If GameData2.Ledger.CanHireWorker() AndAlso GameData2.TradeRoutes.emx Then
                         fTransport.haj()
                     Else
-                        If Not GameData2.Ledger.esp Then
+                        If Not GameData2.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
                         ElseIf GameData2.TradeRoutes.emx Then
 
@@ -255,7 +255,7 @@ Partial Public Class HorseCommandPanel
                         End If
                     End If
                 Case 6 'TradeAbort
-                    If GameData2.Ledger.esp Then
+                    If GameData2.Ledger.CanHireWorker() Then
                         fAbort.gqk()
                     Else
                         dxa("命令書がありません", False, "はい", False)

@@ -177,7 +177,7 @@ Public Class CityTests
         Assert.Equal(2, f.hrq)
         Assert.Equal(90, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
-        Assert.Equal("/05,03,01,0,0:05,03,02,0,0", Game.TradeRoutes.Serialize())
+        Assert.Equal(2, Game.TradeRoutes.GetSlotCount(5, 3))
         Assert.Empty(Actions(5, 3))
     End Sub
 

@@ -1,0 +1,105 @@
+' The shelves of the shops: what each slot offers, its prices and its customers.
+Partial Public Class TradeRoutes
+    Private ReadOnly sold As New Dictionary(Of Integer, Integer)   ' item id → units sold in all
+
+    ' Shelf slot i of a plot (a blank one where the plot has none).
+    Public Function GetShopEntry(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer) As ShopEntry
+        Dim e As ShopEntry = Nothing
+        If slots.TryGetValue(SlotKey(sec, plot, i), e) Then Return e
+        Return New ShopEntry("僕は王国行政官") With {.ShopNumber = i}
+    End Function
+    ' The number of shelf slots of a plot.
+    Public Function GetSlotCount(ByVal sec As Integer, ByVal plot As Integer) As Integer
+        Return slots.Keys.Where(Function(k) k.StartsWith(SlotKey(sec, plot, 0).Substring(0, 6))).Count()
+    End Function
+    ' The cost a shelf may hold: one per slot when selling, ten per level otherwise.
+    Public Function GetMaxCost(ByVal mode As GameEnums.ShopMode, ByVal level As Integer) As Integer
+        If mode = GameEnums.ShopMode.店の状態_売却 Then Return ekv(GameData.BuildingKind.bar, level)
+        Return level * 10
+    End Function
+    ' The purchase price of an item (wholesale: half its value).
+    Public Function GetPurchasePrice(ByVal item As Integer, ByVal wholesale As Boolean) As Integer
+        Dim v As Integer = Game.qj.GetItem(item).Value
+        Return If(wholesale, v \ 2, v)
+    End Function
+    ' The cost of the raw materials of an item.
+    Public Function GetItemReqValue(ByVal item As Integer) As Integer
+        Return Game.qj.GetItem(item).ReqFood * 2
+    End Function
+    ' The customers of a type in the town: nobles are wealthy, merchants and artisans middle, farmers poor.
+    Public Function GetCustomerCount(ByVal type As GameEnums.CustomerType) As Integer
+        Select Case type
+            Case GameEnums.CustomerType.Wealthy
+                Return Game.Populace.ClassCount(GameData.CitySide.Noble)
+            Case GameEnums.CustomerType.Middle
+                Return Game.Populace.ClassCount(GameData.CitySide.Merchant) + Game.Populace.ClassCount(GameData.CitySide.Artisan)
+        End Select
+        Return Game.Populace.ClassCount(GameData.CitySide.Farmer)
+    End Function
+    ' The price a customer type pays for a value.
+    Public Function GetSellPrice(ByVal value As Integer, ByVal type As GameEnums.CustomerType) As Integer
+        Select Case type
+            Case GameEnums.CustomerType.Wealthy
+                Return value * 3 \ 2
+            Case GameEnums.CustomerType.Poor
+                Return value * 2 \ 3
+        End Select
+        Return value
+    End Function
+    Public Function CustomerLabel(ByVal name As String, ByVal type As GameEnums.CustomerType) As String
+        Return name & "(" & Game.qi.GetCustomerTypeName(type) & ")"
+    End Function
+    Public Function GetPicFileName(ByVal item As Integer) As String
+        Return "t" & item.ToString("000")
+    End Function
+    Public Function GetItemName(ByVal item As Integer) As String
+        Return elp(item)
+    End Function
+    Public Function GetSoldCount(ByVal item As Integer) As Integer
+        Dim n As Integer = 0
+        sold.TryGetValue(item, n)
+        Return n
+    End Function
+    ' Popularity grows with what was sold: one point a ten, at most 100.
+    Public Function GetPopularity(ByVal item As Integer) As Integer
+        Return Math.Min(100, GetSoldCount(item) \ 10)
+    End Function
+End Class
+
+' One item (Data/items.txt, keyed by ID): its value, the food it weighs on a shelf (Food) or takes to make
+' (ReqFood), its customer type and how many it serves, and whether it is sold in bulk.
+Public Class ItemInfo
+    Public ID As Integer
+    Public Name As String = ""
+    Public Label As String = ""
+    Public Value As Integer
+    Public Food As Integer
+    Public ReqFood As Integer
+    Public CharaType As Integer
+    Public CharaNumber As Integer
+    Public IsBulk As Boolean
+End Class
+
+' One shelf slot of a shop: its number, the item on it (0 = none), the amount, the sale type and what was sold.
+Public Class ShopEntry
+    Private ReadOnly key As String
+    Public ShopNumber As Integer
+    Public Number As Integer
+    Public Value As Integer
+    Public SellType As Integer
+    Public Sold As Integer
+
+    Public Sub New(ByVal key As String)
+        Me.key = key
+    End Sub
+    Public Sub New(ByVal key As String, ByVal data As String)
+        Me.key = key
+        Dim v() As String = data.Split(","c)
+        Number = CInt(v(0))
+        Value = CInt(v(1))
+        If v.Length > 2 Then ShopNumber = CInt(v(2)) : SellType = CInt(v(3)) : Sold = CInt(v(4))
+    End Sub
+    Public Function Serialize() As String
+        Return Number & "," & Value & "," & ShopNumber & "," & SellType & "," & Sold
+    End Function
+End Class
