@@ -1,9 +1,42 @@
+' 交易中止: pick a running trade (中止リスト) and stop it: the horse comes back and the goods or the coach
+' return to stock. Uses one order.
 Public Class AbortPanel
     Inherits ListPanelBase
 
+    Private runId As Integer
+
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
+        gqt = "中止リスト"
+        Popup.si(dwc, "交易中止", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
+        Popup.si(dwc, "交易の中止には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        hyg.Text = "中止する"
     End Sub
+
     Public Sub gqk()
+        runId = 0
+        Dim rows As ArrayList = GameData2.TradeRoutes.GetRunRows()
+        grf()
+        If rows.Count = 0 Then
+            Popup.si(dwc, "中止できる交易がありません", -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+            Using dwx(True, 50)
+            End Using
+        Else
+            grg(rows, GameData2.qe.aat(gqt))
+        End If
+        hyg.Visible = True
+        hyg.Enabled = False
+        Refresh()
+    End Sub
+
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
+        runId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+        hyg.Enabled = runId > 0
+    End Sub
+
+    Private Sub OnCommit() Handles Me.hyk
+        GameData2.TradeRoutes.AbortRun(runId)
+        GameData2.Ledger.AddWorkers(1)
+        dwt()
     End Sub
 End Class

@@ -1,4 +1,4 @@
-Public Class City
+Partial Public Class City
     Private Enum Phase
         Idle
         Running

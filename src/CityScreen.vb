@@ -506,6 +506,8 @@ Public Class CityScreen
 
         Game.Stable.Initialize()
 
+        Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+
         Call CenterView()
 
         Call Disp_Bgm_Draw()

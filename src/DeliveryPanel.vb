@@ -12,6 +12,7 @@ Public Class DeliveryPanel
 
 	Public Sub StartDelivery()
 		grf()
+		hyg.Enabled = False
 
 		RedrawSummary()
 

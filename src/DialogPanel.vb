@@ -74,6 +74,8 @@ Public Class DialogPanel
         Result = DialogResult.None
         Visible = True
         BringToFront()
+        ' Under Mono the control clicked to open the message keeps the mouse: taking it and letting go frees it.
+        Capture = True : Capture = False
         If MoveCursor Then Cursor.Position = okButton.PointToScreen(New Point(okButton.Width \ 2, okButton.Height \ 2))
         keySource = host.FindForm()
         If keySource IsNot Nothing Then AddHandler keySource.KeyDown, AddressOf OnKey

@@ -109,10 +109,10 @@ Public Class DisposalPanel
 		Dim disposeCount As Integer = CInt(iov.ahr(index, "処分数"))
 
 		Select Case button
-			Case 9, 10
-				If button = 9 Then
+			Case 11, 12
+				If button = 12 Then
 					add = 10
-				ElseIf button = 10 Then
+				ElseIf button = 11 Then
 					add = 1
 				End If
 
@@ -129,10 +129,10 @@ Public Class DisposalPanel
 
 					RedrawSummary()
 				End If
-			Case 11, 12
-				If button = 11 Then
+			Case 9, 10
+				If button = 10 Then
 					add = 1
-				ElseIf button = 12 Then
+				ElseIf button = 9 Then
 					add = 10
 				End If
 

@@ -1,7 +1,57 @@
+' 交換: the kingdom exchange. The options on offer (交換リスト, GameState.GetAvailableOptions) are bought
+' with kingdom points (王国ポイント) for one order (命令書): check a row, then 交換する. Too few points:
+' refused. CityScreen opens the panel only while an order is left; a purchase closes it.
 Public Class ExchangePanel
-    Inherits ScreenBase
+    Inherits ListPanelBase
+
+    Private _kind As Integer
+    Private _level As Integer
 
     Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas, "", "")
+        MyBase.New(canvas, "交換", "")
+        gqt = "交換リスト"
+        With hyg
+            .Text = "交換する"
+            .Visible = True
+            .Enabled = False
+        End With
+        Popup.si(dwc, "王国ポイントで交換します。命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
     End Sub
+
+    Public Overrides Sub Open()
+        hyg.Enabled = False
+        grf()
+        Popup.si(dwc, "王国ポイント " & GameData2.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
+        Using dwx(True, 50)
+        End Using
+        grg(GameData2.Ledger.GetAvailableOptions(), GameData2.qe.aat(gqt))
+        Refresh()
+    End Sub
+
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioz
+        hyg.Enabled = iov(index)
+        If iov(index) Then
+            _kind = CInt(iov.ahr(index, "ID"))
+            _level = CInt(iov.ahr(index, "SubID"))
+        End If
+    End Sub
+
+    Private Sub OnCommit() Handles Me.hyk
+        Dim message As String = ""
+        Dim bought As Boolean = Purchase(CType(_kind, GameData.OptionKind), _level, message)
+        dxa(message, False, "はい", False)
+        If bought Then dwt()
+    End Sub
+
+    ' Buys option kind at level when the points reach its cost; message tells what happened.
+    Public Function Purchase(ByVal kind As GameData.OptionKind, ByVal level As Integer, ByRef message As String) As Boolean
+        Dim cost As Integer = GameData2.Ledger.GetCost(kind, level)
+        If GameData2.Ledger.Knowledge < cost Then
+            message = "王国ポイントが足りません(必要ポイント" & cost & ")"
+            Return False
+        End If
+        GameData2.Ledger.TryPurchase(kind, level)
+        message = GameData2.Ledger.GetDescription(kind, level) & "を交換しました"
+        Return True
+    End Function
 End Class

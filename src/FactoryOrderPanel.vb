@@ -1,7 +1,22 @@
+' 工場: the factory's production queue (ProductionPanel, Maker 1: the foods). 生産登録 hands the queue
+' to the model (TradeRoutes.SetQueue), which makes its first order at each turn end.
 Public Class FactoryOrderPanel
     Inherits ProductionPanel
 
     Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas)
+        MyBase.New(canvas, "工場", "")
+        _maker = 1
+        Popup.si(dwc, "番号の順に、ターン終了時に一件ずつ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+    End Sub
+
+    Public Overrides Sub Open()
+        LoadReservations()
+        ResetReservations()
+        DrawSlots()
+    End Sub
+
+    Private Sub OnReservationRequested(ByVal clReserve As Collection) Handles MyBase.ReservationRequested
+        GameData2.TradeRoutes.SetQueue(_maker, clReserve)
+        dwt()
     End Sub
 End Class

@@ -390,8 +390,8 @@ Public Class GameData
         GeneralStore = BuildingKind.shop
         Workshop = BuildingKind.restaurant
         Wholesaler = BuildingKind.bar
-        Inn = BuildingKind.hotel
-        Lodge = BuildingKind.lodge
+        Inn = BuildingKind.house
+        Lodge = BuildingKind.noble_house
         店の状態_仕入 = GeneralStore
         店の状態_原料 = Workshop
         店の状態_売却 = Wholesaler

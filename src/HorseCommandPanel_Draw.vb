@@ -1,5 +1,20 @@
-' The drawing half of HorseCommandPanel: its six command slots.
+' The drawing half of HorseCommandPanel: its six command slots, the one under the pointer in aqua,
+' and a line with the stable's horses and the trade routes in use.
 Partial Public Class HorseCommandPanel
     Private Sub dep(ByVal arg As Integer)
+        Using g = dwx(True, 50)
+            For i As Integer = 0 To commandSlots.Count - 1
+                Dim c As System.Drawing.Color = If(i + 1 = hoverIndex, System.Drawing.Color.Aqua, System.Drawing.Color.White)
+                Using p As New System.Drawing.Pen(c)
+                    g.DrawRectangle(p, commandSlots(i).cmn)
+                End Using
+                With commandSlots(i)
+                    TextRenderer.wz(g, commandNames(i), Resources.tw, 0, .hrz + 10, .hsa, .hsb - 20, .hsc, c, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center)
+                End With
+            Next
+            Dim line As String = "馬車馬 " & GameData2.Stable.HorseCount() & "頭(疲労 " & (GameData2.Stable.HorseCount() - GameData2.Stable.RestedCount()) & "頭)  交易路 " & GameData2.TradeRoutes.RunCount() & "/" & GameData2.TradeRoutes.RouteCount()
+            TextRenderer.wz(g, line, Resources.tu, 0, MarginLeft, MarginTop + (SlotHeight + GapY) * 3, 600, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+        End Using
+        Me.Refresh()
     End Sub
 End Class

@@ -1,9 +1,52 @@
+' 交配: pick a stallion, then a mare (交配リスト), and breed them: a foal joins the stable. Uses one order.
 Public Class MatingPanel
     Inherits ListPanelBase
 
+    Private sireId, damId As Integer
+
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
+        gqt = "交配リスト"
+        Popup.si(dwc, "交配", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
+        Popup.si(dwc, "交配には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        hyg.Text = "交配する"
     End Sub
+
     Public Sub dbb()
+        sireId = 0
+        damId = 0
+        ShowStep(Stable.Stallion, "牡馬を選んでください")
+    End Sub
+
+    ' Lists the horses of one sex, or tells that there is none.
+    Private Sub ShowStep(ByVal sex As Integer, ByVal prompt As String)
+        Dim rows As ArrayList = GameData2.Stable.GetMatingRows(sex)
+        grf()
+        If rows.Count = 0 Then prompt = "交配できる" & If(sex = Stable.Stallion, "牡馬", "牝馬") & "がいません"
+        Popup.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+        Using dwx(True, 50)
+        End Using
+        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
+        hyg.Visible = True
+        hyg.Enabled = False
+        Refresh()
+    End Sub
+
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
+        If sireId = 0 Then
+            If Not iov(index) Then Return
+            sireId = CInt(iov.ahr(index, "ID"))
+            ShowStep(Stable.Mare, GameData2.Stable.GetHorse(sireId).Name & "と交配する牝馬を選んでください")
+        Else
+            damId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+            hyg.Enabled = damId > 0
+        End If
+    End Sub
+
+    Private Sub OnCommit() Handles Me.hyk
+        Dim foal As Horse = GameData2.Stable.Breed(sireId, damId)
+        GameData2.Ledger.AddWorkers(1)
+        dxa(foal.Name & "(" & If(foal.Sex = Stable.Stallion, "牡", "牝") & ")が生まれました", False, "はい", False)
+        dwt()
     End Sub
 End Class

@@ -1,4 +1,10 @@
 ' The end of a turn: runs the turn through the model and shows its report.
+' Open: when the money can't pay this turn's upkeep (GameState.CanAffordUpkeep) the game is over
+' (GameOver) and nothing is processed. Otherwise the turn is processed (ProcessTurn), the town redraws
+' (Changed), the autosave slot is written (AutoSaveRequested, after every turn: no setting turns it
+' off) and the report is shown a page at a time; OK turns the page and, on the last page, closes.
+' Cancelled is handled by CityScreen, but once the turn is processed there is nothing to back out of,
+' so it is not raised.
 Public Class ResultPanel
     Inherits ScreenBase
 
@@ -6,7 +12,138 @@ Public Class ResultPanel
     Public Event AutoSaveRequested()
     Public Event GameOver()
 
+    Private Const FirstRow As Integer = 110
+    Private Const RowHeight As Integer = 22
+    Private ReadOnly rowsPerPage As Integer
+
+    ' The last turn's report in display order: each header with a value above 0 followed by its
+    ' detail lines (keyed header & 1..N), and the lines of no header that have a value above 0.
+    Public ReadOnly Lines As New List(Of ReportLine)
+    Private ReadOnly details As New HashSet(Of ReportLine)
+    ' The turn's popup notices (SpawnEncounters: the names of the cities visitors came from).
+    Public Notices As New Collection
+    ' Money, food, materials, residents and fame (by GameData.StatType) before and after the turn.
+    Public Before(), After() As Integer
+    Private page As Integer
+
     Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas, "", "")
+        MyBase.New(canvas, "ターン終了", "")
+        rowsPerPage = (Height - 60 - FirstRow) \ RowHeight
+        btOK.Visible = True
+    End Sub
+
+    Public Overrides Sub Open()
+        If Not ProcessTurn() Then
+            RaiseEvent GameOver()
+            Exit Sub
+        End If
+        et()
+        RaiseEvent AutoSaveRequested()
+        page = 0
+        draw_init()
+        DrawPage()
+    End Sub
+
+    ' One turn end through the model; False, with nothing done, when the upkeep can't be paid.
+    Public Function ProcessTurn() As Boolean
+        If Not Game.Ledger.CanAffordUpkeep() Then Return False
+        Dim eve As New Collection
+        Dim encounters As New Collection
+        Notices = New Collection
+        Before = Totals()
+
+        Game.Ledger.PayUpkeep(eve)
+        Game.Ledger.FeedPopulation(eve)
+        Game.CityMap.AdvanceConstruction()
+        Game.CityMap.UpdateSlotLevels()
+        Game.CityMap.ApplyStorageBonuses()
+        Game.Populace.ProcessTurn(Game.Ledger.BuildEvents(), eve)
+        Game.Ledger.SpawnEncounters(encounters, Notices)
+        Game.TradeRoutes.ProcessRoutes(eve)
+        Game.TradeRoutes.ProcessProduction(eve)
+        Game.Stable.ProcessTurn(eve)
+        Game.Units.ProcessTurnEnd(eve)
+        Game.Units.RestoreUnits(eve)
+        Game.CityMap.ApplyPrisonBonus(eve)
+
+        ' The turn's change of each value goes to the turn, season, year and total stats.
+        Dim current() As Integer = Totals()
+        For s As Integer = 0 To GameData2.ItemNames.MaxStat()
+            Game.Ledger.RecordStat(CType(s, GameData.StatType), current(s) - Before(s))
+        Next
+        Game.Ledger.AdvanceTurn(eve)
+
+        After = Totals()
+        BuildLines(eve)
+        Return True
+    End Function
+
+    Private Shared Function Totals() As Integer()
+        Return New Integer() {Game.Ledger.Money, Game.Ledger.Food, Game.Ledger.Materials, Game.Populace.Total(), Game.Ledger.GetTotalCitySize()}
+    End Function
+
+    Private Sub BuildLines(ByVal eve As Collection)
+        Lines.Clear()
+        details.Clear()
+        For Each l As ReportLine In eve
+            If l.IsHeader Then
+                If l.Value > 0 Then
+                    Lines.Add(l)
+                    For i As Integer = 1 To l.Value
+                        If eve.Contains(l.Key & i) Then
+                            Lines.Add(CType(eve(l.Key & i), ReportLine))
+                            details.Add(CType(eve(l.Key & i), ReportLine))
+                        End If
+                    Next
+                End If
+            ElseIf l.Value > 0 AndAlso Not IsDetail(eve, l.Key) Then
+                Lines.Add(l)
+            End If
+        Next
+    End Sub
+    ' A line keyed header & n belongs to that header.
+    Private Shared Function IsDetail(ByVal eve As Collection, ByVal key As String) As Boolean
+        Dim head As String = key.TrimEnd("0"c, "1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c)
+        Return head <> key AndAlso eve.Contains(head) AndAlso CType(eve(head), ReportLine).IsHeader
+    End Function
+
+    Private Function PageCount() As Integer
+        Return Math.Max(1, (Lines.Count + rowsPerPage - 1) \ rowsPerPage)
+    End Function
+
+    Private Sub DrawPage()
+        Using g As Graphics = GetGraphics(True, 60)
+            Dice.DrawText(g, Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)) & "になりました", UiTheme.LabelFont, New RectangleF(200, 20, 400, 24), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            For s As Integer = 0 To GameData2.ItemNames.MaxStat()
+                Dice.DrawText(g, GameData2.ItemNames.StatName(CType(s, GameData.StatType)) & " " & Before(s) & " → " & After(s), UiTheme.ItemFont, New RectangleF(20 + s * 240, 60, 240, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            Next
+            If Notices.Count > 0 Then
+                Dice.DrawText(g, "来訪 " & String.Join("、", Notices.Cast(Of String)()), UiTheme.ItemFont, New RectangleF(20, 84, Width - 40, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            End If
+            If Lines.Count = 0 Then
+                Dice.DrawText(g, "報告はありません", UiTheme.LabelFont, New RectangleF(40, FirstRow, 600, RowHeight), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            End If
+            For i As Integer = 0 To rowsPerPage - 1
+                Dim n As Integer = page * rowsPerPage + i
+                If n >= Lines.Count Then Exit For
+                Dim l As ReportLine = Lines(n)
+                Dim x As Integer = If(details.Contains(l), 60, 40) + l.Indent * 20
+                Dice.DrawText(g, l.Text, UiTheme.LabelFont, New RectangleF(x, FirstRow + i * RowHeight, Width - x - 40, RowHeight), Color.FromArgb(&HFF000000 Or Convert.ToInt32(l.Color, 16)), StringAlignment.Near, StringAlignment.Center, False)
+            Next
+            If PageCount() > 1 Then
+                Dice.DrawText(g, (page + 1) & "/" & PageCount(), UiTheme.ItemFont, New RectangleF(20, Height - 40, 200, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            End If
+        End Using
+        btOK.Text = If(page < PageCount() - 1, "次へ", "OK")
+        Refresh()
+    End Sub
+
+    Private Sub ResultPanel_Commit() Handles MyBase.Commit
+        If page < PageCount() - 1 Then
+            page += 1
+            DrawPage()
+        Else
+            ClosePanel()
+        End If
     End Sub
 End Class

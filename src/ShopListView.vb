@@ -1,12 +1,104 @@
-' The goods picker for one shelf slot of a shop.
+' The goods picker for one shelf slot of a shop (商店リスト), restaurant (食堂リスト) or bar (酒場リスト):
+' every good not on another slot of the shelf, with its cost (red where it is over the budget left).
+' Choosing a good within the budget raises ApplyChange(item, amount) and closes the list; one over the
+' budget is refused. A shop stocks a good by the lot (Lot units, costing Food each); the others by one.
 Public Class ShopListView
     Inherits ListPanelBase
 
     Public Event ApplyChange(ByVal itemId As Integer, ByVal value As Integer)
 
+    Public Const Lot As Integer = 5
+
+    Private mode As GameEnums.ShopMode
+    Private budget As Integer
+
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
+        Notifier.AddLine(textList, "棚に並べる商品を選んでください。右クリックで戻ります", -10000, "", "", 20, 660, 900, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
+
     Public Sub Start(ByVal mode As GameEnums.ShopMode, ByVal budget As Integer, ByVal current As Collection, ByVal x As Integer, ByVal y As Integer, ByVal slotNo As Integer)
+        Me.mode = mode
+        Me.budget = budget
+        Select Case mode
+            Case GameEnums.ShopMode.店の状態_売却
+                gqt = "酒場リスト"
+            Case GameEnums.ShopMode.店の状態_原料
+                gqt = "食堂リスト"
+            Case Else
+                gqt = "商店リスト"
+        End Select
+        grf()
+        Notifier.AddLine(textList, Game.ItemNames.GetModeName(mode) & " " & slotNo & "番", -10000, "", "", 20, 20, 400, 20, StringAlignment.Near, UiTheme.TitleFont, "")
+        Notifier.AddLine(textList, "残りコスト " & budget, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
+        Using GetGraphics(True, 50)
+        End Using
+
+        Dim rows As New ArrayList
+        For Each it As ItemInfo In Game.Catalog.Items
+            Dim onShelf As Boolean = False
+            For Each e As ShopEntry In current
+                If e.Number = it.ID AndAlso e.ShopNumber <> slotNo Then onShelf = True
+            Next
+            If onShelf Then Continue For
+            Dim type As GameEnums.CustomerType = CType(it.CharaType, GameEnums.CustomerType)
+            Dim row As New ListItem(12, False)
+            row.Text = "0"
+            row.Text = it.Name
+            Select Case mode
+                Case GameEnums.ShopMode.店の状態_売却
+                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
+                    row.Text = CStr(Game.TradeRoutes.GetCustomerCount(type))
+                Case GameEnums.ShopMode.店の状態_原料
+                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    row.Text = CStr(it.Value)
+                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = CStr(it.CharaNumber)
+                    row.Text = CStr(Game.TradeRoutes.GetItemReqValue(it.ID))
+                    row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
+                Case Else
+                    row.Text = it.Label
+                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    row.Text = CStr(it.Value)
+                    row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Text = CStr(it.Value - Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = "-"
+                    row.Text = CStr(Game.TradeRoutes.GetPopularity(it.ID))
+                    row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
+            End Select
+            row.Text = CStr(it.ID)
+            rows.Add(row)
+        Next
+        grg(rows, GameData2.qe.aat(gqt))
+        Refresh()
+    End Sub
+
+    ' The cost of a good on the shelf, as ShopPanel counts it.
+    Private Function Cost(ByVal it As ItemInfo) As Integer
+        Select Case mode
+            Case GameEnums.ShopMode.店の状態_売却
+                Return 1
+            Case GameEnums.ShopMode.店の状態_原料
+                Return it.ReqFood
+        End Select
+        Return it.Food * Lot
+    End Function
+
+    ' Puts item on the slot (ApplyChange) and closes the list; refused ("最大コストを超えています") when
+    ' its cost is over the budget. "" when done.
+    Public Function Choose(ByVal item As Integer) As String
+        If Cost(Game.Catalog.GetItem(item)) > budget Then Return "最大コストを超えています"
+        ClosePanel()
+        RaiseEvent ApplyChange(item, If(mode = GameEnums.ShopMode.店の状態_仕入, Lot, 1))
+        Return ""
+    End Function
+
+    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.ioy
+        Dim refusal As String = Choose(CInt(iov.ahr(row, "ID")))
+        If refusal <> "" Then ShowPopup(refusal, False, "はい", False)
     End Sub
 End Class

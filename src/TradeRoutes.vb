@@ -1,5 +1,5 @@
 ' Trade and stock: the goods the town holds, the item names (Data/items.txt) and the shelf slots of
-' the shops (shop, restaurant, bar plots). There are no trade routes yet, so their volume and upkeep are 0.
+' the shops (shop, restaurant, bar plots). The routes have no running cost.
 Partial Public Class TradeRoutes
     Private stock As New Dictionary(Of Integer, Integer)          ' item id → count held
     Private ReadOnly slots As New SortedDictionary(Of String, ShopEntry)   ' SlotKey(sec, plot, i) → shelf entry
@@ -12,6 +12,8 @@ Partial Public Class TradeRoutes
     Public Sub Initialize()
         stock.Clear()
         slots.Clear()
+        InitializeRoutes()
+        InitializeOrders()
     End Sub
 
     ' The number of an item held.
@@ -52,10 +54,6 @@ Partial Public Class TradeRoutes
         Next
     End Sub
 
-    ' Goods carried on the routes to (Inbound) or from (Outbound) a city.
-    Public Function GetVolume(ByVal cityId As Integer, ByVal side As GameData.RouteSide) As Integer
-        Return 0
-    End Function
     ' The running cost of the routes.
     Public Function Upkeep() As Integer
         Return 0

@@ -1,9 +1,204 @@
 ' The trade routes: horses carrying goods and tourists to other cities.
+' Each level of a 交易所 (trade_inn: "商品売却、観光客運搬の交易路増加") in the town gives one route, and
+' each running trade holds one until it is settled or aborted (HorseCommandPanel: "交易路がありません
+' 交易を中止するか、都市に停留所を設置してください"). A trade takes the horse to the city; at the turn end
+' it arrives the goods are sold (SetCityLevel) or the tourists carried (SetCityCount), and the horse
+' comes back tired.
 Partial Public Class TradeRoutes
-    ' A trade route exists.
+    Public Const SaleRun As Integer = 1
+    Public Const TouristRun As Integer = 2
+
+    Private ReadOnly runs As New List(Of TradeRun)
+    Private nextRunId As Integer = 1
+
+    Public Sub InitializeRoutes()
+        runs.Clear()
+        nextRunId = 1
+    End Sub
+    ' The routes' part of a save: "nextId;run;run…", each run "Id,Kind,CityId,HorseId,Goods,Count,Turns,Trip".
+    Public Function SerializeRoutes() As String
+        Dim parts As New List(Of String) From {CStr(nextRunId)}
+        For Each r As TradeRun In runs
+            parts.Add(String.Join(",", r.Id, r.Kind, r.CityId, r.HorseId, r.Goods, r.Count, r.Turns, r.Trip))
+        Next
+        Return String.Join(";", parts)
+    End Function
+    Public Sub DeserializeRoutes(ByVal data As String)
+        InitializeRoutes()
+        If data = "" Then Return
+        Dim parts() As String = data.Split(";"c)
+        nextRunId = CInt(parts(0))
+        For i As Integer = 1 To parts.Length - 1
+            Dim v() As String = parts(i).Split(","c)
+            runs.Add(New TradeRun With {.Id = CInt(v(0)), .Kind = CInt(v(1)), .CityId = CInt(v(2)), .HorseId = CInt(v(3)),
+                .Goods = CInt(v(4)), .Count = CInt(v(5)), .Turns = CInt(v(6)), .Trip = CInt(v(7))})
+        Next
+    End Sub
+
+    ' Settles the routes at the end of a turn: the trades that arrive sell their goods (paid at the
+    ' city's price) or bring their tourists, and their horses come back.
+    Public Sub ProcessRoutes(ByRef eve As Collection)
+        Dim done As Integer = 0
+        For Each r As TradeRun In runs.ToList()
+            r.Turns -= 1
+            If r.Turns > 0 Then Continue For
+            Dim city As String = GameData2.Ledger.GetCityName(r.CityId)
+            done += 1
+            If r.Kind = SaleRun Then
+                Dim money As Integer = SalePrice(r.Goods, r.CityId) * r.Count
+                GameData2.Ledger.AddMoney(money)
+                GameData2.Ledger.SetCityLevel(r.CityId, r.Count)
+                GameData2.AddReport(eve, "trade" & done, money, city & "で" & elp(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
+            Else
+                GameData2.Ledger.SetCityCount(r.CityId, r.Count)
+                GameData2.Stable.AddCoach(r.Goods, 1)
+                GameData2.AddReport(eve, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
+            End If
+            ' Stable.ProcessTurn follows at the same turn end, so the horse rests for Trip turns after it.
+            GameData2.Stable.ComeBack(r.HorseId, r.Trip + 1)
+            runs.Remove(r)
+        Next
+        GameData2.AddReport(eve, "trade", done, done & "件の交易が終わりました", True, 0, "ffff00")
+    End Sub
+
+    ' A trade route is free.
     Public ReadOnly Property emx As Boolean
         Get
-            Return False
+            Return runs.Count < RouteCount()
         End Get
     End Property
+    ' The routes: one per level of each 交易所 (a renovation counts when done).
+    Public Function RouteCount() As Integer
+        Dim n As Integer = 0
+        For Each f As Facility In GameData2.Town.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
+            n += If(f.hrq > 0, f.hrn - 1, f.hrn)
+        Next
+        Return n
+    End Function
+    Public Function RunCount() As Integer
+        Return runs.Count
+    End Function
+
+    ' The highest 馬車馬制限 the town may trade with: 1, or that of the highest 馬車馬 licence bought.
+    Public Function MaxRank() As Integer
+        Dim rank As Integer = 1
+        Dim licences() As GameData.OptionKind = {GameData.OptionKind.Operation1, GameData.OptionKind.Operation2, GameData.OptionKind.Operation3, GameData.OptionKind.Operation4}
+        For i As Integer = 0 To licences.Length - 1
+            If GameData2.Ledger(licences(i)) > 0 Then rank = i + 2
+        Next
+        Return rank
+    End Function
+    ' The horse can go to the city: not too far for it, and not above the rank.
+    Public Function CanReach(ByVal horseId As Integer, ByVal cityId As Integer) As Boolean
+        Dim c As CityData = GameData2.World.GetCity(cityId)
+        Return c.Level <= GameData2.Stable.Reach(GameData2.Stable.GetHorse(horseId)) AndAlso c.Rank <= MaxRank()
+    End Function
+    ' The turns a trip to the city takes: its distance at SP 20, at least 1.
+    Public Function TripTurns(ByVal horseId As Integer, ByVal cityId As Integer) As Integer
+        Dim h As Horse = GameData2.Stable.GetHorse(horseId)
+        Return Math.Max(1, GameData2.World.GetCity(cityId).Level * 20 \ Math.Max(1, h.Sp))
+    End Function
+    ' The price a city pays for one item: what its customers pay (GetSellPrice) times its 物価.
+    Public Function SalePrice(ByVal item As Integer, ByVal cityId As Integer) As Integer
+        Dim c As CityData = GameData2.World.GetCity(cityId)
+        Return CInt(GetSellPrice(Game.qj.GetItem(item).Value, CType(c.Kind, GameEnums.CustomerType)) * GameData2.Ledger.GetGrowthFactor(c.Rank))
+    End Function
+
+    ' 商品売却リスト rows: the goods in stock, priced for the city (売却比率 = price / value).
+    Public Function GetSaleRows(ByVal cityId As Integer) As ArrayList
+        Dim al As New ArrayList
+        For Each it As ItemInfo In Game.qj.Items
+            If elo(it.ID) <= 0 Then Continue For
+            Dim item As New ListItem(9, False)
+            item.Text = "0"
+            item.Text = it.Name
+            item.Text = CStr(it.Value)
+            item.Text = CStr(elo(it.ID))
+            item.Text = CStr(it.Food)
+            item.Text = CStr(SalePrice(it.ID, cityId) * 100 \ Math.Max(1, it.Value)) & "%"
+            item.Text = GameData2.ItemNames.TypeName(CType(it.CharaType, GameEnums.CustomerType))
+            item.Text = CStr(GetPopularity(it.ID))
+            item.Text = CStr(it.ID)
+            al.Add(item)
+        Next
+        Return al
+    End Function
+
+    ' The horse sets out to sell an item in the city, loaded with as many as its 力 carries (重さ each)
+    ' and the stock holds; returns the number loaded (0: nothing to load, nothing done).
+    Public Function StartSale(ByVal horseId As Integer, ByVal cityId As Integer, ByVal item As Integer) As Integer
+        Dim h As Horse = GameData2.Stable.GetHorse(horseId)
+        Dim n As Integer = Math.Min(elo(item), h.Pw \ Math.Max(1, Game.qj.GetItem(item).Food))
+        If n <= 0 Then Return 0
+        eln(item, n)
+        AddRun(SaleRun, horseId, cityId, item, n)
+        Return n
+    End Function
+    ' The horse sets out with a coach to bring the city's tourists (one per seat); returns their number.
+    Public Function StartTransport(ByVal horseId As Integer, ByVal cityId As Integer, ByVal coachId As Integer) As Integer
+        Dim seats As Integer = Catalog.Find(Of Coach)(GameData2.Stable.Coaches(), coachId).Seats
+        GameData2.Stable.AddCoach(coachId, -1)
+        AddRun(TouristRun, horseId, cityId, coachId, seats)
+        Return seats
+    End Function
+    Private Sub AddRun(ByVal kind As Integer, ByVal horseId As Integer, ByVal cityId As Integer, ByVal goods As Integer, ByVal count As Integer)
+        Dim trip As Integer = TripTurns(horseId, cityId)
+        runs.Add(New TradeRun With {.Id = nextRunId, .Kind = kind, .CityId = cityId, .HorseId = horseId, .Goods = goods, .Count = count, .Turns = trip, .Trip = trip})
+        nextRunId += 1
+        GameData2.Stable.SendOut(horseId, cityId)
+    End Sub
+    ' Stops a running trade: the horse comes back at once and the goods or the coach go back to stock.
+    Public Sub AbortRun(ByVal id As Integer)
+        Dim r As TradeRun = runs.Find(Function(x) x.Id = id)
+        If r.Kind = SaleRun Then
+            eln(r.Goods, -r.Count)
+        Else
+            GameData2.Stable.AddCoach(r.Goods, 1)
+        End If
+        GameData2.Stable.ComeBack(r.HorseId, 0)
+        runs.Remove(r)
+    End Sub
+
+    ' 中止リスト rows: the running trades (残り回数 = turn ends until the trade arrives).
+    Public Function GetRunRows() As ArrayList
+        Dim al As New ArrayList
+        For Each r As TradeRun In runs
+            Dim h As Horse = GameData2.Stable.GetHorse(r.HorseId)
+            Dim item As New ListItem(9, False)
+            item.Text = "0"
+            item.Text = GameData2.Ledger.GetCityName(r.CityId)
+            item.Text = CStr(r.Turns)
+            item.Text = If(r.Kind = SaleRun, "売却", "観光客")
+            item.Text = "出発済"
+            item.Text = h.Name
+            item.Text = "SP" & h.Sp & " ST" & h.St & " 力" & h.Pw
+            If r.Kind = SaleRun Then
+                item.Text = elp(r.Goods) & " " & r.Count & "個"
+            Else
+                item.Text = Catalog.Find(Of Coach)(GameData2.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
+            End If
+            item.Text = CStr(r.Id)
+            al.Add(item)
+        Next
+        Return al
+    End Function
+
+    ' The goods (Inbound, 積荷) or tourists (Outbound, 客車) on their way with a city's trades.
+    Public Function GetVolume(ByVal cityId As Integer, ByVal side As GameData.RouteSide) As Integer
+        Dim kind As Integer = If(side = GameData.RouteSide.Inbound, SaleRun, TouristRun)
+        Return runs.Where(Function(r) r.CityId = cityId AndAlso r.Kind = kind).Sum(Function(r) r.Count)
+    End Function
+End Class
+
+' A running trade: a horse on its way to a city with Count of item Goods (SaleRun) or with coach Goods
+' and Count tourists' seats (TouristRun); Turns left of a Trip of that many turns.
+Public Class TradeRun
+    Public Id As Integer
+    Public Kind As Integer
+    Public CityId As Integer
+    Public HorseId As Integer
+    Public Goods As Integer
+    Public Count As Integer
+    Public Turns As Integer
+    Public Trip As Integer
 End Class

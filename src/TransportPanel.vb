@@ -1,9 +1,58 @@
+' 観光客運搬: pick a horse ready to set out (馬車馬リスト), a city it can reach (都市リスト) and a coach it can
+' pull (客車リスト). The horse brings the city's tourists, one a seat, when it arrives
+' (TradeRoutes.ProcessRoutes). Uses one order.
 Public Class TransportPanel
     Inherits ListPanelBase
 
+    Private horseId, cityId, coachId As Integer
+
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
+        Popup.si(dwc, "観光客運搬", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
+        Popup.si(dwc, "観光客運搬には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        hyg.Text = "出発する"
     End Sub
+
     Public Sub haj()
+        horseId = 0
+        cityId = 0
+        coachId = 0
+        ShowStep("馬車馬リスト", GameData2.Stable.GetHorseRows(True), "客車を引く馬車馬を選んでください", "出発できる馬車馬がいません")
+    End Sub
+
+    ' Lists rows under a layout with a prompt, or tells that there is nothing to choose.
+    Private Sub ShowStep(ByVal layout As String, ByVal rows As ArrayList, ByVal prompt As String, ByVal none As String)
+        gqt = layout
+        grf()
+        Popup.si(dwc, If(rows.Count = 0, none, prompt), -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+        Using dwx(True, 50)
+        End Using
+        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
+        hyg.Visible = True
+        hyg.Enabled = False
+        Refresh()
+    End Sub
+
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
+        If horseId = 0 Then
+            If Not iov(index) Then Return
+            horseId = CInt(iov.ahr(index, "ID"))
+            Dim h As Horse = GameData2.Stable.GetHorse(horseId)
+            ShowStep("都市リスト", GameData2.Ledger.GetCityRows(0, GameData2.Stable.Reach(h), GameData2.TradeRoutes.MaxRank()), h.Name & "で観光客を迎えに行く都市を選んでください(赤字の都市には行けません)", "")
+        ElseIf cityId = 0 Then
+            If Not iov(index) OrElse Not GameData2.TradeRoutes.CanReach(horseId, CInt(iov.ahr(index, "ID"))) Then Return
+            cityId = CInt(iov.ahr(index, "ID"))
+            ShowStep("客車リスト", GameData2.Stable.GetCoachRows(GameData2.Stable.GetHorse(horseId).Pw), "客車を選んでください(赤字の客車は使えません)", "")
+        Else
+            coachId = If(iov(index) AndAlso GameData2.Stable.CanPull(CInt(iov.ahr(index, "ID")), GameData2.Stable.GetHorse(horseId).Pw), CInt(iov.ahr(index, "ID")), 0)
+            hyg.Enabled = coachId > 0
+        End If
+    End Sub
+
+    Private Sub OnCommit() Handles Me.hyk
+        Dim n As Integer = GameData2.TradeRoutes.StartTransport(horseId, cityId, coachId)
+        GameData2.Ledger.AddWorkers(1)
+        dxa(GameData2.Stable.GetHorse(horseId).Name & "が観光客" & n & "人を迎えに" & GameData2.Ledger.GetCityName(cityId) & "へ出発しました", False, "はい", False)
+        dwt()
     End Sub
 End Class

@@ -107,8 +107,8 @@ Public Class GameStateTests
         Assert.Equal(1, Game.Ledger.Turn)
         Assert.Equal(0, Game.Ledger.Workers)
         Assert.Equal(2, Game.Ledger.Prestige) ' population 10 reached: one more order
-        Assert.Equal(1, Game.Ledger.Cursor)
-        Assert.Equal(1, CType(eve("popbonus"), ReportLine).Value)
+        Assert.Equal(2, Game.Ledger.Cursor)
+        Assert.Equal(2, CType(eve("popbonus"), ReportLine).Value) ' and 50 materials
 
         AdvanceTurns(11)
         Assert.Equal(2, Game.Ledger.CurrentSeason)

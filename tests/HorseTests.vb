@@ -1,0 +1,170 @@
+' Horses (issue 7): the stable and the trade routes through the calls HorseCommandPanel's dialogs make.
+Public Class HorseTests
+
+    ' A new game: three horses (1 アルテ 牡 SP20 ST25 力20, 2 ベルン 牝 ST30 力15, 3 クロエ 牝 ST15 力25),
+    ' one of each coach, one order a turn, no 交易所.
+    Private Shared Sub NewGame()
+        Game.Ledger.StartGame(1)
+        Game.CityMap.StartNewGame()
+        Game.Populace.Initialize()
+        Game.TradeRoutes.Initialize()
+        Game.Stable.Initialize()
+    End Sub
+
+    ' A 交易所 of level 1 on plot (5, 3): one trade route. The building record is the test's own.
+    Private Shared Sub BuildTradeInn()
+        If Not Game.qj.brc.Contains("ID999") Then Game.qj.brc.Add(New Building With {.hyv = 999, .hzg = GameData.BuildingKind.trade_inn, .hzj = 1}, "ID999")
+        Dim f As Facility = Game.CityMap.GetFacilityAt(5, 3)
+        f.hrl = 999
+        f.hrn = 1
+    End Sub
+    Private Shared Sub DropTradeInn()
+        Game.qj.brc.Remove("ID999")
+    End Sub
+
+    Private Shared Function Cell(ByVal rows As ArrayList, ByVal row As Integer, ByVal i As Integer) As String
+        Return CType(rows(row), ListItem).Value(i)
+    End Function
+
+    <Fact>
+    Public Sub RenameHorse_ShowsInTheListAndInTheSave()
+        NewGame()
+        Game.Stable.Rename(1, "ハヤテ,号:2/3")
+        Assert.Equal("ハヤテ,号:2/3", Cell(Game.Stable.GetHorseRows(), 0, 1))
+        Dim saved As String = Game.Stable.Serialize()
+        Assert.Contains("ハヤテ,号:2/3", saved)
+
+        Game.Stable.Initialize()
+        Game.Stable.Deserialize(saved)
+        Assert.Equal("ハヤテ,号:2/3", Game.Stable.GetHorse(1).Name)
+        Assert.Equal(saved, Game.Stable.Serialize())
+        Assert.True(Game.Ledger.CanHireWorker())
+    End Sub
+
+    <Fact>
+    Public Sub BreedTwoHorses_AddsAFoalFromItsParentsAndSpendsTheOnlyOrder()
+        NewGame()
+        Assert.True(Game.Ledger.CanHireWorker())
+        Dim foal As Horse = Game.Stable.Breed(1, 2)
+        Game.Ledger.AddWorkers(1)
+
+        Assert.Equal(4, Game.Stable.HorseCount())
+        Assert.Equal((20 + 18) \ 2 + 2 * (1 + 0), foal.Sp)
+        Assert.Equal((25 + 30) \ 2 + 2 * (0 + 2), foal.St)
+        Assert.Equal((20 + 15) \ 2 + 2 * (2 + 0), foal.Pw)
+        Assert.Equal(2, foal.Generation)
+        Assert.False(Game.Stable.IsReady(foal))
+        ' HorseCommandPanel shows "命令書がありません" instead of the next dialog.
+        Assert.False(Game.Ledger.CanHireWorker())
+        ' Only grown horses are offered for breeding; the foal grows up in 4 turn ends.
+        Assert.Equal(2, Game.Stable.GetMatingRows(Stable.Mare).Count)
+        Assert.Equal(1, Game.Stable.GetMatingRows(Stable.Stallion).Count)
+        For i As Integer = 1 To 4
+            Game.Stable.ProcessTurn(New Collection)
+        Next
+        Assert.True(Game.Stable.IsReady(foal))
+    End Sub
+
+    <Fact>
+    Public Sub SellGoods_HorseLeavesWithTheGoodsAndTheSaleIsSettledAtTheTurnEnd()
+        NewGame()
+        BuildTradeInn()
+        Try
+            Game.TradeRoutes.eln(2, -30)                        ' 30 パン (value 20, weight 1)
+            Assert.True(Game.TradeRoutes.emx)
+            Dim money As Integer = Game.Ledger.Money
+
+            Assert.Equal(20, Game.TradeRoutes.StartSale(1, 1, 2)) ' アルテ (力20) to リーベル (distance 1)
+            Assert.Equal(10, Game.TradeRoutes.elo(2))
+            Assert.Equal(1, Game.Stable.GetHorse(1).Away)
+            Assert.Equal(20, Game.TradeRoutes.GetVolume(1, GameData.RouteSide.Inbound))
+            Assert.False(Game.TradeRoutes.emx)
+
+            Dim eve As New Collection
+            Game.TradeRoutes.ProcessRoutes(eve)
+            ' リーベル: 庶民 pay 2/3 of 20 = 13, 物価 1.0.
+            Assert.Equal(money + 13 * 20, Game.Ledger.Money)
+            Assert.Equal(20, Game.Ledger.GetCityIncome(1))
+            Assert.Equal(20, Game.Ledger.GetCityCapacity(1))
+            Assert.Equal(1, CType(eve("trade"), ReportLine).Value)
+            Assert.Equal(0, Game.Stable.GetHorse(1).Away)
+            Assert.True(Game.TradeRoutes.emx)
+            ' Back tired: the alert of CityScreen (RestedCount < HorseCount) shows until it has rested.
+            Game.Stable.ProcessTurn(New Collection)
+            Assert.Equal(2, Game.Stable.RestedCount())
+            Game.Stable.ProcessTurn(New Collection)
+            Assert.Equal(3, Game.Stable.RestedCount())
+        Finally
+            DropTradeInn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CarryTourists_AbortATrade_ReturnAHorse()
+        NewGame()
+        BuildTradeInn()
+        Try
+            Assert.Equal(10, Game.TradeRoutes.StartTransport(1, 1, 1))  ' 小型客車, 10 seats
+            Assert.Equal(0, Game.Stable.CoachCount(1))
+            Game.TradeRoutes.ProcessRoutes(New Collection)
+            Assert.Equal(10, Game.Ledger.GetCityDefense(1))
+            Assert.Equal(10, Game.Ledger.GetCityWealth(1))
+            Assert.Equal(1, Game.Stable.CoachCount(1))
+
+            Game.TradeRoutes.eln(2, -5)
+            Game.TradeRoutes.StartSale(3, 1, 2)
+            Assert.Equal(0, Game.TradeRoutes.elo(2))
+            Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows(), 0, 8))
+            Game.TradeRoutes.AbortRun(runId)
+            Assert.Equal(5, Game.TradeRoutes.elo(2))
+            Assert.True(Game.Stable.IsReady(Game.Stable.GetHorse(3)))
+            Assert.Empty(Game.TradeRoutes.GetRunRows())
+
+            Game.Stable.Remove(3)
+            Assert.Equal(2, Game.Stable.HorseCount())
+            Assert.Null(Game.Stable.GetHorse(3))
+        Finally
+            DropTradeInn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NoTradeInn_NoRoute()
+        NewGame()
+        Assert.Equal(0, Game.TradeRoutes.RouteCount())
+        Assert.False(Game.TradeRoutes.emx)
+    End Sub
+
+    <Fact>
+    Public Sub CityRows_RedAndUnreachableWhenTooFarOrAboveTheRank()
+        NewGame()
+        Dim h As Horse = Game.Stable.GetHorse(3)                      ' クロエ, ST15: distance 1
+        Dim rows As ArrayList = Game.Ledger.GetCityRows(0, Game.Stable.Reach(h), Game.TradeRoutes.MaxRank())
+        Assert.Equal("", CType(rows(0), ListItem).hiv(3))
+        Assert.Equal("ff0000", CType(rows(1), ListItem).hiv(3))
+        Assert.True(Game.TradeRoutes.CanReach(3, 1))
+        Assert.False(Game.TradeRoutes.CanReach(3, 2))
+        ' ベルン (ST30) reaches アウルム (distance 3), but its 馬車馬制限 三級 needs the licence.
+        Assert.False(Game.TradeRoutes.CanReach(2, 3))
+        Game.Ledger.SetCounter(GameData.OptionKind.Operation2)
+        Assert.True(Game.TradeRoutes.CanReach(2, 3))
+    End Sub
+
+    <Fact>
+    Public Sub RoutesAndStable_SurviveASave()
+        NewGame()
+        Game.TradeRoutes.eln(2, -30)
+        Game.TradeRoutes.StartSale(2, 2, 2)                         ' ベルン to ヴァレン: 2 * 20 \ 18 = 2 turns
+        Dim routes As String = Game.TradeRoutes.SerializeRoutes()
+        Dim stable As String = Game.Stable.Serialize()
+        NewGame()
+        Game.TradeRoutes.DeserializeRoutes(routes)
+        Game.Stable.Deserialize(stable)
+        Assert.Equal(routes, Game.TradeRoutes.SerializeRoutes())
+        Assert.Equal(2, Game.Stable.GetHorse(2).Away)
+        Game.TradeRoutes.ProcessRoutes(New Collection)
+        Assert.Equal(0, Game.Ledger.GetCityIncome(2))
+        Game.TradeRoutes.ProcessRoutes(New Collection)
+        Assert.Equal(15, Game.Ledger.GetCityIncome(2))
+    End Sub
+End Class

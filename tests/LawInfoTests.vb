@@ -1,0 +1,158 @@
+Imports System.Reflection
+
+' Issue 9: the law panel (LawPanel with its list LawDialog) and the information tables, driven the way
+' a user drives them: pointer on a slot, click, a row of the list, the commit button.
+Public Class LawInfoTests
+
+    Private Shared Function NewGame() As PictureBox
+        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize()
+        Game.Units.ImportAllies() : Game.TradeRoutes.Initialize() : Game.Stable.Initialize()
+        Game.Land.Initialize() : Game.Staff.Initialize() : Game.ql.Initialize()
+        If Game.Columns.aat("条例リスト") Is Nothing Then Call New ColumnLayoutBuilder().BuildAllColumns()
+        Dim host As New PictureBox With {.Size = New Size(1280, 720)}
+        Game.MainCanvas = host
+        Return host
+    End Function
+
+    ' LawPanel with the pointer and the commit button in reach.
+    Private Class Panel
+        Inherits LawPanel
+        Public Sub New(ByVal host As PictureBox)
+            MyBase.New(host)
+        End Sub
+        Public Sub ClickAt(ByVal x As Integer, ByVal y As Integer)
+            OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
+            OnMouseClick(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        End Sub
+        Public ReadOnly Property List As LawDialog
+            Get
+                Return Controls.OfType(Of LawDialog)().First()
+            End Get
+        End Property
+        ' Picks row of the law list (opened by a click on an empty slot); returns the law's id.
+        Public Function PickRow(ByVal row As Integer) As Integer
+            Dim id As Integer = CInt(List.iov.ahr(row, "ID"))
+            CallProtected(List.iov, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 50, 30 + 20 * row, 0))
+            Return id
+        End Function
+        Public Sub CommitClick()
+            CallProtected(btOK, "OnClick", EventArgs.Empty)
+        End Sub
+        Public Function Shown() As String
+            Return String.Join("/", popupList.Cast(Of Notifier.Line)().Select(Function(l) l.Text()))
+        End Function
+    End Class
+
+    Private Shared Sub CallProtected(ByVal target As Control, ByVal name As String, ByVal e As EventArgs)
+        Dim m As MethodInfo = Nothing
+        Dim t As Type = target.GetType()
+        While m Is Nothing
+            m = t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            t = t.BaseType
+        End While
+        m.Invoke(target, {e})
+    End Sub
+
+    ' Answers OK to every modal message that shows on host.
+    Private Shared Function AnswerOk(ByVal host As Control) As Timer
+        Dim t As New Timer With {.Interval = 20}
+        AddHandler t.Tick, Sub()
+                               For Each d As DialogPanel In host.Controls.OfType(Of DialogPanel)().ToList()
+                                   d.Result = DialogResult.OK
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub Laws_EnactTwoCommitRepealAndNoOrderLeft()
+        Dim host As PictureBox = NewGame()
+        Game.Ledger.Ordinances = 2
+        Dim upkeep As Integer = Game.Ledger.TotalUpkeep()
+        Dim p As New Panel(host)
+        p.LoadState()
+
+        p.ClickAt(30, 70)
+        Assert.True(p.List.Visible)
+        Dim a As Integer = p.PickRow(0)
+        Assert.False(p.List.Visible)
+        p.ClickAt(670, 70)
+        Assert.NotEqual(a.ToString(), p.List.iov.ahr(0, "ID")) ' the chosen law is not offered again
+        Dim b As Integer = p.PickRow(0)
+        p.CommitClick()
+
+        Assert.True(Game.Ledger.HasProject(a)) : Assert.True(Game.Ledger.HasProject(b))
+        Assert.Equal(1, Game.Ledger.Workers)
+        Dim cost As Integer = Game.Ledger.GetProjectCost(a) + Game.Ledger.GetProjectCost(b)
+        Assert.True(cost > 0)
+        Assert.Equal(cost, Game.Ledger.ProjectUpkeepTotal())
+        Dim money As Integer = Game.Ledger.Money
+        Game.Ledger.PayUpkeep(New Collection)
+        Assert.Equal(money - upkeep - cost, Game.Ledger.Money)
+
+        Game.Ledger.AddPrestige(1)
+        Dim answer As Timer = AnswerOk(host)
+        p.LoadState()
+        p.ClickAt(30, 70) ' repeal: confirmed by OK
+        p.CommitClick()
+        Assert.False(Game.Ledger.HasProject(a)) : Assert.True(Game.Ledger.HasProject(b))
+        Assert.Equal(2, Game.Ledger.Workers)
+
+        p.LoadState()
+        p.ClickAt(30, 70)
+        Dim c As Integer = p.PickRow(0)
+        p.CommitClick()
+        answer.Stop()
+        Assert.Equal("命令書がありません", p.Shown())
+        Assert.False(Game.Ledger.HasProject(c))
+    End Sub
+
+    <Fact>
+    Public Sub Laws_NoSlotsSaysSoAndOffersNoSlot()
+        Dim host As PictureBox = NewGame()
+        Game.Ledger.Ordinances = 0
+        Dim p As New Panel(host)
+        p.LoadState()
+        p.ClickAt(30, 70)
+
+        Assert.False(p.List.Visible)
+        Dim bmp As Bitmap = CType(p.Image, Bitmap)
+        Dim lit As Boolean = False
+        For x As Integer = 20 To 200
+            For y As Integer = 60 To 80
+                If bmp.GetPixel(x, y).R > 200 Then lit = True
+            Next
+        Next
+        Assert.True(lit) ' 条例を制定できません
+        Assert.True(bmp.GetPixel(300, 110).R < 100) ' no slot frame
+    End Sub
+
+    <Fact>
+    Public Sub Information_EachTableShowsTheGamesRowsCellForCell()
+        Dim host As PictureBox = NewGame()
+        Game.Units.AcquireTreasure(1)
+        Game.Units.IncrementTrial(1)
+        Dim p As New InformationPanel(host)
+        p.Open()
+        Assert.True(p.Visible)
+
+        Dim filled As New List(Of String)
+        For i As Integer = 0 To p.Tables.Length - 1
+            p.ShowTable(i)
+            Dim rows As ArrayList = p.GetRows(p.Tables(i))
+            Dim layout As ColumnLayouts.Layout = Game.Columns.aat(p.Tables(i))
+            Assert.Equal(rows.Count - 1, p.iov.hla)
+            For Each r As ListItem In rows
+                Assert.Equal(layout.Columns.Count, r.Count)
+            Next
+            If rows.Count > 0 Then filled.Add(p.Tables(i).Substring(2))
+        Next
+
+        Assert.Equal({"都市", "建物", "維持費", "陣形", "財宝", "モンスター"}, filled.ToArray())
+        p.ShowTable(0)
+        Assert.Equal(CType(Game.World.GetCities()(1), CityData).Name, p.iov.ahr(0, "都市"))
+        p.ShowTable(5) ' 迷宮: no ally explored yet
+        Assert.Equal(-1, p.iov.hla)
+    End Sub
+End Class

@@ -1,0 +1,168 @@
+' Save, load, autosave, settings and the final score (issue 4), through the panels' own calls,
+' with the save slots and the settings file in a fresh temporary folder.
+Public Class SaveLoadTests
+    Implements IDisposable
+
+    Private ReadOnly folder As String
+
+    Public Sub New()
+        folder = IO.Path.Combine(IO.Path.GetTempPath(), "saveload-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        SaveLoadPanel.SaveFolder = folder
+        Game.Settings = New SettingsFile(IO.Path.Combine(folder, "settings.txt"))
+        Call New ColumnLayoutBuilder().BuildAllColumns()
+        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies()
+        Game.TradeRoutes.Initialize() : Game.Stable.Initialize() : Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.Directory.Delete(folder, True)
+    End Sub
+
+    Private Shared Function Canvas() As PictureBox
+        Return New PictureBox With {.Size = New Size(1280, 720)}
+    End Function
+
+    ' Changes the town: a shop on the empty plot, a turn ended, money spent.
+    Private Shared Sub ChangeTown()
+        Game.Ledger.Materials = 100
+        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Game.Ledger.AdvanceTurn(New Collection)
+        Game.Ledger.Money -= 1234
+    End Sub
+
+    <Fact>
+    Public Sub SaveToSlot2_ChangeTheTown_LoadSlot2_GivesTheTownBack()
+        Game.Ledger.Money = 4321
+        Dim panel As New SaveLoadPanel(Canvas(), 2)
+        Game.Ledger.StartTimer()
+        panel.AutoSave("2")
+        Dim town As String = Game.CityMap.Serialize()
+        Dim turn As Integer = Game.Ledger.Turn
+        ChangeTown()
+        Assert.NotEqual(town, Game.CityMap.Serialize())
+
+        Assert.True(panel.LoadSlot("2"))
+
+        Assert.Equal(town, Game.CityMap.Serialize())
+        Assert.Equal(4321, Game.Ledger.Money)
+        Assert.Equal(turn, Game.Ledger.Turn)
+        panel.Open("load")
+        Assert.Equal("1年目春1turn", panel.iov.ahr(1, "赴任暦"))
+        Assert.Equal("10", panel.iov.ahr(1, "人口"))
+        Assert.Equal("4321", panel.iov.ahr(1, "金"))
+        Assert.Equal("0:00:00", panel.iov.ahr(1, "プレイ時間"))
+        Assert.StartsWith(Now.ToString("yyyy/MM/dd"), panel.iov.ahr(1, "セーブ日時"))
+        Assert.Equal("データなし", panel.iov.ahr(0, "赴任暦"))
+    End Sub
+
+    <Fact>
+    Public Sub Load_GivesBackEveryPartAsSaved()
+        ChangeTown()
+        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        panel.AutoSave("3")
+        Dim saved() As String = IO.File.ReadAllLines(SaveLoadPanel.SlotPath("3"))
+        Game.Ledger.StartGame(2) : Game.CityMap.StartNewGame() : Game.Populace.Initialize()
+
+        panel.LoadSlot("3")
+        panel.AutoSave("4")
+
+        Assert.Equal(12, saved.Length)
+        Assert.Equal(saved.Skip(1), IO.File.ReadAllLines(SaveLoadPanel.SlotPath("4")).Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub ContinueFromTheTitle_LoadsTheChosenSave_AndBackingOutCancels()
+        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        panel.AutoSave("5")
+        ChangeTown()
+        Dim loaded, cancelled, closed As Integer
+        AddHandler panel.Loaded, Sub() loaded += 1
+        AddHandler panel.Cancelled, Sub() cancelled += 1
+        AddHandler panel.Closed, Sub() closed += 1
+
+        panel.Open("title")
+        Assert.Equal(13, panel.iov.hla + 1)
+        panel.ClosePanel()
+        Assert.Equal({0, 1, 0}, {loaded, cancelled, closed})
+
+        panel.Open("title")
+        Assert.True(panel.LoadSlot("5"))
+        Assert.Equal(1, loaded)
+        Assert.False(panel.Visible)
+        Assert.Equal(0, Game.Ledger.Turn)
+        Assert.Equal(5000, Game.Ledger.Money)
+
+        panel.Open("save")
+        Assert.Equal(10, panel.iov.hla + 1)
+        panel.ClosePanel()
+        Assert.Equal({1, 1, 1}, {loaded, cancelled, closed})
+    End Sub
+
+    <Fact>
+    Public Sub LoadingAnEmptySlot_IsRefused()
+        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        ChangeTown()
+        Dim state As String = Game.Ledger.Serialize()
+        Dim loaded As Integer
+        AddHandler panel.Loaded, Sub() loaded += 1
+
+        Assert.False(panel.LoadSlot("7"))
+
+        Assert.Equal(state, Game.Ledger.Serialize())
+        Assert.Equal(0, loaded)
+    End Sub
+
+    <Fact>
+    Public Sub AutoSave_WritesTheAutosaveSlotsInTurn()
+        Dim screen As New CityScreen(New Form With {.ClientSize = New Size(1280, 720)})
+        screen.ToggleAutoSave()
+        Assert.True(IO.File.Exists(SaveLoadPanel.SlotPath("0")))
+        Assert.Equal("1", Game.Settings("autosaveswitch"))
+        Game.Ledger.Money = 777
+        screen.ToggleAutoSave()
+        screen.ToggleAutoSave()
+        Assert.Equal("0", Game.Settings("autosaveswitch"))
+        Assert.True(IO.File.Exists(SaveLoadPanel.SlotPath("000")))
+
+        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        panel.Open("load")
+        Assert.Equal("5000", panel.iov.ahr(10, "金"))
+        Assert.Equal("777", panel.iov.ahr(11, "金"))
+        Assert.Equal("777", panel.iov.ahr(12, "金"))
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingAnAlertOff_IsKeptAfterARestart()
+        Dim panel As New SettingPanel(Canvas())
+        panel.Toggle("alertfood")
+        panel.Toggle("movecursol")
+        Assert.False(SettingPanel.IsOn("alertfood"))
+
+        Game.Settings = New SettingsFile(IO.Path.Combine(folder, "settings.txt"))
+
+        Assert.Equal("1", Game.Settings("alertfood"))
+        Assert.Equal("0", Game.Settings("alertmoney"))
+        Assert.True(SettingPanel.IsOn("movecursol"))
+        panel.Toggle("alertfood")
+        Assert.Equal("0", Game.Settings("alertfood"))
+    End Sub
+
+    <Fact>
+    Public Sub ScorePanel_ShowsTheTotals_AndClosingRaisesClosed()
+        Game.Ledger.RecordStat(GameData.StatType.Money, 300)
+        Dim panel As New ScorePanel(Canvas())
+        Dim closed As Integer
+        AddHandler panel.Closed, Sub() closed += 1
+
+        panel.Open()
+        Dim lines As List(Of String) = panel.ScoreLines()
+        Assert.Contains("所持金　5000", lines)
+        Assert.Contains("人口　10", lines)
+        Assert.Contains("観光値　" & Game.CityMap.CalculateScore(), lines)
+        Assert.Contains("累計お金　300", lines)
+        Assert.Contains("財宝発見数　0", lines)
+        panel.ClosePanel()
+        Assert.Equal(1, closed)
+    End Sub
+End Class

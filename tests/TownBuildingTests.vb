@@ -1,0 +1,192 @@
+' Building the town (issue 5) through the panels' model calls: districts, construction, shop shelves,
+' upgrade/demolish/repair and the hotkey searches with the area view.
+Public Class TownBuildingTests
+
+    Private Shared ReadOnly canvas As New PictureBox With {.Size = New Size(1280, 720)}
+
+    Private Shared Sub NewGame()
+        Call New ColumnLayoutBuilder().BuildAllColumns()
+        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies() : Game.TradeRoutes.Initialize() : Game.Stable.Initialize()
+        Game.ql.Initialize()
+    End Sub
+
+    ' A new turn's orders (AdvanceTurn resets the orders used).
+    Private Shared Sub NextTurn()
+        Game.Ledger.RemoveWorkers(Game.Ledger.Workers)
+    End Sub
+
+    ' A finished shop on the empty plot 5-3.
+    Private Shared Sub FinishedShop()
+        Game.CityMap.ConstructBuilding(5, 3, 30, True)
+        Game.CityMap.GetFacilityAt(5, 3).hrq = 0
+    End Sub
+
+    Private Shared Function Lines(ByVal list As Collection) As String()
+        Return list.Cast(Of Notifier.Line)().Select(Function(l) l.Text()).ToArray()
+    End Function
+
+    Private Shared Sub CallPrivate(ByVal obj As Object, ByVal type As Type, ByVal name As String, ByVal ParamArray args() As Object)
+        type.GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(obj, args)
+    End Sub
+
+    <Fact>
+    Public Sub Job1_OpenADistrict_SpendsItsMaterialsAndOneOrder()
+        NewGame()
+        Game.Ledger.Materials = 30
+        Dim panel As New DistrictPanel(canvas)
+
+        Assert.Equal("可能", Game.CityMap.BuildStatusRows()(1).hiu(2))
+        Assert.Equal("", panel.OpenDistrict(2, 16))
+        Assert.True(Game.CityMap.IsCardActive(16))
+        Assert.Equal("済み", Game.CityMap.BuildStatusRows()(1).hiu(2))
+        Assert.Equal(3, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(2)))
+        Assert.Equal(2, Game.CityMap.GetFacilityAt(2, 1).hrr)
+        Assert.Equal(20, Game.Ledger.Materials)
+        Assert.False(Game.Ledger.CanHireWorker())
+        Assert.Equal("命令書がありません", panel.OpenDistrict(4, 16))
+
+        NextTurn()
+        Assert.Equal("資源が30必要です", panel.OpenDistrict(4, 17))
+        Assert.False(Game.CityMap.IsKindActive(4))
+        Assert.Equal("", panel.ExpandDistrict(5))
+        Assert.Equal(4, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(5)))
+        Assert.Equal(0, Game.Ledger.Materials)
+    End Sub
+
+    <Fact>
+    Public Sub Job2_BuildAShop_PaysItsCost_OrIsRefusedNamingWhatIsMissing()
+        NewGame()
+        Dim panel As New ConstructPanel(canvas)
+        Dim ids As New List(Of String)
+        For Each row As ListItem In Game.CityMap.BuildConstructionRows(5)
+            ids.Add(row.hiu(12))
+        Next
+        Assert.Contains("30", ids)
+        Assert.DoesNotContain("1", ids)
+
+        Assert.Equal({"商店の建設に必要なものが足りません", "資源が10必要です"}, Lines(panel.Missing(30)))
+        Assert.Equal("食材が2個必要です(所有0個)", Lines(panel.Missing(40)).Last())
+
+        Game.Ledger.Materials = 10
+        Assert.Equal(0, panel.Missing(30).Count)
+        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(0, Game.Ledger.Materials)
+        Assert.False(Game.Ledger.CanHireWorker())
+        Assert.Equal(2, Game.TradeRoutes.GetSlotCount(5, 3))
+    End Sub
+
+    <Fact>
+    Public Sub Job3_SetTheShelf_TwoGoods_OverTheLimitRefused_ConfirmKeepsIt()
+        NewGame()
+        FinishedShop()
+        Dim panel As New ShopPanel(canvas)
+        panel.LoadDay(5, 3)
+        Dim list As ShopListView = CType(GetType(ShopPanel).GetProperty("fShopList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(panel), ShopListView)
+
+        CallPrivate(panel, GetType(ShopPanel), "panel_click", 1, True)
+        Assert.Equal("", list.Choose(1))
+        CallPrivate(panel, GetType(ShopPanel), "panel_click", 2, True)
+        Assert.Equal("最大コストを超えています", list.Choose(3))
+        Assert.Equal("", list.Choose(2))
+        Assert.Equal(0, Game.TradeRoutes.GetShopEntry(5, 3, 1).Number)
+
+        CallPrivate(panel, GetType(ScreenBase), "btOK_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({1, 2}, {Game.TradeRoutes.GetShopEntry(5, 3, 1).Number, Game.TradeRoutes.GetShopEntry(5, 3, 2).Number})
+        Assert.Equal(ShopListView.Lot, Game.TradeRoutes.GetShopEntry(5, 3, 1).Value)
+        Assert.False(Game.Ledger.CanHireWorker())
+        Assert.False(panel.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Job4_UpgradeDemolishRepair_EachSpendsAnOrder_HqRefusesDemolish()
+        NewGame()
+        Dim city As City = Game.CityMap
+        Game.Ledger.Materials = 40
+        Assert.Equal("行政府は解体できません", city.GetActionMessage(GameData.ActionKind.demolish, 5, 1))
+
+        Assert.Equal("", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
+        city.UpgradeFacilityLevel(5, 2)
+        Assert.Equal({91, 2, 2}, {city.GetFacilityAt(5, 2).hrl, city.GetFacilityAt(5, 2).hrn, city.GetFacilityAt(5, 2).hrq})
+        Assert.Equal(20, Game.Ledger.Materials)
+        For Each k As GameData.ActionKind In {GameData.ActionKind.upgrade, GameData.ActionKind.demolish, GameData.ActionKind.repair}
+            Assert.Equal("命令書がありません", city.GetActionMessage(k, 5, 1))
+        Next
+
+        NextTurn()
+        FinishedShop()
+        city.GetFacilityAt(5, 3).hro = 3
+        Assert.Equal("", city.GetActionMessage(GameData.ActionKind.repair, 5, 3))
+        Dim money As Integer = Game.Ledger.Money
+        city.RepairFacility(5, 3)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).hro)
+        Assert.Equal({money - 15, 17}, {Game.Ledger.Money, Game.Ledger.Materials})
+        Assert.False(Game.Ledger.CanHireWorker())
+
+        NextTurn()
+        city.DemolishFacility(5, 3, False)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(0, Game.TradeRoutes.GetSlotCount(5, 3))
+        Assert.False(Game.Ledger.CanHireWorker())
+    End Sub
+
+    <Fact>
+    Public Sub Job5_Hotkeys_FindTheNextUnitBuildableDamagedIdlePlot_OrNothing()
+        NewGame()
+        Dim city As City = Game.CityMap
+        Dim area As New AreaPanel(canvas)
+        Dim sec As Integer = 0, plot As Integer = 0
+        Assert.Equal(0, Game.Units.ChooseFormation(plot))
+        Assert.False(city.NextDamaged(sec, plot))
+        Assert.False(city.NextIdle(sec, plot))
+        Assert.Equal({0, 0}, {sec, plot})
+
+        Assert.True(city.NextBuildable(sec, plot))
+        Assert.Equal({5, 3}, {sec, plot})
+        FinishedShop()
+        Assert.False(city.NextBuildable(sec, plot))
+        Assert.True(city.NextIdle(sec, plot))
+        Assert.Equal({5, 3}, {sec, plot})
+        city.GetFacilityAt(5, 1).hro = 2
+        Assert.True(city.NextDamaged(sec, plot))
+        Assert.Equal({5, 1}, {sec, plot})
+
+        Game.Units.AssignFormationUnit(1, 5)
+        sec = Game.Units.ChooseFormation(plot)
+        Assert.Equal({5, 1}, {sec, plot})
+        city.CurrentSection = 2
+        area.Open(sec, plot)
+        Assert.Equal(5, city.CurrentSection)
+        Assert.Equal(1, area.Selected)
+        area.OnKeyDown(New KeyEventArgs(Keys.Left))
+        Assert.Equal(3, area.Selected)
+        Dim closed As Boolean = False
+        AddHandler area.Closed, Sub() closed = True
+        area.OnKeyDown(New KeyEventArgs(Keys.Escape))
+        Assert.True(closed)
+    End Sub
+
+    <Fact>
+    Public Sub ConstructBuilding_WithTooFewMaterials_BuildsNothingAndMakesNoShelf()
+        NewGame()
+        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Assert.Equal(0, Game.CityMap.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(0, Game.TradeRoutes.GetSlotCount(5, 3))
+        Assert.True(Game.Ledger.CanHireWorker())
+    End Sub
+
+    <Fact>
+    Public Sub ShopListView_ListsTheGoodsNotOnOtherSlots_WithTheirLotCost()
+        NewGame()
+        Dim list As New ShopListView(canvas)
+        Dim current As New Collection From {New ShopEntry("僕は王国行政官") With {.ShopNumber = 1, .Number = 1}}
+        list.Start(GameData.ShopMode.店の状態_仕入, 5, current, 5, 3, 2)
+        Dim ids As New List(Of String)
+        For r As Integer = 0 To list.iov.hla
+            ids.Add(list.iov.ahr(r, "ID"))
+        Next
+        Assert.Equal({"2", "3", "4"}, ids.ToArray())
+        Assert.Equal("5", list.iov.ahr(0, "コスト"))
+        Assert.Equal("10", list.iov.ahr(1, "コスト"))
+    End Sub
+End Class

@@ -1,0 +1,153 @@
+' The end of a turn (issue 6) through ResultPanel's own calls: ProcessTurn (what Open runs) and Open.
+Public Class TurnTests
+
+    ' A new game as CityScreen.StartGame makes it: an HQ and a full house of 10 residents, 5000 money,
+    ' 50 food, one order a turn.
+    Private Shared Function NewGame() As ResultPanel
+        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies()
+        Game.TradeRoutes.Initialize() : Game.Stable.Initialize() : Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+        Return New ResultPanel(New PictureBox With {.Size = New Size(1280, 720)})
+    End Function
+
+    Private Shared Function Keys(ByVal p As ResultPanel) As String()
+        Return p.Lines.Select(Function(l) l.Key).ToArray()
+    End Function
+
+    ' Job 1: the report lists the upkeep paid and the turn's events; food is eaten; the turn label
+    ' advances and the orders used are reset.
+    <Fact>
+    Public Sub EndTurn_PaysUpkeepFeedsAndAdvancesTheTurn()
+        Dim p As ResultPanel = NewGame()
+        Dim upkeep As Integer = Game.Ledger.TotalUpkeep()
+        Game.Ledger.AddWorkers(1)
+        Assert.False(Game.Ledger.CanHireWorker())
+
+        Assert.True(p.ProcessTurn())
+
+        Dim pay As ReportLine = p.Lines.First(Function(l) l.Key = "pay")
+        Assert.Equal("維持費として" & upkeep & "エニスを支払いました", pay.Text)
+        Assert.Equal(5000 - upkeep, p.After(GameData.StatType.Money))
+        Assert.Equal({50, 40}, {p.Before(GameData.StatType.Food), p.After(GameData.StatType.Food)})
+        ' the population bonus at 10 residents: the header, then its detail line
+        Dim i As Integer = Array.IndexOf(Keys(p), "popbonus")
+        Assert.Equal("popbonus1", Keys(p)(i + 1))
+        Assert.Equal("人口が10人を超えたので、命令書が1枚増えました", p.Lines(i + 1).Text)
+        ' groups and lines with nothing to tell are left out
+        Assert.DoesNotContain("turnbest", Keys(p))
+        Assert.DoesNotContain("returnunit", Keys(p))
+        Assert.Equal("1年目春2turn", Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)))
+        Assert.Equal(0, Game.Ledger.Workers)
+        Assert.True(Game.Ledger.CanHireWorker())
+    End Sub
+
+    ' Job 2: the 12th turn of a season pays the season's upkeep too, and the fame won by advertising
+    ' shows with the season's best.
+    <Fact>
+    Public Sub EndOfSeason_PaysTheSeasonUpkeepAndShowsFameChanges()
+        Dim p As ResultPanel = NewGame()
+        Game.Ledger.Turn = 11
+        Game.Ledger.TryUpgradeCity(1)
+        Dim due As Integer = Game.Ledger.BaseUpkeep() + Game.Ledger.TotalUpkeep()
+        Assert.True(Game.Ledger.BaseUpkeep() > 0)
+
+        Assert.True(p.ProcessTurn())
+
+        Assert.Equal("維持費として" & due & "エニスを支払いました", p.Lines.First(Function(l) l.Key = "pay").Text)
+        Dim i As Integer = Array.IndexOf(Keys(p), "advertise")
+        Assert.StartsWith("都市リーベルで知名度が", p.Lines(i + 1).Text)
+        Dim gained As Integer = p.Lines(i + 1).Value
+        Assert.True(Keys(p).Contains("seasonbest"))
+        Assert.Contains(p.Lines, Function(l) l.Text = "知名度 " & gained)
+        Assert.Equal("1年目夏1turn", Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)))
+    End Sub
+
+    ' Job 3: with too little food the alert's test holds, the hunger line shows in red and hunger rises.
+    <Fact>
+    Public Sub TooLittleFood_ShowsHungerAndHungerRises()
+        Dim p As ResultPanel = NewGame()
+        Game.Ledger.Food = 5
+        Assert.True(Game.Ledger.Food < Game.Population.FoodNeeded())
+
+        Assert.True(p.ProcessTurn())
+
+        Dim hunger As ReportLine = p.Lines.First(Function(l) l.Key = "nofood")
+        Assert.Equal("ff0000", hunger.Color)
+        Assert.Equal(1, Game.Ledger.Hunger)
+        Assert.Equal(0, Game.Ledger.Food)
+        Game.Ledger.Food = 5
+        p.ProcessTurn()
+        Assert.Equal(2, Game.Ledger.Hunger)
+    End Sub
+
+    ' Job 4: money short of the upkeep is the alert's test; going on ends the game (GameOver) and
+    ' nothing of the turn is processed.
+    <Fact>
+    Public Sub MoneyShortOfUpkeep_EndsTheGame()
+        Dim p As ResultPanel = NewGame()
+        Game.Ledger.Money = Game.Ledger.TotalUpkeep() - 1
+        Assert.False(Game.Ledger.CanAffordUpkeep())
+        Dim over As Boolean = False, changed As Boolean = False
+        AddHandler p.GameOver, Sub() over = True
+        AddHandler p.Changed, Sub() changed = True
+
+        p.Open()
+
+        Assert.True(over)
+        Assert.False(changed)
+        Assert.False(p.Visible)
+        Assert.Equal(0, Game.Ledger.Turn)
+    End Sub
+
+    ' Exactly the upkeep is enough: the turn goes on, the town redraws, the autosave is asked for.
+    <Fact>
+    Public Sub MoneyJustEnough_PaysAndGoesOn()
+        Dim p As ResultPanel = NewGame()
+        Game.Ledger.Money = Game.Ledger.TotalUpkeep()
+        Dim over As Boolean = False, changed As Boolean = False, saved As Boolean = False
+        AddHandler p.GameOver, Sub() over = True
+        AddHandler p.Changed, Sub() changed = True
+        AddHandler p.AutoSaveRequested, Sub() saved = True
+
+        p.Open()
+
+        Assert.False(over)
+        Assert.True(changed And saved)
+        Assert.True(p.Visible)
+        Assert.Equal(0, p.After(GameData.StatType.Money))
+        Assert.Equal(1, Game.Ledger.Turn)
+    End Sub
+
+    ' Builds and plot developments count down one a turn; a plot still in development takes one
+    ' order of the next turn.
+    <Fact>
+    Public Sub BuildsAndDevelopments_CountDownEachTurn()
+        Dim p As ResultPanel = NewGame()
+        Dim sec, plot As Integer
+        Assert.True(Game.CityMap.NextBuildable(sec, plot))
+        Game.Ledger.AddMaterials(100)
+        Game.CityMap.ConstructBuilding(sec, plot, 50)
+        Dim site As Facility = Game.CityMap.GetFacilityAt(sec, plot)
+        Assert.Equal(2, site.hrq)
+        Game.CityMap.PlaceBuilding(6, 16, 0)
+        Dim plan As Facility = Game.CityMap.GetFacilityAt(6, 1)
+        Assert.Equal(2, plan.hrr)
+
+        p.ProcessTurn()
+        Assert.Equal({1, 1, 1}, {site.hrq, plan.hrr, Game.Ledger.Workers})
+        Assert.Equal(0, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
+        p.ProcessTurn()
+        Assert.Equal({0, 0, 0}, {site.hrq, plan.hrr, Game.Ledger.Workers})
+        Assert.Equal(1, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
+    End Sub
+
+    ' The turn's changes go to the stats: the total holds what the turns gained or lost.
+    <Fact>
+    Public Sub TurnChanges_AreRecordedInTheStats()
+        Dim p As ResultPanel = NewGame()
+        p.ProcessTurn()
+        p.ProcessTurn()
+        Dim total As StatEntry = Game.Ledger.GetStat(GameData.StatKind.Total)
+        Assert.Equal(Game.Ledger.Money - 5000, total(GameData.StatType.Money))
+        Assert.Equal(Game.Ledger.Food - 50, total(GameData.StatType.Food))
+    End Sub
+End Class

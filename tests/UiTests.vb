@@ -1,0 +1,52 @@
+' The rules the program start and the town view rest on: image descriptors, column layouts, plot masks, settings.
+Public Class UiTests
+
+    <Fact>
+    Public Sub ImageDescriptor_ReadsSizeAndOffsetsOfEachForm()
+        Dim d As New ImageDescriptor With {.Kind = "image"}
+        d.Arguments = "a.png,16" : Assert.Equal({16, 16, 0, 0}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
+        d.Arguments = "a.png,16,32" : Assert.Equal({16, 32, 0, 0}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
+        d.Arguments = "a.png,2,3,16" : Assert.Equal({16, 16, 2, 3}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
+        d.Arguments = "a.png,2,3,16,32" : Assert.Equal({16, 32, 2, 3}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
+        d.Kind = "text" : Assert.Equal(0, d.GetWidth())
+    End Sub
+
+    <Fact>
+    Public Sub ColumnLayouts_AreFoundByNameWithTheirColumnsInOrder()
+        Call New ColumnLayoutBuilder().BuildAllColumns()
+        Dim l As ColumnLayouts.Layout = Game.qe.aat("地区リスト")
+        Assert.Equal({"", "地区名", "開発", "区画", "必要アイテム", "ID"}, l.Columns.Select(Function(c) c.Title).ToArray())
+        Assert.True(l.Columns(0).IsCheck)
+        Assert.True(l.Columns(5).Hidden)
+        Assert.False(Game.qe.aat("在庫リスト").Columns(0).IsCheck)
+        Assert.Null(Game.qe.aat("ないリスト"))
+    End Sub
+
+    <Fact>
+    Public Sub PlotMask_GivesThePlotNumberUnderEachPixel()
+        Dim mask As Bitmap = Game.Images.GetImage("masksection16")
+        Assert.Equal(New Size(640, 320), mask.Size)
+        ' plot 2 of plan 16 lies at column 8, row 4: its diamond's centre is (400, 160)
+        Assert.Equal(2, mask.GetPixel(400, 160).R)
+        Assert.Equal(255, mask.GetPixel(5, 5).R)
+    End Sub
+
+    <Fact>
+    Public Sub Images_GiveAPlaceholderOfTheListedSize()
+        Assert.Equal(New Size(40, 80), Game.Images.GetImage("塔").Size)
+        Assert.NotEqual(Game.Images.GetImage("システム情報").GetPixel(20, 20), Game.Images.GetImage("システム情報2").GetPixel(20, 20))
+    End Sub
+
+    <Fact>
+    Public Sub Settings_HaveDefaultsAndKeepWhatIsSet()
+        Dim path As String = IO.Path.GetTempFileName()
+        IO.File.Delete(path)
+        Dim s As New SettingsFile(path)
+        Assert.Equal("0", s("alertfood"))
+        Assert.False(CBool(s("movecursol")))
+        s("alertfood") = CStr(1)
+        Dim reread As New SettingsFile(path)
+        Assert.Equal("1", reread("alertfood"))
+        IO.File.Delete(path)
+    End Sub
+End Class
