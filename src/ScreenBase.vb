@@ -28,6 +28,7 @@ Public Class ScreenBase
     Private ReadOnly host As PictureBox
     Private background As Bitmap
     Private popupCount As Integer
+    Private popupOpen As Boolean
 
     Public Sub New(ByVal parent As PictureBox, ByVal caption As String, ByVal note As String)
         host = parent
@@ -104,7 +105,13 @@ Public Class ScreenBase
     Public Function ShowPopup(ByVal list As Collection, ByVal okCancel As Boolean, ByVal okText As String) As DialogResult
         popupCount += 1
         RaiseEvent DialogOpening()
-        Enabled = False
+        ' The panel stays enabled, so that the mouse does not fall through to the town below it;
+        ' its controls are disabled and its own mouse events are dropped while the message is up.
+        Dim wasEnabled As Dictionary(Of Control, Boolean) = Controls.Cast(Of Control)().ToDictionary(Function(c) c, Function(c) c.Enabled)
+        For Each c As Control In wasEnabled.Keys
+            c.Enabled = False
+        Next
+        popupOpen = True
         Dim box As New DialogPanel(Game.MainCanvas)
         box.SetBackground(Me)
         box.ButtonMode = okCancel
@@ -113,7 +120,10 @@ Public Class ScreenBase
         box.SetItems(list)
         ShowPopup = box.Result
         box.Close()
-        Enabled = True
+        popupOpen = False
+        For Each p As KeyValuePair(Of Control, Boolean) In wasEnabled
+            p.Key.Enabled = p.Value
+        Next
         RaiseEvent DialogClosing()
     End Function
     ' The same for a text (lines split at line breaks); append: after the lines already in popupList.
@@ -159,8 +169,16 @@ Public Class ScreenBase
         RaiseEvent hyk()
     End Sub
 
+    Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+        If Not popupOpen Then MyBase.OnMouseMove(e)
+    End Sub
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        If Not popupOpen Then MyBase.OnMouseDown(e)
+    End Sub
     Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
-        If e.Button <> MouseButtons.Right Then
+        If popupOpen Then
+            Exit Sub
+        ElseIf e.Button <> MouseButtons.Right Then
             MyBase.OnMouseClick(e)
         ElseIf dwg Then
             ClosePanel()
