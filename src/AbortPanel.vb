@@ -15,18 +15,7 @@ Public Class AbortPanel
 
     Public Sub gqk()
         runId = 0
-        Dim rows As ArrayList = GameData2.TradeRoutes.GetRunRows()
-        grf()
-        If rows.Count = 0 Then
-            Popup.si(dwc, "中止できる交易がありません", -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
-            Using dwx(True, 50)
-            End Using
-        Else
-            grg(rows, GameData2.qe.aat(gqt))
-        End If
-        hyg.Visible = True
-        hyg.Enabled = False
-        Refresh()
+        ShowStep(gqt, GameData2.TradeRoutes.GetRunRows(), "", "中止できる交易がありません")
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy

@@ -35,6 +35,20 @@ Public Class ListPanelBase
         iov.Visible = True
     End Sub
 
+    ' Shows rows under a layout with a prompt, or the line none when there is nothing to choose;
+    ' the OK button waits for a choice.
+    Protected Overloads Sub ShowStep(ByVal layout As String, ByVal rows As ArrayList, ByVal prompt As String, ByVal none As String)
+        gqt = layout
+        grf()
+        Popup.si(dwc, If(rows.Count = 0, none, prompt), -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+        Using dwx(True, 50)
+        End Using
+        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
+        hyg.Visible = True
+        hyg.Enabled = False
+        Refresh()
+    End Sub
+
     ' Empties the table (after a committed action).
     Public Sub ResetScreen()
         iov.Clear()

@@ -19,17 +19,8 @@ Public Class MatingPanel
     End Sub
 
     ' Lists the horses of one sex, or tells that there is none.
-    Private Sub ShowStep(ByVal sex As Integer, ByVal prompt As String)
-        Dim rows As ArrayList = GameData2.Stable.GetMatingRows(sex)
-        grf()
-        If rows.Count = 0 Then prompt = "交配できる" & If(sex = Stable.Stallion, "牡馬", "牝馬") & "がいません"
-        Popup.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
-        Using dwx(True, 50)
-        End Using
-        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
-        hyg.Visible = True
-        hyg.Enabled = False
-        Refresh()
+    Private Overloads Sub ShowStep(ByVal sex As Integer, ByVal prompt As String)
+        MyBase.ShowStep("交配リスト", GameData2.Stable.GetMatingRows(sex), prompt, "交配できる" & If(sex = Stable.Stallion, "牡馬", "牝馬") & "がいません")
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy

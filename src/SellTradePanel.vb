@@ -20,19 +20,6 @@ Public Class SellTradePanel
         ShowStep("馬車馬リスト", GameData2.Stable.GetHorseRows(True), "売却に行く馬車馬を選んでください", "出発できる馬車馬がいません")
     End Sub
 
-    ' Lists rows under a layout with a prompt, or tells that there is nothing to choose.
-    Private Sub ShowStep(ByVal layout As String, ByVal rows As ArrayList, ByVal prompt As String, ByVal none As String)
-        gqt = layout
-        grf()
-        Popup.si(dwc, If(rows.Count = 0, none, prompt), -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
-        Using dwx(True, 50)
-        End Using
-        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
-        hyg.Visible = True
-        hyg.Enabled = False
-        Refresh()
-    End Sub
-
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
         If horseId = 0 Then
             If Not iov(index) Then Return
