@@ -159,7 +159,8 @@ Partial Public Class TradeRoutes
         runs.Remove(r)
     End Sub
 
-    ' 中止リスト rows: the running trades (残り回数 = turn ends until the trade arrives).
+    ' 中止リスト rows: the running trades (残り回数 = turn ends until the trade arrives), and after ID
+    ' the trade's Kind (情報交易's CarryType).
     Public Function GetRunRows() As ArrayList
         Dim al As New ArrayList
         For Each r As TradeRun In runs
@@ -178,6 +179,7 @@ Partial Public Class TradeRoutes
                 item.Text = Catalog.Find(Of Coach)(GameData2.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
             End If
             item.Text = CStr(r.Id)
+            item.Text = CStr(r.Kind)
             al.Add(item)
         Next
         Return al

@@ -114,7 +114,7 @@ Partial Public Class TradeRoutes
         Next
     End Sub
 
-    Private Shared Function MakerName(ByVal maker As Integer) As String
+    Public Shared Function MakerName(ByVal maker As Integer) As String
         Return If(maker = 1, "工場", If(maker = 2, "工房", "なし"))
     End Function
     Private Shared Function KindName(ByVal maker As Integer) As String

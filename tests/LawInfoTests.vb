@@ -128,11 +128,21 @@ Public Class LawInfoTests
         Assert.True(bmp.GetPixel(300, 110).R < 100) ' no slot frame
     End Sub
 
+    ' Three horses, horse 1 carrying tourists with 小型客車, パン 10 in stock and a shop on plot 5-3
+    ' with パン on slot 1 that sold 3 (売上 60).
     <Fact>
     Public Sub Information_EachTableShowsTheGamesRowsCellForCell()
         Dim host As PictureBox = NewGame()
         Game.Units.AcquireTreasure(1)
         Game.Units.IncrementTrial(1)
+        Game.TradeRoutes.StartTransport(1, 1, 1)
+        Game.TradeRoutes.eln(2, -10)
+        Game.CityMap.ConstructBuilding(5, 3, 30, True)
+        Dim shop As Facility = Game.CityMap.GetFacilityAt(5, 3)
+        shop.hrq = 0
+        shop.hru = 60
+        Game.TradeRoutes.GetShopEntry(5, 3, 1).Number = 2
+        Game.TradeRoutes.GetShopEntry(5, 3, 1).Sold = 3
         Dim p As New InformationPanel(host)
         p.Open()
         Assert.True(p.Visible)
@@ -149,10 +159,27 @@ Public Class LawInfoTests
             If rows.Count > 0 Then filled.Add(p.Tables(i).Substring(2))
         Next
 
-        Assert.Equal({"都市", "建物", "維持費", "陣形", "財宝", "モンスター"}, filled.ToArray())
+        Assert.Equal({"都市", "建物", "建物売上", "維持費", "陣形", "財宝", "モンスター", "馬車馬", "商品", "交易", "商品売上"}, filled.ToArray())
         p.ShowTable(0)
         Assert.Equal(CType(Game.World.GetCities()(1), CityData).Name, p.iov.ahr(0, "都市"))
         p.ShowTable(5) ' 迷宮: no ally explored yet
         Assert.Equal(-1, p.iov.hla)
+        p.ShowTable(8)
+        Assert.Equal(2, p.iov.hla)
+        Assert.Equal({"アルテ", "牡", "交易中", Game.Ledger.GetCityName(1), "", "1代", "96", "1"},
+                     {p.iov.ahr(0, "名前"), p.iov.ahr(0, "性別"), p.iov.ahr(0, "状態1"), p.iov.ahr(0, "状態2"), p.iov.ahr(0, "状態3"), p.iov.ahr(0, "世代"), p.iov.ahr(0, "引退"), p.iov.ahr(0, "ID")})
+        p.ShowTable(12)
+        Assert.Equal({"観光客", Game.Ledger.GetCityName(1), "アルテ", "小型客車 10人", "1", "2"},
+                     {p.iov.ahr(0, "種類"), p.iov.ahr(0, "都市"), p.iov.ahr(0, "馬車馬名"), p.iov.ahr(0, "備考"), p.iov.ahr(0, "ID"), p.iov.ahr(0, "CarryType")})
+        p.ShowTable(10)
+        Assert.Equal({"パン", "食品", "10", "20", "工場", "4", "0", "2"},
+                     {p.iov.ahr(1, "商品名"), p.iov.ahr(1, "種類"), p.iov.ahr(1, "在庫"), p.iov.ahr(1, "値段"), p.iov.ahr(1, "レシピ"), p.iov.ahr(1, "生産コスト"), p.iov.ahr(1, "売却数"), p.iov.ahr(1, "ID")})
+        p.ShowTable(2)
+        Dim address As String = p.iov.ahr(0, "住所")
+        Assert.Equal("60", p.iov.ahr(0, "売上"))
+        p.ShowTable(13)
+        Assert.Equal(0, p.iov.hla) ' slot 2 is empty
+        Assert.Equal({"パン", address, "3", "60", "2"},
+                     {p.iov.ahr(0, "商品名"), p.iov.ahr(0, "住所"), p.iov.ahr(0, "販売数"), p.iov.ahr(0, "売上"), p.iov.ahr(0, "ID")})
     End Sub
 End Class
