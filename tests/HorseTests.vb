@@ -11,16 +11,19 @@ Public Class HorseTests
         Game.Stable.Initialize()
     End Sub
 
-    ' A 交易所 of level 1 on plot (5, 3): one trade route. The building record is the test's own.
+    ' A finished 交易所 (building 60) of level 1 on plot (5, 3): one trade route.
     Private Shared Sub BuildTradeInn()
-        If Not Game.qj.brc.Contains("ID999") Then Game.qj.brc.Add(New Building With {.hyv = 999, .hzg = GameData.BuildingKind.trade_inn, .hzj = 1}, "ID999")
         Dim f As Facility = Game.CityMap.GetFacilityAt(5, 3)
-        f.hrl = 999
+        f.hrl = 60
         f.hrn = 1
     End Sub
-    Private Shared Sub DropTradeInn()
-        Game.qj.brc.Remove("ID999")
-    End Sub
+
+    ' A canvas for the panels, where their message boxes show too.
+    Private Shared Function Canvas() As PictureBox
+        Game.MainCanvas = New PictureBox
+        Game.MainCanvas.Size = New Size(1280, 720)
+        Return CType(Game.MainCanvas, PictureBox)
+    End Function
 
     Private Shared Function Cell(ByVal rows As ArrayList, ByVal row As Integer, ByVal i As Integer) As String
         Return CType(rows(row), ListItem).Value(i)
@@ -44,17 +47,22 @@ Public Class HorseTests
     <Fact>
     Public Sub BreedTwoHorses_AddsAFoalFromItsParentsAndSpendsTheOnlyOrder()
         NewGame()
-        Assert.True(Game.Ledger.CanHireWorker())
-        Dim foal As Horse = Game.Stable.Breed(1, 2)
-        Game.Ledger.AddWorkers(1)
+        Dim m As New MatingPanel(Canvas())
+        Dim boxes As New Messages
+        m.dbb()
+        Assert.Equal("1", m.iov.ahr(0, "ID"))                       ' the only stallion: アルテ
+        User.ClickAt(m.iov, 60, 30)
+        Assert.Equal("2", m.iov.ahr(0, "ID"))                       ' the mares: ベルン first
+        User.ClickAt(m.iov, 60, 30)
+        User.Click(m.hyg)
+        boxes.Stop()
 
-        Assert.Equal(4, Game.Stable.HorseCount())
-        Assert.Equal((20 + 18) \ 2 + 2 * (1 + 0), foal.Sp)
-        Assert.Equal((25 + 30) \ 2 + 2 * (0 + 2), foal.St)
-        Assert.Equal((20 + 15) \ 2 + 2 * (2 + 0), foal.Pw)
+        Dim foal As Horse = Game.Stable.GetHorse(4)
+        Assert.Equal(1, boxes.Lines.Count)
+        Assert.False(m.Visible)
+        Assert.Equal({21, 31, 21}, {foal.Sp, foal.St, foal.Pw})
         Assert.Equal(2, foal.Generation)
         Assert.False(Game.Stable.IsReady(foal))
-        ' HorseCommandPanel shows "命令書がありません" instead of the next dialog.
         Assert.False(Game.Ledger.CanHireWorker())
         ' Only grown horses are offered for breeding; the foal grows up in 4 turn ends.
         Assert.Equal(2, Game.Stable.GetMatingRows(Stable.Mare).Count)
@@ -69,70 +77,76 @@ Public Class HorseTests
     Public Sub SellGoods_HorseLeavesWithTheGoodsAndTheSaleIsSettledAtTheTurnEnd()
         NewGame()
         BuildTradeInn()
-        Try
-            Game.TradeRoutes.eln(2, -30)                        ' 30 パン (value 20, weight 1)
-            Assert.True(Game.TradeRoutes.emx)
-            Dim money As Integer = Game.Ledger.Money
+        Game.TradeRoutes.eln(2, -30)                        ' 30 パン (value 20, weight 1)
+        Assert.True(Game.TradeRoutes.emx)
+        Dim money As Integer = Game.Ledger.Money
 
-            Assert.Equal(20, Game.TradeRoutes.StartSale(1, 1, 2)) ' アルテ (力20) to リーベル (distance 1)
-            Assert.Equal(10, Game.TradeRoutes.elo(2))
-            Assert.Equal(1, Game.Stable.GetHorse(1).Away)
-            Assert.Equal(20, Game.TradeRoutes.GetVolume(1, GameData.RouteSide.Inbound))
-            Assert.False(Game.TradeRoutes.emx)
+        Assert.Equal(20, Game.TradeRoutes.StartSale(1, 1, 2)) ' アルテ (力20) to リーベル (distance 1)
+        Assert.Equal(10, Game.TradeRoutes.elo(2))
+        Assert.Equal(1, Game.Stable.GetHorse(1).Away)
+        Assert.Equal(20, Game.TradeRoutes.GetVolume(1, GameData.RouteSide.Inbound))
+        Assert.False(Game.TradeRoutes.emx)
 
-            Dim eve As New Collection
-            Game.TradeRoutes.ProcessRoutes(eve)
-            ' リーベル: 庶民 pay 2/3 of 20 = 13, 物価 1.0.
-            Assert.Equal(money + 13 * 20, Game.Ledger.Money)
-            Assert.Equal(20, Game.Ledger.GetCityIncome(1))
-            Assert.Equal(20, Game.Ledger.GetCityCapacity(1))
-            Assert.Equal(1, CType(eve("trade"), ReportLine).Value)
-            Assert.Equal(0, Game.Stable.GetHorse(1).Away)
-            Assert.True(Game.TradeRoutes.emx)
-            ' Back tired: the alert of CityScreen (RestedCount < HorseCount) shows until it has rested.
-            Game.Stable.ProcessTurn(New Collection)
-            Assert.Equal(2, Game.Stable.RestedCount())
-            Game.Stable.ProcessTurn(New Collection)
-            Assert.Equal(3, Game.Stable.RestedCount())
-        Finally
-            DropTradeInn()
-        End Try
+        Dim eve As New Collection
+        Game.TradeRoutes.ProcessRoutes(eve)
+        ' リーベル: 庶民 pay 2/3 of 20 = 13, 物価 1.0.
+        Assert.Equal(money + 13 * 20, Game.Ledger.Money)
+        Assert.Equal(20, Game.Ledger.GetCityIncome(1))
+        Assert.Equal(20, Game.Ledger.GetCityCapacity(1))
+        Assert.Equal(1, CType(eve("trade"), ReportLine).Value)
+        Assert.Equal(0, Game.Stable.GetHorse(1).Away)
+        Assert.True(Game.TradeRoutes.emx)
+        ' Back tired: the alert of CityScreen (RestedCount < HorseCount) shows until it has rested.
+        Game.Stable.ProcessTurn(New Collection)
+        Assert.Equal(2, Game.Stable.RestedCount())
+        Game.Stable.ProcessTurn(New Collection)
+        Assert.Equal(3, Game.Stable.RestedCount())
     End Sub
 
     <Fact>
     Public Sub CarryTourists_AbortATrade_ReturnAHorse()
         NewGame()
         BuildTradeInn()
-        Try
-            Assert.Equal(10, Game.TradeRoutes.StartTransport(1, 1, 1))  ' 小型客車, 10 seats
-            Assert.Equal(0, Game.Stable.CoachCount(1))
-            Game.TradeRoutes.ProcessRoutes(New Collection)
-            Assert.Equal(10, Game.Ledger.GetCityDefense(1))
-            Assert.Equal(10, Game.Ledger.GetCityWealth(1))
-            Assert.Equal(1, Game.Stable.CoachCount(1))
+        Assert.Equal(10, Game.TradeRoutes.StartTransport(1, 1, 1))  ' 小型客車, 10 seats
+        Assert.Equal(0, Game.Stable.CoachCount(1))
+        Game.TradeRoutes.ProcessRoutes(New Collection)
+        Assert.Equal(10, Game.Ledger.GetCityDefense(1))
+        Assert.Equal(10, Game.Ledger.GetCityWealth(1))
+        Assert.Equal(1, Game.Stable.CoachCount(1))
 
-            Game.TradeRoutes.eln(2, -5)
-            Game.TradeRoutes.StartSale(3, 1, 2)
-            Assert.Equal(0, Game.TradeRoutes.elo(2))
-            Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows(), 0, 8))
-            Game.TradeRoutes.AbortRun(runId)
-            Assert.Equal(5, Game.TradeRoutes.elo(2))
-            Assert.True(Game.Stable.IsReady(Game.Stable.GetHorse(3)))
-            Assert.Empty(Game.TradeRoutes.GetRunRows())
+        Game.TradeRoutes.eln(2, -5)
+        Game.TradeRoutes.StartSale(3, 1, 2)
+        Assert.Equal(0, Game.TradeRoutes.elo(2))
+        Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows(), 0, 8))
+        Game.TradeRoutes.AbortRun(runId)
+        Assert.Equal(5, Game.TradeRoutes.elo(2))
+        Assert.True(Game.Stable.IsReady(Game.Stable.GetHorse(3)))
+        Assert.Empty(Game.TradeRoutes.GetRunRows())
 
-            Game.Stable.Remove(3)
-            Assert.Equal(2, Game.Stable.HorseCount())
-            Assert.Null(Game.Stable.GetHorse(3))
-        Finally
-            DropTradeInn()
-        End Try
+        Game.Stable.Remove(3)
+        Assert.Equal(2, Game.Stable.HorseCount())
+        Assert.Null(Game.Stable.GetHorse(3))
     End Sub
 
+    ' 商品売却 without a 交易所: 交易路がありません (two lines); with the turn's order used, 商品売却 and
+    ' 交配 say 命令書がありません. No dialog opens.
     <Fact>
-    Public Sub NoTradeInn_NoRoute()
+    Public Sub HorseCommands_RefusedWithoutARouteOrAnOrder()
         NewGame()
-        Assert.Equal(0, Game.TradeRoutes.RouteCount())
-        Assert.False(Game.TradeRoutes.emx)
+        Dim p As New HorseCommandPanel(Canvas())
+        Dim boxes As New Messages
+        p.RebuildSlots()
+        User.ClickAt(p, 700, 150)
+        Game.Ledger.AddWorkers(1)
+        User.ClickAt(p, 700, 150)
+        User.ClickAt(p, 100, 150)
+        boxes.Stop()
+
+        Assert.Equal({2, 1, 1}, boxes.Lines.ToArray())
+        Assert.Equal("命令書がありません", CType(p.dwd(1), Notifier.Line).Text())
+        For Each c As Control In p.Controls
+            If TypeOf c Is ScreenBase Then Assert.False(c.Visible)
+        Next
     End Sub
 
     <Fact>

@@ -1,0 +1,137 @@
+' The window as the program starts it (MainForm with its CityScreen): the title, the opening and
+' ending scenes, and the keys of the town view. Message boxes are answered OK.
+Public Class ScreenTests
+    Implements IDisposable
+
+    Private ReadOnly window As New MainForm
+    Private ReadOnly boxes As New Messages
+
+    Public Sub New()
+        window.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        boxes.Stop()
+        window.Close()
+    End Sub
+
+    ' The town view (CityScreen's picture), over which the panels open.
+    Private Function Town() As Control
+        For Each c As Control In window.Controls
+            If TypeOf c Is PictureBox Then Return c
+        Next
+        Return Nothing
+    End Function
+
+    ' The panel open over the town, or Nothing.
+    Private Function Shown() As ScreenBase
+        For Each c As Control In Town().Controls
+            If TypeOf c Is ScreenBase AndAlso c.Visible Then Return CType(c, ScreenBase)
+        Next
+        Return Nothing
+    End Function
+
+    ' Clicks the title's button with this text.
+    Private Sub TitleButton(ByVal text As String)
+        For Each c As Control In window.Controls
+            If TypeOf c Is Panel Then
+                For Each b As Control In c.Controls
+                    If b.Text = text Then User.Click(b)
+                Next
+            End If
+        Next
+    End Sub
+
+    ' はじめから, then Enter through the pages of the opening scene.
+    Private Sub NewGame()
+        TitleButton("はじめから")
+        For i As Integer = 1 To 6
+            User.Press(window, Keys.Enter)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Title_NewGameShowsTheOpeningSceneThenTheTown()
+        Game.Ledger.Money = 1
+        TitleButton("はじめから")
+        Assert.IsType(Of ScenePanel)(Shown())
+        Assert.Equal(5000, Game.Ledger.Money)
+        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 1).hrl)
+        For i As Integer = 1 To 6
+            User.Press(window, Keys.Enter)
+        Next
+        Assert.Null(Shown())
+        User.Press(window, Keys.W)
+        Assert.IsType(Of DistrictPanel)(Shown())
+    End Sub
+
+    <Fact>
+    Public Sub Title_ContinueOpensTheSaveList_BackingOutShowsTheTitle()
+        TitleButton("つづきから")
+        Dim list As SaveLoadPanel = CType(Shown(), SaveLoadPanel)
+        Assert.Equal(12, list.iov.hla)
+        list.ClosePanel()
+        For Each c As Control In window.Controls
+            If TypeOf c Is Panel Then Assert.True(c.Visible)
+        Next
+    End Sub
+
+    ' Money short of the upkeep: G, the alert answered OK, the ending scene, then the score.
+    <Fact>
+    Public Sub EndTurnWithoutMoney_ShowsTheEndingSceneThenTheScore()
+        NewGame()
+        Game.Ledger.Money = 0
+        User.Press(window, Keys.G)
+        Assert.IsType(Of ScenePanel)(Shown())
+        For i As Integer = 1 To 4
+            User.Press(window, Keys.Enter)
+        Next
+        Assert.IsType(Of ScorePanel)(Shown())
+        Assert.Equal(0, Game.Ledger.Turn)
+    End Sub
+
+    ' Each menu key opens its panel; closing it gives the keys back to the town.
+    <Fact>
+    Public Sub MenuKeys_OpenTheirPanels()
+        NewGame()
+        Dim menu() As Keys = {Keys.Q, Keys.W, Keys.E, Keys.R, Keys.T, Keys.A, Keys.S, Keys.D, Keys.F, Keys.C}
+        Dim panels() As Type = {GetType(AreaPanel), GetType(DistrictPanel), GetType(WorkshopOrderPanel), GetType(FactoryOrderPanel), GetType(HorseCommandPanel), GetType(NegotiatePanel), GetType(LawPanel), GetType(ExchangePanel), GetType(InformationPanel), GetType(SettingPanel)}
+        For i As Integer = 0 To menu.Length - 1
+            User.Press(window, menu(i))
+            Assert.IsType(panels(i), Shown())
+            Shown().ClosePanel()
+        Next
+        ' Z saves (the ten slots), X loads (with the three autosave slots).
+        User.Press(window, Keys.Z)
+        Assert.Equal(9, CType(Shown(), SaveLoadPanel).iov.hla)
+        Shown().ClosePanel()
+        User.Press(window, Keys.X)
+        Assert.Equal(12, CType(Shown(), SaveLoadPanel).iov.hla)
+    End Sub
+
+    ' M, H, J and N/Space open the area on the next buildable, idle, damaged and unit plot.
+    <Fact>
+    Public Sub JumpKeys_OpenTheAreaOnTheirPlot()
+        NewGame()
+        Dim area As AreaPanel = Nothing
+        User.Press(window, Keys.M)
+        area = CType(Shown(), AreaPanel)
+        Assert.Equal(3, area.Selected)
+        User.Press(window, Keys.Escape)
+        Game.Ledger.Materials = 10
+        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Game.CityMap.GetFacilityAt(5, 3).hrq = 0
+        Game.CityMap.GetFacilityAt(5, 2).hro = 2
+        Game.Units.AssignFormationUnit(1, 5)
+        Dim jumps() As Keys = {Keys.H, Keys.J, Keys.N, Keys.Space}
+        Dim plots() As Integer = {3, 2, 1, 1}
+        For i As Integer = 0 To jumps.Length - 1
+            area.Selected = 0
+            User.Press(window, jumps(i))
+            Assert.Equal(plots(i), area.Selected)
+            User.Press(window, Keys.Escape)
+        Next
+        User.Press(window, Keys.M)
+        Assert.Null(Shown())
+    End Sub
+End Class
