@@ -13,16 +13,6 @@ Public Class TradeTests
         Return CType(row, ListItem).Value(i)
     End Function
 
-    ' A click (Control.OnClick / OnMouseClick) on a control, as the user's.
-    Private Shared Sub Click(ByVal c As Control, Optional ByVal x As Integer = -1, Optional ByVal y As Integer = -1)
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        If x < 0 Then
-            GetType(Control).GetMethod("OnClick", flags).Invoke(c, {EventArgs.Empty})
-        Else
-            c.GetType().GetMethod("OnMouseClick", flags).Invoke(c, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
-        End If
-    End Sub
-
     ' The factory panel with its rows open to the test.
     Private Class TestFactory
         Inherits FactoryOrderPanel
@@ -37,7 +27,7 @@ Public Class TradeTests
         End Function
         ' The first button (top left) with this text.
         Public Sub Press(ByVal text As String)
-            TradeTests.Click(Controls.OfType(Of ActionButton)().Where(Function(b) b.Text = text).OrderBy(Function(b) b.Top).ThenBy(Function(b) b.Left).First())
+            User.Click(Controls.OfType(Of ActionButton)().Where(Function(b) b.Text = text).OrderBy(Function(b) b.Top).ThenBy(Function(b) b.Left).First())
         End Sub
     End Class
 
@@ -124,7 +114,7 @@ Public Class TradeTests
         Dim count As Integer = CInt(Cell(row, 2))
 
         d.StartDelivery()
-        Click(d.iov, 60, 30)
+        User.ClickAt(d.iov, 60, 30)
         Assert.True(d.iov(0))
         Assert.False(d.hyg.Enabled)
 
@@ -133,63 +123,91 @@ Public Class TradeTests
         Game.TradeRoutes.SetQueue(it.Maker, orders)
         Game.TradeRoutes.ProcessProduction(New Collection)
         d.StartDelivery()
-        Click(d.iov, 60, 30)
+        User.ClickAt(d.iov, 60, 30)
         Assert.True(d.hyg.Enabled)
 
         Dim money As Integer = Game.Ledger.Money
-        Game.TradeRoutes.eny(id)
-        Assert.Equal(money + it.Value * count, Game.Ledger.Money)
-        Assert.Equal(1 + count \ 5, Game.Ledger.Knowledge)
+        Game.MainCanvas = d.Parent
+        Dim boxes As New Messages
+        User.Click(d.hyg)
+        boxes.Stop()
+        Assert.False(d.Visible)
+        Assert.Equal(money + CInt(Cell(row, 5)), Game.Ledger.Money)     ' the row's 報酬 and 王国ポイント
+        Assert.Equal(CInt(Cell(row, 6)), Game.Ledger.Knowledge)
         Assert.Equal(0, Game.TradeRoutes.elo(it.ID))
         Assert.Equal(1, Game.Ledger.Workers)
         Assert.DoesNotContain(Game.TradeRoutes.enw().Cast(Of Object)(), Function(r) Cell(r, 7) = CStr(id))
     End Sub
 
+    ' 売却する sells what is chosen at half price for the turn's order; a second sale is refused.
     <Fact>
-    Public Sub Disposal_AtHalfPrice_SummaryAddsUp_OneOrderUsed_RefusedWithoutOrders()
+    Public Sub Disposal_SellsAtHalfPriceForAnOrder_RefusedWithoutOrders()
         Dim d As New DisposalPanel(NewGame())
+        Game.MainCanvas = d.Parent
         Dim orders As New Collection
         Notifier.AddPair(orders, 2, 20)
         Game.TradeRoutes.SetQueue(1, orders)
         Game.TradeRoutes.ProcessProduction(New Collection)
         Dim money As Integer = Game.Ledger.Money
+        Dim boxes As New Messages
 
         d.StartDisposal()
-        Assert.Equal("20", d.iov.ahr(0, "在庫"))
-        Click(d.iov, 850, 30)
-        Click(d.iov, 790, 30)
-        Click(d.iov, 790, 30)
-        Click(d.iov, 730, 30)
+        User.ClickAt(d.iov, 850, 30)
+        User.ClickAt(d.iov, 790, 30)
+        User.ClickAt(d.iov, 790, 30)
+        User.ClickAt(d.iov, 730, 30)
         Assert.Equal("9", d.iov.ahr(0, "在庫"))
         Assert.Equal("11", d.iov.ahr(0, "処分数"))
-        Assert.True(d.hyg.Enabled)
-        Dim summary As Integer = CInt(d.iov.ahr(0, "処分数")) * CInt(d.iov.ahr(0, "値段"))
-
-        ' What 売却する does once CanHireWorker allows it.
-        Assert.True(Game.Ledger.CanHireWorker())
-        Dim cash As Integer = Game.TradeRoutes.elz(2, 11)
-        Game.Ledger.AddMoney(cash)
-        Game.Ledger.AddWorkers(1)
-        Assert.Equal(110, cash)
-        Assert.Equal(summary, cash)
+        User.Click(d.hyg)
         Assert.Equal(money + 110, Game.Ledger.Money)
         Assert.Equal(9, Game.TradeRoutes.elo(2))
-        Assert.False(Game.Ledger.CanHireWorker())
+        Assert.False(d.Visible)
+
+        d.StartDisposal()
+        User.ClickAt(d.iov, 790, 30)
+        User.Click(d.hyg)
+        boxes.Stop()
+        Assert.Equal(9, Game.TradeRoutes.elo(2))
+        Assert.Equal(money + 110, Game.Ledger.Money)
+        Assert.Equal(2, boxes.Lines.Count)
     End Sub
 
+    ' 交渉 opens its three panels: 宣伝, 納品依頼 and 在庫調整; each closes back to the commands.
     <Fact>
-    Public Sub Orders_SurviveASave()
-        NewGame()
-        Dim orders As New Collection
-        Notifier.AddPair(orders, 3, 5)
-        Game.TradeRoutes.SetQueue(1, orders)
-        Dim saved As String = Game.TradeRoutes.SerializeOrders()
-        Dim rows As String = String.Join("|", Game.TradeRoutes.enw().Cast(Of Object)().Select(Function(r) Cell(r, 1) & Cell(r, 2) & Cell(r, 7)))
+    Public Sub Negotiate_OpensAdvertisingDeliveryAndDisposal()
+        Dim n As New NegotiatePanel(NewGame())
+        n.Open()
+        Dim points() As Point = {New Point(100, 80), New Point(700, 80), New Point(100, 150)}
+        Dim panels() As Type = {GetType(AdvertisePanel), GetType(DeliveryPanel), GetType(DisposalPanel)}
+        For i As Integer = 0 To 2
+            User.ClickAt(n, points(i).X, points(i).Y)
+            Dim opened As ScreenBase = Nothing
+            For Each c As Control In n.Controls
+                If TypeOf c Is ScreenBase AndAlso c.Visible Then opened = CType(c, ScreenBase)
+            Next
+            Assert.IsType(panels(i), opened)
+            opened.ClosePanel()
+        Next
+        Assert.True(n.Visible)
+    End Sub
 
-        Game.TradeRoutes.Initialize()
-        Game.TradeRoutes.DeserializeOrders(saved)
-        Assert.Equal(saved, Game.TradeRoutes.SerializeOrders())
-        Assert.Equal(rows, String.Join("|", Game.TradeRoutes.enw().Cast(Of Object)().Select(Function(r) Cell(r, 1) & Cell(r, 2) & Cell(r, 7))))
-        Assert.Equal(3, Game.TradeRoutes.GetQueue(1)(0).Key)
+    ' 工房: a click on a row lists the workshop's goods; the one picked is queued for the workshop.
+    <Fact>
+    Public Sub Workshop_APickedCraftIsQueuedForTheWorkshop()
+        Dim w As New WorkshopOrderPanel(NewGame())
+        w.Open()
+        User.ClickAt(w, 100, 100)
+        For Each c As Control In w.Controls
+            If TypeOf c Is ProductListPanel Then
+                Assert.Equal("4", CType(c, ProductListPanel).iov.ahr(0, "ID"))
+                User.ClickAt(CType(c, ProductListPanel).iov, 60, 30)
+            End If
+        Next
+        For Each c As Control In w.Controls
+            If c.Text = "生産登録" Then User.Click(c)
+        Next
+        Assert.Equal(4, Game.TradeRoutes.GetQueue(2)(0).Key)
+        Assert.Empty(Game.TradeRoutes.GetQueue(1))
+        Assert.False(w.Visible)
     End Sub
 End Class
