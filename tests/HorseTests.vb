@@ -20,6 +20,7 @@ Public Class HorseTests
 
     ' A canvas for the panels, where their message boxes show too.
     Private Shared Function Canvas() As PictureBox
+        Call New ColumnLayoutBuilder().BuildAllColumns()
         Game.MainCanvas = New PictureBox
         Game.MainCanvas.Size = New Size(1280, 720)
         Return CType(Game.MainCanvas, PictureBox)
@@ -162,23 +163,5 @@ Public Class HorseTests
         Assert.False(Game.TradeRoutes.CanReach(2, 3))
         Game.Ledger.SetCounter(GameData.OptionKind.Operation2)
         Assert.True(Game.TradeRoutes.CanReach(2, 3))
-    End Sub
-
-    <Fact>
-    Public Sub RoutesAndStable_SurviveASave()
-        NewGame()
-        Game.TradeRoutes.eln(2, -30)
-        Game.TradeRoutes.StartSale(2, 2, 2)                         ' ベルン to ヴァレン: 2 * 20 \ 18 = 2 turns
-        Dim routes As String = Game.TradeRoutes.SerializeRoutes()
-        Dim stable As String = Game.Stable.Serialize()
-        NewGame()
-        Game.TradeRoutes.DeserializeRoutes(routes)
-        Game.Stable.Deserialize(stable)
-        Assert.Equal(routes, Game.TradeRoutes.SerializeRoutes())
-        Assert.Equal(2, Game.Stable.GetHorse(2).Away)
-        Game.TradeRoutes.ProcessRoutes(New Collection)
-        Assert.Equal(0, Game.Ledger.GetCityIncome(2))
-        Game.TradeRoutes.ProcessRoutes(New Collection)
-        Assert.Equal(15, Game.Ledger.GetCityIncome(2))
     End Sub
 End Class

@@ -1,4 +1,4 @@
-' PartyState (Game.Units) through the parts Game creates: new game, save and load, turn processing,
+' PartyState (Game.Units) through the parts Game creates: new game, turn processing,
 ' units, formations, experience, sites, treasures, monster records, skills and the clipboard export.
 Public Class PartyStateTests
 
@@ -27,36 +27,6 @@ Public Class PartyStateTests
         Assert.Equal("経験値 0/20", Game.Units.DescribeExperience(2))
         Assert.Equal(10, Game.Units.GetAllyStatus(1))
         Assert.Equal(1, Game.Units.GetRegionStageLimit(1))
-    End Sub
-
-    <Fact>
-    Public Sub SerializeThenDeserialize_GivesBackTheSameParty()
-        NewGame()
-        Dim id As Integer = Game.Units.AddUnit(2)
-        Game.Units.SetLevelExperience(1, 7)
-        Game.Units.SetAllyDetails(1, 1, 3, 4)
-        Game.Units.AcquireTreasure(1)
-        Game.Units.IncrementTrial(1)
-        Game.Units.AddPerk(GameData.PerkId.Rest20)
-        Game.Units.SetItemPerk(id, GameData.PerkId.Rest20, 2)
-        Game.Units.SetStat(GameData.StatKind.Battles, 9)
-        Game.ql.ewo(4, 7, id)
-        Dim saved As String = Game.Units.Serialize()
-        Dim map As String = Game.ql.Serialize()
-
-        Dim loaded As New PartyState
-        loaded.Deserialize(saved)
-        NewGame()
-        Game.ql.Deserialize(map)
-
-        Assert.Equal(saved, loaded.Serialize())
-        Assert.Equal(2, loaded.GetItemsForUnit(id).Count)
-        Assert.Equal(1, loaded.FindAllyByDetails(1, 3, 4))
-        Assert.True(loaded.HasLandmark(1))
-        Assert.Equal(1, loaded.GetPerkCount(GameData.PerkId.Rest20))
-        Assert.Equal(2, loaded.CalculatePerkBonus(id, GameData.PerkCategory.Rest))
-        Assert.Equal(9, loaded.GetStat(GameData.StatKind.Battles))
-        Assert.Equal(map, Game.ql.Serialize())
     End Sub
 
     <Fact>

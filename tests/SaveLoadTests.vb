@@ -11,6 +11,10 @@ Public Class SaveLoadTests
         SaveLoadPanel.SaveFolder = folder
         Game.Settings = New SettingsFile(IO.Path.Combine(folder, "settings.txt"))
         Call New ColumnLayoutBuilder().BuildAllColumns()
+        NewGame()
+    End Sub
+
+    Private Shared Sub NewGame()
         Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies()
         Game.TradeRoutes.Initialize() : Game.Stable.Initialize() : Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
     End Sub
@@ -56,13 +60,26 @@ Public Class SaveLoadTests
         Assert.Equal("データなし", panel.iov.ahr(0, "赴任暦"))
     End Sub
 
+    ' Every part, changed from a new game, is read back as it was saved.
     <Fact>
     Public Sub Load_GivesBackEveryPartAsSaved()
         ChangeTown()
+        Game.CityMap.PlaceBuilding(2, 16, GameData.ZoningRule.to_trade)
+        Game.CityMap.AddPolicyOptions(GameData.BuildingCategory.trade, 2)
+        Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
+        Game.Ledger.SetCounter(GameData.OptionKind.License)
+        Game.ql.ewo(4, 7, Game.Units.AddUnit(2))
+        Game.Units.AcquireTreasure(1)
+        Dim orders As New Collection
+        Notifier.AddPair(orders, 3, 5)
+        Game.TradeRoutes.SetQueue(1, orders)
+        Game.TradeRoutes.eln(2, -30)
+        Game.TradeRoutes.StartSale(2, 2, 2)
+        Game.Stable.Rename(1, "ハヤテ")
         Dim panel As New SaveLoadPanel(Canvas(), 1)
         panel.AutoSave("3")
         Dim saved() As String = IO.File.ReadAllLines(SaveLoadPanel.SlotPath("3"))
-        Game.Ledger.StartGame(2) : Game.CityMap.StartNewGame() : Game.Populace.Initialize()
+        NewGame()
 
         panel.LoadSlot("3")
         panel.AutoSave("4")
