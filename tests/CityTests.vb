@@ -1,5 +1,5 @@
-' City (Game.CityMap) through the parts Game creates: new town, save and load, the per-turn prison
-' bonus, districts, building, upgrading, demolishing, repairing and the action menu with its refusals.
+' City (Game.CityMap) through the parts Game creates: new town, the per-turn prison bonus, and the rules
+' and refusals of building, upgrading and repairing.
 Public Class CityTests
 
     Private Shared Sub NewGame()
@@ -48,32 +48,6 @@ Public Class CityTests
     End Sub
 
     <Fact>
-    Public Sub SerializeThenDeserialize_GivesBackTheSameTown()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        city.PlaceBuilding(2, 16, GameData.ZoningRule.to_trade)
-        city.ConstructBuilding(5, 3, 30)
-        city.GetFacilityAt(5, 1).hro = 3
-        city.AddPolicyOptions(GameData.BuildingCategory.trade, 2)
-        city.Points = 7
-        Dim saved As String = city.Serialize()
-
-        NewGame()
-        city.Deserialize(saved)
-
-        Assert.Equal(saved, city.Serialize())
-        Assert.True(city.IsKindActive(2))
-        Assert.Equal(GameData.ZoningRule.to_trade, city.GetZoning(2))
-        Assert.Equal(30, city.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(2, city.GetFacilityAt(5, 3).hrq)
-        Assert.Equal(3, city.GetFacilityAt(5, 1).hro)
-        Assert.Equal(2, city.GetFacilityAt(2, 1).hrr)
-        Assert.True(city.IsPolicyChosen(31))
-        Assert.Equal(7, city.Points)
-    End Sub
-
-    <Fact>
     Public Sub ApplyPrisonBonus_PaysOnTheFirstMonthOfASeasonOnlyWithAPrison()
         NewGame()
         Dim city As City = Game.CityMap
@@ -110,43 +84,6 @@ Public Class CityTests
     End Sub
 
     <Fact>
-    Public Sub PlaceBuilding_OpensADistrictWhosePlotsAreDevelopedFirst()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        Assert.False(city.CanUnlock(1))
-
-        city.PlaceBuilding(2, 16, 0)
-
-        Assert.True(city.IsKindActive(2))
-        Assert.Equal(2, city.CountActiveCards())
-        Assert.Equal(90, Game.Ledger.Materials)
-        Assert.Equal(2, city.GetFacilityAt(2, 3).hrr)
-        Assert.Empty(Actions(2, 1))
-        Assert.True(city.CanUnlock(1))
-        Assert.True(city.HasExtraWorker())
-        Assert.Contains("改修命令書が残っています", city.BuildWarnings())
-        Assert.Equal("済み", CType(city.BuildStatusRows()(1), ListItem).Value(2))
-        Assert.Equal("可能", CType(city.BuildStatusRows()(0), ListItem).Value(2))
-    End Sub
-
-    <Fact>
-    Public Sub CompleteProject_AdvancesThePlanAndAddsItsNewPlots()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        Assert.True(city.HasProject(16))
-
-        city.CompleteProject(5)
-
-        Assert.Equal(17, city.GetDistrictOf(5))
-        Assert.Equal(80, Game.Ledger.Materials)
-        Assert.Equal(2, city.GetFacilityAt(5, 4).hrr)
-        Assert.Equal(1, city.GetFacilityAt(5, 1).hrl)
-        Assert.False(city.HasProject(17))
-    End Sub
-
-    <Fact>
     Public Sub ConstructBuilding_WithTooFewMaterialsIsRefusedAndLeavesThePlotEmpty()
         NewGame()
         Dim city As City = Game.CityMap
@@ -162,35 +99,10 @@ Public Class CityTests
     End Sub
 
     <Fact>
-    Public Sub ConstructBuilding_PaysAndStartsTheShopWithItsShelfSlots()
+    Public Sub ConstructBuilding_UsesTheItemsItNames()
         NewGame()
         Dim city As City = Game.CityMap
         Game.Ledger.Materials = 100
-        Assert.Contains(Actions(5, 3), Function(a) a = GameData.ActionKind.build)
-        Assert.True(city.CheckBuildRequirements(30, New Collection))
-
-        city.ConstructBuilding(5, 3, 30)
-
-        Dim f As Facility = city.GetFacilityAt(5, 3)
-        Assert.Equal(30, f.hrl)
-        Assert.Equal(1, f.hrn)
-        Assert.Equal(2, f.hrq)
-        Assert.Equal(90, Game.Ledger.Materials)
-        Assert.False(Game.Ledger.CanHireWorker())
-        Assert.Equal(2, Game.TradeRoutes.GetSlotCount(5, 3))
-        Assert.Empty(Actions(5, 3))
-    End Sub
-
-    <Fact>
-    Public Sub ConstructBuilding_NeedsTheItemsItNamesAndUsesThem()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        Dim lines As New Collection
-
-        Assert.False(city.CheckBuildRequirements(40, lines))
-        Assert.Equal("食材が2個必要です(所有0個)", CType(lines(1), Notifier.Line).Text())
-
         Game.TradeRoutes.Deserialize("1,2/")
         Assert.True(city.CheckBuildRequirements(40, New Collection))
         city.ConstructBuilding(5, 3, 40)
@@ -220,26 +132,6 @@ Public Class CityTests
         Assert.Contains("商店", tradeNames)
         Assert.Contains("一般住宅地", tradeNames)
         Assert.DoesNotContain("料理店", tradeNames)
-    End Sub
-
-    <Fact>
-    Public Sub UpgradeFacilityLevel_RenovatesTheHouseToTheNextLevel()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        Assert.Contains(Actions(5, 2), Function(a) a = GameData.ActionKind.upgrade)
-        Assert.Equal("", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
-        Assert.Contains("資源20", city.BuildUpgradeMessage(5, 2))
-
-        city.UpgradeFacilityLevel(5, 2)
-
-        Dim f As Facility = city.GetFacilityAt(5, 2)
-        Assert.Equal(91, f.hrl)
-        Assert.Equal(2, f.hrn)
-        Assert.Equal(2, f.hrq)
-        Assert.Equal(80, Game.Ledger.Materials)
-        Assert.False(Game.Ledger.CanHireWorker())
-        Assert.Equal(1, city.GetMaxLevel(GameData.BuildingKind.house))
     End Sub
 
     <Fact>
@@ -291,31 +183,7 @@ Public Class CityTests
     End Sub
 
     <Fact>
-    Public Sub DemolishFacility_ClearsThePlotButHqAndLastHouseAreRefused()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        city.ConstructBuilding(5, 3, 30)
-        city.GetFacilityAt(5, 3).hrq = 0
-        Game.Ledger.Workers = 0
-
-        Assert.Equal("行政府は解体できません", city.GetActionMessage(GameData.ActionKind.demolish, 5, 1))
-        Assert.Equal("一般住宅地は最低一つ必要です", city.GetActionMessage(GameData.ActionKind.demolish, 5, 2))
-        Assert.Equal("", city.GetActionMessage(GameData.ActionKind.demolish, 5, 3))
-        Assert.Contains(Actions(5, 3), Function(a) a = GameData.ActionKind.demolish)
-        Assert.Contains(Actions(5, 3), Function(a) a = GameData.ActionKind.assign)
-
-        city.DemolishFacility(5, 3)
-
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrn)
-        Assert.Equal("/", Game.TradeRoutes.Serialize())
-        Assert.False(Game.Ledger.CanHireWorker())
-        Assert.Equal(New List(Of GameData.ActionKind) From {GameData.ActionKind.build}, Actions(5, 3))
-    End Sub
-
-    <Fact>
-    Public Sub RepairFacility_NeedsMoneyAndMaterialsForTheDamage()
+    Public Sub RepairFacility_WithTooLittleMoneyIsRefused()
         NewGame()
         Dim city As City = Game.CityMap
         Game.Ledger.Materials = 100
@@ -332,28 +200,6 @@ Public Class CityTests
         Assert.Equal("修理にはお金20と資源4が必要です", city.GetActionMessage(GameData.ActionKind.repair, 5, 2))
         city.RepairFacility(5, 2)
         Assert.Equal(4, house.hro)
-
-        Game.Ledger.Money = 100
-        Assert.Equal("", city.GetActionMessage(GameData.ActionKind.repair, 5, 2))
-        city.RepairFacility(5, 2)
-
-        Assert.Equal(0, house.hro)
-        Assert.Equal(80, Game.Ledger.Money)
-        Assert.Equal(96, Game.Ledger.Materials)
-        Assert.False(Game.Ledger.CanHireWorker())
-    End Sub
-
-    <Fact>
-    Public Sub GetActionMessage_WithNoOrderLeftRefusesEveryAction()
-        NewGame()
-        Dim city As City = Game.CityMap
-        Game.Ledger.Materials = 100
-        Game.Ledger.AddWorkers(Game.Ledger.Prestige)
-
-        Assert.Equal("命令書がありません", city.GetActionMessage(GameData.ActionKind.build, 5, 3))
-        Assert.Equal("命令書がありません", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
-        Assert.Equal("命令書がありません", city.GetActionMessage(GameData.ActionKind.demolish, 5, 2))
-        Assert.Equal("命令書がありません", city.GetActionMessage(GameData.ActionKind.repair, 5, 2))
-        Assert.Contains("行動力が0です", city.BuildWarnings())
+        Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 End Class

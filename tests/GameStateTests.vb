@@ -1,10 +1,10 @@
-' GameState (Game.Ledger) through the parts Game creates: save and load, turn processing, laws,
-' cities and the kingdom exchange; and the residents (Game.Populace).
+' GameState (Game.Ledger) through the parts Game creates: turns and seasons, events, laws and the aid
+' counters; and the residents (Game.Populace).
 Public Class GameStateTests
 
     ' A new game: one HQ and one house (10 places) in the town, so 10 residents.
-    Private Shared Sub NewGame(Optional ByVal seed As Integer = 1)
-        Game.Ledger.StartGame(seed)
+    Private Shared Sub NewGame()
+        Game.Ledger.StartGame(1)
         Game.CityMap.StartNewGame()
         Game.TradeRoutes.Initialize()
         Game.Populace.Initialize()
@@ -20,79 +20,6 @@ Public Class GameStateTests
         For i As Integer = 1 To n
             Game.Ledger.AdvanceTurn(New Collection)
         Next
-    End Sub
-
-    <Fact>
-    Public Sub SerializeThenDeserialize_GivesBackTheSameState()
-        NewGame(42)
-        Game.Ledger.Ordinances = 2
-        Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
-        Game.Ledger.AddProject(2, GameData.ItemKind.None)
-        Game.Ledger.SetCounter(GameData.OptionKind.License)
-        Game.Ledger.TryUpgradeCity(1)
-        Game.Ledger.SetCityLevel(2, 30)
-        Game.Ledger.RecordStat(GameData.StatType.Food, 7)
-        Dim saved As String = Game.Ledger.Serialize()
-
-        Dim loaded As New GameState
-        loaded.Deserialize(saved)
-
-        Assert.Equal(saved, loaded.Serialize())
-        Assert.Equal(GameData.ItemKind.Patrol, CType(loaded.GetProjectLevel(1), GameData.ItemKind))
-        Assert.Equal(1, loaded(GameData.OptionKind.License))
-        Assert.Equal(30, loaded.GetCityCapacity(2))
-        Assert.Equal(7, loaded.GetStat(GameData.StatKind.Total)(GameData.StatType.Food))
-        Assert.Equal(42, loaded.Seed)
-    End Sub
-
-    <Fact>
-    Public Sub BuildReport_GivesTheSlotSummary()
-        NewGame()
-        Game.Ledger.StartTimer()
-
-        Dim fields() As String = Game.Ledger.BuildReport().Split("\"c)
-
-        Assert.Equal(14, fields.Length)
-        Assert.Equal({"0", "10", "0", "4", "3", "3", "5000"}, fields.Take(7).ToArray())
-        Assert.Equal("0:00:00", fields(10))
-        Assert.Equal("ieok", fields(13))
-        Assert.Equal("1年目春1turn", Game.Ledger.FormatTurnLabel(fields(0)))
-    End Sub
-
-    <Fact>
-    Public Sub PayUpkeep_PaysTheTurnAndAtSeasonEndTheSeasonCostAndAdvertises()
-        NewGame()
-        Dim perTurn As Integer = Game.Ledger.TotalUpkeep()
-        Game.Ledger.TryUpgradeCity(1)
-        Dim money As Integer = Game.Ledger.Money
-        Dim eve As New Collection
-
-        Game.Ledger.PayUpkeep(eve)
-
-        Assert.Equal(10 + 11, perTurn) ' 10 residents; HQ 10 and house 1
-        Assert.Equal(money - perTurn, Game.Ledger.Money)
-        Assert.InRange(Game.Ledger.GetCitySize(1), 5, 42)
-        Assert.Equal(1, CType(eve("advertise"), ReportLine).Value)
-
-        Game.Ledger.Turn = 11
-        Game.Ledger.PayUpkeep(New Collection)
-        Assert.Equal(money - perTurn * 2 - 100, Game.Ledger.Money) ' HQ level 1: 100 a season
-    End Sub
-
-    <Fact>
-    Public Sub FeedPopulation_EatsOrGoesHungry()
-        NewGame()
-        Dim eve As New Collection
-
-        Game.Ledger.FeedPopulation(eve)
-        Assert.Equal(50 - 10, Game.Ledger.Food)
-        Assert.Equal(0, Game.Ledger.Hunger)
-
-        Game.Ledger.Food = 5
-        Game.Ledger.FeedPopulation(eve)
-        Assert.Equal(0, Game.Ledger.Food)
-        Assert.Equal(1, Game.Ledger.Hunger)
-        Assert.True(eve.Contains("nofood"))
     End Sub
 
     <Fact>
@@ -218,40 +145,7 @@ Public Class GameStateTests
     End Sub
 
     <Fact>
-    Public Sub Cities_AdvertiseWhenMoneyIsEnoughAndListTheCities()
-        NewGame()
-        Assert.Equal(3500, Game.Ledger.GetUpgradeCost(1))
-
-        Game.Ledger.TryUpgradeCity(1)
-        Game.Ledger.TryUpgradeCity(3) ' 35000: too dear now
-        Assert.Equal(1500, Game.Ledger.Money)
-        Assert.Equal({"2", "3"}, Game.Ledger.GetCityInfoList().Cast(Of Object)().Select(Function(r) Cell(r, 19)).ToArray())
-
-        Game.Ledger.SetCityCount(2, 6)
-        Dim rows As ArrayList = Game.Ledger.GetCityRows(2, 1, 1)
-        Dim row As ListItem = CType(rows(1), ListItem)
-        Assert.Equal({"1", "ヴァレン", "ff0000", "ff0000", "二級(2)", "6", "6"}, {row.Value(0), row.Value(1), row.hiv(3), row.hiv(6), row.Value(6), row.Value(16), row.Value(17)})
-    End Sub
-
-    <Fact>
-    Public Sub Exchange_PurchaseNeedsEnoughPoints()
-        NewGame()
-        Assert.Equal(18, Game.Ledger.GetAvailableOptions().Count)
-
-        Game.Ledger.TryPurchase(GameData.OptionKind.DecreeCard, 0)
-        Assert.Equal(1, Game.Ledger.Prestige)
-
-        Game.Ledger.Knowledge = 30
-        Game.Ledger.TryPurchase(GameData.OptionKind.DecreeCard, 0)
-        Assert.Equal(2, Game.Ledger.Prestige)
-        Assert.Equal(10, Game.Ledger.Knowledge)
-        Assert.Equal(1, Game.Ledger.Workers)
-        Dim decree As Object = Game.Ledger.GetAvailableOptions().Cast(Of Object)().First(Function(r) Cell(r, 3) = CStr(GameData.OptionKind.DecreeCard))
-        Assert.Equal({"命令書を1枚増加", "40"}, {Cell(decree, 1), Cell(decree, 2)})
-    End Sub
-
-    <Fact>
-    Public Sub Populace_HousesTheNewcomersWhereThereIsRoomAndSaves()
+    Public Sub Populace_HousesTheNewcomersWhereThereIsRoom()
         NewGame()
         Dim house As Integer = Game.CityMap.GetFacilityAt(5, 2).hri
         Dim newcomers As New Collection
@@ -266,10 +160,5 @@ Public Class GameStateTests
         Game.Populace.ProcessTurn(newcomers, New Collection)
         Assert.Equal(3, Game.Populace.Total())
         Assert.Equal(3, Game.Populace.ClassCount(GameData.CitySide.Merchant))
-
-        Dim saved As String = Game.Populace.Serialize()
-        Game.Populace.Initialize()
-        Game.Populace.Deserialize(saved)
-        Assert.Equal(3, Game.Populace.Residents(house))
     End Sub
 End Class

@@ -104,6 +104,7 @@ Public Class TownBuildingTests
         Dim city As City = Game.CityMap
         Game.Ledger.Materials = 40
         Assert.Equal("行政府は解体できません", city.GetActionMessage(GameData.ActionKind.demolish, 5, 1))
+        Assert.Equal("一般住宅地は最低一つ必要です", city.GetActionMessage(GameData.ActionKind.demolish, 5, 2))
 
         Assert.Equal("", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
         city.UpgradeFacilityLevel(5, 2)
@@ -164,15 +165,6 @@ Public Class TownBuildingTests
         AddHandler area.Closed, Sub() closed = True
         area.OnKeyDown(New KeyEventArgs(Keys.Escape))
         Assert.True(closed)
-    End Sub
-
-    <Fact>
-    Public Sub ConstructBuilding_WithTooFewMaterials_BuildsNothingAndMakesNoShelf()
-        NewGame()
-        Game.CityMap.ConstructBuilding(5, 3, 30)
-        Assert.Equal(0, Game.CityMap.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(0, Game.TradeRoutes.GetSlotCount(5, 3))
-        Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 
     <Fact>

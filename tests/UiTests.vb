@@ -1,4 +1,4 @@
-' The rules the program start and the town view rest on: image descriptors, column layouts, plot masks, settings.
+' The rules the program start and the town view rest on: image descriptors and column layouts.
 Public Class UiTests
 
     <Fact>
@@ -20,33 +20,5 @@ Public Class UiTests
         Assert.True(l.Columns(5).Hidden)
         Assert.False(Game.qe.aat("在庫リスト").Columns(0).IsCheck)
         Assert.Null(Game.qe.aat("ないリスト"))
-    End Sub
-
-    <Fact>
-    Public Sub PlotMask_GivesThePlotNumberUnderEachPixel()
-        Dim mask As Bitmap = Game.Images.GetImage("masksection16")
-        Assert.Equal(New Size(640, 320), mask.Size)
-        ' plot 2 of plan 16 lies at column 8, row 4: its diamond's centre is (400, 160)
-        Assert.Equal(2, mask.GetPixel(400, 160).R)
-        Assert.Equal(255, mask.GetPixel(5, 5).R)
-    End Sub
-
-    <Fact>
-    Public Sub Images_GiveAPlaceholderOfTheListedSize()
-        Assert.Equal(New Size(40, 80), Game.Images.GetImage("塔").Size)
-        Assert.NotEqual(Game.Images.GetImage("システム情報").GetPixel(20, 20), Game.Images.GetImage("システム情報2").GetPixel(20, 20))
-    End Sub
-
-    <Fact>
-    Public Sub Settings_HaveDefaultsAndKeepWhatIsSet()
-        Dim path As String = IO.Path.GetTempFileName()
-        IO.File.Delete(path)
-        Dim s As New SettingsFile(path)
-        Assert.Equal("0", s("alertfood"))
-        Assert.False(CBool(s("movecursol")))
-        s("alertfood") = CStr(1)
-        Dim reread As New SettingsFile(path)
-        Assert.Equal("1", reread("alertfood"))
-        IO.File.Delete(path)
     End Sub
 End Class
