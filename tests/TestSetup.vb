@@ -4,7 +4,7 @@
 ' The user's hand on the controls the program creates: the pointer moved onto a point and a click
 ' there, a click on a button, a key pressed on the window.
 Public Class User
-    Private Shared ReadOnly flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    Private Shared ReadOnly flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
 
     Public Shared Sub ClickAt(ByVal c As Control, ByVal x As Integer, ByVal y As Integer)
         Dim e As New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)
