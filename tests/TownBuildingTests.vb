@@ -68,8 +68,12 @@ Public Class TownBuildingTests
         Assert.Equal("食材が2個必要です(所有0個)", Lines(panel.Missing(40)).Last())
 
         Game.Ledger.Materials = 10
-        Assert.Equal(0, panel.Missing(30).Count)
-        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Game.MainCanvas = canvas
+        Dim boxes As New Messages
+        panel.Open(5, 3)
+        User.ClickAt(panel.iov, 60, 30 + 20 * ids.IndexOf("30"))
+        boxes.Stop()
+        Assert.False(panel.Visible)
         Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).hrl)
         Assert.Equal(0, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
