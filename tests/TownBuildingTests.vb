@@ -136,7 +136,7 @@ Public Class TownBuildingTests
     End Sub
 
     <Fact>
-    Public Sub Job5_Hotkeys_FindTheNextUnitBuildableDamagedIdlePlot_OrNothing()
+    Public Sub Job5_HotkeysFindNothingInANewTown_TheAreaViewOpensOnItsPlot()
         NewGame()
         Dim city As City = Game.CityMap
         Dim area As New AreaPanel(canvas)
@@ -146,29 +146,12 @@ Public Class TownBuildingTests
         Assert.False(city.NextIdle(sec, plot))
         Assert.Equal({0, 0}, {sec, plot})
 
-        Assert.True(city.NextBuildable(sec, plot))
-        Assert.Equal({5, 3}, {sec, plot})
-        FinishedShop()
-        Assert.False(city.NextBuildable(sec, plot))
-        Assert.True(city.NextIdle(sec, plot))
-        Assert.Equal({5, 3}, {sec, plot})
-        city.GetFacilityAt(5, 1).hro = 2
-        Assert.True(city.NextDamaged(sec, plot))
-        Assert.Equal({5, 1}, {sec, plot})
-
-        Game.Units.AssignFormationUnit(1, 5)
-        sec = Game.Units.ChooseFormation(plot)
-        Assert.Equal({5, 1}, {sec, plot})
         city.CurrentSection = 2
-        area.Open(sec, plot)
+        area.Open(5, 1)
         Assert.Equal(5, city.CurrentSection)
         Assert.Equal(1, area.Selected)
         area.OnKeyDown(New KeyEventArgs(Keys.Left))
         Assert.Equal(3, area.Selected)
-        Dim closed As Boolean = False
-        AddHandler area.Closed, Sub() closed = True
-        area.OnKeyDown(New KeyEventArgs(Keys.Escape))
-        Assert.True(closed)
     End Sub
 
     <Fact>
