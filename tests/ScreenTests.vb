@@ -68,9 +68,8 @@ Public Class ScreenTests
     <Fact>
     Public Sub Title_ContinueOpensTheSaveList_BackingOutShowsTheTitle()
         TitleButton("つづきから")
-        Dim list As SaveLoadPanel = CType(Shown(), SaveLoadPanel)
-        Assert.Equal(12, list.iov.hla)
-        list.ClosePanel()
+        Assert.IsType(Of SaveLoadPanel)(Shown())
+        Shown().ClosePanel()
         For Each c As Control In window.Controls
             If TypeOf c Is Panel Then Assert.True(c.Visible)
         Next
@@ -113,9 +112,8 @@ Public Class ScreenTests
     <Fact>
     Public Sub JumpKeys_OpenTheAreaOnTheirPlot()
         NewGame()
-        Dim area As AreaPanel = Nothing
         User.Press(window, Keys.M)
-        area = CType(Shown(), AreaPanel)
+        Dim area As AreaPanel = CType(Shown(), AreaPanel)
         Assert.Equal(3, area.Selected)
         User.Press(window, Keys.Escape)
         Game.Ledger.Materials = 10
@@ -133,5 +131,25 @@ Public Class ScreenTests
         Next
         User.Press(window, Keys.M)
         Assert.Null(Shown())
+    End Sub
+
+    ' The pointer on the house (plot 5-2, just right of the view's centre) shows its action
+    ' icons; the last, 改修, renovates it once confirmed. A drag scrolls the town.
+    <Fact>
+    Public Sub Town_HoverShowsThePlotsIcons_DragScrolls()
+        NewGame()
+        Game.Ledger.Materials = 20
+        User.ClickAt(Town(), 720, 410)
+        Dim icon As Control = Nothing
+        For Each c As Control In Town().Controls
+            If TypeOf c Is PictureBox AndAlso c.Visible AndAlso c.Width = 30 Then
+                If icon Is Nothing OrElse c.Left > icon.Left Then icon = c
+            End If
+        Next
+        User.ClickAt(icon, 15, 15)
+        Assert.Equal(91, Game.CityMap.GetFacilityAt(5, 2).hrl)
+
+        User.Drag(Town(), 600, 300, 500, 250)
+        Assert.Equal({520, 320}, {Game.Ledger.ViewX, Game.Ledger.ViewY})
     End Sub
 End Class

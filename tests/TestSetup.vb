@@ -12,6 +12,13 @@ Public Class User
         GetType(Control).GetMethod("OnMouseClick", flags).Invoke(c, New Object() {e})
     End Sub
 
+    ' A drag with the left button from one point to another.
+    Public Shared Sub Drag(ByVal c As Control, ByVal x As Integer, ByVal y As Integer, ByVal toX As Integer, ByVal toY As Integer)
+        GetType(Control).GetMethod("OnMouseDown", flags).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+        GetType(Control).GetMethod("OnMouseMove", flags).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 0, toX, toY, 0)})
+        GetType(Control).GetMethod("OnMouseUp", flags).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, toX, toY, 0)})
+    End Sub
+
     Public Shared Sub Click(ByVal c As Control)
         GetType(Control).GetMethod("OnClick", flags).Invoke(c, New Object() {EventArgs.Empty})
     End Sub
