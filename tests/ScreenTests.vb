@@ -1,5 +1,5 @@
 ' The window as the program starts it (MainForm with its CityScreen): the title, the opening and
-' ending scenes, and the keys of the town view. Message boxes are answered OK.
+' ending scenes, the town view's pointer and keys. Message boxes are answered OK.
 Public Class ScreenTests
     Implements IDisposable
 
