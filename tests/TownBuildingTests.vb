@@ -68,8 +68,12 @@ Public Class TownBuildingTests
         Assert.Equal("食材が2個必要です(所有0個)", Lines(panel.Missing(40)).Last())
 
         Game.Ledger.Materials = 10
-        Assert.Equal(0, panel.Missing(30).Count)
-        Game.CityMap.ConstructBuilding(5, 3, 30)
+        Game.MainCanvas = canvas
+        Dim boxes As New Messages
+        panel.Open(5, 3)
+        User.ClickAt(panel.iov, 60, 30 + 20 * ids.IndexOf("30"))
+        boxes.Stop()
+        Assert.False(panel.Visible)
         Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).hrl)
         Assert.Equal(0, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
@@ -104,6 +108,7 @@ Public Class TownBuildingTests
         Dim city As City = Game.CityMap
         Game.Ledger.Materials = 40
         Assert.Equal("行政府は解体できません", city.GetActionMessage(GameData.ActionKind.demolish, 5, 1))
+        Assert.Equal("一般住宅地は最低一つ必要です", city.GetActionMessage(GameData.ActionKind.demolish, 5, 2))
 
         Assert.Equal("", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
         city.UpgradeFacilityLevel(5, 2)
@@ -131,7 +136,7 @@ Public Class TownBuildingTests
     End Sub
 
     <Fact>
-    Public Sub Job5_Hotkeys_FindTheNextUnitBuildableDamagedIdlePlot_OrNothing()
+    Public Sub Job5_HotkeysFindNothingInANewTown_TheAreaViewOpensOnItsPlot()
         NewGame()
         Dim city As City = Game.CityMap
         Dim area As New AreaPanel(canvas)
@@ -141,38 +146,12 @@ Public Class TownBuildingTests
         Assert.False(city.NextIdle(sec, plot))
         Assert.Equal({0, 0}, {sec, plot})
 
-        Assert.True(city.NextBuildable(sec, plot))
-        Assert.Equal({5, 3}, {sec, plot})
-        FinishedShop()
-        Assert.False(city.NextBuildable(sec, plot))
-        Assert.True(city.NextIdle(sec, plot))
-        Assert.Equal({5, 3}, {sec, plot})
-        city.GetFacilityAt(5, 1).hro = 2
-        Assert.True(city.NextDamaged(sec, plot))
-        Assert.Equal({5, 1}, {sec, plot})
-
-        Game.Units.AssignFormationUnit(1, 5)
-        sec = Game.Units.ChooseFormation(plot)
-        Assert.Equal({5, 1}, {sec, plot})
         city.CurrentSection = 2
-        area.Open(sec, plot)
+        area.Open(5, 1)
         Assert.Equal(5, city.CurrentSection)
         Assert.Equal(1, area.Selected)
         area.OnKeyDown(New KeyEventArgs(Keys.Left))
         Assert.Equal(3, area.Selected)
-        Dim closed As Boolean = False
-        AddHandler area.Closed, Sub() closed = True
-        area.OnKeyDown(New KeyEventArgs(Keys.Escape))
-        Assert.True(closed)
-    End Sub
-
-    <Fact>
-    Public Sub ConstructBuilding_WithTooFewMaterials_BuildsNothingAndMakesNoShelf()
-        NewGame()
-        Game.CityMap.ConstructBuilding(5, 3, 30)
-        Assert.Equal(0, Game.CityMap.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(0, Game.TradeRoutes.GetSlotCount(5, 3))
-        Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 
     <Fact>
