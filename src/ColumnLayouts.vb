@@ -9,7 +9,6 @@ Public Class ColumnLayouts
         Public Hidden As Boolean
     End Class
     Public Class Layout
-        Public Name As String
         Public Columns As New List(Of Column)
         ' The index of the column titled name, or -1.
         Public Function IndexOf(ByVal name As String) As Integer
@@ -27,7 +26,7 @@ Public Class ColumnLayouts
         CheckWidth = width
     End Sub
     Public Sub BeginLayout(ByVal name As String)
-        current = New Layout With {.Name = name}
+        current = New Layout
         layouts(name) = current
     End Sub
     Public Sub AddCheckColumn()

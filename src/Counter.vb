@@ -2,13 +2,11 @@
 Public Class Counter
     Private ReadOnly key As String
     Private value As Long
-    Public Tag As String
     Public Property MaxValue As Long
 
     Public Sub New(ByVal key As String, ByVal initial As Long, ByVal tag As String)
         Me.key = key
         value = initial
-        Me.Tag = tag
     End Sub
     Public Function GetValue() As Long
         Return value

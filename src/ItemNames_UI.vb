@@ -1,4 +1,4 @@
-' The names the town screen shows for its menu commands, plot actions, zonings, shop modes and customer types.
+' The names the town screen shows for its menu commands, plot actions, zonings and shop modes.
 Partial Public Class ItemNames
     Public Function LastCommand() As Integer
         Return GameData.MenuCommand.Setting
@@ -22,8 +22,5 @@ Partial Public Class ItemNames
                 Return "酒場の品書き"
         End Select
         Return ""
-    End Function
-    Public Function GetCustomerTypeName(ByVal type As GameEnums.CustomerType) As String
-        Return {"", "富裕層", "中間層", "貧困層"}(type)
     End Function
 End Class

@@ -4,11 +4,9 @@ Public Class ListItem
     Private ReadOnly cells As New List(Of String)
     Private ReadOnly colors As New List(Of String)
     Private nextColor As String = ""
-    Public Checked As Boolean
 
     Public Sub New(ByVal columns As Integer, ByVal flag As Boolean)
         cells.Capacity = Math.Max(columns, 1)
-        Checked = flag
     End Sub
 
     ' hiu = x appends the next cell; hiu(i) = x sets cell i.

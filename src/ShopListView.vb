@@ -49,13 +49,13 @@ Public Class ShopListView
                 Case GameEnums.ShopMode.店の状態_売却
                     row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
                     row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
-                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = Game.ItemNames.TypeName(type)
                     row.Text = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
                     row.Text = CStr(Game.TradeRoutes.GetCustomerCount(type))
                 Case GameEnums.ShopMode.店の状態_原料
                     row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
                     row.Text = CStr(it.Value)
-                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = Game.ItemNames.TypeName(type)
                     row.Text = CStr(it.CharaNumber)
                     row.Text = CStr(Game.TradeRoutes.GetItemReqValue(it.ID))
                     row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
@@ -65,7 +65,7 @@ Public Class ShopListView
                     row.Text = CStr(it.Value)
                     row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
                     row.Text = CStr(it.Value - Game.TradeRoutes.GetPurchasePrice(it.ID, True))
-                    row.Text = Game.ItemNames.GetCustomerTypeName(type)
+                    row.Text = Game.ItemNames.TypeName(type)
                     row.Text = "-"
                     row.Text = CStr(Game.TradeRoutes.GetPopularity(it.ID))
                     row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))

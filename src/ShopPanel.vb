@@ -215,7 +215,7 @@ Public Class ShopPanel
                     Dice.DrawString(g, price3, UiTheme.DetailFont, 0, left + 60, top + 61, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 End If
 
-                Dice.DrawString(g, "客層 " & Game.ItemNames.GetCustomerTypeName(CType(item.CharaType, GameEnums.CustomerType)), UiTheme.DetailFont, 0, left + 160, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "客層 " & Game.ItemNames.TypeName(CType(item.CharaType, GameEnums.CustomerType)), UiTheme.DetailFont, 0, left + 160, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dice.DrawString(g, "売却数 " & Game.TradeRoutes.GetSoldCount(item.ID), UiTheme.DetailFont, 0, left + 160, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dim price4 As String = ""
 

@@ -47,7 +47,7 @@ Partial Public Class TradeRoutes
         Return value
     End Function
     Public Function CustomerLabel(ByVal name As String, ByVal type As GameEnums.CustomerType) As String
-        Return name & "(" & Game.qi.GetCustomerTypeName(type) & ")"
+        Return name & "(" & Game.qi.TypeName(type) & ")"
     End Function
     Public Function GetPicFileName(ByVal item As Integer) As String
         Return "t" & item.ToString("000")
