@@ -39,7 +39,7 @@ Public Class AreaMap
 
     ' Puts the unit at (section, block), taking off whoever stood there; unit 0 only clears it.
     Public Sub ewo(ByVal section As Integer, ByVal block As Integer, ByVal unitId As Integer)
-        For Each id As Integer In positions.Keys.ToList()
+        For Each id As Integer In New List(Of Integer)(positions.Keys)
             If positions(id)(0) = section AndAlso positions(id)(1) = block Then positions.Remove(id)
         Next
         If unitId > 0 Then positions(unitId) = New Integer() {section, block}

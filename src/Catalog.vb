@@ -24,8 +24,14 @@ Partial Public Class Catalog
 
     Private Shared Sub SetMember(ByVal record As Object, ByVal name As String, ByVal text As String)
         Dim f As Reflection.FieldInfo = record.GetType().GetField(name)
-        Dim p As Reflection.PropertyInfo = If(f Is Nothing, record.GetType().GetProperty(name), Nothing)
-        Dim t As Type = If(f IsNot Nothing, f.FieldType, p.PropertyType)
+        Dim p As Reflection.PropertyInfo = Nothing
+        Dim t As Type
+        If f Is Nothing Then
+            p = record.GetType().GetProperty(name)
+            t = p.PropertyType
+        Else
+            t = f.FieldType
+        End If
         Dim v As Object
         If t.IsEnum Then
             v = [Enum].Parse(t, text, True)

@@ -2541,10 +2541,10 @@ Jump:
     Public Property CurrentSection As Integer = 5
     Private nextCursor As Integer = 0
 
-    Private Function FindNext(ByRef sec As Integer, ByRef plot As Integer, ByVal match As Func(Of Facility, Boolean)) As Boolean
+    Private Function FindNext(ByRef sec As Integer, ByRef plot As Integer, ByVal kind As Integer) As Boolean
         For n As Integer = 1 To facilityList.Count
             Dim f As Facility = facilityList((nextCursor + n - 1) Mod facilityList.Count + 1)
-            If match(f) Then
+            If IsNextKind(f, kind) Then
                 nextCursor = (nextCursor + n) Mod facilityList.Count
                 sec = f.hrj
                 plot = f.hrk
@@ -2554,17 +2554,25 @@ Jump:
         Next
         Return False
     End Function
-    ' An empty plot ready for a building.
+    ' 1: an empty plot ready for a building; 2: a damaged building; 3: a finished building with staff
+    ' places that nobody works in.
+    Private Function IsNextKind(ByVal f As Facility, ByVal kind As Integer) As Boolean
+        Select Case kind
+            Case 1
+                Return f.hrl = 0 AndAlso f.hrr = 0
+            Case 2
+                Return f.hrl > 0 AndAlso f.hro > 0
+        End Select
+        Return f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.qj.bsj(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.qj.bsj(f.hrl).hzi > 0 AndAlso Game.Residents.ejf(f.hri) = 0
+    End Function
     Public Function NextBuildable(ByRef sec As Integer, ByRef plot As Integer) As Boolean
-        Return FindNext(sec, plot, Function(f) f.hrl = 0 AndAlso f.hrr = 0)
+        Return FindNext(sec, plot, 1)
     End Function
-    ' A damaged building.
     Public Function NextDamaged(ByRef sec As Integer, ByRef plot As Integer) As Boolean
-        Return FindNext(sec, plot, Function(f) f.hrl > 0 AndAlso f.hro > 0)
+        Return FindNext(sec, plot, 2)
     End Function
-    ' A finished building with staff places that nobody works in.
     Public Function NextIdle(ByRef sec As Integer, ByRef plot As Integer) As Boolean
-        Return FindNext(sec, plot, Function(f) f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.qj.bsj(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.qj.bsj(f.hrl).hzi > 0 AndAlso Game.Residents.ejf(f.hri) = 0)
+        Return FindNext(sec, plot, 3)
     End Function
     ' Some building can be renovated (改修) now.
     Public Function HasNewPolicy() As Boolean

@@ -28,7 +28,9 @@ Public Class Card
     End Sub
     Public ReadOnly Property bwg As String
         Get
-            Return Join(New String() {CStr(hrc), CStr(hrd), If(hre, "1", "0"), CStr(hrf), CStr(hrg), CStr(hrh)}, ",")
+            Dim flag As String = "0"
+            If hre Then flag = "1"
+            Return Join(New String() {CStr(hrc), CStr(hrd), flag, CStr(hrf), CStr(hrg), CStr(hrh)}, ",")
         End Get
     End Property
 End Class
@@ -95,7 +97,8 @@ Public Class Policy
     End Sub
     Public ReadOnly Property fmi As String
         Get
-            Return CStr(ifl) & "," & If(ifm, "1", "0")
+            If ifm Then Return CStr(ifl) & ",1"
+            Return CStr(ifl) & ",0"
         End Get
     End Property
 End Class

@@ -26,7 +26,15 @@ Partial Public Module Game
     ' Adds one line to a turn report. Detail lines are keyed prefix1..N; the header line of the
     ' group is keyed prefix, with value N, and shows only when N > 0.
     Public Sub AddReport(ByRef list As Collection, ByVal key As String, ByVal value As Integer, ByVal text As String, ByVal isHeader As Boolean, ByVal indent As Integer, ByVal color As String)
-        Dim line As New ReportLine With {.Key = key, .Value = value, .Text = text, .IsHeader = isHeader, .Indent = indent, .Color = color}
+        Dim line As New ReportLine
+        With line
+            .Key = key
+            .Value = value
+            .Text = text
+            .IsHeader = isHeader
+            .Indent = indent
+            .Color = color
+        End With
         If list.Contains(key) Then list.Remove(key)
         list.Add(line, key)
     End Sub

@@ -3,9 +3,12 @@ Partial Public Class ItemNames
     ' Monster kind (UnitInfo.hqr).
     Public Function bcz(ByVal kind As Integer) As String
         Select Case kind
-            Case 1 : Return "獣"
-            Case 2 : Return "魔物"
-            Case 3 : Return "不死"
+            Case 1
+                Return "獣"
+            Case 2
+                Return "魔物"
+            Case 3
+                Return "不死"
         End Select
         Return ""
     End Function
@@ -13,10 +16,14 @@ Partial Public Class ItemNames
     ' Treasure set bonus kind.
     Public Function bdb(ByVal kind As GameData.TreasureKind) As String
         Select Case kind
-            Case GameData.TreasureKind.Power : Return "戦闘"
-            Case GameData.TreasureKind.Guard : Return "防御"
-            Case GameData.TreasureKind.Exploration : Return "探索"
-            Case GameData.TreasureKind.Resources : Return "命令書"
+            Case GameData.TreasureKind.Power
+                Return "戦闘"
+            Case GameData.TreasureKind.Guard
+                Return "防御"
+            Case GameData.TreasureKind.Exploration
+                Return "探索"
+            Case GameData.TreasureKind.Resources
+                Return "命令書"
         End Select
         Return ""
     End Function
@@ -24,12 +31,18 @@ Partial Public Class ItemNames
     ' Unit stat, as the formation lists head it.
     Public Function bdk(ByVal kind As GameData.UnitStatKind) As String
         Select Case kind
-            Case GameData.UnitStatKind.Hp : Return "行動"
-            Case GameData.UnitStatKind.Stamina : Return "食料"
-            Case GameData.UnitStatKind.Attack : Return "戦闘"
-            Case GameData.UnitStatKind.Exploration : Return "探索"
-            Case GameData.UnitStatKind.Agility : Return "隠密"
-            Case GameData.UnitStatKind.Special : Return "コスト"
+            Case GameData.UnitStatKind.Hp
+                Return "行動"
+            Case GameData.UnitStatKind.Stamina
+                Return "食料"
+            Case GameData.UnitStatKind.Attack
+                Return "戦闘"
+            Case GameData.UnitStatKind.Exploration
+                Return "探索"
+            Case GameData.UnitStatKind.Agility
+                Return "隠密"
+            Case GameData.UnitStatKind.Special
+                Return "コスト"
         End Select
         Return ""
     End Function

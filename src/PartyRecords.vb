@@ -26,10 +26,19 @@ Public Class Unit
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        hof = CInt(f(0)) : UnitDefId = CInt(f(1)) : hox = CInt(f(2))
-        hoi = CInt(f(3)) : hom = CInt(f(4)) : hoj = CInt(f(5)) : hon = CInt(f(6))
-        hok = CInt(f(7)) : hol = CInt(f(8)) : hoo = CBool(f(9)) : hop = CInt(f(10))
-        hou = CInt(f(11)) : hov = CInt(f(12))
+        hof = CInt(f(0))
+        UnitDefId = CInt(f(1))
+        hox = CInt(f(2))
+        hoi = CInt(f(3))
+        hom = CInt(f(4))
+        hoj = CInt(f(5))
+        hon = CInt(f(6))
+        hok = CInt(f(7))
+        hol = CInt(f(8))
+        hoo = CBool(f(9))
+        hop = CInt(f(10))
+        hou = CInt(f(11))
+        hov = CInt(f(12))
         For i As Integer = 0 To 5
             perks(i) = CInt(f(13 + i))
         Next
@@ -83,8 +92,15 @@ Public Class Item
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        hpb = CInt(f(0)) : hpc = CInt(f(1)) : Durability = CInt(f(2)) : hpd = CInt(f(3)) : hpe = CInt(f(4))
-        hpg = CInt(f(5)) : hph = CInt(f(6)) : hpn = CInt(f(7)) : hpp = CInt(f(8))
+        hpb = CInt(f(0))
+        hpc = CInt(f(1))
+        Durability = CInt(f(2))
+        hpd = CInt(f(3))
+        hpe = CInt(f(4))
+        hpg = CInt(f(5))
+        hph = CInt(f(6))
+        hpn = CInt(f(7))
+        hpp = CInt(f(8))
         For i As Integer = 0 To values.Length - 1
             values(i) = CInt(f(9 + i))
         Next
@@ -122,7 +138,9 @@ Public Class LevelRecord
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ika = CInt(f(0)) : ikb = CInt(f(1)) : ikc = CInt(f(2))
+        ika = CInt(f(0))
+        ikb = CInt(f(1))
+        ikc = CInt(f(2))
     End Sub
     Public Sub gau(ByVal n As Integer)
         ikb += n
@@ -160,8 +178,16 @@ Public Class Ally
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ici = CInt(f(0)) : icj = CInt(f(1)) : ick = CInt(f(2)) : icl = CInt(f(3)) : icm = CInt(f(4))
-        icn = CInt(f(5)) : ico = CInt(f(6)) : Strength = CInt(f(7)) : icq = CInt(f(8)) : icr = CInt(f(9))
+        ici = CInt(f(0))
+        icj = CInt(f(1))
+        ick = CInt(f(2))
+        icl = CInt(f(3))
+        icm = CInt(f(4))
+        icn = CInt(f(5))
+        ico = CInt(f(6))
+        Strength = CInt(f(7))
+        icq = CInt(f(8))
+        icr = CInt(f(9))
     End Sub
     Public Sub fbo(ByVal n As Integer)
         icm += n
@@ -195,7 +221,8 @@ Public Class TreasureState
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ics = CInt(f(0)) : ict = CBool(f(1))
+        ics = CInt(f(0))
+        ict = CBool(f(1))
     End Sub
     Public Function fcs() As String
         Return ics & "," & ict
@@ -214,7 +241,8 @@ Public Class Landmark
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        icu = CInt(f(0)) : icv = CBool(f(1))
+        icu = CInt(f(0))
+        icv = CBool(f(1))
     End Sub
     Public Function fda() As String
         Return icu & "," & icv
@@ -233,7 +261,8 @@ Public Class Trial
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ikd = CInt(f(0)) : ike = CInt(f(1))
+        ikd = CInt(f(0))
+        ike = CInt(f(1))
     End Sub
     Public Sub gbg(ByVal n As Integer)
         ike += n
@@ -255,7 +284,8 @@ Public Class PerkRecord
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ikf = CInt(f(0)) : ikg = CInt(f(1))
+        ikf = CInt(f(0))
+        ikg = CInt(f(1))
     End Sub
     Public Sub gbp(ByVal n As Integer)
         ikg += n

@@ -61,7 +61,7 @@ Public Class Populace
         homes.Remove(facilityId)
         For side As Integer = GameData2.ItemNames.FirstSide() To GameData2.ItemNames.LastSide()
             Dim excess As Integer = Employed(side) - ClassCount(side)
-            For Each id As Integer In jobs.Keys.ToList()
+            For Each id As Integer In New List(Of Integer)(jobs.Keys)
                 If excess <= 0 Then Exit For
                 Dim n As Integer = Math.Min(excess, jobs(id)(side))
                 jobs(id)(side) -= n
@@ -87,7 +87,9 @@ Public Class Populace
     Public Function Total() As Integer
         Dim n As Integer = 0
         For Each r As Integer() In homes.Values
-            n += r.Sum()
+            For Each v As Integer In r
+                n += v
+            Next
         Next
         Return n
     End Function
@@ -190,10 +192,22 @@ Public Class Populace
     End Sub
     Private Shared Function Sum(ByVal table As Dictionary(Of Integer, Integer()), ByVal id As Integer) As Integer
         If Not table.ContainsKey(id) Then Return 0
-        Return table(id).Sum()
+        Dim n As Integer = 0
+        For Each v As Integer In table(id)
+            n += v
+        Next
+        Return n
     End Function
     Private Shared Function Write(ByVal table As Dictionary(Of Integer, Integer())) As String
-        Return String.Join(":", table.Select(Function(kv) kv.Key & "," & String.Join(",", kv.Value.Skip(1))))
+        Dim entries As New List(Of String)
+        For Each kv As KeyValuePair(Of Integer, Integer()) In table
+            Dim cells As New List(Of String)
+            For i As Integer = 1 To kv.Value.Length - 1
+                cells.Add(CStr(kv.Value(i)))
+            Next
+            entries.Add(kv.Key & "," & String.Join(",", cells))
+        Next
+        Return String.Join(":", entries)
     End Function
     Private Shared Sub Read(ByVal table As Dictionary(Of Integer, Integer()), ByVal s As String)
         If s = "" Then Return

@@ -27,7 +27,11 @@ Public Class Stable
     End Function
     ' Horses not tired.
     Public Function RestedCount() As Integer
-        Return horses.Where(Function(h) h.Tired = 0).Count()
+        Dim n As Integer = 0
+        For Each h As Horse In horses
+            If h.Tired = 0 Then n += 1
+        Next
+        Return n
     End Function
 
     ' The coach kinds (Data/coaches.txt).
@@ -46,7 +50,10 @@ Public Class Stable
 
     ' A horse by id (Nothing when there is none).
     Public Function GetHorse(ByVal id As Integer) As Horse
-        Return horses.Find(Function(h) h.ID = id)
+        For Each h As Horse In horses
+            If h.ID = id Then Return h
+        Next
+        Return Nothing
     End Function
     ' The horse can set out: at home, rested and grown.
     Public Function IsReady(ByVal h As Horse) As Boolean
@@ -73,7 +80,11 @@ Public Class Stable
         With f
             .ID = nextId
             .Name = d.Name & "の仔"
-            .Coat = If(Dice.Roll(0, 1) = 0, s.Coat, d.Coat)
+            If Dice.Roll(0, 1) = 0 Then
+                .Coat = s.Coat
+            Else
+                .Coat = d.Coat
+            End If
             .Sex = Dice.Roll(Stallion, Mare)
             .Sp = (s.Sp + d.Sp) \ 2 + 2 * (s.SpFactor + d.SpFactor)
             .St = (s.St + d.St) \ 2 + 2 * (s.StFactor + d.StFactor)
@@ -111,14 +122,22 @@ Public Class Stable
             item.Text = "0"
             item.Text = h.Name
             item.Text = h.Coat
-            item.Text = If(h.Sex = Stallion, "牡", "牝")
+            If h.Sex = Stallion Then
+                item.Text = "牡"
+            Else
+                item.Text = "牝"
+            End If
             item.Text = CStr(h.Sp)
             item.Text = CStr(h.St)
             item.Text = CStr(h.Pw)
             item.Text = Stars(h.SpFactor)
             item.Text = Stars(h.StFactor)
             item.Text = Stars(h.PwFactor)
-            item.Text = If(h.Growth > 0, "残り" & h.Growth, "完了")
+            If h.Growth > 0 Then
+                item.Text = "残り" & h.Growth
+            Else
+                item.Text = "完了"
+            End If
             If h.Away > 0 Then
                 item.Text = "交易中"
                 item.Text = GameData2.Ledger.GetCityName(h.Away)
@@ -127,7 +146,11 @@ Public Class Stable
                 item.Text = "疲労"
                 item.Text = "休養" & h.Tired & "T"
             Else
-                item.Text = If(h.Growth > 0, "成長中", "待機")
+                If h.Growth > 0 Then
+                    item.Text = "成長中"
+                Else
+                    item.Text = "待機"
+                End If
                 item.Text = ""
             End If
             item.Text = h.Generation & "代"
@@ -179,12 +202,19 @@ Public Class Stable
         Return CoachCount(coachId) > 0 AndAlso Catalog.Find(Of Coach)(Coaches(), coachId).Power <= power
     End Function
     Private Shared Function Stars(ByVal n As Integer) As String
-        Return If(n > 0, New String("★"c, n), "-")
+        If n > 0 Then Return New String("★"c, n)
+        Return "-"
     End Function
 
     ' "nextId<TAB>coach,count;…<TAB>horse<TAB>horse…" (a horse's name is its last field).
     Public Function Serialize() As String
-        Dim parts As New List(Of String) From {CStr(nextId), String.Join(";", coachStock.Select(Function(p) p.Key & "," & p.Value))}
+        Dim coachList As New List(Of String)
+        For Each p As KeyValuePair(Of Integer, Integer) In coachStock
+            coachList.Add(p.Key & "," & p.Value)
+        Next
+        Dim parts As New List(Of String)
+        parts.Add(CStr(nextId))
+        parts.Add(String.Join(";", coachList))
         For Each h As Horse In horses
             parts.Add(String.Join(",", h.ID, h.Sex, h.Sp, h.St, h.Pw, h.SpFactor, h.StFactor, h.PwFactor, h.Growth, h.Tired, h.Generation, h.Retire, h.Away, h.Coat, h.Name))
         Next
@@ -204,16 +234,32 @@ Public Class Stable
         End If
         For i As Integer = 2 To parts.Length - 1
             Dim v() As String = parts(i).Split(New Char() {","c}, 15)
-            horses.Add(New Horse With {.ID = CInt(v(0)), .Sex = CInt(v(1)), .Sp = CInt(v(2)), .St = CInt(v(3)), .Pw = CInt(v(4)),
-                .SpFactor = CInt(v(5)), .StFactor = CInt(v(6)), .PwFactor = CInt(v(7)), .Growth = CInt(v(8)), .Tired = CInt(v(9)),
-                .Generation = CInt(v(10)), .Retire = CInt(v(11)), .Away = CInt(v(12)), .Coat = v(13), .Name = v(14)})
+            Dim h As New Horse
+            With h
+                .ID = CInt(v(0))
+                .Sex = CInt(v(1))
+                .Sp = CInt(v(2))
+                .St = CInt(v(3))
+                .Pw = CInt(v(4))
+                .SpFactor = CInt(v(5))
+                .StFactor = CInt(v(6))
+                .PwFactor = CInt(v(7))
+                .Growth = CInt(v(8))
+                .Tired = CInt(v(9))
+                .Generation = CInt(v(10))
+                .Retire = CInt(v(11))
+                .Away = CInt(v(12))
+                .Coat = v(13)
+                .Name = v(14)
+            End With
+            horses.Add(h)
         Next
     End Sub
 
     ' The horses rest and grow at the end of a turn; a horse at home whose time is up retires.
     Public Sub ProcessTurn(ByRef eve As Collection)
         Dim retired As Integer = 0
-        For Each h As Horse In horses.ToList()
+        For Each h As Horse In New List(Of Horse)(horses)
             If h.Tired > 0 AndAlso h.Away = 0 Then h.Tired -= 1
             If h.Growth > 0 Then h.Growth -= 1
             If h.Retire > 0 Then h.Retire -= 1

@@ -14,6 +14,7 @@ Public Class Staff
         Return CStr(upkeepValue)
     End Function
     Public Sub Deserialize(ByVal s As String)
-        upkeepValue = If(s = "", 0, CInt(s))
+        upkeepValue = 0
+        If s <> "" Then upkeepValue = CInt(s)
     End Sub
 End Class

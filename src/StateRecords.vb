@@ -13,7 +13,8 @@ Public Class Tracker
         Return CStr(seconds)
     End Function
     Public Sub Deserialize(ByVal s As String)
-        seconds = If(s = "", 0, CLng(s))
+        seconds = 0
+        If s <> "" Then seconds = CLng(s)
     End Sub
     ' Adds sec seconds and returns the total play time as h:mm:ss.
     Public Function AddSeconds(ByVal sec As Long) As String
@@ -126,7 +127,9 @@ Public Class CityEntry
         _wealth += n
     End Sub
     Public Function Serialize() As String
-        Return Id & "," & Size & "," & If(Acted, "1", "0") & "," & Income & "," & _capacity & "," & Defense & "," & _wealth
+        Dim flag As String = "0"
+        If Acted Then flag = "1"
+        Return Id & "," & Size & "," & flag & "," & Income & "," & _capacity & "," & Defense & "," & _wealth
     End Function
 End Class
 

@@ -41,12 +41,12 @@ Partial Public Class TradeRoutes
     ' Creates shelf slot i of a plot (an empty one; a slot already there is kept).
     Public Sub ekr(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer)
         Dim key As String = SlotKey(sec, plot, i)
-        If Not slots.ContainsKey(key) Then slots.Add(key, New ShopEntry("僕は王国行政官") With {.ShopNumber = i})
+        If Not slots.ContainsKey(key) Then slots.Add(key, NewEntry(i))
     End Sub
     ' Sets the number of shelf slots of a plot to n (0: removes them all).
     Public Sub eku(ByVal sec As Integer, ByVal plot As Integer, Optional ByVal n As Integer = 0)
         Dim prefix As String = SlotKey(sec, plot, 0).Substring(0, 6)
-        For Each key As String In slots.Keys.ToList()
+        For Each key As String In New List(Of String)(slots.Keys)
             If key.StartsWith(prefix) AndAlso CInt(key.Substring(6)) > n Then slots.Remove(key)
         Next
         For i As Integer = 1 To n

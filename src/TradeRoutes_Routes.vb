@@ -17,7 +17,8 @@ Partial Public Class TradeRoutes
     End Sub
     ' The routes' part of a save: "nextId;run;run…", each run "Id,Kind,CityId,HorseId,Goods,Count,Turns,Trip".
     Public Function SerializeRoutes() As String
-        Dim parts As New List(Of String) From {CStr(nextRunId)}
+        Dim parts As New List(Of String)
+        parts.Add(CStr(nextRunId))
         For Each r As TradeRun In runs
             parts.Add(String.Join(",", r.Id, r.Kind, r.CityId, r.HorseId, r.Goods, r.Count, r.Turns, r.Trip))
         Next
@@ -30,8 +31,18 @@ Partial Public Class TradeRoutes
         nextRunId = CInt(parts(0))
         For i As Integer = 1 To parts.Length - 1
             Dim v() As String = parts(i).Split(","c)
-            runs.Add(New TradeRun With {.Id = CInt(v(0)), .Kind = CInt(v(1)), .CityId = CInt(v(2)), .HorseId = CInt(v(3)),
-                .Goods = CInt(v(4)), .Count = CInt(v(5)), .Turns = CInt(v(6)), .Trip = CInt(v(7))})
+            Dim r As New TradeRun
+            With r
+                .Id = CInt(v(0))
+                .Kind = CInt(v(1))
+                .CityId = CInt(v(2))
+                .HorseId = CInt(v(3))
+                .Goods = CInt(v(4))
+                .Count = CInt(v(5))
+                .Turns = CInt(v(6))
+                .Trip = CInt(v(7))
+            End With
+            runs.Add(r)
         Next
     End Sub
 
@@ -39,7 +50,7 @@ Partial Public Class TradeRoutes
     ' city's price) or bring their tourists, and their horses come back.
     Public Sub ProcessRoutes(ByRef eve As Collection)
         Dim done As Integer = 0
-        For Each r As TradeRun In runs.ToList()
+        For Each r As TradeRun In New List(Of TradeRun)(runs)
             r.Turns -= 1
             If r.Turns > 0 Then Continue For
             Dim city As String = GameData2.Ledger.GetCityName(r.CityId)
@@ -71,7 +82,11 @@ Partial Public Class TradeRoutes
     Public Function RouteCount() As Integer
         Dim n As Integer = 0
         For Each f As Facility In GameData2.Town.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
-            n += If(f.hrq > 0, f.hrn - 1, f.hrn)
+            If f.hrq > 0 Then
+                n += f.hrn - 1
+            Else
+                n += f.hrn
+            End If
         Next
         Return n
     End Function
@@ -143,13 +158,30 @@ Partial Public Class TradeRoutes
     End Function
     Private Sub AddRun(ByVal kind As Integer, ByVal horseId As Integer, ByVal cityId As Integer, ByVal goods As Integer, ByVal count As Integer)
         Dim trip As Integer = TripTurns(horseId, cityId)
-        runs.Add(New TradeRun With {.Id = nextRunId, .Kind = kind, .CityId = cityId, .HorseId = horseId, .Goods = goods, .Count = count, .Turns = trip, .Trip = trip})
+        Dim r As New TradeRun
+        With r
+            .Id = nextRunId
+            .Kind = kind
+            .CityId = cityId
+            .HorseId = horseId
+            .Goods = goods
+            .Count = count
+            .Turns = trip
+            .Trip = trip
+        End With
+        runs.Add(r)
         nextRunId += 1
         GameData2.Stable.SendOut(horseId, cityId)
     End Sub
     ' Stops a running trade: the horse comes back at once and the goods or the coach go back to stock.
     Public Sub AbortRun(ByVal id As Integer)
-        Dim r As TradeRun = runs.Find(Function(x) x.Id = id)
+        Dim r As TradeRun = Nothing
+        For Each x As TradeRun In runs
+            If x.Id = id Then
+                r = x
+                Exit For
+            End If
+        Next
         If r.Kind = SaleRun Then
             eln(r.Goods, -r.Count)
         Else
@@ -168,7 +200,11 @@ Partial Public Class TradeRoutes
             item.Text = "0"
             item.Text = GameData2.Ledger.GetCityName(r.CityId)
             item.Text = CStr(r.Turns)
-            item.Text = If(r.Kind = SaleRun, "売却", "観光客")
+            If r.Kind = SaleRun Then
+                item.Text = "売却"
+            Else
+                item.Text = "観光客"
+            End If
             item.Text = "出発済"
             item.Text = h.Name
             item.Text = "SP" & h.Sp & " ST" & h.St & " 力" & h.Pw
@@ -185,8 +221,13 @@ Partial Public Class TradeRoutes
 
     ' The goods (Inbound, 積荷) or tourists (Outbound, 客車) on their way with a city's trades.
     Public Function GetVolume(ByVal cityId As Integer, ByVal side As GameData.RouteSide) As Integer
-        Dim kind As Integer = If(side = GameData.RouteSide.Inbound, SaleRun, TouristRun)
-        Return runs.Where(Function(r) r.CityId = cityId AndAlso r.Kind = kind).Sum(Function(r) r.Count)
+        Dim kind As Integer = TouristRun
+        If side = GameData.RouteSide.Inbound Then kind = SaleRun
+        Dim n As Integer = 0
+        For Each r As TradeRun In runs
+            If r.CityId = cityId AndAlso r.Kind = kind Then n += r.Count
+        Next
+        Return n
     End Function
 End Class
 

@@ -6,11 +6,21 @@ Partial Public Class TradeRoutes
     Public Function GetShopEntry(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer) As ShopEntry
         Dim e As ShopEntry = Nothing
         If slots.TryGetValue(SlotKey(sec, plot, i), e) Then Return e
-        Return New ShopEntry("僕は王国行政官") With {.ShopNumber = i}
+        Return NewEntry(i)
+    End Function
+    ' A blank shelf slot numbered i.
+    Private Function NewEntry(ByVal i As Integer) As ShopEntry
+        Dim e As New ShopEntry("僕は王国行政官")
+        e.ShopNumber = i
+        Return e
     End Function
     ' The number of shelf slots of a plot.
     Public Function GetSlotCount(ByVal sec As Integer, ByVal plot As Integer) As Integer
-        Return slots.Keys.Where(Function(k) k.StartsWith(SlotKey(sec, plot, 0).Substring(0, 6))).Count()
+        Dim n As Integer = 0
+        For Each k As String In slots.Keys
+            If k.StartsWith(SlotKey(sec, plot, 0).Substring(0, 6)) Then n += 1
+        Next
+        Return n
     End Function
     ' The cost a shelf may hold: one per slot when selling, ten per level otherwise.
     Public Function GetMaxCost(ByVal mode As GameEnums.ShopMode, ByVal level As Integer) As Integer
@@ -20,7 +30,8 @@ Partial Public Class TradeRoutes
     ' The purchase price of an item (wholesale: half its value).
     Public Function GetPurchasePrice(ByVal item As Integer, ByVal wholesale As Boolean) As Integer
         Dim v As Integer = Game.qj.GetItem(item).Value
-        Return If(wholesale, v \ 2, v)
+        If wholesale Then Return v \ 2
+        Return v
     End Function
     ' The cost of the raw materials of an item.
     Public Function GetItemReqValue(ByVal item As Integer) As Integer
@@ -97,7 +108,11 @@ Public Class ShopEntry
         Dim v() As String = data.Split(","c)
         Number = CInt(v(0))
         Value = CInt(v(1))
-        If v.Length > 2 Then ShopNumber = CInt(v(2)) : SellType = CInt(v(3)) : Sold = CInt(v(4))
+        If v.Length > 2 Then
+            ShopNumber = CInt(v(2))
+            SellType = CInt(v(3))
+            Sold = CInt(v(4))
+        End If
     End Sub
     Public Function Serialize() As String
         Return Number & "," & Value & "," & ShopNumber & "," & SellType & "," & Sold

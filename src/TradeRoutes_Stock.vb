@@ -22,18 +22,28 @@ Partial Public Class TradeRoutes
     ' The requests' and production's part of a save: "nextId/factory queue/workshop queue/requests",
     ' queues as "item,units:…", requests as DeliveryRequest.Serialize joined by ":".
     Public Function SerializeOrders() As String
-        Dim parts As New List(Of String) From {CStr(nextRequestId)}
+        Dim parts As New List(Of String)
+        parts.Add(CStr(nextRequestId))
         For maker As Integer = 1 To 2
-            parts.Add(String.Join(":", GetQueue(maker).Select(Function(p) p.Key & "," & p.Value)))
+            Dim orders As New List(Of String)
+            For Each p As KeyValuePair(Of Integer, Integer) In GetQueue(maker)
+                orders.Add(p.Key & "," & p.Value)
+            Next
+            parts.Add(String.Join(":", orders))
         Next
-        parts.Add(String.Join(":", requests.Select(Function(r) r.Serialize())))
+        Dim list As New List(Of String)
+        For Each r As DeliveryRequest In requests
+            list.Add(r.Serialize())
+        Next
+        parts.Add(String.Join(":", list))
         Return String.Join("/", parts)
     End Function
     Public Sub DeserializeOrders(ByVal data As String)
         queues.Clear()
         requests.Clear()
         Dim parts() As String = data.Split("/"c)
-        nextRequestId = If(parts(0) = "", 1, CInt(parts(0)))
+        nextRequestId = 1
+        If parts(0) <> "" Then nextRequestId = CInt(parts(0))
         For maker As Integer = 1 To Math.Min(2, parts.Length - 1)
             If parts(maker) = "" Then Continue For
             For Each e As String In parts(maker).Split(":"c)
@@ -70,7 +80,7 @@ Partial Public Class TradeRoutes
         GameData2.AddReport(eve, "production", n, "工場と工房で" & n & "件の生産をしました", True, 0, "ffff00")
 
         n = 0
-        For Each r As DeliveryRequest In requests.ToList()
+        For Each r As DeliveryRequest In New List(Of DeliveryRequest)(requests)
             r.Deadline -= 1
             If r.Deadline <= 0 Then
                 requests.Remove(r)
@@ -84,12 +94,22 @@ Partial Public Class TradeRoutes
 
     ' New requests up to three, each a report line after the n already there; the new count of lines.
     Private Function AddRequests(ByVal eve As Collection, ByVal n As Integer) As Integer
-        Dim goods As List(Of StockItem) = Game.qj.Items.Cast(Of StockItem)().Where(Function(i) i.Maker > 0).ToList()
+        Dim goods As New List(Of StockItem)
+        For Each i As StockItem In Game.qj.Items
+            If i.Maker > 0 Then goods.Add(i)
+        Next
         Dim cities As Collection = Game.World.GetCities()
         Do While requests.Count < MaxRequests
             Dim it As StockItem = goods(Dice.Roll(0, goods.Count - 1))
             Dim city As CityData = CType(cities(Dice.Roll(1, cities.Count)), CityData)
-            Dim r As New DeliveryRequest With {.Id = nextRequestId, .CityId = city.Id, .Item = it.ID, .Count = it.iae * Dice.Roll(1, 3), .Deadline = Dice.Roll(6, 12)}
+            Dim r As New DeliveryRequest
+            With r
+                .Id = nextRequestId
+                .CityId = city.Id
+                .Item = it.ID
+                .Count = it.iae * Dice.Roll(1, 3)
+                .Deadline = Dice.Roll(6, 12)
+            End With
             r.Reward = it.Value * r.Count
             r.Points = 1 + r.Count \ 5
             nextRequestId += 1
@@ -115,10 +135,22 @@ Partial Public Class TradeRoutes
     End Sub
 
     Private Shared Function MakerName(ByVal maker As Integer) As String
-        Return If(maker = 1, "工場", If(maker = 2, "工房", "なし"))
+        Select Case maker
+            Case 1
+                Return "工場"
+            Case 2
+                Return "工房"
+        End Select
+        Return "なし"
     End Function
     Private Shared Function KindName(ByVal maker As Integer) As String
-        Return If(maker = 1, "食品", If(maker = 2, "工芸品", "原料"))
+        Select Case maker
+            Case 1
+                Return "食品"
+            Case 2
+                Return "工芸品"
+        End Select
+        Return "原料"
     End Function
 
     ' The goods a maker makes (生産物リスト); 予約数 counts the orders for each in reserved, the
@@ -156,7 +188,11 @@ Partial Public Class TradeRoutes
 
     ' The units of goods held.
     Public Function StockCount() As Integer
-        Return stock.Values.Where(Function(n) n > 0).Sum()
+        Dim total As Integer = 0
+        For Each n As Integer In stock.Values
+            If n > 0 Then total += n
+        Next
+        Return total
     End Function
     ' The units of goods on their way out: the cargo (積荷) on the routes to the world's cities. The
     ' end-turn alert ストレージアイテムがあります shows while more lie in the stock.
@@ -187,15 +223,22 @@ Partial Public Class TradeRoutes
         Next
         Return al
     End Function
+    ' The open request id, or Nothing.
+    Private Function FindRequest(ByVal id As Integer) As DeliveryRequest
+        For Each r As DeliveryRequest In requests
+            If r.Id = id Then Return r
+        Next
+        Return Nothing
+    End Function
     ' Request id can be delivered: the stock holds its goods and an order (命令書) is left.
     Public Function enx(ByVal id As Integer) As Boolean
-        Dim r As DeliveryRequest = requests.Find(Function(x) x.Id = id)
+        Dim r As DeliveryRequest = FindRequest(id)
         Return r IsNot Nothing AndAlso elo(r.Item) >= r.Count AndAlso Game.Ledger.CanHireWorker()
     End Function
     ' Delivers request id: the goods leave the stock, the reward and the points are paid, one order
     ' is used and the request goes. The message to show.
     Public Function eny(ByVal id As Integer) As String
-        Dim r As DeliveryRequest = requests.Find(Function(x) x.Id = id)
+        Dim r As DeliveryRequest = FindRequest(id)
         eln(r.Item, r.Count)
         Game.Ledger.AddMoney(r.Reward)
         Game.Ledger.AddKnowledge(r.Points)
@@ -245,8 +288,14 @@ Public Class DeliveryRequest
     Public Sub New()
     End Sub
     Public Sub New(ByVal data As String)
-        Dim v() As Integer = data.Split(","c).Select(Function(s) CInt(s)).ToArray()
-        Id = v(0) : CityId = v(1) : Item = v(2) : Count = v(3) : Deadline = v(4) : Reward = v(5) : Points = v(6)
+        Dim v() As String = data.Split(","c)
+        Id = CInt(v(0))
+        CityId = CInt(v(1))
+        Item = CInt(v(2))
+        Count = CInt(v(3))
+        Deadline = CInt(v(4))
+        Reward = CInt(v(5))
+        Points = CInt(v(6))
     End Sub
     Public Function Serialize() As String
         Return Id & "," & CityId & "," & Item & "," & Count & "," & Deadline & "," & Reward & "," & Points

@@ -25,7 +25,15 @@ Public Class World
         If bonuses Is Nothing Then
             Dim table As Collection = Catalog.LoadTable(Of PopulationBonus)("popbonus", "Id")
             bonuses = New Collection
-            For Each b As PopulationBonus In table.Cast(Of PopulationBonus)().OrderBy(Function(x) x.Threshold)
+            Dim sorted As New List(Of PopulationBonus)
+            For Each b As PopulationBonus In table
+                Dim i As Integer = sorted.Count
+                Do While i > 0 AndAlso sorted(i - 1).Threshold > b.Threshold
+                    i -= 1
+                Loop
+                sorted.Insert(i, b)
+            Next
+            For Each b As PopulationBonus In sorted
                 bonuses.Add(b, "ID" & b.Id)
             Next
         End If
