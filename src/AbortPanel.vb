@@ -19,7 +19,8 @@ Public Class AbortPanel
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
-        runId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+        runId = 0
+        If iov(index) Then runId = CInt(iov.ahr(index, "ID"))
         hyg.Enabled = runId > 0
     End Sub
 

@@ -21,7 +21,8 @@ Public Class AreaPanel
         Me.section = section
         Game.CityMap.CurrentSection = section
         plotCount = Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(section))
-        Selected = If(block > 0, block, Math.Min(1, plotCount))
+        Selected = block
+        If block <= 0 Then Selected = Math.Min(1, plotCount)
         draw_init()
         Notifier.AddLine(textList, Game.CityMap.GetDistrictName(section) & "地区", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
         DrawPlots()
@@ -32,9 +33,15 @@ Public Class AreaPanel
             Case Keys.Escape
                 ClosePanel()
             Case Keys.Right, Keys.Down
-                If plotCount > 0 Then Selected = Selected Mod plotCount + 1 : DrawPlots()
+                If plotCount > 0 Then
+                    Selected = Selected Mod plotCount + 1
+                    DrawPlots()
+                End If
             Case Keys.Left, Keys.Up
-                If plotCount > 0 Then Selected = (Selected + plotCount - 2) Mod plotCount + 1 : DrawPlots()
+                If plotCount > 0 Then
+                    Selected = (Selected + plotCount - 2) Mod plotCount + 1
+                    DrawPlots()
+                End If
         End Select
     End Sub
 
@@ -67,14 +74,27 @@ Public Class AreaPanel
                         g.FillPolygon(b, p)
                     End Using
                 End If
-                g.DrawPolygon(If(plot = Selected, Pens.Aqua, Pens.White), p)
+                If plot = Selected Then
+                    g.DrawPolygon(Pens.Aqua, p)
+                Else
+                    g.DrawPolygon(Pens.White, p)
+                End If
                 Dim f As Facility = Game.CityMap.GetFacilityAt(section, plot)
                 Dice.DrawText(g, plot & "番地" & vbCrLf & PlotText(f), UiTheme.ItemFont, New RectangleF(p(1).X, p(0).Y, p(3).X - p(1).X, p(2).Y - p(0).Y), Color.White, StringAlignment.Center, StringAlignment.Center, False)
             Next
             If Selected > 0 Then
                 Dim f As Facility = Game.CityMap.GetFacilityAt(section, Selected)
-                Dim lines As New List(Of String) From {Selected & "番地 " & PlotText(f), "最大Lv" & Game.CityMap.GetRequiredCount(section, Selected), "犯罪発生率" & f.hrs}
-                If f.hrl > 0 AndAlso f.hrq > 0 Then lines.Add(If(f.hrn = 1, "建設中 ", "改修中 ") & f.hrq & "Turn")
+                Dim lines As New List(Of String)
+                lines.Add(Selected & "番地 " & PlotText(f))
+                lines.Add("最大Lv" & Game.CityMap.GetRequiredCount(section, Selected))
+                lines.Add("犯罪発生率" & f.hrs)
+                If f.hrl > 0 AndAlso f.hrq > 0 Then
+                    If f.hrn = 1 Then
+                        lines.Add("建設中 " & f.hrq & "Turn")
+                    Else
+                        lines.Add("改修中 " & f.hrq & "Turn")
+                    End If
+                End If
                 If f.hrr > 0 Then lines.Add("造成中 あと" & f.hrr & "turn")
                 If f.hro > 0 Then lines.Add("損傷 " & f.hro)
                 For i As Integer = 0 To lines.Count - 1

@@ -2,11 +2,17 @@
 Public Class ChangeNameDialog
     Inherits ListPanelBase
 
-    Private ReadOnly nameBox As New TextBox With {.Location = New Point(20, 500), .Size = New Size(200, 24), .MaxLength = 20, .Visible = False}
+    Private ReadOnly nameBox As New TextBox
     Private horseId As Integer
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
+        With nameBox
+            .Location = New Point(20, 500)
+            .Size = New Size(200, 24)
+            .MaxLength = 20
+            .Visible = False
+        End With
         gqt = "馬車馬リスト"
         Popup.si(dwc, "馬名変更", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
         Popup.si(dwc, "名前を変える馬車馬を選び、新しい名前を入力してください", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")

@@ -12,7 +12,10 @@ Public Class ColumnLayouts
         Public Columns As New List(Of Column)
         ' The index of the column titled name, or -1.
         Public Function IndexOf(ByVal name As String) As Integer
-            Return Columns.FindIndex(Function(c) c.Title = name)
+            For i As Integer = 0 To Columns.Count - 1
+                If Columns(i).Title = name Then Return i
+            Next
+            Return -1
         End Function
     End Class
 
@@ -30,13 +33,23 @@ Public Class ColumnLayouts
         layouts(name) = current
     End Sub
     Public Sub AddCheckColumn()
-        current.Columns.Add(New Column With {.Title = "", .Width = CheckWidth, .Align = StringAlignment.Center, .IsCheck = True})
+        AddColumn("", CheckWidth, StringAlignment.Center)
+        current.Columns(current.Columns.Count - 1).IsCheck = True
     End Sub
     Public Sub AddColumn(ByVal title As String, ByVal width As Integer, ByVal align As StringAlignment)
-        current.Columns.Add(New Column With {.Title = title, .Width = width, .Align = align})
+        Dim c As New Column
+        With c
+            .Title = title
+            .Width = width
+            .Align = align
+        End With
+        current.Columns.Add(c)
     End Sub
     Public Sub AddHiddenColumn(ByVal title As String)
-        current.Columns.Add(New Column With {.Title = title, .Hidden = True})
+        Dim c As New Column
+        c.Title = title
+        c.Hidden = True
+        current.Columns.Add(c)
     End Sub
     ' The layout declared under name, or Nothing.
     Public Function aat(ByVal name As String) As Layout

@@ -14,10 +14,11 @@ Public Class DialogPanel
     Private ReadOnly host As Control
     Private background As PictureBox
     Private WithEvents okButton As New ActionButton
-    Private WithEvents cancelButton As New ActionButton With {.Text = "キャンセル"}
+    Private WithEvents cancelButton As New ActionButton
     Private keySource As Form
 
     Public Sub New(ByVal host As Control)
+        cancelButton.Text = "キャンセル"
         Me.host = host
         Visible = False
         Controls.Add(okButton)
@@ -36,7 +37,7 @@ Public Class DialogPanel
         Dim width As Integer = 300
         Using m As Graphics = CreateGraphics()
             For Each l As Notifier.Line In lines
-                width = Math.Max(width, CInt(m.MeasureString(l.Text(), If(l.Font, font)).Width) + 40)
+                width = Math.Max(width, CInt(m.MeasureString(l.Text(), l.FontOr(font)).Width) + 40)
             Next
         End Using
         Size = New Size(width, lines.Count * 20 + 70)
@@ -53,7 +54,7 @@ Public Class DialogPanel
             g.DrawRectangle(Pens.White, 0, 0, Width - 1, Height - 1)
             Dim i As Integer = 0
             For Each l As Notifier.Line In lines
-                Notifier.DrawLine(g, l.Text(), If(l.Font, font), New RectangleF(20, 15 + i * 20, Width - 40, 20), l.TextColor(), l.Alignment, False)
+                Notifier.DrawLine(g, l.Text(), l.FontOr(font), New RectangleF(20, 15 + i * 20, Width - 40, 20), l.TextColor(), l.Alignment, False)
                 i += 1
             Next
         End Using
@@ -75,7 +76,8 @@ Public Class DialogPanel
         Visible = True
         BringToFront()
         ' Under Mono the control clicked to open the message keeps the mouse: taking it and letting go frees it.
-        Capture = True : Capture = False
+        Capture = True
+        Capture = False
         If MoveCursor Then Cursor.Position = okButton.PointToScreen(New Point(okButton.Width \ 2, okButton.Height \ 2))
         keySource = host.FindForm()
         If keySource IsNot Nothing Then AddHandler keySource.KeyDown, AddressOf OnKey

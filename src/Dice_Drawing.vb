@@ -5,7 +5,8 @@ Partial Public Module Dice
 
     ' Text in the box x, y, w, h: in fore when state is 0, else in hoverColor.
     Public Sub DrawString(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal state As Integer, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal fore As Color, ByVal hoverColor As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment)
-        DrawText(g, text, font, New RectangleF(x, y, w, h), If(state = 0, fore, hoverColor), hAlign, vAlign, False)
+        If state <> 0 Then fore = hoverColor
+        DrawText(g, text, font, New RectangleF(x, y, w, h), fore, hAlign, vAlign, False)
     End Sub
     Public Sub wz(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal state As Integer, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal fore As Color, ByVal hoverColor As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment)
         DrawString(g, text, font, state, x, y, w, h, fore, hoverColor, hAlign, vAlign)
@@ -24,7 +25,9 @@ Partial Public Module Dice
     Private Sub DrawParts(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal rect As RectangleF, ByVal fore As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment, ByVal oneColor As Boolean)
         If String.IsNullOrEmpty(text) Then Return
         If Not ColorTag.IsMatch(text) Then
-            Using f As New StringFormat With {.Alignment = hAlign, .LineAlignment = vAlign}, b As New SolidBrush(fore)
+            Using f As New StringFormat, b As New SolidBrush(fore)
+                f.Alignment = hAlign
+                f.LineAlignment = vAlign
                 g.DrawString(text, font, b, rect, f)
             End Using
             Return
@@ -34,7 +37,9 @@ Partial Public Module Dice
         Dim pos As Integer = 0
         For Each m As System.Text.RegularExpressions.Match In ColorTag.Matches(text)
             If m.Index > pos Then parts.Add(New KeyValuePair(Of String, Color)(text.Substring(pos, m.Index - pos), fore))
-            parts.Add(New KeyValuePair(Of String, Color)(m.Groups(2).Value, If(oneColor, fore, Color.FromArgb(255, Color.FromArgb(Convert.ToInt32(m.Groups(1).Value, 16))))))
+            Dim c As Color = fore
+            If Not oneColor Then c = Color.FromArgb(255, Color.FromArgb(Convert.ToInt32(m.Groups(1).Value, 16)))
+            parts.Add(New KeyValuePair(Of String, Color)(m.Groups(2).Value, c))
             pos = m.Index + m.Length
         Next
         If pos < text.Length Then parts.Add(New KeyValuePair(Of String, Color)(text.Substring(pos), fore))

@@ -43,7 +43,8 @@ Public Class ImageStore
                 If IO.File.Exists(file) Then
                     bmp = New Bitmap(file)
                 Else
-                    w = d.GetWidth() : h = d.GetHeight()
+                    w = d.GetWidth()
+                    h = d.GetHeight()
                 End If
             End If
             If bmp Is Nothing Then bmp = MakePlaceholder(name, w, h)
@@ -58,12 +59,16 @@ Public Class ImageStore
     Private Function MakePlaceholder(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As Bitmap
         Dim bmp As Bitmap = Dice.CreateBitmap(Math.Max(w, 1), Math.Max(h, 1))
         Dim hover As Boolean = name.EndsWith("2") AndAlso name.Length > 1 AndAlso Not Char.IsDigit(name(name.Length - 2))
-        Dim baseName As String = If(hover, name.Substring(0, name.Length - 1), name)
+        Dim baseName As String = name
+        Dim shade As Integer = 0
+        If hover Then
+            baseName = name.Substring(0, name.Length - 1)
+            shade = 80
+        End If
         Dim hash As Integer = 0
         For Each c As Char In baseName
             hash = (hash * 31 + AscW(c)) And &HFFFFFF
         Next
-        Dim shade As Integer = If(hover, 80, 0)
         Dim color As Color = Color.FromArgb(Math.Min(255, 60 + (hash And &H7F) + shade), Math.Min(255, 60 + ((hash >> 8) And &H7F) + shade), Math.Min(255, 60 + ((hash >> 16) And &H7F) + shade))
         Using g As Graphics = Graphics.FromImage(bmp)
             If w = 2 * h - 20 OrElse w = 2 * h Then
@@ -99,11 +104,19 @@ End Class
 ' The settings, kept in a plain file beside the program (key=value lines); every key has a default.
 Public Class SettingsFile
     Private ReadOnly path As String
-    Private ReadOnly values As New Dictionary(Of String, String) From {
-        {"savelist", "1"}, {"alertmoney", "0"}, {"alertorder", "0"}, {"alerthorse", "0"}, {"alertstorage", "0"},
-        {"alertunit", "0"}, {"alertimprovement", "0"}, {"alertfood", "0"}, {"movecursol", "False"}, {"autosaveswitch", "0"}}
+    Private ReadOnly values As New Dictionary(Of String, String)
 
     Public Sub New(ByVal path As String)
+        values("savelist") = "1"
+        values("alertmoney") = "0"
+        values("alertorder") = "0"
+        values("alerthorse") = "0"
+        values("alertstorage") = "0"
+        values("alertunit") = "0"
+        values("alertimprovement") = "0"
+        values("alertfood") = "0"
+        values("movecursol") = "False"
+        values("autosaveswitch") = "0"
         Me.path = path
         If IO.File.Exists(path) Then
             For Each line As String In IO.File.ReadAllLines(path, Text.Encoding.UTF8)
@@ -116,11 +129,16 @@ Public Class SettingsFile
     Default Public Property Item(ByVal key As String) As String
         Get
             Dim v As String = Nothing
-            Return If(values.TryGetValue(key, v), v, "")
+            If values.TryGetValue(key, v) Then Return v
+            Return ""
         End Get
         Set(ByVal value As String)
             values(key) = value
-            IO.File.WriteAllLines(path, values.Select(Function(p) p.Key & "=" & p.Value), Text.Encoding.UTF8)
+            Dim lines As New List(Of String)
+            For Each p As KeyValuePair(Of String, String) In values
+                lines.Add(p.Key & "=" & p.Value)
+            Next
+            IO.File.WriteAllLines(path, lines, Text.Encoding.UTF8)
         End Set
     End Property
 End Class

@@ -4,7 +4,8 @@ Partial Public Class HorseCommandPanel
     Private Sub dep(ByVal arg As Integer)
         Using g = dwx(True, 50)
             For i As Integer = 0 To commandSlots.Count - 1
-                Dim c As System.Drawing.Color = If(i + 1 = hoverIndex, System.Drawing.Color.Aqua, System.Drawing.Color.White)
+                Dim c As System.Drawing.Color = System.Drawing.Color.White
+                If i + 1 = hoverIndex Then c = System.Drawing.Color.Aqua
                 Using p As New System.Drawing.Pen(c)
                     g.DrawRectangle(p, commandSlots(i).cmn)
                 End Using

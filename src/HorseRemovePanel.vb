@@ -22,7 +22,8 @@ Public Class HorseRemovePanel
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
-        horseId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+        horseId = 0
+        If iov(index) Then horseId = CInt(iov.ahr(index, "ID"))
         hyg.Enabled = horseId > 0
     End Sub
 

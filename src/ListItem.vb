@@ -13,7 +13,8 @@ Public Class ListItem
     Public Property hiu(Optional ByVal index As Integer = -1) As String
         Get
             If index < 0 Then index = cells.Count - 1
-            Return If(index >= 0 AndAlso index < cells.Count, cells(index), "")
+            If index >= 0 AndAlso index < cells.Count Then Return cells(index)
+            Return ""
         End Get
         Set(ByVal v As String)
             If index < 0 Then index = cells.Count
@@ -29,7 +30,8 @@ Public Class ListItem
     ' hiv = c colours the next cell appended; hiv(i) = c colours cell i.
     Public Property hiv(Optional ByVal index As Integer = -1) As String
         Get
-            Return If(index >= 0 AndAlso index < colors.Count, colors(index), nextColor)
+            If index >= 0 AndAlso index < colors.Count Then Return colors(index)
+            Return nextColor
         End Get
         Set(ByVal v As String)
             If index < 0 OrElse index >= colors.Count Then

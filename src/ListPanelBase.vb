@@ -18,7 +18,12 @@ Public Class ListPanelBase
 
     Public Sub New(ByVal parent As PictureBox, ByVal caption As String, ByVal note As String)
         MyBase.New(parent, caption, note)
-        iov = New ListTable With {.Location = New Point(iow, iox), .Size = New Size(Width - iow * 2, 420), .Visible = False}
+        iov = New ListTable
+        With iov
+            .Location = New Point(iow, iox)
+            .Size = New Size(Width - iow * 2, 420)
+            .Visible = False
+        End With
         Controls.Add(iov)
     End Sub
 
@@ -40,7 +45,8 @@ Public Class ListPanelBase
     Protected Overloads Sub ShowStep(ByVal layout As String, ByVal rows As ArrayList, ByVal prompt As String, ByVal none As String)
         gqt = layout
         grf()
-        Popup.si(dwc, If(rows.Count = 0, none, prompt), -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+        If rows.Count = 0 Then prompt = none
+        Popup.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
         Using dwx(True, 50)
         End Using
         If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
@@ -246,7 +252,11 @@ Public Class ListTable
         End If
         If layout Is Nothing OrElse e.Button <> MouseButtons.Left Then Return
         If rows.Count > VisibleRows AndAlso e.X >= Width - StripWidth Then
-            ScrollBy(If(e.Y < Height \ 2, -(VisibleRows - 1), VisibleRows - 1))
+            If e.Y < Height \ 2 Then
+                ScrollBy(-(VisibleRows - 1))
+            Else
+                ScrollBy(VisibleRows - 1)
+            End If
             Return
         End If
         Dim r As Integer = e.Y \ RowHeight - 1 + firstRow
@@ -256,7 +266,8 @@ Public Class ListTable
             Dim c As ColumnLayouts.Column = layout.Columns(i)
             If c.Hidden Then Continue For
             If e.X < x + c.Width Then
-                Dim column As Integer = If(HasCheck(), i - 1, i)
+                Dim column As Integer = i
+                If HasCheck() Then column = i - 1
                 If IsButton(c) Then
                     RaiseEvent ButtonClicked(r, column)
                 Else

@@ -3,8 +3,8 @@ Public Class MainForm
     Inherits Form
 
     Private WithEvents screen As CityScreen
-    Private WithEvents timer As New Timer With {.Interval = 50}
-    Private ReadOnly title As New Panel With {.Dock = DockStyle.Fill, .BackColor = Color.Black}
+    Private WithEvents timer As New Timer
+    Private ReadOnly title As New Panel
 
     <STAThread>
     Public Shared Sub Main()
@@ -13,6 +13,9 @@ Public Class MainForm
     End Sub
 
     Public Sub New()
+        timer.Interval = 50
+        title.Dock = DockStyle.Fill
+        title.BackColor = Color.Black
         Text = "王国行政官"
         ClientSize = New Size(1280, 720)
         FormBorderStyle = FormBorderStyle.FixedSingle
@@ -22,21 +25,43 @@ Public Class MainForm
         Call New ColumnLayoutBuilder().BuildAllColumns()
         screen = New CityScreen(Me)
 
-        Dim caption As New Label With {.Text = "王国行政官", .Font = UiTheme.TitleFont, .ForeColor = Color.White, .AutoSize = True, .Location = New Point(560, 240)}
-        Dim newGame As New Button With {.Text = "はじめから", .Font = UiTheme.LabelFont, .ForeColor = Color.White, .Size = New Size(200, 40), .Location = New Point(540, 360)}
-        Dim continueGame As New Button With {.Text = "つづきから", .Font = UiTheme.LabelFont, .ForeColor = Color.White, .Size = New Size(200, 40), .Location = New Point(540, 420)}
-        AddHandler newGame.Click, Sub()
-                                      title.Visible = False
-                                      screen.StartGame()
-                                  End Sub
-        AddHandler continueGame.Click, Sub()
-                                           title.Visible = False
-                                           screen.ShowTitle()
-                                       End Sub
+        Dim caption As New Label
+        With caption
+            .Text = "王国行政官"
+            .Font = UiTheme.TitleFont
+            .ForeColor = Color.White
+            .AutoSize = True
+            .Location = New Point(560, 240)
+        End With
+        Dim newGame As Button = TitleButton("はじめから", 360)
+        Dim continueGame As Button = TitleButton("つづきから", 420)
+        AddHandler newGame.Click, AddressOf NewGame_Click
+        AddHandler continueGame.Click, AddressOf ContinueGame_Click
         title.Controls.AddRange(New Control() {caption, newGame, continueGame})
         Controls.Add(title)
         title.BringToFront()
         timer.Start()
+    End Sub
+
+    ' A button of the title at height top.
+    Private Function TitleButton(ByVal text As String, ByVal top As Integer) As Button
+        Dim b As New Button
+        With b
+            .Text = text
+            .Font = UiTheme.LabelFont
+            .ForeColor = Color.White
+            .Size = New Size(200, 40)
+            .Location = New Point(540, top)
+        End With
+        Return b
+    End Function
+    Private Sub NewGame_Click(ByVal sender As Object, ByVal e As EventArgs)
+        title.Visible = False
+        screen.StartGame()
+    End Sub
+    Private Sub ContinueGame_Click(ByVal sender As Object, ByVal e As EventArgs)
+        title.Visible = False
+        screen.ShowTitle()
     End Sub
 
     Private Sub Screen_Cancelled() Handles screen.Cancelled

@@ -20,7 +20,9 @@ Public Class MatingPanel
 
     ' Lists the horses of one sex, or tells that there is none.
     Private Overloads Sub ShowStep(ByVal sex As Integer, ByVal prompt As String)
-        MyBase.ShowStep("交配リスト", GameData2.Stable.GetMatingRows(sex), prompt, "交配できる" & If(sex = Stable.Stallion, "牡馬", "牝馬") & "がいません")
+        Dim sexName As String = "牝馬"
+        If sex = Stable.Stallion Then sexName = "牡馬"
+        MyBase.ShowStep("交配リスト", GameData2.Stable.GetMatingRows(sex), prompt, "交配できる" & sexName & "がいません")
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
@@ -29,7 +31,8 @@ Public Class MatingPanel
             sireId = CInt(iov.ahr(index, "ID"))
             ShowStep(Stable.Mare, GameData2.Stable.GetHorse(sireId).Name & "と交配する牝馬を選んでください")
         Else
-            damId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+            damId = 0
+            If iov(index) Then damId = CInt(iov.ahr(index, "ID"))
             hyg.Enabled = damId > 0
         End If
     End Sub
@@ -37,7 +40,9 @@ Public Class MatingPanel
     Private Sub OnCommit() Handles Me.hyk
         Dim foal As Horse = GameData2.Stable.Breed(sireId, damId)
         GameData2.Ledger.AddWorkers(1)
-        dxa(foal.Name & "(" & If(foal.Sex = Stable.Stallion, "牡", "牝") & ")が生まれました", False, "はい", False)
+        Dim sexName As String = "牝"
+        If foal.Sex = Stable.Stallion Then sexName = "牡"
+        dxa(foal.Name & "(" & sexName & ")が生まれました", False, "はい", False)
         dwt()
     End Sub
 End Class

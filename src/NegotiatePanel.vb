@@ -39,7 +39,9 @@ Public Class NegotiatePanel
     Private Sub DrawCommands()
         Using g As Graphics = dwx(True, 50)
             For Each s As Slot In commandSlots
-                Using p As New Pen(If(s.hry = hoverIndex, Color.Aqua, Color.White))
+                Dim c As Color = Color.White
+                If s.hry = hoverIndex Then c = Color.Aqua
+                Using p As New Pen(c)
                     g.DrawRectangle(p, s.cmn)
                 End Using
                 TextRenderer.wz(g, commandNames(s.hry - 1), UiTheme.tw, 0, s.hrz + 10, s.hsa + 5, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)

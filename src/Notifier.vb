@@ -11,7 +11,14 @@ Partial Public Module Notifier
             Return Content
         End Function
         Public Function Bounds(ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single) As RectangleF
-            Return New RectangleF(Me.X + x, Me.Y + y, If(w > 0, w, Width), If(h > 0, h, Height))
+            If w <= 0 Then w = Width
+            If h <= 0 Then h = Height
+            Return New RectangleF(Me.X + x, Me.Y + y, w, h)
+        End Function
+        ' The line's font, or fallback where it has none.
+        Public Function FontOr(ByVal fallback As Font) As Font
+            If Font Is Nothing Then Return fallback
+            Return Font
         End Function
         Public Function TextColor() As Color
             Return Color.White
@@ -22,7 +29,18 @@ Partial Public Module Notifier
     ' Lines tagged "fix" stay when a panel is reset.
     Public Sub AddLine(ByVal list As Collection, ByVal text As String, ByVal value As Integer, ByVal s1 As String, ByVal s2 As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal align As StringAlignment, ByVal font As Font, ByVal tag As String)
         If value <> -10000 Then text = text.Replace("value", CStr(value))
-        list.Add(New Line With {.Content = text, .X = x, .Y = y, .Width = w, .Height = h, .Alignment = align, .Font = font, .Tag = tag})
+        Dim l As New Line
+        With l
+            .Content = text
+            .X = x
+            .Y = y
+            .Width = w
+            .Height = h
+            .Alignment = align
+            .Font = font
+            .Tag = tag
+        End With
+        list.Add(l)
     End Sub
     Public Sub si(ByVal list As Collection, ByVal text As String, ByVal value As Integer, ByVal s1 As String, ByVal s2 As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal align As StringAlignment, ByVal font As Font, ByVal tag As String)
         AddLine(list, text, value, s1, s2, x, y, w, h, align, font, tag)

@@ -13,7 +13,10 @@ Partial Public Class ProductionPanel
     ' Fills the rows from the maker's queue in the model.
     Protected Sub LoadReservations()
         For Each r As ReservationEntry In _reservations
-            r.iiu = 0 : r.iix = 0 : r.iiv = 0 : r.iiw = 0
+            r.iiu = 0
+            r.iix = 0
+            r.iiv = 0
+            r.iiw = 0
         Next
         Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GameData2.TradeRoutes.GetQueue(_maker)
         For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1

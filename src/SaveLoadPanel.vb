@@ -34,9 +34,11 @@ Public Class SaveLoadPanel
             names.Add(CStr(i))
         Next
         If mode <> "save" Then names.AddRange(New String() {"0", "00", "000"})
-        btOK.Text = If(mode = "save", "セーブする", "ロードする")
+        Dim caption As String = "ロード"
+        If mode = "save" Then caption = "セーブ"
+        btOK.Text = caption & "する"
         grf()
-        Notifier.AddLine(textList, If(mode = "save", "セーブ", "ロード"), -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
+        Notifier.AddLine(textList, caption, -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
         Using GetGraphics(True, 50)
         End Using
         ShowSlots()
@@ -47,7 +49,11 @@ Public Class SaveLoadPanel
         Dim rows As New ArrayList
         For Each name As String In names
             Dim row As New ListItem(13, False)
-            row.hiu = If(name = CStr(slot), "1", "0")
+            If name = CStr(slot) Then
+                row.hiu = "1"
+            Else
+                row.hiu = "0"
+            End If
             row.hiu = name
             If IO.File.Exists(SlotPath(name)) Then
                 Dim f() As String = IO.File.ReadAllLines(SlotPath(name), System.Text.Encoding.UTF8)(0).Split("\"c)

@@ -36,7 +36,12 @@ Public Class ScreenBase
         Size = parent.ClientSize
         Visible = False
         Image = Dice.CreateBitmap(Size)
-        btOK = New ActionButton With {.Text = "OK", .Size = New Size(120, 22), .Visible = False}
+        btOK = New ActionButton
+        With btOK
+            .Text = "OK"
+            .Size = New Size(120, 22)
+            .Visible = False
+        End With
         btOK.Location = New Point(Width - btOK.Width - 20, Height - btOK.Height - 10)
         Controls.Add(btOK)
         If caption <> "" Then Notifier.AddLine(textList, caption, -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
@@ -67,7 +72,8 @@ Public Class ScreenBase
             If CType(textList(i), Notifier.Line).Tag <> "fix" Then textList.Remove(i)
         Next
         If background IsNot Nothing Then background.Dispose()
-        background = If(host.Image Is Nothing, Nothing, New Bitmap(host.Image))
+        background = Nothing
+        If host.Image IsNot Nothing Then background = New Bitmap(host.Image)
         Using GetGraphics(True, 50)
         End Using
         Visible = True
@@ -92,7 +98,7 @@ Public Class ScreenBase
             If background IsNot Nothing Then g.DrawImage(background, 0, 0)
             Dice.FillPanel(g, Point.Empty, Size, Color.Black, alpha)
             For Each l As Notifier.Line In textList
-                Notifier.DrawLine(g, l.Text(), If(l.Font, UiTheme.LabelFont), l.Bounds(0, 0, 0, 0), l.TextColor(), l.Alignment, False)
+                Notifier.DrawLine(g, l.Text(), l.FontOr(UiTheme.LabelFont), l.Bounds(0, 0, 0, 0), l.TextColor(), l.Alignment, False)
             Next
         End If
         Return g
@@ -107,7 +113,10 @@ Public Class ScreenBase
         RaiseEvent DialogOpening()
         ' The panel stays enabled, so that the mouse does not fall through to the town below it;
         ' its controls are disabled and its own mouse events are dropped while the message is up.
-        Dim wasEnabled As Dictionary(Of Control, Boolean) = Controls.Cast(Of Control)().ToDictionary(Function(c) c, Function(c) c.Enabled)
+        Dim wasEnabled As New Dictionary(Of Control, Boolean)
+        For Each c As Control In Controls
+            wasEnabled.Add(c, c.Enabled)
+        Next
         For Each c As Control In wasEnabled.Keys
             c.Enabled = False
         Next
@@ -128,7 +137,8 @@ Public Class ScreenBase
     End Function
     ' The same for a text (lines split at line breaks); append: after the lines already in popupList.
     Public Function ShowPopup(ByVal text As String, ByVal okCancel As Boolean, ByVal okText As String, ByVal append As Boolean) As DialogResult
-        Dim list As Collection = If(append, popupList, New Collection)
+        Dim list As Collection = popupList
+        If Not append Then list = New Collection
         For Each s As String In text.Replace(vbCrLf, vbLf).Split(CChar(vbLf))
             Notifier.AddLine(list, s, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
         Next
@@ -185,7 +195,11 @@ Public Class ScreenBase
         Else
             Dim shown As Integer = popupCount
             MyBase.OnMouseClick(e)
-            If Visible AndAlso popupCount = shown AndAlso Not Controls.OfType(Of ScreenBase)().Any(Function(c) c.Visible) Then ClosePanel()
+            Dim panelShown As Boolean = False
+            For Each c As Control In Controls
+                If TypeOf c Is ScreenBase AndAlso c.Visible Then panelShown = True
+            Next
+            If Visible AndAlso popupCount = shown AndAlso Not panelShown Then ClosePanel()
         End If
     End Sub
 End Class

@@ -31,7 +31,8 @@ Public Class SellTradePanel
             cityId = CInt(iov.ahr(index, "ID"))
             ShowStep("商品売却リスト", GameData2.TradeRoutes.GetSaleRows(cityId), GameData2.Ledger.GetCityName(cityId) & "で売却する商品を選んでください", "売却できる商品がありません")
         Else
-            itemId = If(iov(index), CInt(iov.ahr(index, "ID")), 0)
+            itemId = 0
+            If iov(index) Then itemId = CInt(iov.ahr(index, "ID"))
             hyg.Enabled = itemId > 0
         End If
     End Sub

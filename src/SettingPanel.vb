@@ -10,7 +10,13 @@ Public Class SettingPanel
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "設定", "行をクリックで切り替え。右クリックで戻ります")
         For i As Integer = 0 To keys.Length - 1
-            Dim b As New ActionButton With {.Location = New Point(40, 70 + i * 30), .Size = New Size(420, 24), .TextAlign = ContentAlignment.MiddleLeft, .Tag = keys(i)}
+            Dim b As New ActionButton
+            With b
+                .Location = New Point(40, 70 + i * 30)
+                .Size = New Size(420, 24)
+                .TextAlign = ContentAlignment.MiddleLeft
+                .Tag = keys(i)
+            End With
             AddHandler b.Click, AddressOf OnLineClick
             buttons.Add(b)
             Controls.Add(b)
@@ -37,15 +43,19 @@ Public Class SettingPanel
     Public Sub Toggle(ByVal key As String)
         If key = "movecursol" Then
             Game.Settings(key) = CStr(Not IsOn(key))
+        ElseIf IsOn(key) Then
+            Game.Settings(key) = "1"
         Else
-            Game.Settings(key) = If(IsOn(key), "1", "0")
+            Game.Settings(key) = "0"
         End If
         ShowLines()
     End Sub
 
     Private Sub ShowLines()
         For i As Integer = 0 To keys.Length - 1
-            buttons(i).Text = labels(i) & "　" & If(IsOn(keys(i)), "ON", "OFF")
+            Dim state As String = "OFF"
+            If IsOn(keys(i)) Then state = "ON"
+            buttons(i).Text = labels(i) & "　" & state
         Next
         Refresh()
     End Sub

@@ -47,13 +47,15 @@ Public Class ShopListView
             row.Text = it.Name
             Select Case mode
                 Case GameEnums.ShopMode.店の状態_売却
-                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    If Cost(it) > budget Then row.Color = "ff0000"
+                    row.Text = CStr(Cost(it))
                     row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
                     row.Text = Game.ItemNames.TypeName(type)
                     row.Text = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
                     row.Text = CStr(Game.TradeRoutes.GetCustomerCount(type))
                 Case GameEnums.ShopMode.店の状態_原料
-                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    If Cost(it) > budget Then row.Color = "ff0000"
+                    row.Text = CStr(Cost(it))
                     row.Text = CStr(it.Value)
                     row.Text = Game.ItemNames.TypeName(type)
                     row.Text = CStr(it.CharaNumber)
@@ -61,7 +63,8 @@ Public Class ShopListView
                     row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
                 Case Else
                     row.Text = it.Label
-                    row.Color = If(Cost(it) > budget, "ff0000", "") : row.Text = CStr(Cost(it))
+                    If Cost(it) > budget Then row.Color = "ff0000"
+                    row.Text = CStr(Cost(it))
                     row.Text = CStr(it.Value)
                     row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
                     row.Text = CStr(it.Value - Game.TradeRoutes.GetPurchasePrice(it.ID, True))
@@ -93,7 +96,9 @@ Public Class ShopListView
     Public Function Choose(ByVal item As Integer) As String
         If Cost(Game.Catalog.GetItem(item)) > budget Then Return "最大コストを超えています"
         ClosePanel()
-        RaiseEvent ApplyChange(item, If(mode = GameEnums.ShopMode.店の状態_仕入, Lot, 1))
+        Dim n As Integer = 1
+        If mode = GameEnums.ShopMode.店の状態_仕入 Then n = Lot
+        RaiseEvent ApplyChange(item, n)
         Return ""
     End Function
 

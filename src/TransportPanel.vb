@@ -31,7 +31,8 @@ Public Class TransportPanel
             cityId = CInt(iov.ahr(index, "ID"))
             ShowStep("客車リスト", GameData2.Stable.GetCoachRows(GameData2.Stable.GetHorse(horseId).Pw), "客車を選んでください(赤字の客車は使えません)", "")
         Else
-            coachId = If(iov(index) AndAlso GameData2.Stable.CanPull(CInt(iov.ahr(index, "ID")), GameData2.Stable.GetHorse(horseId).Pw), CInt(iov.ahr(index, "ID")), 0)
+            coachId = 0
+            If iov(index) AndAlso GameData2.Stable.CanPull(CInt(iov.ahr(index, "ID")), GameData2.Stable.GetHorse(horseId).Pw) Then coachId = CInt(iov.ahr(index, "ID"))
             hyg.Enabled = coachId > 0
         End If
     End Sub

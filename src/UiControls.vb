@@ -32,7 +32,12 @@ Public Class ActionButton
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        Dim fore As Color = If(Not Enabled, Color.Gray, If(hot, Color.Aqua, ForeColor))
+        Dim fore As Color = ForeColor
+        If Not Enabled Then
+            fore = Color.Gray
+        ElseIf hot Then
+            fore = Color.Aqua
+        End If
         Dim h As StringAlignment = StringAlignment.Center
         If TextAlign = ContentAlignment.TopLeft OrElse TextAlign = ContentAlignment.MiddleLeft OrElse TextAlign = ContentAlignment.BottomLeft Then h = StringAlignment.Near
         Using p As New Pen(fore)
@@ -176,7 +181,13 @@ Public Class ReservationSlot
         Me.owner = owner
         Dim names() As String = {"上にあげる", "下げる", "消す", "破棄"}
         For i As Integer = 0 To 3
-            buttons(i) = New ActionButton With {.Text = names(i), .Font = UiTheme.SmallFont, .Size = New Size(80, 18), .Tag = i}
+            buttons(i) = New ActionButton
+            With buttons(i)
+                .Text = names(i)
+                .Font = UiTheme.SmallFont
+                .Size = New Size(80, 18)
+                .Tag = i
+            End With
             AddHandler buttons(i).Click, AddressOf OnButton
             owner.Controls.Add(buttons(i))
         Next
@@ -236,10 +247,14 @@ Public Class ReservationSlot
 
     Private Sub OnButton(ByVal sender As Object, ByVal e As EventArgs)
         Select Case CInt(CType(sender, ActionButton).Tag)
-            Case 0 : RaiseEvent inh(imz)
-            Case 1 : RaiseEvent ing(imz)
-            Case 2 : RaiseEvent inf(imz)
-            Case 3 : RaiseEvent ine(imz)
+            Case 0
+                RaiseEvent inh(imz)
+            Case 1
+                RaiseEvent ing(imz)
+            Case 2
+                RaiseEvent inf(imz)
+            Case 3
+                RaiseEvent ine(imz)
         End Select
     End Sub
     Private Sub OnOwnerClick(ByVal sender As Object, ByVal e As MouseEventArgs)
@@ -253,7 +268,12 @@ Public Class ReservationSlot
         If hot Then RaiseEvent ini(imz)
     End Sub
     Private Sub OnOwnerPaint(ByVal sender As Object, ByVal e As PaintEventArgs)
-        If owner.Visible Then e.Graphics.DrawRectangle(If(hot, Pens.Aqua, Pens.White), Bounds)
+        If Not owner.Visible Then Return
+        If hot Then
+            e.Graphics.DrawRectangle(Pens.Aqua, Bounds)
+        Else
+            e.Graphics.DrawRectangle(Pens.White, Bounds)
+        End If
     End Sub
 End Class
 
