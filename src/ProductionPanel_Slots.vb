@@ -5,139 +5,139 @@
 ' empty row, when the row clicked is empty), or adds one order to a row that holds it already.
 ' 破棄 takes one order off a row. The pointer on a row (hdh) shows its details below the rows.
 Partial Public Class ProductionPanel
-    Protected _maker As Integer
-    Private _editIndex As Integer
-    Private _hoverIndex As Integer
-    Private WithEvents fProducts As ProductListPanel
+	Protected _maker As Integer
+	Private _editIndex As Integer
+	Private _hoverIndex As Integer
+	Private WithEvents fProducts As ProductListPanel
 
-    ' Fills the rows from the maker's queue in the model.
-    Protected Sub LoadReservations()
-        For Each r As ReservationEntry In _reservations
-            r.iiu = 0
-            r.iix = 0
-            r.iiv = 0
-            r.iiw = 0
-        Next
-        Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GameData2.TradeRoutes.GetQueue(_maker)
-        For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1
-            With _reservations(i + 1)
-                .iiu = q(i).Key
-                .iix = q(i).Value \ GameData2.qj.bsi(.iiu).iae
-            End With
-        Next
-        _hoverIndex = 0
-        _hasReordered = False
-    End Sub
+	' Fills the rows from the maker's queue in the model.
+	Protected Sub LoadReservations()
+		For Each r As ReservationEntry In _reservations
+			r.iiu = 0
+			r.iix = 0
+			r.iiv = 0
+			r.iiw = 0
+		Next
+		Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GameData2.TradeRoutes.GetQueue(_maker)
+		For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1
+			With _reservations(i + 1)
+				.iiu = q(i).Key
+				.iix = q(i).Value \ GameData2.qj.bsi(.iiu).iae
+			End With
+		Next
+		_hoverIndex = 0
+		_hasReordered = False
+	End Sub
 
-    ' The rows as (item, units) pairs, as 生産登録 hands them on.
-    Private Function ReservedPairs() As Collection
-        Dim list As New Collection
-        For Each r As ReservationEntry In _reservations
-            If r.iiu > 0 Then Popup.AddPair(list, r.iiu, GameData2.qj.bsi(r.iiu).iae * r.iix)
-        Next
-        Return list
-    End Function
+	' The rows as (item, units) pairs, as 生産登録 hands them on.
+	Private Function ReservedPairs() As Collection
+		Dim list As New Collection
+		For Each r As ReservationEntry In _reservations
+			If r.iiu > 0 Then Popup.AddPair(list, r.iiu, GameData2.qj.bsi(r.iiu).iae * r.iix)
+		Next
+		Return list
+	End Function
 
-    ' Draws the rows' contents and the details of the row under the pointer.
-    Protected Sub DrawSlots()
-        Using g As Graphics = dwx(True, 50)
-            For Each s As ReservationSlot In _slots
-                Dim x As Integer = s.imw + 10
-                Dim y As Integer = s.Top + 5
-                TextRenderer.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                With _reservations(s.imz)
-                    If .iiu > 0 Then
-                        Dim it As StockItem = GameData2.qj.bsi(.iiu)
-                        TextRenderer.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                        TextRenderer.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                        TextRenderer.wz(g, "原料費 " & GameData2.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                    Else
-                        TextRenderer.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                    End If
-                End With
-            Next
-            If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).iiu > 0 Then
-                Dim id As Integer = _reservations(_hoverIndex).iiu
-                Dim it As StockItem = GameData2.qj.bsi(id)
-                TextRenderer.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & GameData2.TradeRoutes.GetItemReqValue(id) & "  在庫 " & GameData2.TradeRoutes.elo(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-            End If
-        End Using
-        Refresh()
-    End Sub
+	' Draws the rows' contents and the details of the row under the pointer.
+	Protected Sub DrawSlots()
+		Using g As Graphics = dwx(True, 50)
+			For Each s As ReservationSlot In _slots
+				Dim x As Integer = s.imw + 10
+				Dim y As Integer = s.Top + 5
+				TextRenderer.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				With _reservations(s.imz)
+					If .iiu > 0 Then
+						Dim it As StockItem = GameData2.qj.bsi(.iiu)
+						TextRenderer.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						TextRenderer.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						TextRenderer.wz(g, "原料費 " & GameData2.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+					Else
+						TextRenderer.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+					End If
+				End With
+			Next
+			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).iiu > 0 Then
+				Dim id As Integer = _reservations(_hoverIndex).iiu
+				Dim it As StockItem = GameData2.qj.bsi(id)
+				TextRenderer.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & GameData2.TradeRoutes.GetItemReqValue(id) & "  在庫 " & GameData2.TradeRoutes.elo(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+			End If
+		End Using
+		Refresh()
+	End Sub
 
-    ' The pointer came onto row e.
-    Private Sub hdh(ByVal e As Object)
-        Dim Index As Integer = CInt(e)
+	' The pointer came onto row e.
+	Private Sub hdh(ByVal e As Object)
+		Dim Index As Integer = CInt(e)
 
-        _hoverIndex = Index
-        DrawSlots()
+		_hoverIndex = Index
+		DrawSlots()
 
-        RaiseEvent SlotActivated(Index)
-    End Sub
+		RaiseEvent SlotActivated(Index)
+	End Sub
 
-    Private Sub OnSlotSelected(ByVal Index As Integer) Handles Me.SlotSelected
-        _editIndex = Index
-        If fProducts Is Nothing Then fProducts = New ProductListPanel(Me)
-        fProducts.Start(_maker, ReservedPairs())
-    End Sub
+	Private Sub OnSlotSelected(ByVal Index As Integer) Handles Me.SlotSelected
+		_editIndex = Index
+		If fProducts Is Nothing Then fProducts = New ProductListPanel(Me)
+		fProducts.Start(_maker, ReservedPairs())
+	End Sub
 
-    Private Sub OnProductPicked(ByVal itemId As Integer) Handles fProducts.Picked
-        SetProduct(_editIndex, itemId)
-    End Sub
+	Private Sub OnProductPicked(ByVal itemId As Integer) Handles fProducts.Picked
+		SetProduct(_editIndex, itemId)
+	End Sub
 
-    ' Puts one order of itemId on row Index (see the top of the file).
-    Protected Sub SetProduct(ByVal Index As Integer, ByVal itemId As Integer)
-        If _reservations(Index).iiu = itemId Then
-            _reservations(Index).iix += 1
-        Else
-            If _reservations(Index).iiu = 0 Then
-                Do While Index > 1 AndAlso _reservations(Index - 1).iiu = 0
-                    Index -= 1
-                Loop
-            End If
-            With _reservations(Index)
-                .iiu = itemId
-                .iix = 1
-                .iiv = 0
-            End With
-        End If
-        _hasReordered = True
-        DrawSlots()
-    End Sub
+	' Puts one order of itemId on row Index (see the top of the file).
+	Protected Sub SetProduct(ByVal Index As Integer, ByVal itemId As Integer)
+		If _reservations(Index).iiu = itemId Then
+			_reservations(Index).iix += 1
+		Else
+			If _reservations(Index).iiu = 0 Then
+				Do While Index > 1 AndAlso _reservations(Index - 1).iiu = 0
+					Index -= 1
+				Loop
+			End If
+			With _reservations(Index)
+				.iiu = itemId
+				.iix = 1
+				.iiv = 0
+			End With
+		End If
+		_hasReordered = True
+		DrawSlots()
+	End Sub
 
-    Private Sub OnSlotCleared(ByVal Index As Integer) Handles Me.SlotCleared
-        If _reservations(Index).iix > 1 Then
-            _reservations(Index).iix -= 1
-            _hasReordered = True
-        End If
-        DrawSlots()
-    End Sub
+	Private Sub OnSlotCleared(ByVal Index As Integer) Handles Me.SlotCleared
+		If _reservations(Index).iix > 1 Then
+			_reservations(Index).iix -= 1
+			_hasReordered = True
+		End If
+		DrawSlots()
+	End Sub
 
-    Private Sub OnSlotsChanged(ByVal Index As Integer) Handles Me.SlotMovedForward, Me.SlotMovedBackward, Me.SlotRemoved
-        DrawSlots()
-    End Sub
+	Private Sub OnSlotsChanged(ByVal Index As Integer) Handles Me.SlotMovedForward, Me.SlotMovedBackward, Me.SlotRemoved
+		DrawSlots()
+	End Sub
 End Class
 
 ' The goods a maker makes (生産物リスト); a click on a row raises Picked(item id) and closes the list.
 Public Class ProductListPanel
-    Inherits ListPanelBase
+	Inherits ListPanelBase
 
-    Public Event Picked(ByVal itemId As Integer)
+	Public Event Picked(ByVal itemId As Integer)
 
-    Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas, "生産物", "生産する商品を選んでください")
-        gqt = "生産物リスト"
-    End Sub
+	Public Sub New(ByVal canvas As PictureBox)
+		MyBase.New(canvas, "生産物", "生産する商品を選んでください")
+		gqt = "生産物リスト"
+	End Sub
 
-    Public Sub Start(ByVal maker As Integer, ByVal reserved As Collection)
-        grf()
-        grg(GameData2.TradeRoutes.BuildProductRows(maker, reserved), GameData2.qe.aat(gqt))
-        Refresh()
-    End Sub
+	Public Sub Start(ByVal maker As Integer, ByVal reserved As Collection)
+		grf()
+		grg(GameData2.TradeRoutes.BuildProductRows(maker, reserved), GameData2.qe.aat(gqt))
+		Refresh()
+	End Sub
 
-    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
-        Dim itemId As Integer = CInt(iov.ahr(index, "ID"))
-        ClosePanel()
-        RaiseEvent Picked(itemId)
-    End Sub
+	Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
+		Dim itemId As Integer = CInt(iov.ahr(index, "ID"))
+		ClosePanel()
+		RaiseEvent Picked(itemId)
+	End Sub
 End Class
