@@ -4,7 +4,7 @@ Public Class AreaPanel
     Inherits ScreenBase
 
     ' The plots are drawn as CityScreen draws them inside a 640×320 section, twice as large.
-    Private Const Scale As Integer = 2
+    Private Shadows Const Scale As Integer = 2
     Private Const OriginX As Integer = 0
     Private Const OriginY As Integer = 60
 
@@ -28,7 +28,7 @@ Public Class AreaPanel
         DrawPlots()
     End Sub
 
-    Public Sub OnKeyDown(ByVal e As KeyEventArgs)
+    Public Shadows Sub OnKeyDown(ByVal e As KeyEventArgs)
         Select Case e.KeyCode
             Case Keys.Escape
                 ClosePanel()

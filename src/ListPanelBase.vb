@@ -91,7 +91,7 @@ Public Class ListTable
     Private Const RowHeight As Integer = 20
     Private Const StripWidth As Integer = 20
     Private ReadOnly rows As New List(Of ListItem)
-    Private layout As ColumnLayouts.Layout
+    Private Shadows layout As ColumnLayouts.Layout
     Private firstRow As Integer
     Private updating As Boolean
 
