@@ -93,14 +93,15 @@ Public Class InformationPanel
                     For i As Integer = 1 To GameData2.TradeRoutes.GetSlotCount(f.hrj, f.hrk)
                         Dim e As ShopEntry = GameData2.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
                         For Each g As ListItem In goods
-                            If g.Value(10) <> CStr(e.Number) Then Continue For
-                            Dim row As ListItem = Pick(g, 0, 1, 3, 4)
-                            row.Text = shop.Value(0)
-                            row.Text = shop.Value(2)
-                            row.Text = CStr(e.Sold)
-                            row.Text = CStr(e.Sold * CInt(g.Value(3)))
-                            row.Text = CStr(e.Number)
-                            rows.Add(row)
+                            If g.Value(10) = CStr(e.Number) Then
+                                Dim row As ListItem = Pick(g, 0, 1, 3, 4)
+                                row.Text = shop.Value(0)
+                                row.Text = shop.Value(2)
+                                row.Text = CStr(e.Sold)
+                                row.Text = CStr(e.Sold * CInt(g.Value(3)))
+                                row.Text = CStr(e.Number)
+                                rows.Add(row)
+                            End If
                         Next
                     Next
                 Next
