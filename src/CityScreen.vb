@@ -506,7 +506,9 @@ Public Class CityScreen
 
         Game.Stable.Initialize()
 
-        Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+        Game.ql.Initialize()
+        Game.Land.Initialize()
+        Game.Staff.Initialize()
 
         Call CenterView()
 

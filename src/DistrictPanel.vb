@@ -18,7 +18,10 @@ Public Class DistrictPanel
         grf()
         Dim y As Integer = 500
         For Each s As String In Game.CityMap.BuildWarnings(1).Replace(vbCrLf, vbLf).Split(CChar(vbLf))
-            If s <> "" Then Notifier.AddLine(textList, s, -10000, "", "", 20, y, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "") : y += 20
+            If s <> "" Then
+                Notifier.AddLine(textList, s, -10000, "", "", 20, y, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "")
+                y += 20
+            End If
         Next
         Using GetGraphics(True, 50)
         End Using
