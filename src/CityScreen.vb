@@ -905,7 +905,7 @@ Public Class CityScreen
                 Game.Ledger.ViewY = Me.iDisplayPosY
 
             End If
-        ElseIf Disp_Mode = GameEnums.ScreenMode.Town Then
+        ElseIf Disp_Mode = GameEnums.ScreenMode.Town AndAlso Disp_object_enabled Then
             '移動していない場合は選択中の施設を計算する
             Dim iSelectedSectionNum As Integer = 0
 

@@ -37,6 +37,37 @@ Public Class UiTests
         Assert.NotEqual(Game.Images.GetImage("システム情報").GetPixel(20, 20), Game.Images.GetImage("システム情報2").GetPixel(20, 20))
     End Sub
 
+    ' The town view: the pointer over a plot brings its action icons, but not while a panel the menu
+    ' opened is up.
+    <Fact>
+    Public Sub TownHover_BringsNoIconsWhileAPanelIsOpen()
+        Call New ColumnLayoutBuilder().BuildAllColumns()
+        Game.Ledger.StartGame(1)
+        Game.CityMap.StartNewGame()
+        Game.Populace.Initialize()
+        Game.TradeRoutes.Initialize()
+        Dim form As New Form()
+        form.ClientSize = New Size(1280, 720)
+        Dim screen As New CityScreen(form)
+        form.Show()
+        screen.CenterView()
+        screen.ReturnToCity()
+        Dim f As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim t As Type = GetType(CityScreen)
+        Dim hover As Reflection.MethodInfo = t.GetMethod("Disp_MouseMove", f)
+        Dim disp As Object = t.GetProperty("Disp", f).GetValue(screen)
+        Dim icon As PictureBox = CType(t.GetField("menuAreaLock", f).GetValue(screen), PictureBox())(0)
+        Dim plot3 As New MouseEventArgs(MouseButtons.None, 0, 560, 410, 0) ' the empty plot 3 of the river district
+
+        hover.Invoke(screen, New Object() {disp, plot3})
+        Assert.True(icon.Visible)
+        hover.Invoke(screen, New Object() {disp, New MouseEventArgs(MouseButtons.None, 0, 5, 5, 0)})
+        t.GetMethod("fr", f).Invoke(screen, New Object() {GameData.MenuCommand.Information})
+        hover.Invoke(screen, New Object() {disp, plot3})
+        Assert.False(icon.Visible)
+        form.Close()
+    End Sub
+
     <Fact>
     Public Sub Settings_HaveDefaultsAndKeepWhatIsSet()
         Dim path As String = IO.Path.GetTempFileName()
