@@ -680,7 +680,7 @@ Partial Public Class GameState
 
         Dim bl As Boolean = False
         For Each c As ProjectEntry In a_projects
-            If c.Kind = CInt(kari) Then
+            If c.Kind = CInt(kari) AndAlso c.Kind > 0 Then ' 0 is an empty slot
                 bl = True
                 Exit For
             End If

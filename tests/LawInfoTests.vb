@@ -97,6 +97,7 @@ Public Class LawInfoTests
         p.ClickAt(30, 70) ' repeal: confirmed by OK
         p.CommitClick()
         Assert.False(Game.Ledger.HasProject(a)) : Assert.True(Game.Ledger.HasProject(b))
+        Assert.Equal(0, Game.Populace.ClassLevel(GameData.CitySide.Noble)) ' the repealed slot is no law
         Assert.Equal(2, Game.Ledger.Workers)
 
         p.LoadState()
