@@ -36,7 +36,9 @@ Public Class ScenePanel
         DrawPage()
     End Sub
 
-    Public Sub OnKeyDown(ByVal e As KeyEventArgs)
+    ' Keys reach the panel through CityScreen, which stays in scene mode after the scene has ended.
+    Public Shadows Sub OnKeyDown(ByVal e As KeyEventArgs)
+        If Not Visible Then Exit Sub
         If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Space OrElse e.KeyCode = Keys.Escape Then Advance()
     End Sub
 

@@ -140,6 +140,23 @@ Public Class TurnTests
         Assert.Equal(1, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
     End Sub
 
+    ' After the ending scene has ended, keys reach it no more: the screen is still in scene mode when
+    ' the title's save list takes Enter.
+    <Fact>
+    Public Sub EndingScene_EndsOnce_KeysAfterItDoNothing()
+        Dim scene As New ScenePanel(New PictureBox())
+        AddHandler scene.Finished, AddressOf OnFinished
+        scene.Open(2)
+        For i As Integer = 1 To 5
+            scene.OnKeyDown(New KeyEventArgs(Windows.Forms.Keys.Enter))
+        Next
+        Assert.Equal(1, finished)
+    End Sub
+    Private finished As Integer
+    Private Sub OnFinished(ByVal scene As Integer)
+        finished += 1
+    End Sub
+
     ' The turn's changes go to the stats: the total holds what the turns gained or lost.
     <Fact>
     Public Sub TurnChanges_AreRecordedInTheStats()
