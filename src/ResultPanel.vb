@@ -74,6 +74,10 @@ Public Class ResultPanel
         Game.Ledger.AdvanceTurn(eve)
 
         After = Totals()
+        ' What AdvanceTurn gave (the population bonus, the surplus sold) goes to the new turn's stats.
+        For s As Integer = 0 To GameData2.ItemNames.MaxStat()
+            Game.Ledger.RecordStat(CType(s, GameData.StatType), After(s) - current(s))
+        Next
         BuildLines(eve)
         Return True
     End Function

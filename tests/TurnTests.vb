@@ -166,5 +166,6 @@ Public Class TurnTests
         Dim total As StatEntry = Game.Ledger.GetStat(GameData.StatKind.Total)
         Assert.Equal(Game.Ledger.Money - 5000, total(GameData.StatType.Money))
         Assert.Equal(Game.Ledger.Food - 50, total(GameData.StatType.Food))
+        Assert.Equal(Game.Ledger.Materials, total(GameData.StatType.Materials)) ' the population bonus's 50 too
     End Sub
 End Class
