@@ -1,19 +1,25 @@
 ' 地区整備: the districts (地区リスト). A closed district that can be opened shows the plans to open it
-' with (区画リスト); an open district whose plan has a successor is expanded to it. Either uses one order
-' and the plan's materials; then Changed tells the town to redraw. BuildWarnings are shown as notices.
+' with (区画リスト), then its zonings (特区リスト): OK opens it with the checked one. An open district whose
+' plan has a successor is expanded to it. Either uses one order and the plan's materials; then Changed
+' tells the town to redraw. BuildWarnings are shown as notices.
 Public Class DistrictPanel
     Inherits ListPanelBase
 
     Private section As Integer
+    Private plan As Integer
+    Private zoning As Integer
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
         Notifier.AddLine(textList, "地区整備", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
         Notifier.AddLine(textList, "地区を選んでください。整備と拡張には命令書を一枚消費します。右クリックで戻ります", -10000, "", "", 20, 660, 900, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
+        hyg.Text = "整備する"
     End Sub
 
     Public Overrides Sub Open()
         section = 0
+        plan = 0
+        hyg.Visible = False
         gqt = "地区リスト"
         grf()
         Dim y As Integer = 500
@@ -33,8 +39,12 @@ Public Class DistrictPanel
         Dim id As Integer = CInt(iov.ahr(row, "ID"))
         If section = 0 Then
             ChooseDistrict(id)
-        Else
+        ElseIf plan = 0 Then
             ChoosePlan(id)
+        Else
+            ' Step three: a zoning, checked for OK.
+            zoning = id
+            hyg.Enabled = iov(row)
         End If
     End Sub
 
@@ -71,11 +81,16 @@ Public Class DistrictPanel
         End If
     End Sub
 
-    ' Step two: the plan to open the chosen district with.
+    ' Step two: the plan to open the chosen district with; its zoning is chosen next.
     Private Sub ChoosePlan(ByVal plan As Integer)
         Dim city As City = Game.CityMap
-        If ShowPopup(city.GetDistrictName(section) & "地区を" & city.GetProjectName(plan) & "で整備しますか?" & vbCrLf & "資源" & Game.qj.bsl(plan).igj & "と命令書を一枚消費します", True, "はい", False) <> DialogResult.OK Then Exit Sub
-        Dim refusal As String = OpenDistrict(section, plan)
+        Me.plan = plan
+        ShowStep("特区リスト", city.BuildZoningRows(), city.GetDistrictName(section) & "地区を" & city.GetProjectName(plan) & "で整備します(資源" & Game.qj.bsl(plan).igj & ")。特区を選んでください", "")
+    End Sub
+
+    ' OK: opens the district with the plan and the checked zoning.
+    Private Sub OnCommit() Handles Me.hyk
+        Dim refusal As String = OpenDistrict(section, plan, zoning)
         If refusal <> "" Then
             ShowPopup(refusal, False, "はい", False)
         Else
@@ -83,11 +98,12 @@ Public Class DistrictPanel
         End If
     End Sub
 
-    ' Opens section with plan, spending one order and the plan's materials; "" when done, else why not.
-    Public Function OpenDistrict(ByVal sec As Integer, ByVal plan As Integer) As String
+    ' Opens section with plan and zoning, spending one order and the plan's materials; "" when done,
+    ' else why not.
+    Public Function OpenDistrict(ByVal sec As Integer, ByVal plan As Integer, ByVal zoning As Integer) As String
         If Not Game.Ledger.CanHireWorker() Then Return "命令書がありません"
         If Not Game.CityMap.CanAffordProject(plan) Then Return "資源が" & Game.qj.bsl(plan).igj & "必要です"
-        Game.CityMap.PlaceBuilding(sec, plan, GameData.ZoningRule.unlimited)
+        Game.CityMap.PlaceBuilding(sec, plan, zoning)
         Game.Ledger.AddWorkers(1)
         Return ""
     End Function

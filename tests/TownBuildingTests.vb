@@ -36,21 +36,40 @@ Public Class TownBuildingTests
         Dim panel As New DistrictPanel(canvas)
 
         Assert.Equal("可能", Game.CityMap.BuildStatusRows()(1).hiu(2))
-        Assert.Equal("", panel.OpenDistrict(2, 16))
+        Assert.Equal("", panel.OpenDistrict(2, 16, 0))
         Assert.True(Game.CityMap.IsCardActive(16))
         Assert.Equal("済み", Game.CityMap.BuildStatusRows()(1).hiu(2))
         Assert.Equal(3, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(2)))
         Assert.Equal(2, Game.CityMap.GetFacilityAt(2, 1).hrr)
         Assert.Equal(20, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
-        Assert.Equal("命令書がありません", panel.OpenDistrict(4, 16))
+        Assert.Equal("命令書がありません", panel.OpenDistrict(4, 16, 0))
 
         NextTurn()
-        Assert.Equal("資源が30必要です", panel.OpenDistrict(4, 17))
+        Assert.Equal("資源が30必要です", panel.OpenDistrict(4, 17, 0))
         Assert.False(Game.CityMap.IsKindActive(4))
         Assert.Equal("", panel.ExpandDistrict(5))
         Assert.Equal(4, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(5)))
         Assert.Equal(0, Game.Ledger.Materials)
+    End Sub
+
+    ' The zoning is picked from 特区リスト after the plan; OK opens the district with it.
+    <Fact>
+    Public Sub Job1_OpenADistrict_WithTheZoningPicked()
+        NewGame()
+        Game.Ledger.Materials = 10
+        Dim panel As New DistrictPanel(canvas)
+        panel.Open()
+        ClickRow(panel, 1) ' 森 (section 2)
+        ClickRow(panel, 0) ' 基本区画
+        ClickRow(panel, 1) ' 貴族特区
+        CallPrivate(panel, GetType(ScreenBase), "btOK_Click", Nothing, EventArgs.Empty)
+
+        Assert.Equal(GameData.ZoningRule.to_noble, Game.CityMap.GetZoning(2))
+        Assert.True(Game.Ledger.IsProjectAvailable(GameData.ItemKind.NobleSupport)) ' 貴族優遇
+    End Sub
+    Private Shared Sub ClickRow(ByVal panel As ListPanelBase, ByVal row As Integer)
+        CallPrivate(panel.iov, GetType(ListTable), "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 50, 30 + 20 * row, 0))
     End Sub
 
     <Fact>
