@@ -506,7 +506,9 @@ Public Class CityScreen
 
         Game.Stable.Initialize()
 
-        Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+        Game.ql.Initialize()
+        Game.Land.Initialize()
+        Game.Staff.Initialize()
 
         Call CenterView()
 
@@ -903,7 +905,7 @@ Public Class CityScreen
                 Game.Ledger.ViewY = Me.iDisplayPosY
 
             End If
-        ElseIf Disp_Mode = GameEnums.ScreenMode.Town Then
+        ElseIf Disp_Mode = GameEnums.ScreenMode.Town AndAlso Disp_object_enabled Then
             '移動していない場合は選択中の施設を計算する
             Dim iSelectedSectionNum As Integer = 0
 

@@ -140,6 +140,23 @@ Public Class TurnTests
         Assert.Equal(1, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
     End Sub
 
+    ' After the ending scene has ended, keys reach it no more: the screen is still in scene mode when
+    ' the title's save list takes Enter.
+    <Fact>
+    Public Sub EndingScene_EndsOnce_KeysAfterItDoNothing()
+        Dim scene As New ScenePanel(New PictureBox())
+        AddHandler scene.Finished, AddressOf OnFinished
+        scene.Open(2)
+        For i As Integer = 1 To 5
+            scene.OnKeyDown(New KeyEventArgs(Windows.Forms.Keys.Enter))
+        Next
+        Assert.Equal(1, finished)
+    End Sub
+    Private finished As Integer
+    Private Sub OnFinished(ByVal scene As Integer)
+        finished += 1
+    End Sub
+
     ' The turn's changes go to the stats: the total holds what the turns gained or lost.
     <Fact>
     Public Sub TurnChanges_AreRecordedInTheStats()
@@ -149,5 +166,6 @@ Public Class TurnTests
         Dim total As StatEntry = Game.Ledger.GetStat(GameData.StatKind.Total)
         Assert.Equal(Game.Ledger.Money - 5000, total(GameData.StatType.Money))
         Assert.Equal(Game.Ledger.Food - 50, total(GameData.StatType.Food))
+        Assert.Equal(Game.Ledger.Materials, total(GameData.StatType.Materials)) ' the population bonus's 50 too
     End Sub
 End Class
