@@ -2,13 +2,6 @@
 ' and refusals of building, upgrading and repairing.
 Public Class CityTests
 
-    Private Shared Sub NewGame()
-        Game.Ledger.StartGame(1)
-        Game.TradeRoutes.Initialize()
-        Game.CityMap.StartNewGame()
-        Game.Populace.Initialize()
-    End Sub
-
     ' The actions offered on a plot, as ActionKind values.
     Private Shared Function Actions(ByVal sec As Integer, ByVal plot As Integer) As List(Of GameData.ActionKind)
         Dim result As New List(Of GameData.ActionKind)
@@ -118,14 +111,8 @@ Public Class CityTests
         Game.Ledger.Materials = 100
         city.PlaceBuilding(2, 16, GameData.ZoningRule.to_trade)
 
-        Dim names As New List(Of String)
-        For Each row As ListItem In city.BuildConstructionRows(5)
-            names.Add(row.Value(1))
-        Next
-        Dim tradeNames As New List(Of String)
-        For Each row As ListItem In city.BuildConstructionRows(2)
-            tradeNames.Add(row.Value(1))
-        Next
+        Dim names As List(Of String) = Column(city.BuildConstructionRows(5), 1)
+        Dim tradeNames As List(Of String) = Column(city.BuildConstructionRows(2), 1)
 
         Assert.DoesNotContain("行政府", names)
         Assert.Contains("料理店", names)
@@ -159,7 +146,7 @@ Public Class CityTests
         Assert.Equal(2, city.GetMaxLevel(GameData.BuildingKind.hq))
         Assert.Equal(1000, city.MaxMaterialStock())
         Assert.False(city.CanUpgradeFacility(city.GetFacilityAt(5, 1)))
-        Assert.DoesNotContain(Actions(5, 1), Function(a) a = GameData.ActionKind.upgrade)
+        Assert.DoesNotContain(GameData.ActionKind.upgrade, Actions(5, 1))
     End Sub
 
     <Fact>
@@ -191,8 +178,8 @@ Public Class CityTests
         Dim house As Facility = city.GetFacilityAt(5, 2)
         house.hro = 4
 
-        Assert.Contains(Actions(5, 2), Function(a) a = GameData.ActionKind.repair)
-        Assert.DoesNotContain(Actions(5, 2), Function(a) a = GameData.ActionKind.upgrade)
+        Assert.Contains(GameData.ActionKind.repair, Actions(5, 2))
+        Assert.DoesNotContain(GameData.ActionKind.upgrade, Actions(5, 2))
         Dim materials, money As Integer
         city.GetRepairCost(house, materials, money)
         Assert.Equal(4, materials)

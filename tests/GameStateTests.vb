@@ -2,20 +2,6 @@
 ' counters; and the residents (Game.Populace).
 Public Class GameStateTests
 
-    ' A new game: one HQ and one house (10 places) in the town, so 10 residents.
-    Private Shared Sub NewGame()
-        Game.Ledger.StartGame(1)
-        Game.CityMap.StartNewGame()
-        Game.TradeRoutes.Initialize()
-        Game.Populace.Initialize()
-        Game.Land.Initialize()
-        Game.Staff.Initialize()
-    End Sub
-
-    Private Shared Function Cell(ByVal row As Object, ByVal i As Integer) As String
-        Return CType(row, ListItem).Value(i)
-    End Function
-
     Private Shared Sub AdvanceTurns(ByVal n As Integer)
         For i As Integer = 1 To n
             Game.Ledger.AdvanceTurn(New Collection)
@@ -67,12 +53,13 @@ Public Class GameStateTests
         AdvanceTurns(12)
 
         ' fame 200: from 200\25 = 8 up to 3 + (200\25)*3 = 27 lost, plus the city's bonus
-        Dim lost As New List(Of Integer)
+        Dim most As Integer = 0
         For id As Integer = 1 To 3
-            lost.Add(200 - Game.Ledger.GetCitySize(id))
+            Dim lost As Integer = 200 - Game.Ledger.GetCitySize(id)
+            Assert.InRange(lost, 8, 27 + 2 + 4)
+            If lost > most Then most = lost
         Next
-        Assert.All(lost, Sub(n) Assert.InRange(n, 8, 27 + 2 + 4))
-        Assert.Contains(lost, Function(n) n > 11)
+        Assert.True(most > 11)
     End Sub
 
     <Fact>
@@ -85,8 +72,10 @@ Public Class GameStateTests
 
         Dim incidents As Collection = Game.Ledger.BuildEvents()
 
-        Assert.NotEmpty(incidents.Cast(Of Incident)())
-        Assert.All(incidents.Cast(Of Incident)(), Sub(i) Assert.InRange(i.Kind, 1, 4))
+        Assert.NotEmpty(incidents)
+        For Each i As Incident In incidents
+            Assert.InRange(i.Kind, 1, 4)
+        Next
         Game.Ledger.Hunger = 1
         Assert.Equal(0, Game.Ledger.BuildEvents().Count)
     End Sub
@@ -127,7 +116,7 @@ Public Class GameStateTests
         Game.Ledger.Ordinances = 1
 
         Dim options As ArrayList = Game.Ledger.GetProjectOptions(New Integer() {GameData.ItemKind.TradeTax})
-        Dim ids As List(Of String) = options.Cast(Of Object)().Select(Function(r) Cell(r, 4)).ToList()
+        Dim ids As List(Of String) = Column(options, 4)
         Assert.DoesNotContain("1", ids) ' 無料診断 needs a doctor
         Assert.DoesNotContain("4", ids) ' already in use
         Dim patrol As Object = options(ids.IndexOf("2"))
@@ -150,7 +139,9 @@ Public Class GameStateTests
         Dim house As Integer = Game.CityMap.GetFacilityAt(5, 2).hri
         Dim newcomers As New Collection
         For i As Integer = 1 To 3
-            newcomers.Add(New Incident("僕は王国行政官") With {.Kind = GameData.CitySide.Merchant})
+            Dim newcomer As New Incident("僕は王国行政官")
+            newcomer.Kind = GameData.CitySide.Merchant
+            newcomers.Add(newcomer)
         Next
 
         Game.Populace.ProcessTurn(newcomers, New Collection)

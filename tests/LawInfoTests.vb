@@ -2,65 +2,12 @@
 ' a user drives them: pointer on a slot, click, a row of the list, the commit button.
 Public Class LawInfoTests
 
-    Private Shared Function NewGame() As PictureBox
-        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize()
-        Game.Units.ImportAllies() : Game.TradeRoutes.Initialize() : Game.Stable.Initialize()
-        Game.Land.Initialize() : Game.Staff.Initialize() : Game.ql.Initialize()
-        If Game.Columns.aat("条例リスト") Is Nothing Then Call New ColumnLayoutBuilder().BuildAllColumns()
-        Dim host As New PictureBox With {.Size = New Size(1280, 720)}
-        Game.MainCanvas = host
-        Return host
-    End Function
-
-    ' LawPanel with the pointer and the commit button in reach.
-    Private Class Panel
-        Inherits LawPanel
-        Public Sub New(ByVal host As PictureBox)
-            MyBase.New(host)
-        End Sub
-        Public Sub ClickAt(ByVal x As Integer, ByVal y As Integer)
-            OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
-            OnMouseClick(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
-        End Sub
-        Public ReadOnly Property List As LawDialog
-            Get
-                Return Controls.OfType(Of LawDialog)().First()
-            End Get
-        End Property
-        ' Picks row of the law list (opened by a click on an empty slot); returns the law's id.
-        Public Function PickRow(ByVal row As Integer) As Integer
-            Dim id As Integer = CInt(List.iov.ahr(row, "ID"))
-            CallProtected(List.iov, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 50, 30 + 20 * row, 0))
-            Return id
-        End Function
-        Public Sub CommitClick()
-            CallProtected(btOK, "OnClick", EventArgs.Empty)
-        End Sub
-        Public Function Shown() As String
-            Return String.Join("/", popupList.Cast(Of Notifier.Line)().Select(Function(l) l.Text()))
-        End Function
-    End Class
-
-    Private Shared Sub CallProtected(ByVal target As Control, ByVal name As String, ByVal e As EventArgs)
-        Dim m As MethodInfo = Nothing
-        Dim t As Type = target.GetType()
-        While m Is Nothing
-            m = t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            t = t.BaseType
-        End While
-        m.Invoke(target, {e})
-    End Sub
-
-    ' Answers OK to every modal message that shows on host.
-    Private Shared Function AnswerOk(ByVal host As Control) As Timer
-        Dim t As New Timer With {.Interval = 20}
-        AddHandler t.Tick, Sub()
-                               For Each d As DialogPanel In host.Controls.OfType(Of DialogPanel)().ToList()
-                                   d.Result = DialogResult.OK
-                               Next
-                           End Sub
-        t.Start()
-        Return t
+    ' Picks row of the law list (opened by a click on an empty slot); returns the law's id.
+    Private Shared Function PickRow(ByVal p As LawPanel, ByVal row As Integer) As Integer
+        Dim list As ListTable = CType(Opened(p), LawDialog).iov
+        Dim id As Integer = CInt(list.ahr(row, "ID"))
+        User.ClickAt(list, 50, 30 + 20 * row)
+        Return id
     End Function
 
     <Fact>
@@ -68,19 +15,20 @@ Public Class LawInfoTests
         Dim host As PictureBox = NewGame()
         Game.Ledger.Ordinances = 2
         Dim upkeep As Integer = Game.Ledger.TotalUpkeep()
-        Dim p As New Panel(host)
+        Dim p As New LawPanel(host)
         p.LoadState()
 
-        p.ClickAt(30, 70)
-        Assert.True(p.List.Visible)
-        Dim a As Integer = p.PickRow(0)
-        Assert.False(p.List.Visible)
-        p.ClickAt(670, 70)
-        Assert.NotEqual(a.ToString(), p.List.iov.ahr(0, "ID")) ' the chosen law is not offered again
-        Dim b As Integer = p.PickRow(0)
-        p.CommitClick()
+        User.ClickAt(p, 30, 70)
+        Assert.IsType(Of LawDialog)(Opened(p))
+        Dim a As Integer = PickRow(p, 0)
+        Assert.Null(Opened(p))
+        User.ClickAt(p, 670, 70)
+        Assert.NotEqual(a.ToString(), CType(Opened(p), LawDialog).iov.ahr(0, "ID")) ' the chosen law is not offered again
+        Dim b As Integer = PickRow(p, 0)
+        User.Click(p.btOK)
 
-        Assert.True(Game.Ledger.HasProject(a)) : Assert.True(Game.Ledger.HasProject(b))
+        Assert.True(Game.Ledger.HasProject(a))
+        Assert.True(Game.Ledger.HasProject(b))
         Assert.Equal(1, Game.Ledger.Workers)
         Dim cost As Integer = Game.Ledger.GetProjectCost(a) + Game.Ledger.GetProjectCost(b)
         Assert.True(cost > 0)
@@ -90,20 +38,21 @@ Public Class LawInfoTests
         Assert.Equal(money - upkeep - cost, Game.Ledger.Money)
 
         Game.Ledger.AddPrestige(1)
-        Dim answer As Timer = AnswerOk(host)
+        Dim answer As New Messages
         p.LoadState()
-        p.ClickAt(30, 70) ' repeal: confirmed by OK
-        p.CommitClick()
-        Assert.False(Game.Ledger.HasProject(a)) : Assert.True(Game.Ledger.HasProject(b))
+        User.ClickAt(p, 30, 70) ' repeal: confirmed by OK
+        User.Click(p.btOK)
+        Assert.False(Game.Ledger.HasProject(a))
+        Assert.True(Game.Ledger.HasProject(b))
         Assert.Equal(0, Game.Populace.ClassLevel(GameData.CitySide.Noble)) ' the repealed slot is no law
         Assert.Equal(2, Game.Ledger.Workers)
 
         p.LoadState()
-        p.ClickAt(30, 70)
-        Dim c As Integer = p.PickRow(0)
-        p.CommitClick()
+        User.ClickAt(p, 30, 70)
+        Dim c As Integer = PickRow(p, 0)
+        User.Click(p.btOK)
         answer.Stop()
-        Assert.Equal("命令書がありません", p.Shown())
+        Assert.Equal({"命令書がありません"}, Texts(p.popupList))
         Assert.False(Game.Ledger.HasProject(c))
     End Sub
 
@@ -111,11 +60,11 @@ Public Class LawInfoTests
     Public Sub Laws_NoSlotsSaysSoAndOffersNoSlot()
         Dim host As PictureBox = NewGame()
         Game.Ledger.Ordinances = 0
-        Dim p As New Panel(host)
+        Dim p As New LawPanel(host)
         p.LoadState()
-        p.ClickAt(30, 70)
+        User.ClickAt(p, 30, 70)
 
-        Assert.False(p.List.Visible)
+        Assert.Null(Opened(p))
         Dim bmp As Bitmap = CType(p.Image, Bitmap)
         Dim lit As Boolean = False
         For x As Integer = 20 To 200

@@ -2,11 +2,9 @@
 ' units, formations, experience, sites, treasures, monster records, skills and the clipboard export.
 Public Class PartyStateTests
 
+    ' A new game with money and food for any unit.
     Private Shared Sub NewGame()
-        Game.Ledger.StartGame(1)
-        Game.CityMap.StartNewGame()
-        Game.Units.ImportAllies()
-        Game.ql.Initialize()
+        TestSetup.NewGame()
         Game.Ledger.Money = 100000
         Game.Ledger.Food = 1000
     End Sub
@@ -271,20 +269,23 @@ Public Class PartyStateTests
         Assert.Equal("鉄壁", row.Value(2))
     End Sub
 
+    ' What ExportRosterText puts on the clipboard, read on an STA thread as the clipboard wants.
+    Private text As String
+    Private failure As Exception
+
+    Private Sub ExportRoster()
+        Try
+            Game.Units.ExportRosterText()
+            text = Clipboard.GetText()
+        Catch ex As Exception
+            failure = ex
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ExportRosterText_PutsTheReportOnTheClipboard()
         NewGame()
-        Dim text As String = Nothing
-        Dim failure As Exception = Nothing
-        Dim t As New Threading.Thread(
-            Sub()
-                Try
-                    Game.Units.ExportRosterText()
-                    text = Clipboard.GetText()
-                Catch ex As Exception
-                    failure = ex
-                End Try
-            End Sub)
+        Dim t As New Threading.Thread(AddressOf ExportRoster)
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
         t.Join()

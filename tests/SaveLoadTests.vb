@@ -4,28 +4,19 @@ Public Class SaveLoadTests
     Implements IDisposable
 
     Private ReadOnly folder As String
+    Private ReadOnly canvas As PictureBox
 
     Public Sub New()
         folder = IO.Path.Combine(IO.Path.GetTempPath(), "saveload-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
         SaveLoadPanel.SaveFolder = folder
         Game.Settings = New SettingsFile(IO.Path.Combine(folder, "settings.txt"))
-        Call New ColumnLayoutBuilder().BuildAllColumns()
-        NewGame()
-    End Sub
-
-    Private Shared Sub NewGame()
-        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies()
-        Game.TradeRoutes.Initialize() : Game.Stable.Initialize() : Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
+        canvas = NewGame()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         IO.Directory.Delete(folder, True)
     End Sub
-
-    Private Shared Function Canvas() As PictureBox
-        Return New PictureBox With {.Size = New Size(1280, 720)}
-    End Function
 
     ' Changes the town: a shop on the empty plot, a turn ended, money spent.
     Private Shared Sub ChangeTown()
@@ -38,7 +29,7 @@ Public Class SaveLoadTests
     <Fact>
     Public Sub SaveToSlot2_ChangeTheTown_LoadSlot2_GivesTheTownBack()
         Game.Ledger.Money = 4321
-        Dim panel As New SaveLoadPanel(Canvas(), 2)
+        Dim panel As New SaveLoadPanel(canvas, 2)
         Game.Ledger.StartTimer()
         panel.AutoSave("2")
         Dim town As String = Game.CityMap.Serialize()
@@ -76,7 +67,7 @@ Public Class SaveLoadTests
         Game.TradeRoutes.eln(2, -30)
         Game.TradeRoutes.StartSale(2, 2, 2)
         Game.Stable.Rename(1, "ハヤテ")
-        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        Dim panel As New SaveLoadPanel(canvas, 1)
         panel.AutoSave("3")
         Dim saved() As String = IO.File.ReadAllLines(SaveLoadPanel.SlotPath("3"))
         NewGame()
@@ -84,28 +75,32 @@ Public Class SaveLoadTests
         panel.LoadSlot("3")
         panel.AutoSave("4")
 
+        Dim again() As String = IO.File.ReadAllLines(SaveLoadPanel.SlotPath("4"))
         Assert.Equal(12, saved.Length)
-        Assert.Equal(saved.Skip(1), IO.File.ReadAllLines(SaveLoadPanel.SlotPath("4")).Skip(1))
+        saved(0) = again(0) ' the first line is the save list's report, not a part
+        Assert.Equal(saved, again)
     End Sub
 
     <Fact>
     Public Sub ContinueFromTheTitle_LoadsTheChosenSave_AndBackingOutCancels()
-        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        Dim panel As New SaveLoadPanel(canvas, 1)
         panel.AutoSave("5")
         ChangeTown()
-        Dim loaded, cancelled, closed As Integer
-        AddHandler panel.Loaded, Sub() loaded += 1
-        AddHandler panel.Cancelled, Sub() cancelled += 1
-        AddHandler panel.Closed, Sub() closed += 1
+        Dim loaded As New Tally
+        Dim cancelled As New Tally
+        Dim closed As New Tally
+        AddHandler panel.Loaded, AddressOf loaded.Add
+        AddHandler panel.Cancelled, AddressOf cancelled.Add
+        AddHandler panel.Closed, AddressOf closed.Add
 
         panel.Open("title")
         Assert.Equal(13, panel.iov.hla + 1)
         panel.ClosePanel()
-        Assert.Equal({0, 1, 0}, {loaded, cancelled, closed})
+        Assert.Equal({0, 1, 0}, {loaded.Count, cancelled.Count, closed.Count})
 
         panel.Open("title")
         Assert.True(panel.LoadSlot("5"))
-        Assert.Equal(1, loaded)
+        Assert.Equal(1, loaded.Count)
         Assert.False(panel.Visible)
         Assert.Equal(0, Game.Ledger.Turn)
         Assert.Equal(5000, Game.Ledger.Money)
@@ -113,26 +108,28 @@ Public Class SaveLoadTests
         panel.Open("save")
         Assert.Equal(10, panel.iov.hla + 1)
         panel.ClosePanel()
-        Assert.Equal({1, 1, 1}, {loaded, cancelled, closed})
+        Assert.Equal({1, 1, 1}, {loaded.Count, cancelled.Count, closed.Count})
     End Sub
 
     <Fact>
     Public Sub LoadingAnEmptySlot_IsRefused()
-        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        Dim panel As New SaveLoadPanel(canvas, 1)
         ChangeTown()
         Dim state As String = Game.Ledger.Serialize()
-        Dim loaded As Integer
-        AddHandler panel.Loaded, Sub() loaded += 1
+        Dim loaded As New Tally
+        AddHandler panel.Loaded, AddressOf loaded.Add
 
         Assert.False(panel.LoadSlot("7"))
 
         Assert.Equal(state, Game.Ledger.Serialize())
-        Assert.Equal(0, loaded)
+        Assert.Equal(0, loaded.Count)
     End Sub
 
     <Fact>
     Public Sub AutoSave_WritesTheAutosaveSlotsInTurn()
-        Dim screen As New CityScreen(New Form With {.ClientSize = New Size(1280, 720)})
+        Dim form As New Form
+        form.ClientSize = New Size(1280, 720)
+        Dim screen As New CityScreen(form)
         screen.ToggleAutoSave()
         Assert.True(IO.File.Exists(SaveLoadPanel.SlotPath("0")))
         Assert.Equal("1", Game.Settings("autosaveswitch"))
@@ -142,7 +139,7 @@ Public Class SaveLoadTests
         Assert.Equal("0", Game.Settings("autosaveswitch"))
         Assert.True(IO.File.Exists(SaveLoadPanel.SlotPath("000")))
 
-        Dim panel As New SaveLoadPanel(Canvas(), 1)
+        Dim panel As New SaveLoadPanel(canvas, 1)
         panel.Open("load")
         Assert.Equal("5000", panel.iov.ahr(10, "金"))
         Assert.Equal("777", panel.iov.ahr(11, "金"))
@@ -151,7 +148,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub SwitchingAnAlertOff_IsKeptAfterARestart()
-        Dim panel As New SettingPanel(Canvas())
+        Dim panel As New SettingPanel(canvas)
         panel.Toggle("alertfood")
         panel.Toggle("movecursol")
         Assert.False(SettingPanel.IsOn("alertfood"))
@@ -168,9 +165,9 @@ Public Class SaveLoadTests
     <Fact>
     Public Sub ScorePanel_ShowsTheTotals_AndClosingRaisesClosed()
         Game.Ledger.RecordStat(GameData.StatType.Money, 300)
-        Dim panel As New ScorePanel(Canvas())
-        Dim closed As Integer
-        AddHandler panel.Closed, Sub() closed += 1
+        Dim panel As New ScorePanel(canvas)
+        Dim closed As New Tally
+        AddHandler panel.Closed, AddressOf closed.Add
 
         panel.Open()
         Dim lines As List(Of String) = panel.ScoreLines()
@@ -180,6 +177,6 @@ Public Class SaveLoadTests
         Assert.Contains("累計お金　300", lines)
         Assert.Contains("財宝発見数　0", lines)
         panel.ClosePanel()
-        Assert.Equal(1, closed)
+        Assert.Equal(1, closed.Count)
     End Sub
 End Class
