@@ -1,15 +1,7 @@
 ' Horses (issue 7): the stable and the trade routes through the calls HorseCommandPanel's dialogs make.
+' A new game has three horses (1 アルテ 牡 SP20 ST25 力20, 2 ベルン 牝 ST30 力15, 3 クロエ 牝 ST15 力25),
+' one of each coach, one order a turn, no 交易所.
 Public Class HorseTests
-
-    ' A new game: three horses (1 アルテ 牡 SP20 ST25 力20, 2 ベルン 牝 ST30 力15, 3 クロエ 牝 ST15 力25),
-    ' one of each coach, one order a turn, no 交易所.
-    Private Shared Sub NewGame()
-        Game.Ledger.StartGame(1)
-        Game.CityMap.StartNewGame()
-        Game.Populace.Initialize()
-        Game.TradeRoutes.Initialize()
-        Game.Stable.Initialize()
-    End Sub
 
     ' A finished 交易所 (building 60) of level 1 on plot (5, 3): one trade route.
     Private Shared Sub BuildTradeInn()
@@ -18,23 +10,11 @@ Public Class HorseTests
         f.hrn = 1
     End Sub
 
-    ' A canvas for the panels, where their message boxes show too.
-    Private Shared Function Canvas() As PictureBox
-        Call New ColumnLayoutBuilder().BuildAllColumns()
-        Game.MainCanvas = New PictureBox
-        Game.MainCanvas.Size = New Size(1280, 720)
-        Return CType(Game.MainCanvas, PictureBox)
-    End Function
-
-    Private Shared Function Cell(ByVal rows As ArrayList, ByVal row As Integer, ByVal i As Integer) As String
-        Return CType(rows(row), ListItem).Value(i)
-    End Function
-
     <Fact>
     Public Sub RenameHorse_ShowsInTheListAndInTheSave()
         NewGame()
         Game.Stable.Rename(1, "ハヤテ,号:2/3")
-        Assert.Equal("ハヤテ,号:2/3", Cell(Game.Stable.GetHorseRows(), 0, 1))
+        Assert.Equal("ハヤテ,号:2/3", Cell(Game.Stable.GetHorseRows()(0), 1))
         Dim saved As String = Game.Stable.Serialize()
         Assert.Contains("ハヤテ,号:2/3", saved)
 
@@ -47,8 +27,7 @@ Public Class HorseTests
 
     <Fact>
     Public Sub BreedTwoHorses_AddsAFoalFromItsParentsAndSpendsTheOnlyOrder()
-        NewGame()
-        Dim m As New MatingPanel(Canvas())
+        Dim m As New MatingPanel(NewGame())
         Dim boxes As New Messages
         m.dbb()
         Assert.Equal("1", m.iov.ahr(0, "ID"))                       ' the only stallion: アルテ
@@ -118,7 +97,7 @@ Public Class HorseTests
         Game.TradeRoutes.eln(2, -5)
         Game.TradeRoutes.StartSale(3, 1, 2)
         Assert.Equal(0, Game.TradeRoutes.elo(2))
-        Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows(), 0, 8))
+        Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows()(0), 8))
         Game.TradeRoutes.AbortRun(runId)
         Assert.Equal(5, Game.TradeRoutes.elo(2))
         Assert.True(Game.Stable.IsReady(Game.Stable.GetHorse(3)))
@@ -133,8 +112,7 @@ Public Class HorseTests
     ' 交配 say 命令書がありません. No dialog opens.
     <Fact>
     Public Sub HorseCommands_RefusedWithoutARouteOrAnOrder()
-        NewGame()
-        Dim p As New HorseCommandPanel(Canvas())
+        Dim p As New HorseCommandPanel(NewGame())
         Dim boxes As New Messages
         p.RebuildSlots()
         User.ClickAt(p, 700, 150)
@@ -145,9 +123,7 @@ Public Class HorseTests
 
         Assert.Equal({2, 1, 1}, boxes.Lines.ToArray())
         Assert.Equal("命令書がありません", CType(p.dwd(1), Notifier.Line).Text())
-        For Each c As Control In p.Controls
-            If TypeOf c Is ScreenBase Then Assert.False(c.Visible)
-        Next
+        Assert.Null(Opened(p))
     End Sub
 
     <Fact>

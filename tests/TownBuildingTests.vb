@@ -2,14 +2,6 @@
 ' upgrade/demolish/repair and the hotkey searches with the area view.
 Public Class TownBuildingTests
 
-    Private Shared ReadOnly canvas As New PictureBox With {.Size = New Size(1280, 720)}
-
-    Private Shared Sub NewGame()
-        Call New ColumnLayoutBuilder().BuildAllColumns()
-        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies() : Game.TradeRoutes.Initialize() : Game.Stable.Initialize()
-        Game.ql.Initialize()
-    End Sub
-
     ' A new turn's orders (AdvanceTurn resets the orders used).
     Private Shared Sub NextTurn()
         Game.Ledger.RemoveWorkers(Game.Ledger.Workers)
@@ -21,19 +13,15 @@ Public Class TownBuildingTests
         Game.CityMap.GetFacilityAt(5, 3).hrq = 0
     End Sub
 
-    Private Shared Function Lines(ByVal list As Collection) As String()
-        Return list.Cast(Of Notifier.Line)().Select(Function(l) l.Text()).ToArray()
-    End Function
-
-    Private Shared Sub CallPrivate(ByVal obj As Object, ByVal type As Type, ByVal name As String, ByVal ParamArray args() As Object)
-        type.GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(obj, args)
+    ' A click on slot n of the shop's shelf.
+    Private Shared Sub ClickSlot(ByVal panel As ShopPanel, ByVal n As Integer)
+        GetType(ShopPanel).GetMethod("panel_click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(panel, New Object() {n, True})
     End Sub
 
     <Fact>
     Public Sub Job1_OpenADistrict_SpendsItsMaterialsAndOneOrder()
-        NewGame()
+        Dim panel As New DistrictPanel(NewGame())
         Game.Ledger.Materials = 30
-        Dim panel As New DistrictPanel(canvas)
 
         Assert.Equal("可能", Game.CityMap.BuildStatusRows()(1).hiu(2))
         Assert.Equal("", panel.OpenDistrict(2, 16, 0))
@@ -56,38 +44,30 @@ Public Class TownBuildingTests
     ' The zoning is picked from 特区リスト after the plan; OK opens the district with it.
     <Fact>
     Public Sub Job1_OpenADistrict_WithTheZoningPicked()
-        NewGame()
+        Dim panel As New DistrictPanel(NewGame())
         Game.Ledger.Materials = 10
-        Dim panel As New DistrictPanel(canvas)
         panel.Open()
-        ClickRow(panel, 1) ' 森 (section 2)
-        ClickRow(panel, 0) ' 基本区画
-        ClickRow(panel, 1) ' 貴族特区
-        CallPrivate(panel, GetType(ScreenBase), "btOK_Click", Nothing, EventArgs.Empty)
+        User.ClickAt(panel.iov, 50, 50) ' 森 (section 2)
+        User.ClickAt(panel.iov, 50, 30) ' 基本区画
+        User.ClickAt(panel.iov, 50, 50) ' 貴族特区
+        User.Click(panel.btOK)
 
         Assert.Equal(GameData.ZoningRule.to_noble, Game.CityMap.GetZoning(2))
         Assert.True(Game.Ledger.IsProjectAvailable(GameData.ItemKind.NobleSupport)) ' 貴族優遇
     End Sub
-    Private Shared Sub ClickRow(ByVal panel As ListPanelBase, ByVal row As Integer)
-        CallPrivate(panel.iov, GetType(ListTable), "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 50, 30 + 20 * row, 0))
-    End Sub
 
     <Fact>
     Public Sub Job2_BuildAShop_PaysItsCost_OrIsRefusedNamingWhatIsMissing()
-        NewGame()
-        Dim panel As New ConstructPanel(canvas)
-        Dim ids As New List(Of String)
-        For Each row As ListItem In Game.CityMap.BuildConstructionRows(5)
-            ids.Add(row.hiu(12))
-        Next
+        Dim panel As New ConstructPanel(NewGame())
+        Dim ids As List(Of String) = Column(Game.CityMap.BuildConstructionRows(5), 12)
         Assert.Contains("30", ids)
         Assert.DoesNotContain("1", ids)
 
-        Assert.Equal({"商店の建設に必要なものが足りません", "資源が10必要です"}, Lines(panel.Missing(30)))
-        Assert.Equal("食材が2個必要です(所有0個)", Lines(panel.Missing(40)).Last())
+        Assert.Equal({"商店の建設に必要なものが足りません", "資源が10必要です"}, Texts(panel.Missing(30)))
+        Dim missing() As String = Texts(panel.Missing(40))
+        Assert.Equal("食材が2個必要です(所有0個)", missing(missing.Length - 1))
 
         Game.Ledger.Materials = 10
-        Game.MainCanvas = canvas
         Dim boxes As New Messages
         panel.Open(5, 3)
         User.ClickAt(panel.iov, 60, 30 + 20 * ids.IndexOf("30"))
@@ -101,20 +81,19 @@ Public Class TownBuildingTests
 
     <Fact>
     Public Sub Job3_SetTheShelf_TwoGoods_OverTheLimitRefused_ConfirmKeepsIt()
-        NewGame()
+        Dim panel As New ShopPanel(NewGame())
         FinishedShop()
-        Dim panel As New ShopPanel(canvas)
         panel.LoadDay(5, 3)
-        Dim list As ShopListView = CType(GetType(ShopPanel).GetProperty("fShopList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(panel), ShopListView)
+        Dim list As ShopListView = CType(GetType(ShopPanel).GetProperty("fShopList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(panel), ShopListView)
 
-        CallPrivate(panel, GetType(ShopPanel), "panel_click", 1, True)
+        ClickSlot(panel, 1)
         Assert.Equal("", list.Choose(1))
-        CallPrivate(panel, GetType(ShopPanel), "panel_click", 2, True)
+        ClickSlot(panel, 2)
         Assert.Equal("最大コストを超えています", list.Choose(3))
         Assert.Equal("", list.Choose(2))
         Assert.Equal(0, Game.TradeRoutes.GetShopEntry(5, 3, 1).Number)
 
-        CallPrivate(panel, GetType(ScreenBase), "btOK_Click", Nothing, EventArgs.Empty)
+        User.Click(panel.btOK)
         Assert.Equal({1, 2}, {Game.TradeRoutes.GetShopEntry(5, 3, 1).Number, Game.TradeRoutes.GetShopEntry(5, 3, 2).Number})
         Assert.Equal(ShopListView.Lot, Game.TradeRoutes.GetShopEntry(5, 3, 1).Value)
         Assert.False(Game.Ledger.CanHireWorker())
@@ -156,9 +135,8 @@ Public Class TownBuildingTests
 
     <Fact>
     Public Sub Job5_HotkeysFindNothingInANewTown_TheAreaViewOpensOnItsPlot()
-        NewGame()
+        Dim area As New AreaPanel(NewGame())
         Dim city As City = Game.CityMap
-        Dim area As New AreaPanel(canvas)
         Dim sec As Integer = 0, plot As Integer = 0
         Assert.Equal(0, Game.Units.ChooseFormation(plot))
         Assert.False(city.NextDamaged(sec, plot))
@@ -175,9 +153,12 @@ Public Class TownBuildingTests
 
     <Fact>
     Public Sub ShopListView_ListsTheGoodsNotOnOtherSlots_WithTheirLotCost()
-        NewGame()
-        Dim list As New ShopListView(canvas)
-        Dim current As New Collection From {New ShopEntry("僕は王国行政官") With {.ShopNumber = 1, .Number = 1}}
+        Dim list As New ShopListView(NewGame())
+        Dim entry As New ShopEntry("僕は王国行政官")
+        entry.ShopNumber = 1
+        entry.Number = 1
+        Dim current As New Collection
+        current.Add(entry)
         list.Start(GameData.ShopMode.店の状態_仕入, 5, current, 5, 3, 2)
         Dim ids As New List(Of String)
         For r As Integer = 0 To list.iov.hla

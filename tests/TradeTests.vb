@@ -2,17 +2,6 @@
 ' and disposal, through the panels and the model calls they make (Game.TradeRoutes, Game.Ledger).
 Public Class TradeTests
 
-    Private Shared Function NewGame() As PictureBox
-        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize()
-        Game.Units.ImportAllies() : Game.TradeRoutes.Initialize() : Game.Stable.Initialize()
-        If Game.Columns.aat("納品依頼リスト") Is Nothing Then Call New ColumnLayoutBuilder().BuildAllColumns()
-        Return New PictureBox With {.Size = New Size(1280, 720)}
-    End Function
-
-    Private Shared Function Cell(ByVal row As Object, ByVal i As Integer) As String
-        Return CType(row, ListItem).Value(i)
-    End Function
-
     ' The factory panel with its rows open to the test.
     Private Class TestFactory
         Inherits FactoryOrderPanel
@@ -25,10 +14,6 @@ Public Class TradeTests
         Public Function Rows() As Integer()
             Return {_reservations(1).iiu, _reservations(2).iiu, _reservations(3).iiu}
         End Function
-        ' The first button (top left) with this text.
-        Public Sub Press(ByVal text As String)
-            User.Click(Controls.OfType(Of ActionButton)().Where(Function(b) b.Text = text).OrderBy(Function(b) b.Top).ThenBy(Function(b) b.Left).First())
-        End Sub
     End Class
 
     <Fact>
@@ -45,7 +30,7 @@ Public Class TradeTests
         Assert.Equal(6000, Game.Ledger.Money)
         Assert.Equal(2, Game.Ledger.Knowledge)
         Assert.False(Game.Ledger.CanHireWorker())
-        Assert.DoesNotContain(Game.Ledger.GetAvailableOptions().Cast(Of Object)(), Function(r) Cell(r, 3) = CStr(CInt(GameData.OptionKind.MoneyAid)))
+        Assert.DoesNotContain(CStr(CInt(GameData.OptionKind.MoneyAid)), Column(Game.Ledger.GetAvailableOptions(), 3))
     End Sub
 
     <Fact>
@@ -60,7 +45,7 @@ Public Class TradeTests
         Assert.False(a.Advertise(3, message))
         Assert.Equal("お金が足りません(宣伝費35000エニス)", message)
         Assert.Equal(8000, Game.Ledger.Money)
-        Assert.Equal({"3"}, Game.Ledger.GetCityInfoList().Cast(Of Object)().Select(Function(r) Cell(r, 19)).ToArray())
+        Assert.Equal({"3"}, Column(Game.Ledger.GetCityInfoList(), 19).ToArray())
 
         Game.Ledger.PayUpkeep(New Collection)
         Assert.InRange(Game.Ledger.GetCitySize(1), 5, 999)
@@ -77,11 +62,15 @@ Public Class TradeTests
         f.Pick(2, 3)
         Assert.Equal({2, 3, 0}, f.Rows())
 
-        f.Press("上にあげる")
+        User.ClickButton(f, "上にあげる")
         Assert.Equal({3, 2, 0}, f.Rows())
-        f.Press("生産登録")
+        User.ClickButton(f, "生産登録")
         Assert.False(f.Visible)
-        Assert.Equal({"3,10", "2,10"}, Game.TradeRoutes.GetQueue(1).Select(Function(q) q.Key & "," & q.Value).ToArray())
+        Dim queued As New List(Of String)
+        For Each q As KeyValuePair(Of Integer, Integer) In Game.TradeRoutes.GetQueue(1)
+            queued.Add(q.Key & "," & q.Value)
+        Next
+        Assert.Equal({"3,10", "2,10"}, queued.ToArray())
 
         Game.TradeRoutes.ProcessProduction(New Collection)
         Assert.Equal(10, Game.TradeRoutes.elo(3))
@@ -110,7 +99,10 @@ Public Class TradeTests
         Dim d As New DeliveryPanel(NewGame())
         Dim row As Object = Game.TradeRoutes.enw()(0)
         Dim id As Integer = CInt(Cell(row, 7))
-        Dim it As StockItem = Game.qj.Items.Cast(Of StockItem)().First(Function(i) i.Name = Cell(row, 1))
+        Dim it As StockItem = Nothing
+        For Each i As StockItem In Game.qj.Items
+            If it Is Nothing AndAlso i.Name = Cell(row, 1) Then it = i
+        Next
         Dim count As Integer = CInt(Cell(row, 2))
 
         d.StartDelivery()
@@ -127,7 +119,6 @@ Public Class TradeTests
         Assert.True(d.hyg.Enabled)
 
         Dim money As Integer = Game.Ledger.Money
-        Game.MainCanvas = d.Parent
         Dim boxes As New Messages
         User.Click(d.hyg)
         boxes.Stop()
@@ -136,14 +127,13 @@ Public Class TradeTests
         Assert.Equal(CInt(Cell(row, 6)), Game.Ledger.Knowledge)
         Assert.Equal(0, Game.TradeRoutes.elo(it.ID))
         Assert.Equal(1, Game.Ledger.Workers)
-        Assert.DoesNotContain(Game.TradeRoutes.enw().Cast(Of Object)(), Function(r) Cell(r, 7) = CStr(id))
+        Assert.DoesNotContain(CStr(id), Column(Game.TradeRoutes.enw(), 7))
     End Sub
 
     ' 売却する sells what is chosen at half price for the turn's order; a second sale is refused.
     <Fact>
     Public Sub Disposal_SellsAtHalfPriceForAnOrder_RefusedWithoutOrders()
         Dim d As New DisposalPanel(NewGame())
-        Game.MainCanvas = d.Parent
         Dim orders As New Collection
         Notifier.AddPair(orders, 2, 20)
         Game.TradeRoutes.SetQueue(1, orders)
@@ -181,12 +171,8 @@ Public Class TradeTests
         Dim panels() As Type = {GetType(AdvertisePanel), GetType(DeliveryPanel), GetType(DisposalPanel)}
         For i As Integer = 0 To 2
             User.ClickAt(n, points(i).X, points(i).Y)
-            Dim opened As ScreenBase = Nothing
-            For Each c As Control In n.Controls
-                If TypeOf c Is ScreenBase AndAlso c.Visible Then opened = CType(c, ScreenBase)
-            Next
-            Assert.IsType(panels(i), opened)
-            opened.ClosePanel()
+            Assert.IsType(panels(i), Opened(n))
+            Opened(n).ClosePanel()
         Next
         Assert.True(n.Visible)
     End Sub
@@ -203,9 +189,7 @@ Public Class TradeTests
                 User.ClickAt(CType(c, ProductListPanel).iov, 60, 30)
             End If
         Next
-        For Each c As Control In w.Controls
-            If c.Text = "生産登録" Then User.Click(c)
-        Next
+        User.ClickButton(w, "生産登録")
         Assert.Equal(4, Game.TradeRoutes.GetQueue(2)(0).Key)
         Assert.Empty(Game.TradeRoutes.GetQueue(1))
         Assert.False(w.Visible)
