@@ -11,12 +11,6 @@ Public Class CityTests
         Return result
     End Function
 
-    ' A finished building on an empty plot, paid for.
-    Private Shared Sub BuildFinished(ByVal sec As Integer, ByVal plot As Integer, ByVal id As Integer)
-        Game.CityMap.ConstructBuilding(sec, plot, id, True)
-        Game.CityMap.GetFacilityAt(sec, plot).hrq = 0
-    End Sub
-
     <Fact>
     Public Sub StartNewGame_OpensTheRiverDistrictWithHqAndHouse()
         NewGame()
@@ -154,8 +148,7 @@ Public Class CityTests
         NewGame()
         Dim city As City = Game.CityMap
         Game.Ledger.Materials = 100
-        BuildFinished(5, 3, 30)
-        Dim shop As Facility = city.GetFacilityAt(5, 3)
+        Dim shop As Facility = BuildFinished(5, 3, 30)
 
         Assert.False(city.CanUpgradeFacility(shop))
         shop.hrm = 100

@@ -85,9 +85,7 @@ Public Class LawInfoTests
         Game.Units.IncrementTrial(1)
         Game.TradeRoutes.StartTransport(1, 1, 1)
         Game.TradeRoutes.eln(2, -10)
-        Game.CityMap.ConstructBuilding(5, 3, 30, True)
-        Dim shop As Facility = Game.CityMap.GetFacilityAt(5, 3)
-        shop.hrq = 0
+        Dim shop As Facility = BuildFinished(5, 3, 30)
         shop.hru = 60
         Game.TradeRoutes.GetShopEntry(5, 3, 1).Number = 2
         Game.TradeRoutes.GetShopEntry(5, 3, 1).Sold = 3

@@ -25,10 +25,7 @@ Public Class ScreenTests
 
     ' The panel open over the town, or Nothing.
     Private Function Shown() As ScreenBase
-        For Each c As Control In Town().Controls
-            If TypeOf c Is ScreenBase AndAlso c.Visible Then Return CType(c, ScreenBase)
-        Next
-        Return Nothing
+        Return Opened(Town())
     End Function
 
     ' Clicks the title's button with this text.

@@ -96,6 +96,13 @@ Public Module TestSetup
         Return canvas
     End Function
 
+    ' A finished building on an empty plot, paid for.
+    Public Function BuildFinished(ByVal sec As Integer, ByVal plot As Integer, ByVal id As Integer) As Facility
+        Game.CityMap.ConstructBuilding(sec, plot, id, True)
+        Game.CityMap.GetFacilityAt(sec, plot).hrq = 0
+        Return Game.CityMap.GetFacilityAt(sec, plot)
+    End Function
+
     Public Function Cell(ByVal row As Object, ByVal i As Integer) As String
         Return CType(row, ListItem).Value(i)
     End Function

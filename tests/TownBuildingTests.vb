@@ -7,12 +7,6 @@ Public Class TownBuildingTests
         Game.Ledger.RemoveWorkers(Game.Ledger.Workers)
     End Sub
 
-    ' A finished shop on the empty plot 5-3.
-    Private Shared Sub FinishedShop()
-        Game.CityMap.ConstructBuilding(5, 3, 30, True)
-        Game.CityMap.GetFacilityAt(5, 3).hrq = 0
-    End Sub
-
     ' A click on slot n of the shop's shelf.
     Private Shared Sub ClickSlot(ByVal panel As ShopPanel, ByVal n As Integer)
         GetType(ShopPanel).GetMethod("panel_click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(panel, New Object() {n, True})
@@ -82,7 +76,7 @@ Public Class TownBuildingTests
     <Fact>
     Public Sub Job3_SetTheShelf_TwoGoods_OverTheLimitRefused_ConfirmKeepsIt()
         Dim panel As New ShopPanel(NewGame())
-        FinishedShop()
+        BuildFinished(5, 3, 30) ' a shop
         panel.LoadDay(5, 3)
         Dim list As ShopListView = CType(GetType(ShopPanel).GetProperty("fShopList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(panel), ShopListView)
 
@@ -117,7 +111,7 @@ Public Class TownBuildingTests
         Next
 
         NextTurn()
-        FinishedShop()
+        BuildFinished(5, 3, 30)
         city.GetFacilityAt(5, 3).hro = 3
         Assert.Equal("", city.GetActionMessage(GameData.ActionKind.repair, 5, 3))
         Dim money As Integer = Game.Ledger.Money

@@ -1,21 +1,32 @@
 ' The rules the program start and the town view rest on: image descriptors and column layouts.
 Public Class UiTests
 
+    ' Width, height and offsets of a descriptor of this kind and arguments.
+    Private Shared Function Read(ByVal kind As String, ByVal arguments As String) As Integer()
+        Dim d As New ImageDescriptor
+        d.Kind = kind
+        d.Arguments = arguments
+        Return New Integer() {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()}
+    End Function
+
     <Fact>
     Public Sub ImageDescriptor_ReadsSizeAndOffsetsOfEachForm()
-        Dim d As New ImageDescriptor With {.Kind = "image"}
-        d.Arguments = "a.png,16" : Assert.Equal({16, 16, 0, 0}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
-        d.Arguments = "a.png,16,32" : Assert.Equal({16, 32, 0, 0}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
-        d.Arguments = "a.png,2,3,16" : Assert.Equal({16, 16, 2, 3}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
-        d.Arguments = "a.png,2,3,16,32" : Assert.Equal({16, 32, 2, 3}, {d.GetWidth(), d.GetHeight(), d.GetOffsetX(), d.GetOffsetY()})
-        d.Kind = "text" : Assert.Equal(0, d.GetWidth())
+        Assert.Equal({16, 16, 0, 0}, Read("image", "a.png,16"))
+        Assert.Equal({16, 32, 0, 0}, Read("image", "a.png,16,32"))
+        Assert.Equal({16, 16, 2, 3}, Read("image", "a.png,2,3,16"))
+        Assert.Equal({16, 32, 2, 3}, Read("image", "a.png,2,3,16,32"))
+        Assert.Equal(0, Read("text", "a.png,2,3,16,32")(0))
     End Sub
 
     <Fact>
     Public Sub ColumnLayouts_AreFoundByNameWithTheirColumnsInOrder()
         Call New ColumnLayoutBuilder().BuildAllColumns()
         Dim l As ColumnLayouts.Layout = Game.qe.aat("地区リスト")
-        Assert.Equal({"", "地区名", "開発", "区画", "必要アイテム", "ID"}, l.Columns.Select(Function(c) c.Title).ToArray())
+        Dim titles As New List(Of String)
+        For Each c As ColumnLayouts.Column In l.Columns
+            titles.Add(c.Title)
+        Next
+        Assert.Equal({"", "地区名", "開発", "区画", "必要アイテム", "ID"}, titles.ToArray())
         Assert.True(l.Columns(0).IsCheck)
         Assert.True(l.Columns(5).Hidden)
         Assert.False(Game.qe.aat("在庫リスト").Columns(0).IsCheck)
@@ -26,20 +37,16 @@ Public Class UiTests
     ' opened is up.
     <Fact>
     Public Sub TownHover_BringsNoIconsWhileAPanelIsOpen()
-        Call New ColumnLayoutBuilder().BuildAllColumns()
-        Game.Ledger.StartGame(1)
-        Game.CityMap.StartNewGame()
-        Game.Populace.Initialize()
-        Game.TradeRoutes.Initialize()
+        NewGame()
         Dim form As New Form()
         form.ClientSize = New Size(1280, 720)
         Dim screen As New CityScreen(form)
         form.Show()
         screen.CenterView()
         screen.ReturnToCity()
-        Dim f As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim f As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         Dim t As Type = GetType(CityScreen)
-        Dim hover As Reflection.MethodInfo = t.GetMethod("Disp_MouseMove", f)
+        Dim hover As MethodInfo = t.GetMethod("Disp_MouseMove", f)
         Dim disp As Object = t.GetProperty("Disp", f).GetValue(screen)
         Dim icon As PictureBox = CType(t.GetField("menuAreaLock", f).GetValue(screen), PictureBox())(0)
         Dim plot3 As New MouseEventArgs(MouseButtons.None, 0, 560, 410, 0) ' the empty plot 3 of the river district
