@@ -9,7 +9,7 @@ Partial Public Class Catalog
     Public bre As Collection    ' plans, keyed by id
     Public bru As Collection    ' unlock requirements
     Public ReadOnly bpc As Integer = 2   ' base turns to develop a district
-    Public ReadOnly bpg As Integer = 0   ' base value of the production incomes
+    Public ReadOnly bpg As Integer = 10   ' base production power: one run of any good
 
     Public Sub New()
         LoadCityTables()

@@ -20,7 +20,8 @@ Public Class ResultPanel
     ' detail lines (keyed header & 1..N), and the lines of no header that have a value above 0.
     Public ReadOnly Lines As New List(Of ReportLine)
     Private ReadOnly details As New HashSet(Of ReportLine)
-    ' The turn's popup notices (SpawnEncounters: the names of the cities visitors came from).
+    ' The turn's popup notices (SpawnEncounters: the names of the cities visitors came from). The
+    ' visitors, with the tourists the horses carry in, spend in the shops and inns.
     Public Notices As New Collection
     ' Money, food, materials, residents and fame (by GameData.StatType) before and after the turn.
     Public Before(), After() As Integer
@@ -55,11 +56,14 @@ Public Class ResultPanel
         Game.Ledger.PayUpkeep(eve)
         Game.Ledger.FeedPopulation(eve)
         Game.CityMap.AdvanceConstruction()
+        Game.CityMap.ApplyGrowthAndCrime(eve)
         Game.CityMap.UpdateSlotLevels()
         Game.CityMap.ApplyStorageBonuses()
         Game.Populace.ProcessTurn(Game.Ledger.BuildEvents(), eve)
         Game.Ledger.SpawnEncounters(encounters, Notices)
-        Game.TradeRoutes.ProcessRoutes(eve)
+        Game.TradeRoutes.ProcessRoutes(eve, encounters)
+        Game.TradeRoutes.SellToVisitors(encounters, eve)
+        Game.CityMap.LodgeVisitors(encounters, eve)
         Game.TradeRoutes.ProcessProduction(eve)
         Game.Stable.ProcessTurn(eve)
         Game.Units.ProcessTurnEnd(eve)
@@ -118,7 +122,12 @@ Public Class ResultPanel
                 Dice.DrawText(g, GameData2.ItemNames.StatName(CType(s, GameData.StatType)) & " " & Before(s) & " → " & After(s), UiTheme.ItemFont, New RectangleF(20 + s * 240, 60, 240, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             Next
             If Notices.Count > 0 Then
-                Dice.DrawText(g, "来訪 " & String.Join("、", Notices.Cast(Of String)()), UiTheme.ItemFont, New RectangleF(20, 84, Width - 40, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                Dim names As String = ""
+                For Each name As String In Notices
+                    If names <> "" Then names = names & "、"
+                    names = names & name
+                Next
+                Dice.DrawText(g, "来訪 " & names, UiTheme.ItemFont, New RectangleF(20, 84, Width - 40, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             End If
             If Lines.Count = 0 Then
                 Dice.DrawText(g, "報告はありません", UiTheme.LabelFont, New RectangleF(40, FirstRow, 600, RowHeight), Color.White, StringAlignment.Near, StringAlignment.Center, False)
@@ -127,14 +136,19 @@ Public Class ResultPanel
                 Dim n As Integer = page * rowsPerPage + i
                 If n >= Lines.Count Then Exit For
                 Dim l As ReportLine = Lines(n)
-                Dim x As Integer = If(details.Contains(l), 60, 40) + l.Indent * 20
+                Dim x As Integer = 40 + l.Indent * 20
+                If details.Contains(l) Then x = x + 20
                 Dice.DrawText(g, l.Text, UiTheme.LabelFont, New RectangleF(x, FirstRow + i * RowHeight, Width - x - 40, RowHeight), Color.FromArgb(&HFF000000 Or Convert.ToInt32(l.Color, 16)), StringAlignment.Near, StringAlignment.Center, False)
             Next
             If PageCount() > 1 Then
                 Dice.DrawText(g, (page + 1) & "/" & PageCount(), UiTheme.ItemFont, New RectangleF(20, Height - 40, 200, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             End If
         End Using
-        btOK.Text = If(page < PageCount() - 1, "次へ", "OK")
+        If page < PageCount() - 1 Then
+            btOK.Text = "次へ"
+        Else
+            btOK.Text = "OK"
+        End If
         Refresh()
     End Sub
 

@@ -210,7 +210,8 @@ Public Class Incident
     End Sub
 End Class
 
-' A party of visitors from a city, drawn by SpawnEncounters.
+' A party of Level visitors of a customer type (CityType) from a city, drawn by SpawnEncounters or
+' carried in by a horse; they spend in the town's shops and inns at the turn's end.
 Public Class Encounter
     Public CityId As Integer
     Public CityType As Integer

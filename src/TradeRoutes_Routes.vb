@@ -2,8 +2,8 @@
 ' Each level of a 交易所 (trade_inn: "商品売却、観光客運搬の交易路増加") in the town gives one route, and
 ' each running trade holds one until it is settled or aborted (HorseCommandPanel: "交易路がありません
 ' 交易を中止するか、都市に停留所を設置してください"). A trade takes the horse to the city; at the turn end
-' it arrives the goods are sold (SetCityLevel) or the tourists carried (SetCityCount), and the horse
-' comes back tired.
+' it arrives the goods are sold (SetCityLevel) or the tourists carried in, to spend in the town with
+' the turn's other visitors, and the horse comes back tired.
 Partial Public Class TradeRoutes
     Public Const SaleRun As Integer = 1
     Public Const TouristRun As Integer = 2
@@ -36,8 +36,9 @@ Partial Public Class TradeRoutes
     End Sub
 
     ' Settles the routes at the end of a turn: the trades that arrive sell their goods (paid at the
-    ' city's price) or bring their tourists, and their horses come back.
-    Public Sub ProcessRoutes(ByRef eve As Collection)
+    ' city's price) or bring their tourists (a party of the city's customer type joins the visitors),
+    ' and their horses come back.
+    Public Sub ProcessRoutes(ByRef eve As Collection, ByVal visitors As Collection)
         Dim done As Integer = 0
         For Each r As TradeRun In runs.ToList()
             r.Turns -= 1
@@ -50,7 +51,11 @@ Partial Public Class TradeRoutes
                 GameData2.Ledger.SetCityLevel(r.CityId, r.Count)
                 GameData2.AddReport(eve, "trade" & done, money, city & "で" & elp(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
             Else
-                GameData2.Ledger.SetCityCount(r.CityId, r.Count)
+                Dim party As New Encounter
+                party.CityId = r.CityId
+                party.CityType = GameData2.World.GetCity(r.CityId).Kind
+                party.Level = r.Count
+                visitors.Add(party)
                 GameData2.Stable.AddCoach(r.Goods, 1)
                 GameData2.AddReport(eve, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
             End If

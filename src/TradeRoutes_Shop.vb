@@ -64,6 +64,75 @@ Partial Public Class TradeRoutes
     Public Function GetPopularity(ByVal item As Integer) As Integer
         Return Math.Min(100, GetSoldCount(item) \ 10)
     End Function
+
+    ' The shops sell to the turn's visitors (Encounter parties of Level visitors): each visitor buys one
+    ' of every slot whose item's customer type is the party's, while the slot holds one. The slot's
+    ' Sold, the shop's guests (hrt, the visitors who bought) and sales (hru) are this turn's; the sales
+    ' come in less the goods' cost, and each visitor's city records what it bought.
+    Public Sub SellToVisitors(ByVal visitors As Collection, ByRef eve As Collection)
+        Dim holds, price, cost As Integer
+        Dim n As Integer = 0
+        For Each kind As GameData.BuildingKind In New GameData.BuildingKind() {GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar}
+            For Each f As Facility In GameData2.Town.GetFacilitiesOfKind(kind)
+                Dim count As Integer = GetSlotCount(f.hrj, f.hrk)
+                f.hrt = 0
+                f.hru = 0
+                For i As Integer = 1 To count
+                    GetShopEntry(f.hrj, f.hrk, i).Sold = 0
+                Next
+                For Each v As Encounter In visitors
+                    Dim guests As Integer = 0
+                    For i As Integer = 1 To count
+                        Dim e As ShopEntry = GetShopEntry(f.hrj, f.hrk, i)
+                        If e.Number > 0 AndAlso Game.qj.GetItem(e.Number).CharaType = v.CityType Then
+                            SlotTerms(kind, e, holds, price, cost)
+                            Dim k As Integer = Math.Min(v.Level, holds - e.Sold)
+                            e.Sold += k
+                            sold(e.Number) = GetSoldCount(e.Number) + k
+                            f.hru += k * price
+                            guests = Math.Max(guests, k)
+                            GameData2.Ledger.SetCityLevel(v.CityId, k)
+                        End If
+                    Next
+                    f.hrt += guests
+                Next
+                Dim total As Integer = 0
+                For i As Integer = 1 To count
+                    If GetShopEntry(f.hrj, f.hrk, i).Number > 0 Then
+                        SlotTerms(kind, GetShopEntry(f.hrj, f.hrk, i), holds, price, cost)
+                        total += cost
+                    End If
+                Next
+                GameData2.Ledger.AddMoney(f.hru - total)
+                If f.hru > 0 OrElse total > 0 Then
+                    n += 1
+                    GameData2.AddReport(eve, "shop" & n, f.hru, GameData2.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & "で客" & f.hrt & "人に売りました(売上" & f.hru & "エニス 仕入値" & total & "エニス)", False, 0, "ffffff")
+                End If
+            Next
+        Next
+        GameData2.AddReport(eve, "shop", n, n & "軒の店で商売をしました", True, 0, "ffff00")
+    End Sub
+    ' What shelf slot e of a shop kind holds for a turn (販売数 …/holds), the price of one and the cost
+    ' of its goods, as the town's hover counts them (仕入値, 原料費).
+    Private Sub SlotTerms(ByVal kind As GameData.BuildingKind, ByVal e As ShopEntry, ByRef holds As Integer, ByRef price As Integer, ByRef cost As Integer)
+        Dim it As ItemInfo = Game.qj.GetItem(e.Number)
+        Dim type As GameEnums.CustomerType = CType(it.CharaType, GameEnums.CustomerType)
+        Select Case kind
+            Case GameData.BuildingKind.shop
+                holds = e.Value
+                price = it.Value
+                cost = GetPurchasePrice(it.ID, True) * e.Sold
+                If it.IsBulk Then cost = GetPurchasePrice(it.ID, True) * e.Value
+            Case GameData.BuildingKind.restaurant
+                holds = it.CharaNumber
+                price = it.Value
+                cost = GetItemReqValue(it.ID)
+            Case Else
+                holds = GetCustomerCount(type)
+                price = GetSellPrice(it.Value, type)
+                cost = GetPurchasePrice(it.ID, True)
+        End Select
+    End Sub
 End Class
 
 ' One item (Data/items.txt, keyed by ID): its value, the food it weighs on a shelf (Food) or takes to make

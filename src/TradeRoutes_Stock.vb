@@ -1,8 +1,9 @@
 ' The town's stock of goods, delivery requests and production.
 ' Production: the factory (工場, Maker 1) and the workshop (工房, Maker 2) each keep a queue of orders
-' (item, units), set by their panels. At each turn end the first order of each queue is made: its raw
-' materials (原料費 a unit, TradeRoutes.GetItemReqValue) are paid and the goods go into the stock; an
-' order the money can't pay waits.
+' (item, units), set by their panels. At each turn end each makes as many units of its first order as its
+' power allows (the factory CalculateCommerceIncome, the workshop CalculateIndustryIncome); the rest
+' goes on next turn. Their raw materials (原料費 a unit, TradeRoutes.GetItemReqValue) are paid and the
+' goods go into the stock; an order the money can't pay waits.
 ' Delivery requests (納品依頼): three at a time, from the world's cities, each for goods made here, with
 ' a deadline in turns (期限), a reward (報酬) and kingdom points (王国ポイント). They age at each turn
 ' end; expired ones go and new ones fill up to three.
@@ -48,21 +49,25 @@ Partial Public Class TradeRoutes
         End If
     End Sub
 
-    ' Makes the first order of each queue, then ages the requests and fills them up to three.
+    ' Makes what the power allows of the first order of each queue, then ages the requests and fills
+    ' them up to three.
     Public Sub ProcessProduction(ByRef eve As Collection)
         Dim n As Integer = 0
         For maker As Integer = 1 To 2
             Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GetQueue(maker)
             If q.Count = 0 Then Continue For
             Dim item As Integer = q(0).Key
-            Dim units As Integer = q(0).Value
+            Dim units As Integer = Game.CityMap.CalculateCommerceIncome()
+            If maker = 2 Then units = Game.CityMap.CalculateIndustryIncome()
+            units = Math.Min(units, q(0).Value)
             Dim cost As Integer = GetItemReqValue(item) * units
             n += 1
             If Game.Ledger.Money >= cost Then
                 Game.Ledger.SpendMoney(cost)
                 stock(item) = elo(item) + units
-                q.RemoveAt(0)
-                GameData2.AddReport(eve, "production" & n, units, MakerName(maker) & "で" & elp(item) & "を" & units & "個生産しました(原料費" & cost & "エニス)", False, 0, "ffffff")
+                q(0) = New KeyValuePair(Of Integer, Integer)(item, q(0).Value - units)
+                GameData2.AddReport(eve, "production" & n, units, MakerName(maker) & "で" & elp(item) & "を" & units & "個生産しました(原料費" & cost & "エニス 残り" & q(0).Value & "個)", False, 0, "ffffff")
+                If q(0).Value = 0 Then q.RemoveAt(0)
             Else
                 GameData2.AddReport(eve, "production" & n, 1, MakerName(maker) & "の" & elp(item) & "は原料費" & cost & "エニスが足りず生産できませんでした", False, 0, "ff0000")
             End If

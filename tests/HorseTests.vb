@@ -81,7 +81,7 @@ Public Class HorseTests
             Assert.False(Game.TradeRoutes.emx)
 
             Dim eve As New Collection
-            Game.TradeRoutes.ProcessRoutes(eve)
+            Game.TradeRoutes.ProcessRoutes(eve, New Collection)
             ' リーベル: 庶民 pay 2/3 of 20 = 13, 物価 1.0.
             Assert.Equal(money + 13 * 20, Game.Ledger.Money)
             Assert.Equal(20, Game.Ledger.GetCityIncome(1))
@@ -106,9 +106,9 @@ Public Class HorseTests
         Try
             Assert.Equal(10, Game.TradeRoutes.StartTransport(1, 1, 1))  ' 小型客車, 10 seats
             Assert.Equal(0, Game.Stable.CoachCount(1))
-            Game.TradeRoutes.ProcessRoutes(New Collection)
-            Assert.Equal(10, Game.Ledger.GetCityDefense(1))
-            Assert.Equal(10, Game.Ledger.GetCityWealth(1))
+            Dim visitors As New Collection
+            Game.TradeRoutes.ProcessRoutes(New Collection, visitors)
+            Assert.Equal({1, 3, 10}, {CType(visitors(1), Encounter).CityId, CType(visitors(1), Encounter).CityType, CType(visitors(1), Encounter).Level})
             Assert.Equal(1, Game.Stable.CoachCount(1))
 
             Game.TradeRoutes.eln(2, -5)
@@ -162,9 +162,9 @@ Public Class HorseTests
         Game.Stable.Deserialize(stable)
         Assert.Equal(routes, Game.TradeRoutes.SerializeRoutes())
         Assert.Equal(2, Game.Stable.GetHorse(2).Away)
-        Game.TradeRoutes.ProcessRoutes(New Collection)
+        Game.TradeRoutes.ProcessRoutes(New Collection, New Collection)
         Assert.Equal(0, Game.Ledger.GetCityIncome(2))
-        Game.TradeRoutes.ProcessRoutes(New Collection)
+        Game.TradeRoutes.ProcessRoutes(New Collection, New Collection)
         Assert.Equal(15, Game.Ledger.GetCityIncome(2))
     End Sub
 End Class

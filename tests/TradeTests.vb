@@ -131,7 +131,9 @@ Public Class TradeTests
         Dim orders As New Collection
         Notifier.AddPair(orders, it.ID, count)
         Game.TradeRoutes.SetQueue(it.Maker, orders)
-        Game.TradeRoutes.ProcessProduction(New Collection)
+        For i As Integer = 1 To 3                            ' up to 3 runs, one a turn
+            Game.TradeRoutes.ProcessProduction(New Collection)
+        Next
         d.StartDelivery()
         Click(d.iov, 60, 30)
         Assert.True(d.hyg.Enabled)
@@ -151,6 +153,9 @@ Public Class TradeTests
         Dim orders As New Collection
         Notifier.AddPair(orders, 2, 20)
         Game.TradeRoutes.SetQueue(1, orders)
+        Game.TradeRoutes.ProcessProduction(New Collection)
+        ' a town with no guild makes one run (10) a turn; the rest goes on next turn
+        Assert.Equal({10, 10}, {Game.TradeRoutes.elo(2), Game.TradeRoutes.GetQueue(1)(0).Value})
         Game.TradeRoutes.ProcessProduction(New Collection)
         Dim money As Integer = Game.Ledger.Money
 

@@ -140,6 +140,50 @@ Public Class TurnTests
         Assert.Equal(1, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
     End Sub
 
+    ' A finished building on a plot.
+    Private Shared Function Finished(ByVal sec As Integer, ByVal plot As Integer, ByVal id As Integer) As Facility
+        Game.CityMap.ConstructBuilding(sec, plot, id, True)
+        Game.CityMap.GetFacilityAt(sec, plot).hrq = 0
+        Return Game.CityMap.GetFacilityAt(sec, plot)
+    End Function
+
+    ' The turn's visitors spend in the town. A coach brings 30 tourists of リーベル (庶民). A shop with
+    ' 食材 and パン (庶民, 5 each) sells both out; one with 葡萄酒 (富裕層) and an empty slot sells
+    ' nothing; the inn lodges its 10 rooms at 8 each; crime at 100 per cent damages the house.
+    <Fact>
+    Public Sub Visitors_BuyWhatFitsTheShelves_LodgeUpToTheRooms_CrimeDamages()
+        Dim p As ResultPanel = NewGame()
+        Game.CityMap.PlaceBuilding(4, 16, 0, True)
+        Dim shop As Facility = Finished(4, 1, 30)
+        Dim other As Facility = Finished(4, 2, 30)
+        Dim inn As Facility = Finished(4, 3, 70)
+        For i As Integer = 1 To 2
+            Game.TradeRoutes.GetShopEntry(4, 1, i).Number = i
+            Game.TradeRoutes.GetShopEntry(4, 1, i).Value = ShopListView.Lot
+        Next
+        Game.TradeRoutes.GetShopEntry(4, 2, 1).Number = 3
+        Game.TradeRoutes.GetShopEntry(4, 2, 1).Value = ShopListView.Lot
+        Game.TradeRoutes.StartTransport(1, 1, 2)
+        Game.CityMap.GetFacilityAt(5, 2).hrs = 100
+        Dim money As Integer = Game.Ledger.Money - Game.Ledger.TotalUpkeep()
+        Dice.Reseed(0, 0, 0, 1)                        ' no visitors of its own from リーベル
+
+        p.ProcessTurn()
+
+        Assert.Equal({5, 5, 5, 150}, {Game.TradeRoutes.GetShopEntry(4, 1, 1).Sold, Game.TradeRoutes.GetShopEntry(4, 1, 2).Sold, shop.hrt, shop.hru})
+        Assert.Equal({0, 0, 0}, {Game.TradeRoutes.GetShopEntry(4, 2, 1).Sold, other.hrt, other.hru})
+        Assert.Equal({10, 80}, {inn.hrt, inn.hru})
+        ' sales 150 less the goods: 食材 is paid by the lot (5 x 5), パン as sold (5 x 10)
+        Assert.Equal(money + 150 - 75 + 80, Game.Ledger.Money)
+        Assert.Equal({10, 30}, {Game.Ledger.GetCityIncome(1), Game.Ledger.GetCityDefense(1)})
+        Assert.Equal(5, Game.TradeRoutes.GetSoldCount(1))
+        Assert.Equal({1, 0}, {shop.hrm, Game.CityMap.GetFacilityAt(5, 2).hrm})
+        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).hro)
+        Assert.Contains(p.Lines, Function(l) l.Text = "西地区1番地の商店で客5人に売りました(売上150エニス 仕入値75エニス)")
+        Assert.Contains("inn1", Keys(p))
+        Assert.Contains("crime1", Keys(p))
+    End Sub
+
     ' The turn's changes go to the stats: the total holds what the turns gained or lost.
     <Fact>
     Public Sub TurnChanges_AreRecordedInTheStats()
