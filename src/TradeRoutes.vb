@@ -12,6 +12,7 @@ Partial Public Class TradeRoutes
     Public Sub Initialize()
         stock.Clear()
         slots.Clear()
+        sold.Clear()
         InitializeRoutes()
         InitializeOrders()
     End Sub
@@ -59,32 +60,39 @@ Partial Public Class TradeRoutes
         Return 0
     End Function
 
-    ' "id,count:…/sec,plot,i,entry:…"
+    ' "id,count:…/sec,plot,i,entry:…/id,sold:…"
     Public Function Serialize() As String
-        Dim s As New List(Of String)
-        For Each p As KeyValuePair(Of Integer, Integer) In stock
-            s.Add(p.Key & "," & p.Value)
-        Next
         Dim t As New List(Of String)
         For Each p As KeyValuePair(Of String, ShopEntry) In slots
             t.Add(p.Key & "," & p.Value.Serialize())
         Next
-        Return String.Join(":", s) & "/" & String.Join(":", t)
+        Return JoinCounts(stock) & "/" & String.Join(":", t) & "/" & JoinCounts(sold)
     End Function
     Public Sub Deserialize(ByVal data As String)
         Initialize()
         Dim parts() As String = data.Split("/"c)
-        If parts(0) <> "" Then
-            For Each e As String In parts(0).Split(":"c)
-                Dim v() As String = e.Split(","c)
-                stock(CInt(v(0))) = CInt(v(1))
-            Next
-        End If
+        SplitCounts(parts(0), stock)
+        If parts.Length > 2 Then SplitCounts(parts(2), sold)
         If parts.Length > 1 AndAlso parts(1) <> "" Then
             For Each e As String In parts(1).Split(":"c)
                 Dim v() As String = e.Split(New Char() {","c}, 4)
                 slots(SlotKey(CInt(v(0)), CInt(v(1)), CInt(v(2)))) = New ShopEntry("僕は王国行政官", v(3))
             Next
         End If
+    End Sub
+    ' Item counts as "id,count:…", and back.
+    Private Shared Function JoinCounts(ByVal counts As Dictionary(Of Integer, Integer)) As String
+        Dim s As New List(Of String)
+        For Each p As KeyValuePair(Of Integer, Integer) In counts
+            s.Add(p.Key & "," & p.Value)
+        Next
+        Return String.Join(":", s)
+    End Function
+    Private Shared Sub SplitCounts(ByVal data As String, ByVal counts As Dictionary(Of Integer, Integer))
+        If data = "" Then Return
+        For Each e As String In data.Split(":"c)
+            Dim v() As String = e.Split(","c)
+            counts(CInt(v(0))) = CInt(v(1))
+        Next
     End Sub
 End Class

@@ -158,7 +158,7 @@ Public Class CityTests
 
         Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
         Assert.True(Game.Ledger.CanHireWorker())
-        Assert.Equal("/", Game.TradeRoutes.Serialize())
+        Assert.Equal("//", Game.TradeRoutes.Serialize())
     End Sub
 
     <Fact>
@@ -309,7 +309,7 @@ Public Class CityTests
 
         Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
         Assert.Equal(0, city.GetFacilityAt(5, 3).hrn)
-        Assert.Equal("/", Game.TradeRoutes.Serialize())
+        Assert.Equal("//", Game.TradeRoutes.Serialize())
         Assert.False(Game.Ledger.CanHireWorker())
         Assert.Equal(New List(Of GameData.ActionKind) From {GameData.ActionKind.build}, Actions(5, 3))
     End Sub

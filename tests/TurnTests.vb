@@ -176,6 +176,7 @@ Public Class TurnTests
         ' sales 150 less the goods: 食材 is paid by the lot (5 x 5), パン as sold (5 x 10)
         Assert.Equal(money + 150 - 75 + 80, Game.Ledger.Money)
         Assert.Equal({10, 30}, {Game.Ledger.GetCityIncome(1), Game.Ledger.GetCityDefense(1)})
+        Game.TradeRoutes.Deserialize(Game.TradeRoutes.Serialize())   ' as a save and load do
         Assert.Equal(5, Game.TradeRoutes.GetSoldCount(1))
         Assert.Equal({1, 0}, {shop.hrm, Game.CityMap.GetFacilityAt(5, 2).hrm})
         Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).hro)
