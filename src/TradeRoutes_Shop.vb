@@ -106,11 +106,11 @@ Partial Public Class TradeRoutes
                 GameData2.Ledger.AddMoney(f.hru - total)
                 If f.hru > 0 OrElse total > 0 Then
                     n += 1
-                    GameData2.AddReport(eve, "shop" & n, f.hru, GameData2.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & "で客" & f.hrt & "人に売りました(売上" & f.hru & "エニス 仕入値" & total & "エニス)", False, 0, "ffffff")
+                    GameData2.AddReport(eve, "shop" & n, f.hru, GameData2.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
                 End If
             Next
         Next
-        GameData2.AddReport(eve, "shop", n, n & "軒の店で商売をしました", True, 0, "ffff00")
+        GameData2.AddReport(eve, "shop", n, "店の売上", True, 0, "ffff00")
     End Sub
     ' What shelf slot e of a shop kind holds for a turn (販売数 …/holds), the price of one and the cost
     ' of its goods, as the town's hover counts them (仕入値, 原料費).

@@ -180,7 +180,7 @@ Public Class TurnTests
         Assert.Equal(5, Game.TradeRoutes.GetSoldCount(1))
         Assert.Equal({1, 0}, {shop.hrm, Game.CityMap.GetFacilityAt(5, 2).hrm})
         Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).hro)
-        Assert.Contains(p.Lines, Function(l) l.Text = "西地区1番地の商店で客5人に売りました(売上150エニス 仕入値75エニス)")
+        Assert.Contains(p.Lines, Function(l) l.Text = "西地区1番地の商店 客5人 売上150エニス(仕入値75エニス)")
         Assert.Contains("inn1", Keys(p))
         Assert.Contains("crime1", Keys(p))
     End Sub
