@@ -82,7 +82,7 @@ Public Class CityTests
 
         Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
         Assert.True(Game.Ledger.CanHireWorker())
-        Assert.Equal("/", Game.TradeRoutes.Serialize())
+        Assert.Equal("//", Game.TradeRoutes.Serialize())
     End Sub
 
     <Fact>

@@ -68,7 +68,7 @@ Public Class HorseTests
         Assert.False(Game.TradeRoutes.emx)
 
         Dim eve As New Collection
-        Game.TradeRoutes.ProcessRoutes(eve)
+        Game.TradeRoutes.ProcessRoutes(eve, New Collection)
         ' リーベル: 庶民 pay 2/3 of 20 = 13, 物価 1.0.
         Assert.Equal(money + 13 * 20, Game.Ledger.Money)
         Assert.Equal(20, Game.Ledger.GetCityIncome(1))
@@ -89,9 +89,9 @@ Public Class HorseTests
         BuildTradeInn()
         Assert.Equal(10, Game.TradeRoutes.StartTransport(1, 1, 1))  ' 小型客車, 10 seats
         Assert.Equal(0, Game.Stable.CoachCount(1))
-        Game.TradeRoutes.ProcessRoutes(New Collection)
-        Assert.Equal(10, Game.Ledger.GetCityDefense(1))
-        Assert.Equal(10, Game.Ledger.GetCityWealth(1))
+        Dim visitors As New Collection
+        Game.TradeRoutes.ProcessRoutes(New Collection, visitors)
+        Assert.Equal({1, 3, 10}, {CType(visitors(1), Encounter).CityId, CType(visitors(1), Encounter).CityType, CType(visitors(1), Encounter).Level})
         Assert.Equal(1, Game.Stable.CoachCount(1))
 
         Game.TradeRoutes.eln(2, -5)
