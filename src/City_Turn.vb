@@ -10,7 +10,7 @@ Partial Public Class City
     End Sub
 
     ' Each finished building whose type has experience gains its plot's growth rate (GetSupply), and
-    ' crime, at the plot's crime rate (hrs, per cent), damages it by one (hro).
+    ' crime, at the plot's crime rate (hrs in tenths: 1 is one turn in ten), damages it by one (hro).
     Public Sub ApplyGrowthAndCrime(ByRef eve As Collection)
         Dim grown As Integer = 0
         Dim n As Integer = 0
@@ -21,7 +21,7 @@ Partial Public Class City
                     f.hrm += GetSupply(f.hrj, f.hrk)
                     grown += 1
                 End If
-                If Dice.Roll(1, 100) <= f.hrs Then
+                If Dice.Roll(1, 10) <= f.hrs Then
                     f.hro += 1
                     n += 1
                     Game.qv(eve, "crime" & n, f.hro, GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & "が犯罪で損傷しました(損傷" & f.hro & ")", False, 0, "ff0000")

@@ -166,7 +166,7 @@ Public Class TurnTests
 
     ' The turn's visitors spend in the town. A coach brings 30 tourists of リーベル (庶民). A shop with
     ' 食材 and パン (庶民, 5 each) sells both out; one with 葡萄酒 (富裕層) and an empty slot sells
-    ' nothing; the inn lodges its 10 rooms at 8 each; crime at 100 per cent damages the house.
+    ' nothing; the inn lodges its 10 rooms at 8 each; crime at a rate of 10 damages the house.
     <Fact>
     Public Sub Visitors_BuyWhatFitsTheShelves_LodgeUpToTheRooms_CrimeDamages()
         Dim p As ResultPanel = NewGame()
@@ -181,7 +181,7 @@ Public Class TurnTests
         Game.TradeRoutes.GetShopEntry(4, 2, 1).Number = 3
         Game.TradeRoutes.GetShopEntry(4, 2, 1).Value = ShopListView.Lot
         Game.TradeRoutes.StartTransport(1, 1, 2)
-        Game.CityMap.GetFacilityAt(5, 2).hrs = 100
+        Game.CityMap.GetFacilityAt(5, 2).hrs = 10
         Dim money As Integer = Game.Ledger.Money - Game.Ledger.TotalUpkeep()
         Dice.Reseed(0, 0, 0, 1)                        ' no visitors of its own from リーベル
 
