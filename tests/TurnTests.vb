@@ -1,30 +1,35 @@
 ' The end of a turn (issue 6) through ResultPanel's own calls: ProcessTurn (what Open runs) and Open.
 Public Class TurnTests
 
-    ' A new game as CityScreen.StartGame makes it: an HQ and a full house of 10 residents, 5000 money,
-    ' 50 food, one order a turn.
-    Private Shared Function NewGame() As ResultPanel
-        Game.Ledger.StartGame(1) : Game.CityMap.StartNewGame() : Game.Populace.Initialize() : Game.Units.ImportAllies()
-        Game.TradeRoutes.Initialize() : Game.Stable.Initialize() : Game.ql.Initialize() : Game.Land.Initialize() : Game.Staff.Initialize()
-        Return New ResultPanel(New PictureBox With {.Size = New Size(1280, 720)})
+    ' The turn end of a new game (50 food).
+    Private Shared Function NewTurn() As ResultPanel
+        Return New ResultPanel(NewGame())
     End Function
 
+    ' The keys of the report's lines, and the line of a key.
     Private Shared Function Keys(ByVal p As ResultPanel) As String()
-        Return p.Lines.Select(Function(l) l.Key).ToArray()
+        Dim result As New List(Of String)
+        For Each l As ReportLine In p.Lines
+            result.Add(l.Key)
+        Next
+        Return result.ToArray()
+    End Function
+    Private Shared Function Line(ByVal p As ResultPanel, ByVal key As String) As ReportLine
+        Return p.Lines(Array.IndexOf(Keys(p), key))
     End Function
 
     ' Job 1: the report lists the upkeep paid and the turn's events; food is eaten; the turn label
     ' advances and the orders used are reset.
     <Fact>
     Public Sub EndTurn_PaysUpkeepFeedsAndAdvancesTheTurn()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Dim upkeep As Integer = Game.Ledger.TotalUpkeep()
         Game.Ledger.AddWorkers(1)
         Assert.False(Game.Ledger.CanHireWorker())
 
         Assert.True(p.ProcessTurn())
 
-        Dim pay As ReportLine = p.Lines.First(Function(l) l.Key = "pay")
+        Dim pay As ReportLine = Line(p, "pay")
         Assert.Equal("維持費として" & upkeep & "エニスを支払いました", pay.Text)
         Assert.Equal(5000 - upkeep, p.After(GameData.StatType.Money))
         Assert.Equal({50, 40}, {p.Before(GameData.StatType.Food), p.After(GameData.StatType.Food)})
@@ -44,7 +49,7 @@ Public Class TurnTests
     ' shows with the season's best.
     <Fact>
     Public Sub EndOfSeason_PaysTheSeasonUpkeepAndShowsFameChanges()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Game.Ledger.Turn = 11
         Game.Ledger.TryUpgradeCity(1)
         Dim due As Integer = Game.Ledger.BaseUpkeep() + Game.Ledger.TotalUpkeep()
@@ -52,25 +57,25 @@ Public Class TurnTests
 
         Assert.True(p.ProcessTurn())
 
-        Assert.Equal("維持費として" & due & "エニスを支払いました", p.Lines.First(Function(l) l.Key = "pay").Text)
+        Assert.Equal("維持費として" & due & "エニスを支払いました", Line(p, "pay").Text)
         Dim i As Integer = Array.IndexOf(Keys(p), "advertise")
         Assert.StartsWith("都市リーベルで知名度が", p.Lines(i + 1).Text)
         Dim gained As Integer = p.Lines(i + 1).Value
-        Assert.True(Keys(p).Contains("seasonbest"))
-        Assert.Contains(p.Lines, Function(l) l.Text = "知名度 " & gained)
+        Assert.Contains("seasonbest", Keys(p))
+        Assert.Equal("知名度 " & gained, Line(p, "seasonbest1").Text)
         Assert.Equal("1年目夏1turn", Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)))
     End Sub
 
     ' Job 3: with too little food the alert's test holds, the hunger line shows in red and hunger rises.
     <Fact>
     Public Sub TooLittleFood_ShowsHungerAndHungerRises()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Game.Ledger.Food = 5
         Assert.True(Game.Ledger.Food < Game.Population.FoodNeeded())
 
         Assert.True(p.ProcessTurn())
 
-        Dim hunger As ReportLine = p.Lines.First(Function(l) l.Key = "nofood")
+        Dim hunger As ReportLine = Line(p, "nofood")
         Assert.Equal("ff0000", hunger.Color)
         Assert.Equal(1, Game.Ledger.Hunger)
         Assert.Equal(0, Game.Ledger.Food)
@@ -83,17 +88,17 @@ Public Class TurnTests
     ' nothing of the turn is processed.
     <Fact>
     Public Sub MoneyShortOfUpkeep_EndsTheGame()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Game.Ledger.Money = Game.Ledger.TotalUpkeep() - 1
         Assert.False(Game.Ledger.CanAffordUpkeep())
-        Dim over As Boolean = False, changed As Boolean = False
-        AddHandler p.GameOver, Sub() over = True
-        AddHandler p.Changed, Sub() changed = True
+        Dim over As New Tally
+        Dim changed As New Tally
+        AddHandler p.GameOver, AddressOf over.Add
+        AddHandler p.Changed, AddressOf changed.Add
 
         p.Open()
 
-        Assert.True(over)
-        Assert.False(changed)
+        Assert.Equal({1, 0}, {over.Count, changed.Count})
         Assert.False(p.Visible)
         Assert.Equal(0, Game.Ledger.Turn)
     End Sub
@@ -101,17 +106,18 @@ Public Class TurnTests
     ' Exactly the upkeep is enough: the turn goes on, the town redraws, the autosave is asked for.
     <Fact>
     Public Sub MoneyJustEnough_PaysAndGoesOn()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Game.Ledger.Money = Game.Ledger.TotalUpkeep()
-        Dim over As Boolean = False, changed As Boolean = False, saved As Boolean = False
-        AddHandler p.GameOver, Sub() over = True
-        AddHandler p.Changed, Sub() changed = True
-        AddHandler p.AutoSaveRequested, Sub() saved = True
+        Dim over As New Tally
+        Dim changed As New Tally
+        Dim saved As New Tally
+        AddHandler p.GameOver, AddressOf over.Add
+        AddHandler p.Changed, AddressOf changed.Add
+        AddHandler p.AutoSaveRequested, AddressOf saved.Add
 
         p.Open()
 
-        Assert.False(over)
-        Assert.True(changed And saved)
+        Assert.Equal({0, 1, 1}, {over.Count, changed.Count, saved.Count})
         Assert.True(p.Visible)
         Assert.Equal(0, p.After(GameData.StatType.Money))
         Assert.Equal(1, Game.Ledger.Turn)
@@ -121,7 +127,7 @@ Public Class TurnTests
     ' order of the next turn.
     <Fact>
     Public Sub BuildsAndDevelopments_CountDownEachTurn()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Dim sec, plot As Integer
         Assert.True(Game.CityMap.NextBuildable(sec, plot))
         Game.Ledger.AddMaterials(100)
@@ -150,30 +156,23 @@ Public Class TurnTests
         For i As Integer = 1 To 5
             scene.OnKeyDown(New KeyEventArgs(Windows.Forms.Keys.Enter))
         Next
-        Assert.Equal(1, endings)
+        Assert.Equal(1, endings.Count)
     End Sub
-    Private endings As Integer
+    Private ReadOnly endings As New Tally
     Private Sub OnFinished(ByVal scene As Integer)
-        endings += 1
+        endings.Add()
     End Sub
-
-    ' A finished building on a plot.
-    Private Shared Function Finished(ByVal sec As Integer, ByVal plot As Integer, ByVal id As Integer) As Facility
-        Game.CityMap.ConstructBuilding(sec, plot, id, True)
-        Game.CityMap.GetFacilityAt(sec, plot).hrq = 0
-        Return Game.CityMap.GetFacilityAt(sec, plot)
-    End Function
 
     ' The turn's visitors spend in the town. A coach brings 30 tourists of リーベル (庶民). A shop with
     ' 食材 and パン (庶民, 5 each) sells both out; one with 葡萄酒 (富裕層) and an empty slot sells
     ' nothing; the inn lodges its 10 rooms at 8 each; crime at a rate of 10 damages the house.
     <Fact>
     Public Sub Visitors_BuyWhatFitsTheShelves_LodgeUpToTheRooms_CrimeDamages()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         Game.CityMap.PlaceBuilding(4, 16, 0, True)
-        Dim shop As Facility = Finished(4, 1, 30)
-        Dim other As Facility = Finished(4, 2, 30)
-        Dim inn As Facility = Finished(4, 3, 70)
+        Dim shop As Facility = BuildFinished(4, 1, 30)
+        Dim other As Facility = BuildFinished(4, 2, 30)
+        Dim inn As Facility = BuildFinished(4, 3, 70)
         For i As Integer = 1 To 2
             Game.TradeRoutes.GetShopEntry(4, 1, i).Number = i
             Game.TradeRoutes.GetShopEntry(4, 1, i).Value = ShopListView.Lot
@@ -197,7 +196,7 @@ Public Class TurnTests
         Assert.Equal(5, Game.TradeRoutes.GetSoldCount(1))
         Assert.Equal({1, 0}, {shop.hrm, Game.CityMap.GetFacilityAt(5, 2).hrm})
         Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).hro)
-        Assert.Contains(p.Lines, Function(l) l.Text = "西地区1番地の商店 客5人 売上150エニス(仕入値75エニス)")
+        Assert.Equal("西地区1番地の商店 客5人 売上150エニス(仕入値75エニス)", Line(p, "shop1").Text)
         Assert.Contains("inn1", Keys(p))
         Assert.Contains("crime1", Keys(p))
     End Sub
@@ -205,7 +204,7 @@ Public Class TurnTests
     ' The turn's changes go to the stats: the total holds what the turns gained or lost.
     <Fact>
     Public Sub TurnChanges_AreRecordedInTheStats()
-        Dim p As ResultPanel = NewGame()
+        Dim p As ResultPanel = NewTurn()
         p.ProcessTurn()
         p.ProcessTurn()
         Dim total As StatEntry = Game.Ledger.GetStat(GameData.StatKind.Total)
