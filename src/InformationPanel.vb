@@ -86,19 +86,21 @@ Public Class InformationPanel
                 Next
             Case "情報商品売上"
                 ' Each shelf slot of 建物売上's shops (建物, Lv, 住所, 売上, ID) with its good's 商品 row;
-                ' 売上 = 販売数 × 値段.
+                ' 売上 = 販売数 × the shop's price of it.
                 Dim goods As ArrayList = GetRows("情報商品")
+                Dim holds, price, cost As Integer
                 For Each shop As ListItem In Game.CityMap.BuildRenovationRows()
                     Dim f As Facility = Game.CityMap.GetFacilityById(CInt(shop.Value(4)))
                     For i As Integer = 1 To GameData2.TradeRoutes.GetSlotCount(f.hrj, f.hrk)
                         Dim e As ShopEntry = GameData2.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
                         For Each g As ListItem In goods
                             If g.Value(10) = CStr(e.Number) Then
+                                GameData2.TradeRoutes.SlotTerms(Game.qj.bsj(f.hrl).hzg, e, holds, price, cost)
                                 Dim row As ListItem = Pick(g, 0, 1, 3, 4)
                                 row.Text = shop.Value(0)
                                 row.Text = shop.Value(2)
                                 row.Text = CStr(e.Sold)
-                                row.Text = CStr(e.Sold * CInt(g.Value(3)))
+                                row.Text = CStr(e.Sold * price)
                                 row.Text = CStr(e.Number)
                                 rows.Add(row)
                             End If

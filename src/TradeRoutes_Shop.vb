@@ -125,7 +125,7 @@ Partial Public Class TradeRoutes
     End Sub
     ' What shelf slot e of a shop kind holds for a turn (販売数 …/holds), the price of one and the cost
     ' of its goods, as the town's hover counts them (仕入値, 原料費).
-    Private Sub SlotTerms(ByVal kind As GameData.BuildingKind, ByVal e As ShopEntry, ByRef holds As Integer, ByRef price As Integer, ByRef cost As Integer)
+    Public Sub SlotTerms(ByVal kind As GameData.BuildingKind, ByVal e As ShopEntry, ByRef holds As Integer, ByRef price As Integer, ByRef cost As Integer)
         Dim it As ItemInfo = Game.qj.GetItem(e.Number)
         Dim type As GameEnums.CustomerType = CType(it.CharaType, GameEnums.CustomerType)
         Select Case kind
