@@ -1,12 +1,16 @@
 ' 工場: the factory's production queue (ProductionPanel, Maker 1: the foods). 生産登録 hands the queue
-' to the model (TradeRoutes.SetQueue), which makes its first order at each turn end.
+' to the model (TradeRoutes.SetQueue), which makes what the power allows of its first order at each
+' turn end. The workshop's queue (WorkshopOrderPanel) is the same panel for Maker 2.
 Public Class FactoryOrderPanel
     Inherits ProductionPanel
 
     Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas, "工場", "")
-        _maker = 1
-        Popup.si(dwc, "番号の順に、ターン終了時に一件ずつ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Me.New(canvas, "工場", 1)
+    End Sub
+    Protected Sub New(ByVal canvas As PictureBox, ByVal title As String, ByVal maker As Integer)
+        MyBase.New(canvas, title, "")
+        _maker = maker
+        Popup.si(dwc, "番号の順に、ターン終了時に生産力の分だけ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
     End Sub
 
     Public Overrides Sub Open()

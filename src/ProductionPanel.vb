@@ -244,7 +244,7 @@ Partial Public Class ProductionPanel
 	Private _isMouseDown As Boolean = False
 	Private _pressedIndex As Integer
 
-	Private Sub OnMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
+	Private Shadows Sub OnMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
 		_mouseDownPoint = e.Location
 		_isMouseDown = True
 	End Sub

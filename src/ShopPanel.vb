@@ -77,7 +77,7 @@ Public Class ShopPanel
 #End Region
 
     Private currentlist As Collection '現在入っているアイテムのコレクション
-    Private changed As Boolean
+    Private Shadows changed As Boolean
 
     '更新処理
     Public Sub LoadDay(ByVal shopid As Integer, ByVal facenumber As Integer)

@@ -1,22 +1,8 @@
-' 工房: the workshop's production queue (ProductionPanel, Maker 2: the crafts). 生産登録 hands the queue
-' to the model (TradeRoutes.SetQueue), which makes its first order at each turn end.
+' 工房: the workshop's production queue (Maker 2: the crafts), as the factory's (FactoryOrderPanel).
 Public Class WorkshopOrderPanel
-    Inherits ProductionPanel
+    Inherits FactoryOrderPanel
 
     Public Sub New(ByVal canvas As PictureBox)
-        MyBase.New(canvas, "工房", "")
-        _maker = 2
-        Popup.si(dwc, "番号の順に、ターン終了時に一件ずつ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
-    End Sub
-
-    Public Overrides Sub Open()
-        LoadReservations()
-        ResetReservations()
-        DrawSlots()
-    End Sub
-
-    Private Sub OnReservationRequested(ByVal clReserve As Collection) Handles MyBase.ReservationRequested
-        GameData2.TradeRoutes.SetQueue(_maker, clReserve)
-        dwt()
+        MyBase.New(canvas, "工房", 2)
     End Sub
 End Class
