@@ -67,8 +67,12 @@ Partial Public Class TradeRoutes
             Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GetQueue(maker)
             If q.Count = 0 Then Continue For
             Dim item As Integer = q(0).Key
-            Dim units As Integer = Game.CityMap.CalculateCommerceIncome()
-            If maker = 2 Then units = Game.CityMap.CalculateIndustryIncome()
+            Dim units As Integer
+            If maker = 1 Then
+                units = Game.CityMap.CalculateCommerceIncome()
+            Else
+                units = Game.CityMap.CalculateIndustryIncome()
+            End If
             units = Math.Min(units, q(0).Value)
             Dim cost As Integer = GetItemReqValue(item) * units
             n += 1
