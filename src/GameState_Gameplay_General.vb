@@ -21,7 +21,7 @@ Partial Public Class GameState
             a_money.Minus(TotalUpkeep())
             tb = TotalUpkeep()
         End If
-        GameData2.AddReport(eve, "pay", TotalUpkeep(), "維持費として" + CStr(tb) + "エニスを支払いました", False, 0, "ffffff")
+        GameData2.AddReport(eve, "pay", tb, "維持費として" + CStr(tb) + "エニスを支払いました", False, 0, "ffffff")
 
         Dim maxadvertise As Integer = 0
         For Each p As CityEntry In a_cities
@@ -241,7 +241,7 @@ Partial Public Class GameState
             Return
         End If
         If Elapsed > 0 Then
-            RemoveElapsed(4)
+            RemoveElapsed(Math.Min(4, Elapsed))
         End If
     End Sub
 

@@ -131,6 +131,11 @@ Public Class GameStateTests
 
         Game.Ledger.ClearProjects()
         Assert.False(Game.Ledger.HasProject(GameData.ItemKind.Patrol))
+
+        ' without 軍事教練 its turns wear off by 4 a turn, down to none
+        Game.Ledger.Elapsed = 13
+        AdvanceTurns(4)
+        Assert.Equal(0, Game.Ledger.Elapsed)
     End Sub
 
     <Fact>
