@@ -8,14 +8,14 @@ Public Class AbortPanel
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
         gqt = "中止リスト"
-        Popup.si(dwc, "交易中止", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
-        Popup.si(dwc, "交易の中止には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        Notifier.si(dwc, "交易中止", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "交易の中止には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
         hyg.Text = "中止する"
     End Sub
 
     Public Sub gqk()
         runId = 0
-        ShowStep(gqt, GameData2.TradeRoutes.GetRunRows(), "", "中止できる交易がありません")
+        ShowStep(gqt, Game.TradeRoutes.GetRunRows(), "", "中止できる交易がありません")
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
@@ -25,8 +25,8 @@ Public Class AbortPanel
     End Sub
 
     Private Sub OnCommit() Handles Me.hyk
-        GameData2.TradeRoutes.AbortRun(runId)
-        GameData2.Ledger.AddWorkers(1)
+        Game.TradeRoutes.AbortRun(runId)
+        Game.Ledger.AddWorkers(1)
         dwt()
     End Sub
 End Class

@@ -14,8 +14,8 @@ Public Class ChangeNameDialog
             .Visible = False
         End With
         gqt = "馬車馬リスト"
-        Popup.si(dwc, "馬名変更", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
-        Popup.si(dwc, "名前を変える馬車馬を選び、新しい名前を入力してください", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        Notifier.si(dwc, "馬名変更", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "名前を変える馬車馬を選び、新しい名前を入力してください", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
         Controls.Add(nameBox)
         hyg.Text = "変更する"
     End Sub
@@ -23,7 +23,7 @@ Public Class ChangeNameDialog
     Public Sub gvy()
         horseId = 0
         grf()
-        grg(GameData2.Stable.GetHorseRows(), GameData2.qe.aat(gqt))
+        grg(Game.Stable.GetHorseRows(), Game.qe.aat(gqt))
         nameBox.Visible = False
         hyg.Visible = True
         hyg.Enabled = False
@@ -45,7 +45,7 @@ Public Class ChangeNameDialog
 
     Private Sub OnCommit() Handles Me.hyk
         If nameBox.Text.Trim() = "" Then Return
-        GameData2.Stable.Rename(horseId, nameBox.Text.Trim())
+        Game.Stable.Rename(horseId, nameBox.Text.Trim())
         ClosePanel()
     End Sub
 End Class

@@ -43,21 +43,21 @@ Partial Public Class City
             ari(0) = ari(0) & ti.bwg & ":"
             ti = Nothing
         Next
-        ari(0) = TextRenderer.wd(ari(0))
+        ari(0) = Dice.wd(ari(0))
 
         '施設
         For Each si As Facility In facilityList
             ari(1) = ari(1) & si.Serialize() & ":"
             si = Nothing
         Next
-        ari(1) = TextRenderer.wd(ari(1))
+        ari(1) = Dice.wd(ari(1))
 
         '施設:適用リスト(建設設定)
         For Each teki As Policy In policyList
             ari(2) = ari(2) & teki.fmi & ":"
             teki = Nothing
         Next
-        ari(2) = TextRenderer.wd(ari(2))
+        ari(2) = Dice.wd(ari(2))
 
         'ポイント
         ari(3) = pointCounter.GetValue()
@@ -323,7 +323,7 @@ Partial Public Class City
             End With
         Next
 
-        If GetPlotRule.hyo = 0 Then TextRenderer.xi(Index, zone, "", "", False, True)
+        If GetPlotRule.hyo = 0 Then Dice.xi(Index, zone, "", "", False, True)
     End Function
     '================================================================================
     '　説　明：土地データに空き地データを加える
@@ -671,13 +671,13 @@ Partial Public Class City
 
         '改修項目があるならば
         If HasPendingUpgrade() Then
-            BuildWarnings = TextRenderer.wf(BuildWarnings, "改修命令書が残っています")
+            BuildWarnings = Dice.wf(BuildWarnings, "改修命令書が残っています")
         End If
         If Game.qk.CanHireWorker() = False Then
-            BuildWarnings = TextRenderer.wf(BuildWarnings, "行動力が0です")
+            BuildWarnings = Dice.wf(BuildWarnings, "行動力が0です")
         End If
         If type = Phase.Running AndAlso CountActiveCards() >= Game.qk(GameData.df.total_guard_branch) + 1 Then
-            BuildWarnings = TextRenderer.wf(BuildWarnings, "駐在所の数が最大値に達しています")
+            BuildWarnings = Dice.wf(BuildWarnings, "駐在所の数が最大値に達しています")
         End If
     End Function
     '================================================================================
@@ -731,7 +731,7 @@ Partial Public Class City
                     GetRequiredCount = b.hyr
                 End If
             Catch ex As Exception
-                TextRenderer.xi(zone_id, ID, "", "", False, True)
+                Dice.xi(zone_id, ID, "", "", False, True)
             End Try
         End If
     End Function
@@ -1162,18 +1162,18 @@ Partial Public Class City
                         GetActionMessage = "改修に必要なものが足りません"
                         If d.hyx > Game.qk.Materials Then
                             '資源が足りないならば
-                            GetActionMessage = TextRenderer.wf(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
+                            GetActionMessage = Dice.wf(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
                         Else
-                            GetActionMessage = TextRenderer.wf(GetActionMessage, "資源 " & d.hyx)
+                            GetActionMessage = Dice.wf(GetActionMessage, "資源 " & d.hyx)
                         End If
                         '全てのアイテムを照会
                         For j As Integer = 0 To 2
                             If find(j) Then
                                 If Game.qo.elo(o(j)) < o2(j) Then
                                     '必要数が持っているより大きい場合
-                                    GetActionMessage = TextRenderer.wf(GetActionMessage, Game.qo.elp(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.qo.elo(o(j)) & "個")
+                                    GetActionMessage = Dice.wf(GetActionMessage, Game.qo.elp(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.qo.elo(o(j)) & "個")
                                 Else
-                                    GetActionMessage = TextRenderer.wf(GetActionMessage, Game.qo.elp(o(j)) & " " & o2(j) & "個 所持" & Game.qo.elo(o(j)) & "個")
+                                    GetActionMessage = Dice.wf(GetActionMessage, Game.qo.elp(o(j)) & " " & o2(j) & "個 所持" & Game.qo.elo(o(j)) & "個")
                                 End If
                             End If
                         Next j
@@ -1194,7 +1194,7 @@ Partial Public Class City
                     If ok Then
                         Exit Function
                     Else
-                        GetActionMessage = TextRenderer.wf(GetActionMessage, "修理にはお金" & gold & "と資源" & honkin & "が必要です")
+                        GetActionMessage = Dice.wf(GetActionMessage, "修理にはお金" & gold & "と資源" & honkin & "が必要です")
                     End If
             End Select
         Else
@@ -1445,16 +1445,16 @@ Jump:
         '改修後の建物を取得
         Dim d As Building = FindBuilding(f.hzg, cc.hrn + 1)
 
-        BuildUpgradeMessage = TextRenderer.wf(BuildUpgradeMessage, "改修には" & d.hzf & "ターンかかります")
-        BuildUpgradeMessage = TextRenderer.wf(BuildUpgradeMessage, "維持費 " & f.hze & " ⇒ " & d.hze)
-        BuildUpgradeMessage = TextRenderer.wf(BuildUpgradeMessage, "資源" & d.hyx)
+        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "改修には" & d.hzf & "ターンかかります")
+        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "維持費 " & f.hze & " ⇒ " & d.hze)
+        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "資源" & d.hyx)
 
         Dim fuyo_id As Integer = 0
         Dim f_kosuu As Integer = 0
         '改修に使うアイテムを取得
         For i As Integer = 0 To 2
             If GetRequirementSlot(d.hyv, CInt(i + 1), fuyo_id, f_kosuu) Then
-                BuildUpgradeMessage = TextRenderer.wf(BuildUpgradeMessage, Game.qo.elp(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.qo.elo(fuyo_id) & "個")
+                BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, Game.qo.elp(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.qo.elo(fuyo_id) & "個")
             End If
         Next
     End Function
@@ -2084,22 +2084,22 @@ Jump:
             '所有資源が消費資源より少ないならば
             If .hyx > Game.qk.Materials Then
                 CheckBuildRequirements = False
-                Popup.si(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hyy > 0 AndAlso Game.qo.elo(.hyy) < .hyz Then
                 CheckBuildRequirements = False
-                Popup.si(list, Game.qo.elp(.hyy) & "がvalue個必要です(所有" & Game.qo.elo(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.qo.elp(.hyy) & "がvalue個必要です(所有" & Game.qo.elo(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hza > 0 AndAlso Game.qo.elo(.hza) < .hzb Then
                 CheckBuildRequirements = False
-                Popup.si(list, Game.qo.elp(.hza) & "がvalue個必要です(所有" & Game.qo.elo(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.qo.elp(.hza) & "がvalue個必要です(所有" & Game.qo.elo(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hzc > 0 AndAlso Game.qo.elo(.hzc) < .hzd Then
                 CheckBuildRequirements = False
-                Popup.si(list, Game.qo.elp(.hzc) & "がvalue個必要です(所有" & Game.qo.elo(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.qo.elp(.hzc) & "がvalue個必要です(所有" & Game.qo.elo(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
         End With

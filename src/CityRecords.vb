@@ -117,7 +117,7 @@ Public Class Building
     Public hzj As Integer                      ' level
     Public ActionBonus As Integer              ' crime modifier
 
-    ' What a shop of this building does with its shelf (a GameEnums.ShopMode: its kind).
+    ' What a shop of this building does with its shelf (a GameData.ShopMode: its kind).
     Public ReadOnly Property Category As Integer
         Get
             Return hzg

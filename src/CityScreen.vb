@@ -67,7 +67,7 @@ Public Class CityScreen
     Private fTown_MouseDownDispBgmCursol As Point = New Point(0, 0)
     Private fCity_MouseDownDispBgmCursol As Point = New Point(0, 0)
 
-    Private Disp_Mode As GameEnums.ScreenMode
+    Private Disp_Mode As GameData.ScreenMode
 
     'ディスプレイ下部メニュー
     Private menuADV(Game.ItemNames.LastCommand()) As PictureBox
@@ -270,7 +270,7 @@ Public Class CityScreen
                 Dim ifw As Building = Game.Catalog.bsj(preBlock.hrl)
                 Dim itg As BuildingType = Game.Catalog.bsk(ifw.hzg)
 
-                If itg.hzr = GameEnums.BuildingCategory.Unique Then
+                If itg.hzr = GameData.BuildingCategory.Unique Then
                     tyoum = Game.qi.bcx(itg.hzp)
                 Else
                     tyoum = Game.qi.bcx(itg.hzp)
@@ -295,7 +295,7 @@ Public Class CityScreen
                 If itg.hzt Then
 
                     tyoum = tyoum
-                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(CType(itg.hzr, GameEnums.BuildingCategory), preBlock.hrn)
+                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(CType(itg.hzr, GameData.BuildingCategory), preBlock.hrn)
 
                     Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
 
@@ -309,16 +309,16 @@ Public Class CityScreen
 
                 Select Case itg.hzr
 
-                    Case GameEnums.BuildingCategory.Shop, GameEnums.BuildingCategory.Tavern
+                    Case GameData.BuildingCategory.Shop, GameData.BuildingCategory.Tavern
                         sellCentertext = "客" & preBlock.hrt & "人"
-                    Case GameEnums.BuildingCategory.Inn
+                    Case GameData.BuildingCategory.Inn
                         sellCentertext = "宿泊客" & preBlock.hrt & "/" & Game.CityMap.GetTourismValue(ifw.hzg, lv) & "人"
                 End Select
 
 
                 If ifw.hzi > 0 AndAlso lv > 0 Then
                     Dim blockInfomation As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
-                    If ifw.hzg = GameEnums.ShopMode.Inn OrElse ifw.hzg = GameEnums.ShopMode.Lodge Then
+                    If ifw.hzg = GameData.ShopMode.Inn OrElse ifw.hzg = GameData.ShopMode.Lodge Then
                         refpop = "居住者 " & Game.Population.Residents(preBlock.hri) & " / " & blockInfomation.hzi & "人"
                     Else
                         refpop = "労働者 " & Game.Population.Workers(preBlock.hri) & " / " & blockInfomation.hzi & "人"
@@ -334,7 +334,7 @@ Public Class CityScreen
                 Dim py As Integer = 240
                 If lv > 0 Then
                     Select Case ifw.hzg
-                        Case GameEnums.ShopMode.GeneralStore, GameEnums.ShopMode.Workshop, GameEnums.ShopMode.Wholesaler
+                        Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
                             For iCount As Integer = 1 To 1 + (lv - 1) \ 2
                                 Call Dice.FillPanel(Dialoggrafic, _
                                         New Point(240 + (iCount - 1) * slotWidth, 720 - py), _
@@ -346,7 +346,7 @@ Public Class CityScreen
                     Dim objPosX As Integer = 0
                     Dim objPosY As Integer = 0
                     Select Case ifw.hzg
-                        Case GameEnums.ShopMode.GeneralStore, GameEnums.ShopMode.Workshop, GameEnums.ShopMode.Wholesaler
+                        Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
 
                             salesText = "売上" & preBlock.hru
 
@@ -368,20 +368,20 @@ Public Class CityScreen
                                     Dim wareCenterText As String = tr.Name
                                     Dim itemCount As Integer = objPosSale.Value
 
-                                    If ifw.hzg = GameEnums.ShopMode.Wholesaler Then
-                                        wareCenterText = Game.TradeRoutes.CustomerLabel(tr.Name, CType(tr.CharaType, GameEnums.CustomerType)) _
+                                    If ifw.hzg = GameData.ShopMode.Wholesaler Then
+                                        wareCenterText = Game.TradeRoutes.CustomerLabel(tr.Name, CType(tr.CharaType, GameData.CustomerType)) _
                                                         & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
-                                        itemCount = Game.TradeRoutes.GetCustomerCount(CType(tr.CharaType, GameEnums.CustomerType))
+                                        itemCount = Game.TradeRoutes.GetCustomerCount(CType(tr.CharaType, GameData.CustomerType))
 
                                         total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
-                                    ElseIf ifw.hzg = GameEnums.ShopMode.Workshop Then
+                                    ElseIf ifw.hzg = GameData.ShopMode.Workshop Then
                                         itemCount = tr.CharaNumber
                                         wareCenterText = wareCenterText & "/原料費 " & Game.TradeRoutes.GetItemReqValue(tr.ID)
                                         total = total + Game.TradeRoutes.GetItemReqValue(tr.ID)
 
-                                    ElseIf ifw.hzg = GameEnums.ShopMode.GeneralStore Then
+                                    ElseIf ifw.hzg = GameData.ShopMode.GeneralStore Then
                                         wareCenterText = wareCenterText & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
                                         If tr.IsBulk = False Then
                                             total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True) * objPosSale.Sold
@@ -399,14 +399,14 @@ Public Class CityScreen
                                 End If
                             Next
 
-                            If ifw.hzg = GameEnums.ShopMode.Workshop Then
+                            If ifw.hzg = GameData.ShopMode.Workshop Then
                                 salesText = salesText & "/原料費" & total
                             Else
                                 salesText = salesText & "/仕入値" & total
                             End If
 
                     End Select
-                    If itg.hzr = GameEnums.BuildingCategory.Tavern OrElse itg.hzr = GameEnums.BuildingCategory.Inn Then
+                    If itg.hzr = GameData.BuildingCategory.Tavern OrElse itg.hzr = GameData.BuildingCategory.Inn Then
                         salesText = "売上" & preBlock.hru
                     End If
                 End If
@@ -463,7 +463,7 @@ Public Class CityScreen
     End Sub
 
     Public Sub CenterView()
-        Disp_Mode = GameEnums.ScreenMode.Town
+        Disp_Mode = GameData.ScreenMode.Town
 
         Call Disp_BgmSectionCreate()
         '中央に移動
@@ -475,7 +475,7 @@ Public Class CityScreen
     '視界内のdispを作り直す
     Private Sub Disp_Bgm_Draw()
         Using bgrefe As Graphics = Graphics.FromImage(Disp.Image)
-            If Disp_Mode = GameEnums.ScreenMode.Town Then
+            If Disp_Mode = GameData.ScreenMode.Town Then
                 bgrefe.DrawImage(DISP_BGM_BITMAP, 0, 0, New Rectangle(iDisplayPosX, iDisplayPosY, 1280, 720), GraphicsUnit.Pixel)
 
                 Call Disp_BlockCreate()
@@ -603,7 +603,7 @@ Public Class CityScreen
             menuADV(i) = New PictureBox
             fArrememu(i) = Dice.CreateBitmap(New Size(40, 40))
             Using gz As Graphics = Graphics.FromImage(fArrememu(i))
-                gz.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(i, GameEnums.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+                gz.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(i, GameData.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
             End Using
             Dim pgLink2 As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath
             pgLink2.AddEllipse(New Rectangle(0, 0, 40, 40))
@@ -744,7 +744,7 @@ Public Class CityScreen
     End Sub
 
     Public Sub Tick()
-        If Disp_Mode = GameEnums.ScreenMode.Scene Then
+        If Disp_Mode = GameData.ScreenMode.Scene Then
             Call fScene.Tick()
         End If
     End Sub
@@ -759,7 +759,7 @@ Public Class CityScreen
 
         Select Case Disp_Mode
 
-            Case GameEnums.ScreenMode.Town
+            Case GameData.ScreenMode.Town
                 If Disp_object_enabled = True Then
                     Select Case e.KeyCode
                         Case Keys.B
@@ -806,44 +806,44 @@ Public Class CityScreen
                             '移動した数値を返す
                             Call FarmTownDispPosMove(controlbgmSectionNum, controlbgmBlockNum)
                         Case Keys.Q
-                            Call fr(GameEnums.MenuCommand.Area)
+                            Call fr(GameData.MenuCommand.Area)
 
                         Case Keys.W
-                            Call fr(GameEnums.MenuCommand.District)
+                            Call fr(GameData.MenuCommand.District)
                         Case Keys.E
 
-                            Call fr(GameEnums.MenuCommand.Workshop)
+                            Call fr(GameData.MenuCommand.Workshop)
                         Case Keys.R
-                            Call fr(GameEnums.MenuCommand.Factory)
+                            Call fr(GameData.MenuCommand.Factory)
                         Case Keys.T
-                            Call fr(GameEnums.MenuCommand.Horse)
+                            Call fr(GameData.MenuCommand.Horse)
                         Case Keys.A
-                            Call fr(GameEnums.MenuCommand.Negotiate)
+                            Call fr(GameData.MenuCommand.Negotiate)
 
 
                         Case Keys.S
-                            Call fr(GameEnums.MenuCommand.Regulation)
+                            Call fr(GameData.MenuCommand.Regulation)
 
                         Case Keys.D
-                            Call fr(GameEnums.MenuCommand.Exchange)
+                            Call fr(GameData.MenuCommand.Exchange)
                         Case Keys.F
-                            Call fr(GameEnums.MenuCommand.Information)
+                            Call fr(GameData.MenuCommand.Information)
 
                         Case Keys.G
-                            Call fr(GameEnums.MenuCommand.EndTurn)
+                            Call fr(GameData.MenuCommand.EndTurn)
                         Case Keys.Z
-                            Call fr(GameEnums.MenuCommand.Save)
+                            Call fr(GameData.MenuCommand.Save)
                         Case Keys.X
-                            Call fr(GameEnums.MenuCommand.Load)
+                            Call fr(GameData.MenuCommand.Load)
                         Case Keys.C
-                            Call fr(GameEnums.MenuCommand.Setting)
+                            Call fr(GameData.MenuCommand.Setting)
                     End Select
                 End If
 
-            Case GameEnums.ScreenMode.Area
+            Case GameData.ScreenMode.Area
                 Call fArea.OnKeyDown(e)
 
-            Case GameEnums.ScreenMode.Scene
+            Case GameData.ScreenMode.Scene
                 Call fScene.OnKeyDown(e)
 
         End Select
@@ -876,7 +876,7 @@ Public Class CityScreen
     ''' <summary>街全体のマウスイベント　移動</summary>
     Private Sub Disp_MouseMove(ByVal sender As Object, _
         ByVal e As MouseEventArgs) Handles Disp.MouseMove
-        If bMove AndAlso Disp_Mode = GameEnums.ScreenMode.Town Then
+        If bMove AndAlso Disp_Mode = GameData.ScreenMode.Town Then
 
             Dim posX As Integer = fMouseDownDispBgmCursol.X - e.X + iDisplayPosX
             Dim posY As Integer = fMouseDownDispBgmCursol.Y - e.Y + iDisplayPosY
@@ -905,7 +905,7 @@ Public Class CityScreen
                 Game.Ledger.ViewY = Me.iDisplayPosY
 
             End If
-        ElseIf Disp_Mode = GameEnums.ScreenMode.Town AndAlso Disp_object_enabled Then
+        ElseIf Disp_Mode = GameData.ScreenMode.Town AndAlso Disp_object_enabled Then
             '移動していない場合は選択中の施設を計算する
             Dim iSelectedSectionNum As Integer = 0
 
@@ -973,7 +973,7 @@ Public Class CityScreen
         End If
     End Sub
 
-    Private Sub fr(ByVal IDItem As GameEnums.MenuCommand)
+    Private Sub fr(ByVal IDItem As GameData.MenuCommand)
         Application.DoEvents()
         Disp_object_enabled = False
 
@@ -981,11 +981,11 @@ Public Class CityScreen
 
         Select Case IDItem
 
-            Case GameEnums.MenuCommand.District
+            Case GameData.MenuCommand.District
                 Call fDistrict.Open()
-            Case GameEnums.MenuCommand.Area
+            Case GameData.MenuCommand.Area
                 Call FarmTownDispPosMove(0, 0)
-            Case GameEnums.MenuCommand.EndTurn
+            Case GameData.MenuCommand.EndTurn
 
                 Dim AlertMessage As String = ""
                 If Game.Settings("alertmoney") = "0" Then
@@ -1035,32 +1035,32 @@ Public Class CityScreen
                 End If
 
                 '------------------------------
-            Case GameEnums.MenuCommand.Exchange
+            Case GameData.MenuCommand.Exchange
                 If Game.Ledger.CanHireWorker() Then
                     Call fExchange.Open()
                 Else
                     Call dlg("", False, 0)
                     checkFlag = True
                 End If
-            Case GameEnums.MenuCommand.Factory
+            Case GameData.MenuCommand.Factory
                 Call fOrderFactory.Open()
-            Case GameEnums.MenuCommand.Horse
+            Case GameData.MenuCommand.Horse
                 Call fHorse.RebuildSlots()
-            Case GameEnums.MenuCommand.Information
+            Case GameData.MenuCommand.Information
                 Call fInfomation.Open()
-            Case GameEnums.MenuCommand.Load
+            Case GameData.MenuCommand.Load
                 SceneEscape = True
                 Call fSaveLoad.Open("load")
-            Case GameEnums.MenuCommand.Negotiate
+            Case GameData.MenuCommand.Negotiate
                 Call fNegotiate.Open()
-            Case GameEnums.MenuCommand.Regulation
+            Case GameData.MenuCommand.Regulation
                 Call fRegulation.LoadState()
-            Case GameEnums.MenuCommand.Save
+            Case GameData.MenuCommand.Save
                 SceneEscape = True
                 Call fSaveLoad.Open("save")
-            Case GameEnums.MenuCommand.Setting
+            Case GameData.MenuCommand.Setting
                 Call fSetting.Open()
-            Case GameEnums.MenuCommand.Workshop
+            Case GameData.MenuCommand.Workshop
                 Call fOrderWorkshop.Open()
         End Select
 
@@ -1078,7 +1078,7 @@ Public Class CityScreen
 
         Dim iVal As Integer = CInt(CType(sender, PictureBox).Tag)
 
-        Call fr(CType(iVal, GameEnums.MenuCommand))
+        Call fr(CType(iVal, GameData.MenuCommand))
     End Sub
 
 
@@ -1088,7 +1088,7 @@ Public Class CityScreen
         Dim iVal As Integer = CInt(CType(sender, PictureBox).Tag)
 
         Using _g As Graphics = Graphics.FromImage(menuADV(iVal).Image)
-            _g.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(iVal, GameEnums.MenuCommand)) & "2"), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+            _g.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(iVal, GameData.MenuCommand)) & "2"), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
         End Using
 
         Me.menuADV(iVal).Refresh()
@@ -1101,7 +1101,7 @@ Public Class CityScreen
 
         Dim iVal As Integer = CInt(CType(sender, PictureBox).Tag)
         Using _g As Graphics = Graphics.FromImage(menuADV(iVal).Image)
-            _g.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(iVal, GameEnums.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+            _g.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(iVal, GameData.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
         End Using
         Me.menuADV(iVal).Refresh()
     End Sub
@@ -1137,7 +1137,7 @@ Public Class CityScreen
 
         Dim ii As Integer = CInt(CType(sender, PictureBox).Tag)
 
-        Dim cp As GameEnums.BlockAction = CType(areaLockNo(ii), GameEnums.BlockAction)     '選択したボタンの内容/ブロックの種類に対応している
+        Dim cp As GameData.BlockAction = CType(areaLockNo(ii), GameData.BlockAction)     '選択したボタンの内容/ブロックの種類に対応している
 
         Disp_object_enabled = False
 
@@ -1150,13 +1150,13 @@ Public Class CityScreen
         If stateCenterText = "" Then
             Select Case cp
 
-                Case GameEnums.BlockAction.Build
+                Case GameData.BlockAction.Build
                     Call fConstruct.Open(iSelectedSectionNumber, iSelectedBlockNum)
 
-                Case GameEnums.BlockAction.Shop
+                Case GameData.BlockAction.Shop
                     Call fShop.LoadDay(iSelectedSectionNumber, iSelectedBlockNum)
 
-                Case GameEnums.BlockAction.Demolish
+                Case GameData.BlockAction.Demolish
 
                     Dim fbgInt As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
                     Dim comand As String
@@ -1171,7 +1171,7 @@ Public Class CityScreen
                         cancelFalg = True
                     End If
 
-                Case GameEnums.BlockAction.Develop
+                Case GameData.BlockAction.Develop
                     '造成中　ブロック作成
                     Dim comand As String = Game.CityMap.BuildUpgradeMessage(iSelectedSectionNumber, iSelectedBlockNum)
 
@@ -1185,7 +1185,7 @@ Public Class CityScreen
                         cancelFalg = True
                     End If
 
-                Case GameEnums.BlockAction.Repair
+                Case GameData.BlockAction.Repair
                     Dim fbgInt As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
                     Dim _big As Integer = 0
                     Dim _small As Integer = 0
@@ -1220,7 +1220,7 @@ Public Class CityScreen
     Private Sub FarmTownDispPosMove _
         (Optional ByVal Section_Id As Integer = 0, Optional ByVal BlockNumber As Integer = 0)
 
-        Disp_Mode = GameEnums.ScreenMode.Area
+        Disp_Mode = GameData.ScreenMode.Area
         Game.Sound.Play("エリア")
 
 
@@ -1242,7 +1242,7 @@ Public Class CityScreen
     End Sub
 
     Private Sub DispStart() Handles fArea.Closed
-        Disp_Mode = GameEnums.ScreenMode.Town
+        Disp_Mode = GameData.ScreenMode.Town
 
 
         Game.Sound.Play("街")
@@ -1445,7 +1445,7 @@ Public Class CityScreen
     End Sub
 
     Private Sub Start_MenuCreated(ByVal pnum As Integer)
-        Disp_Mode = GameEnums.ScreenMode.Scene
+        Disp_Mode = GameData.ScreenMode.Scene
         fScene.Open(pnum)
     End Sub
 
@@ -1467,7 +1467,7 @@ Public Class CityScreen
 
     'scene移動
     Private Sub Result_GameOver() Handles fResult.GameOver
-        Disp_Mode = GameEnums.ScreenMode.Scene
+        Disp_Mode = GameData.ScreenMode.Scene
         Call fScene.Open(2)
     End Sub
 
@@ -1479,7 +1479,7 @@ Public Class CityScreen
         Dim _mode As Integer = ncScenePrev
         Select Case _mode
             Case 1
-                Disp_Mode = GameEnums.ScreenMode.Town
+                Disp_Mode = GameData.ScreenMode.Town
                 ReturnToCity()
             Case 2
                 'Disp終了

@@ -20,7 +20,7 @@ Public Class ConstructPanel
         Notifier.AddLine(textList, Game.CityMap.GetDistrictName(section) & "地区" & block & "番地", -10000, "", "", 200, 20, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildConstructionRows(section), GameData2.qe.aat(gqt))
+        grg(Game.CityMap.BuildConstructionRows(section), Game.qe.aat(gqt))
         Refresh()
     End Sub
 

@@ -16,10 +16,10 @@ Public Class DeliveryPanel
 
 		RedrawSummary()
 
-		Dim clTitle As ArrayList = GameData2.TradeRoutes.enw()
+		Dim clTitle As ArrayList = Game.TradeRoutes.enw()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, GameData2.qe.aat(gqt))
+			grg(clTitle, Game.qe.aat(gqt))
 		End If
 	End Sub
 
@@ -34,8 +34,8 @@ Public Class DeliveryPanel
 			.Enabled = False
 		End With
 
-		Popup.si(dwc, "納品依頼", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-		Popup.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Notifier.si(dwc, "納品依頼", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+		Notifier.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
 	End Sub
 
 	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
@@ -46,12 +46,12 @@ Public Class DeliveryPanel
 		If iov(index) Then
 			_requestId = CInt(iov.ahr(index, "ID"))
 
-			hyg.Enabled = GameData2.TradeRoutes.enx(_requestId)
+			hyg.Enabled = Game.TradeRoutes.enx(_requestId)
 		End If
 	End Sub
 
 	Private Sub OnDeliver() Handles Me.hyk
-		Dim str As String = GameData2.TradeRoutes.eny(_requestId)
+		Dim str As String = Game.TradeRoutes.eny(_requestId)
 
 		dxa(str, False, "はい", False)
 

@@ -1,5 +1,4 @@
-' Random numbers and small string helpers. TextRenderer is another name for this module (an alias in App.vbproj);
-' its drawing helpers sit in Dice_Drawing.vb.
+' Random numbers and small string helpers; the drawing helpers sit in Dice_Drawing.vb.
 Partial Public Module Dice
     Private rng As New Random()
 

@@ -1,4 +1,4 @@
-' The drawing helpers of Dice (= TextRenderer): text in a box, translucent panels, new bitmaps.
+' The drawing helpers of Dice: text in a box, translucent panels, new bitmaps.
 ' Text may hold parts written <color rrggbb>…</color>, which are drawn in that colour.
 Partial Public Module Dice
     Private ReadOnly ColorTag As New System.Text.RegularExpressions.Regex("<color ([0-9a-fA-F]{6})>(.*?)</color>")

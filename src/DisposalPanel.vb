@@ -17,7 +17,7 @@ Public Class DisposalPanel
 				End If
 			Next
 
-			TextRenderer.xa(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.tw, New RectangleF(CSng(iow), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+			Dice.xa(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.tw, New RectangleF(CSng(iow), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
 			If count > 0 Then
 				hyg.Enabled = True
@@ -38,12 +38,12 @@ Public Class DisposalPanel
 
 		End Using
 
-		Dim clTitle As ArrayList = GameData2.TradeRoutes.ema()
+		Dim clTitle As ArrayList = Game.TradeRoutes.ema()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, GameData2.qe.aat(gqt))
+			grg(clTitle, Game.qe.aat(gqt))
 		Else
-			Popup.si(dwc, "処分できる商品がありません", -10000, "", "", iow, iox, 300, 20, StringAlignment.Near, UiTheme.ua, "")
+			Notifier.si(dwc, "処分できる商品がありません", -10000, "", "", iow, iox, 300, 20, StringAlignment.Near, UiTheme.ua, "")
 		End If
 
 		RedrawSummary()
@@ -60,13 +60,13 @@ Public Class DisposalPanel
 			.Enabled = False
 		End With
 
-		Popup.si(dwc, "在庫調整", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-		Popup.si(dwc, "在庫を価格の半分の値段で処分します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
-		Popup.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Notifier.si(dwc, "在庫調整", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+		Notifier.si(dwc, "在庫を価格の半分の値段で処分します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Notifier.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
 	End Sub
 
 	Private Sub OnDispose() Handles Me.hyk
-		If Not GameData2.Ledger.CanHireWorker() Then
+		If Not Game.Ledger.CanHireWorker() Then
 			dxa("命令書が足りません", False, "はい", False)
 			Exit Sub
 		End If
@@ -81,7 +81,7 @@ Public Class DisposalPanel
 			count = CInt(iov.ahr(i, "処分数"))
 
 			If count > 0 Then
-				price = GameData2.TradeRoutes.elz(CInt(iov.ahr(i, "ID")), count)
+				price = Game.TradeRoutes.elz(CInt(iov.ahr(i, "ID")), count)
 
 				cash += price
 				num += count
@@ -92,8 +92,8 @@ Public Class DisposalPanel
 
 		dxa(str, False, "はい", False)
 
-		GameData2.Ledger.AddMoney(cash)
-		GameData2.Ledger.AddWorkers(1)
+		Game.Ledger.AddMoney(cash)
+		Game.Ledger.AddWorkers(1)
 
 		ResetScreen()
 

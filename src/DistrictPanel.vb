@@ -31,7 +31,7 @@ Public Class DistrictPanel
         Next
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildStatusRows(), GameData2.qe.aat(gqt))
+        grg(Game.CityMap.BuildStatusRows(), Game.qe.aat(gqt))
         Refresh()
     End Sub
 
@@ -76,7 +76,7 @@ Public Class DistrictPanel
             Notifier.AddLine(textList, city.GetDistrictName(sec) & "地区を整備する区画を選んでください", -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "")
             Using GetGraphics(True, 50)
             End Using
-            grg(city.BuildProjectRows(), GameData2.qe.aat(gqt))
+            grg(city.BuildProjectRows(), Game.qe.aat(gqt))
             Refresh()
         End If
     End Sub

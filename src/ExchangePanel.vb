@@ -15,16 +15,16 @@ Public Class ExchangePanel
             .Visible = True
             .Enabled = False
         End With
-        Popup.si(dwc, "王国ポイントで交換します。命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.si(dwc, "王国ポイントで交換します。命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
     End Sub
 
     Public Overrides Sub Open()
         hyg.Enabled = False
         grf()
-        Popup.si(dwc, "王国ポイント " & GameData2.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
+        Notifier.si(dwc, "王国ポイント " & Game.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        grg(GameData2.Ledger.GetAvailableOptions(), GameData2.qe.aat(gqt))
+        grg(Game.Ledger.GetAvailableOptions(), Game.qe.aat(gqt))
         Refresh()
     End Sub
 
@@ -45,13 +45,13 @@ Public Class ExchangePanel
 
     ' Buys option kind at level when the points reach its cost; message tells what happened.
     Public Function Purchase(ByVal kind As GameData.OptionKind, ByVal level As Integer, ByRef message As String) As Boolean
-        Dim cost As Integer = GameData2.Ledger.GetCost(kind, level)
-        If GameData2.Ledger.Knowledge < cost Then
+        Dim cost As Integer = Game.Ledger.GetCost(kind, level)
+        If Game.Ledger.Knowledge < cost Then
             message = "王国ポイントが足りません(必要ポイント" & cost & ")"
             Return False
         End If
-        GameData2.Ledger.TryPurchase(kind, level)
-        message = GameData2.Ledger.GetDescription(kind, level) & "を交換しました"
+        Game.Ledger.TryPurchase(kind, level)
+        message = Game.Ledger.GetDescription(kind, level) & "を交換しました"
         Return True
     End Function
 End Class

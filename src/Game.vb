@@ -1,5 +1,4 @@
 ' The global module: one instance of each part of the game, reached under every name the files use.
-' GameData2 is another name for this module (an alias in App.vbproj).
 Partial Public Module Game
     Public Ledger As New GameState
     Public ReadOnly Property qk As GameState = Ledger

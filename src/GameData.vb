@@ -1,4 +1,4 @@
-' The enums of the game. GameEnums is another name for this holder (an alias in App.vbproj).
+' The enums of the game.
 Public Class GameData
 
     Public Enum ItemKind

@@ -1,7 +1,7 @@
 Partial Public Class GameState
     Public Function CanAffordUpkeep() As Boolean
         Dim res As Boolean = False
-        If CurrentMonth = GameData2.World.TurnsPerSeason() Then
+        If CurrentMonth = Game.World.TurnsPerSeason() Then
             If Money >= BaseUpkeep() + TotalUpkeep() Then
                 res = True
             End If
@@ -14,31 +14,31 @@ Partial Public Class GameState
     End Function
     Public Sub PayUpkeep(ByRef eve As Collection)
         Dim tb As Integer = 0
-        If CurrentMonth = GameData2.World.TurnsPerSeason() Then
+        If CurrentMonth = Game.World.TurnsPerSeason() Then
             a_money.Minus(BaseUpkeep() + TotalUpkeep())
             tb = BaseUpkeep() + TotalUpkeep()
         Else
             a_money.Minus(TotalUpkeep())
             tb = TotalUpkeep()
         End If
-        GameData2.AddReport(eve, "pay", tb, "維持費として" + CStr(tb) + "エニスを支払いました", False, 0, "ffffff")
+        Game.AddReport(eve, "pay", tb, "維持費として" + CStr(tb) + "エニスを支払いました", False, 0, "ffffff")
 
         Dim maxadvertise As Integer = 0
         For Each p As CityEntry In a_cities
             If p.Acted = True Then
                 Dim value As Integer = 20
-                Dim targetcity As CityData = GameData2.World.GetCity(p.Id)
+                Dim targetcity As CityData = Game.World.GetCity(p.Id)
                 value = value - Dice.Roll(0, targetcity.Level)
-                Select Case CType(targetcity.Kind, GameEnums.CustomerType)
-                    Case GameEnums.CustomerType.Wealthy
+                Select Case CType(targetcity.Kind, GameData.CustomerType)
+                    Case GameData.CustomerType.Wealthy
                         If Dice.Roll(1, 100) >= 20 Then
                             value = value + 8
                         End If
-                    Case GameEnums.CustomerType.Poor
+                    Case GameData.CustomerType.Poor
                         If Dice.Roll(1, 100) >= 50 Then
                             value = value + 5
                         End If
-                    Case GameEnums.CustomerType.Middle
+                    Case GameData.CustomerType.Middle
                         If Dice.Roll(1, 100) >= 70 Then
                             value = value + 3
                         End If
@@ -58,19 +58,19 @@ Partial Public Class GameState
                 p.Grow(value)
 
                 maxadvertise = maxadvertise + 1
-                GameData2.AddReport(eve, "advertise" + CStr(maxadvertise), value, "都市" + GetCityName(p.Id) + "で知名度が" + CStr(value) + "上がりました", False, 0, "ffffff")
+                Game.AddReport(eve, "advertise" + CStr(maxadvertise), value, "都市" + GetCityName(p.Id) + "で知名度が" + CStr(value) + "上がりました", False, 0, "ffffff")
             End If
         Next
-        GameData2.AddReport(eve, "advertise", maxadvertise, CStr(maxadvertise) + "都市で宣伝しました", True, 0, "ffff00")
+        Game.AddReport(eve, "advertise", maxadvertise, CStr(maxadvertise) + "都市で宣伝しました", True, 0, "ffff00")
     End Sub
 
     Public Sub FeedPopulation(ByRef eve As Collection)
-        If Food >= GameData2.Populace.FoodNeed() Then
-            RemoveFood(GameData2.Populace.FoodNeed())
+        If Food >= Game.Populace.FoodNeed() Then
+            RemoveFood(Game.Populace.FoodNeed())
             Hunger = 0
         Else
             Food = 0
-            GameData2.AddReport(eve, "nofood", 1, "食料が足りないので住民の不満が高まっています", False, 0, "ff0000")
+            Game.AddReport(eve, "nofood", 1, "食料が足りないので住民の不満が高まっています", False, 0, "ff0000")
             AddHunger(1)
         End If
 
@@ -78,17 +78,17 @@ Partial Public Class GameState
     Public Sub AdvanceTurn(ByRef eve As Collection)
         a_turn.Plus(1)
         a_workers.SetValue(0)
-        If GameData2.Town.HasExtraWorker() Then
+        If Game.Town.HasExtraWorker() Then
             a_workers.Plus(1)
         End If
 
         '人口ボーナスの処理
-        Dim bonuses As Collection = GameData2.World.GetPopulationBonuses()
+        Dim bonuses As Collection = Game.World.GetPopulationBonuses()
         Dim bonuscount As Integer = 0
         If Cursor < bonuses.Count Then
             For i = Cursor + 1 To bonuses.Count
                 Dim p As PopulationBonus = CType(bonuses(i), PopulationBonus)
-                If p.Threshold <= GameData2.Populace.Total() Then
+                If p.Threshold <= Game.Populace.Total() Then
                     Dim tbstr As String = "人口が" + CStr(p.Threshold) + "人を超えたので、"
                     With p
                         Select Case CType(.Kind, GameData.BonusKind)
@@ -110,31 +110,31 @@ Partial Public Class GameState
                         End Select
                     End With
                     a_cursor.Plus(1)
-                    GameData2.AddReport(eve, "popbonus" + CStr(bonuscount + 1), 0, tbstr, False, 0, "ffffff")
+                    Game.AddReport(eve, "popbonus" + CStr(bonuscount + 1), 0, tbstr, False, 0, "ffffff")
                     bonuscount = bonuscount + 1
                 End If
             Next
         End If
-        GameData2.AddReport(eve, "popbonus", bonuscount, "人口増加ボーナスがあります", True, 0, "00ffff")
+        Game.AddReport(eve, "popbonus", bonuscount, "人口増加ボーナスがあります", True, 0, "00ffff")
 
 
         'ターンベストの更新チェック
         Dim currentturn(30) As Integer
         Dim turnstat As StatEntry = GetStat(GameData.StatKind.Turn, 0)
-        For p1 = 0 To GameData2.ItemNames.MaxStat()
+        For p1 = 0 To Game.ItemNames.MaxStat()
             currentturn(p1) = turnstat(p1)
         Next
         Dim turnupdated As Integer = 0
         Dim turnbest As StatEntry = GetStat(GameData.StatKind.TurnBest, 0)
-        For p1 = 0 To GameData2.ItemNames.MaxStat()
+        For p1 = 0 To Game.ItemNames.MaxStat()
             If currentturn(p1) > turnbest(p1) Then
                 turnbest(p1) = currentturn(p1)
                 turnupdated = turnupdated + 1
-                GameData2.AddReport(eve, "turnbest" + CStr(turnupdated), turnupdated, GameData2.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(turnbest(p1)), False, 0, "ffffff")
+                Game.AddReport(eve, "turnbest" + CStr(turnupdated), turnupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(turnbest(p1)), False, 0, "ffffff")
             End If
         Next
 
-        GameData2.AddReport(eve, "turnbest", turnupdated, "ターンベストを更新しています", True, 0, "00ffff")
+        Game.AddReport(eve, "turnbest", turnupdated, "ターンベストを更新しています", True, 0, "00ffff")
 
         ShiftTurnStats()
 
@@ -146,12 +146,12 @@ Partial Public Class GameState
                     Dice.Reseed(2, 1, 100, cityseed)
                     Dim low As Integer = 0
                     Dim high As Integer = 3
-                    Dim data As CityData = GameData2.World.GetCity(w.Id)
-                    Dim kind As GameEnums.CustomerType = CType(data.Kind, GameEnums.CustomerType)
-                    If kind = GameEnums.CustomerType.Middle Then
+                    Dim data As CityData = Game.World.GetCity(w.Id)
+                    Dim kind As GameData.CustomerType = CType(data.Kind, GameData.CustomerType)
+                    If kind = GameData.CustomerType.Middle Then
                         low = low + 0
                         high = high + 1
-                    ElseIf kind = GameEnums.CustomerType.Wealthy Then
+                    ElseIf kind = GameData.CustomerType.Wealthy Then
                         low = low + 1
                         high = high + 2
                     End If
@@ -187,19 +187,19 @@ Partial Public Class GameState
 
             Dim currentseason(30) As Integer
             Dim seasonstat As StatEntry = GetStat(GameData.StatKind.Season, 0)
-            For p1 = 0 To GameData2.ItemNames.MaxStat()
+            For p1 = 0 To Game.ItemNames.MaxStat()
                 currentseason(p1) = seasonstat(p1)
             Next
             Dim seasonupdated As Integer = 0
             Dim seasonbest As StatEntry = GetStat(GameData.StatKind.SeasonBest, 0)
-            For p1 = 0 To GameData2.ItemNames.MaxStat()
+            For p1 = 0 To Game.ItemNames.MaxStat()
                 If seasonbest(p1) < currentseason(p1) Then
                     seasonbest(p1) = currentseason(p1)
                     seasonupdated = seasonupdated + 1
-                    GameData2.AddReport(eve, "seasonbest" + CStr(seasonupdated), seasonupdated, GameData2.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(currentseason(p1)), False, 0, "ffffff")
+                    Game.AddReport(eve, "seasonbest" + CStr(seasonupdated), seasonupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(currentseason(p1)), False, 0, "ffffff")
                 End If
             Next
-            GameData2.AddReport(eve, "seasonbest", seasonupdated, "季節ベストを更新しています", True, 0, "00ffff")
+            Game.AddReport(eve, "seasonbest", seasonupdated, "季節ベストを更新しています", True, 0, "00ffff")
 
             ShiftSeasonStats()
         End If
@@ -211,25 +211,25 @@ Partial Public Class GameState
             End Select
         Next
 
-        If Turn Mod (GameData2.World.TurnsPerSeason() * 4) = 0 Then
+        If Turn Mod (Game.World.TurnsPerSeason() * 4) = 0 Then
             ShiftYearStats()
         End If
 
         '食料の保管上限チェック
-        Dim maxstockfood As Integer = GameData2.Town.MaxFoodStock()
+        Dim maxstockfood As Integer = Game.Town.MaxFoodStock()
         If Food > maxstockfood Then
             Dim diff As Integer = Food - maxstockfood
             Food = maxstockfood
             AddMoney(diff * 2)
-            GameData2.AddReport(eve, "surplusfood", diff, "保管数を超えた食料" & diff & "を売却しました(金+" & diff * 2 & ")", False, 0, "ffffff")
+            Game.AddReport(eve, "surplusfood", diff, "保管数を超えた食料" & diff & "を売却しました(金+" & diff * 2 & ")", False, 0, "ffffff")
         End If
         '資源の保管上限チェック
-        Dim maxstockres As Integer = GameData2.Town.MaxMaterialStock()
+        Dim maxstockres As Integer = Game.Town.MaxMaterialStock()
         If Materials > maxstockres Then
             Dim diff As Integer = Materials - maxstockres
             Materials = maxstockres
             AddMoney(diff * 5)
-            GameData2.AddReport(eve, "surplusmaterial", diff, "保管数を超えた資源" & diff & "を売却しました(金+" & diff * 5 & ")", False, 0, "ffffff")
+            Game.AddReport(eve, "surplusmaterial", diff, "保管数を超えた資源" & diff & "を売却しました(金+" & diff * 5 & ")", False, 0, "ffffff")
         End If
 
         For Each w As CityEntry In a_cities
@@ -246,31 +246,31 @@ Partial Public Class GameState
     End Sub
 
     Public Function TotalUpkeep() As Integer
-        Dim value As Integer = GameData2.Staff.Upkeep() + GameData2.Land.Upkeep() + ProjectUpkeepTotal() + GameData2.Populace.Upkeep() + GameData2.Facilities.TotalProduction() + GameData2.TradeRoutes.Upkeep()
+        Dim value As Integer = Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.Facilities.TotalProduction() + Game.TradeRoutes.Upkeep()
         Return value
     End Function
 
     Public Function BaseUpkeep() As Integer
-        Dim value As Integer = GameData2.Town.GetSeasonCost() + GameData2.Land.SeasonUpkeep()
+        Dim value As Integer = Game.Town.GetSeasonCost() + Game.Land.SeasonUpkeep()
         Return value
     End Function
 
     Public Sub SpawnEncounters(ByRef eve As Collection, ByRef popups As Collection)
-        Dim cities As Collection = GameData2.World.GetCities()
-        Dim bonus As Integer = GameData2.Town.GetMaxLevel(GameData.BuildingKind.Barracks)
+        Dim cities As Collection = Game.World.GetCities()
+        Dim bonus As Integer = Game.Town.GetMaxLevel(GameData.BuildingKind.Barracks)
         For Each c As CityData In cities
             With c
                 Dim encountercount As Integer = .Size \ 100
                 Dim rate As Integer = 4
                 rate = CInt(rate + Math.Ceiling(Math.Sqrt(CDbl(GetCitySize(.Id))) * 4))
-                rate = rate + GameData2.Town.EncounterBonus
-                Dim kind As GameEnums.CustomerType = CType(c.Kind, GameEnums.CustomerType)
+                rate = rate + Game.Town.EncounterBonus
+                Dim kind As GameData.CustomerType = CType(c.Kind, GameData.CustomerType)
                 Select Case kind
-                    Case GameEnums.CustomerType.Wealthy
+                    Case GameData.CustomerType.Wealthy
                         rate = rate - 10
-                    Case GameEnums.CustomerType.Middle
+                    Case GameData.CustomerType.Middle
                         rate = rate - 5
-                    Case GameEnums.CustomerType.Poor
+                    Case GameData.CustomerType.Poor
                 End Select
                 If Hunger > 0 Then
                     rate = rate \ 2
@@ -414,13 +414,13 @@ Partial Public Class GameState
         Dim str As String = ""
         Select Case kind
             Case GameData.OptionKind.License
-                str = GameData2.ItemNames.OptionName(kind) + "の許可"
+                str = Game.ItemNames.OptionName(kind) + "の許可"
             Case GameData.OptionKind.UnitSlot
-                str = GameData2.ItemNames.OptionName(kind) + "を1枠増加"
+                str = Game.ItemNames.OptionName(kind) + "を1枠増加"
             Case GameData.OptionKind.Operation1, GameData.OptionKind.Operation2, GameData.OptionKind.Operation3, GameData.OptionKind.Operation4
-                str = GameData2.ItemNames.OptionName(kind) + "の運用許可"
+                str = Game.ItemNames.OptionName(kind) + "の運用許可"
             Case GameData.OptionKind.DecreeCard
-                str = GameData2.ItemNames.OptionName(kind) + "を1枚増加"
+                str = Game.ItemNames.OptionName(kind) + "を1枚増加"
             Case GameData.OptionKind.Advisor
                 If level = 0 Then
                     str = "馬車馬博士の派遣"
@@ -430,9 +430,9 @@ Partial Public Class GameState
                     str = "馬車馬仙人の派遣"
                 End If
             Case GameData.OptionKind.OrdinanceSlot
-                str = GameData2.ItemNames.OptionName(kind) + "を1枠増加"
+                str = Game.ItemNames.OptionName(kind) + "を1枠増加"
             Case GameData.OptionKind.FoodAid, GameData.OptionKind.MoneyAid, GameData.OptionKind.MaterialAid
-                str = GameData2.ItemNames.OptionName(kind) + CStr(GetAidCost(kind, level)) + "の援助"
+                str = Game.ItemNames.OptionName(kind) + CStr(GetAidCost(kind, level)) + "の援助"
         End Select
         Return str
     End Function
@@ -567,45 +567,45 @@ Partial Public Class GameState
             Case GameData.ItemKind.None
                 value = 0
             Case GameData.ItemKind.Healthcare
-                value = GameData2.Populace.Total() * 4
+                value = Game.Populace.Total() * 4
             Case GameData.ItemKind.Patrol
-                value = GameData2.Town.CountBuildingsOfKind(GameData.BuildingKind.Housing, True) * 10
+                value = Game.Town.CountBuildingsOfKind(GameData.BuildingKind.Housing, True) * 10
             Case GameData.ItemKind.TourismBoard
-                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Tourism) * 10
+                value = Game.Town.CountByCategory(GameData.BuildingCategory.Tourism) * 10
             Case GameData.ItemKind.TradeTax
                 value = 100
             Case GameData.ItemKind.Guards
-                value = GameData2.Town.CountActiveCards() * 15
+                value = Game.Town.CountActiveCards() * 15
             Case GameData.ItemKind.CraftGuild
-                value = GameData2.Town.CountOccupiedFacilities() * 5
+                value = Game.Town.CountOccupiedFacilities() * 5
             Case GameData.ItemKind.NobleSupport
-                value = GameData2.Town.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
+                value = Game.Town.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
             Case GameData.ItemKind.Reclamation
-                value = GameData2.Land.ImprovementCount() * 2
+                value = Game.Land.ImprovementCount() * 2
             Case GameData.ItemKind.CasinoBan
-                value = GameData2.Populace.Total() * 2
+                value = Game.Populace.Total() * 2
             Case GameData.ItemKind.CommerceSupport
-                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Commercial) * 10
+                value = Game.Town.CountByCategory(GameData.BuildingCategory.Commercial) * 10
             Case GameData.ItemKind.IndustrySupport
-                value = GameData2.Town.CountByCategory(GameData.BuildingCategory.Industrial) * 10
+                value = Game.Town.CountByCategory(GameData.BuildingCategory.Industrial) * 10
             Case GameData.ItemKind.FarmSupport
-                value = GameData2.Land.ImprovementCount() * 2
+                value = Game.Land.ImprovementCount() * 2
             Case GameData.ItemKind.Foraging
-                value = GameData2.Land.DiscoveryCostLow()
+                value = Game.Land.DiscoveryCostLow()
             Case GameData.ItemKind.Drill
-                value = GameData2.Populace.Total() * 1
+                value = Game.Populace.Total() * 1
             Case GameData.ItemKind.MonsterHunt
-                value = GameData2.Land.DiscoveryCostHigh()
+                value = Game.Land.DiscoveryCostHigh()
             Case GameData.ItemKind.Festival
-                value = GameData2.Town.CountActiveCards() * 25
+                value = Game.Town.CountActiveCards() * 25
             Case GameData.ItemKind.Carrier
-                value = GameData2.Town.CountRenovatedFacilities() * 30
+                value = Game.Town.CountRenovatedFacilities() * 30
             Case GameData.ItemKind.PestControl
-                value = (GameData2.Land.CountFields(GameData.LandKind.Farm) + GameData2.Land.CountFields(GameData.LandKind.Ranch) + GameData2.Land.CountFields(GameData.LandKind.Orchard)) * 4
+                value = (Game.Land.CountFields(GameData.LandKind.Farm) + Game.Land.CountFields(GameData.LandKind.Ranch) + Game.Land.CountFields(GameData.LandKind.Orchard)) * 4
             Case GameData.ItemKind.MineSafety
-                value = GameData2.Land.CountFields(GameData.LandKind.Mine) * 4
+                value = Game.Land.CountFields(GameData.LandKind.Mine) * 4
             Case GameData.ItemKind.Walls
-                value = GameData2.Town.CountActiveCards() * 20
+                value = Game.Town.CountActiveCards() * 20
         End Select
         Return value
     End Function
@@ -662,13 +662,13 @@ Partial Public Class GameState
         Dim bl As Boolean = True
         Select Case kari
             Case GameData.ItemKind.NobleSupport
-                If GameData2.Town.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then bl = False
+                If Game.Town.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then bl = False
             Case GameData.ItemKind.CasinoBan
-                If GameData2.Town.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then bl = False
+                If Game.Town.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then bl = False
             Case GameData.ItemKind.Festival
-                If GameData2.Town.CountActiveCards() = 1 Then bl = False
+                If Game.Town.CountActiveCards() = 1 Then bl = False
             Case GameData.ItemKind.Healthcare
-                If GameData2.Town.GetMaxLevel(GameData.BuildingKind.Hospital) < 1 Then bl = False
+                If Game.Town.GetMaxLevel(GameData.BuildingKind.Hospital) < 1 Then bl = False
             Case GameData.ItemKind.Carrier
             Case GameData.ItemKind.PestControl
             Case GameData.ItemKind.MineSafety
@@ -723,7 +723,7 @@ Partial Public Class GameState
 
     Public Function GetProjectOptions(ByVal used() As Integer) As ArrayList
         Dim al As New ArrayList
-        For i = 1 To GameData2.ItemNames.MaxProject()
+        For i = 1 To Game.ItemNames.MaxProject()
             If IsProjectAvailable(CType(i, GameData.ItemKind)) Then
                 Dim notused As Boolean = True
                 For j = 0 To used.Count() - 1
@@ -735,7 +735,7 @@ Partial Public Class GameState
                 If notused Then
                     Dim item As New ListItem(10, False)
                     item.Text = CStr(0)
-                    item.Text = GameData2.ItemNames.ProjectName(CType(i, GameData.ItemKind))
+                    item.Text = Game.ItemNames.ProjectName(CType(i, GameData.ItemKind))
                     item.Text = GetProjectText(CType(i, GameData.ItemKind))
                     item.Text = CStr(GetProjectCost(CType(i, GameData.ItemKind)))
                     item.Text = CStr(i)
@@ -812,15 +812,15 @@ Partial Public Class GameState
 
     Public Function GetUpgradeCost(ByVal index As Integer) As Integer
         Dim value As Integer = 0
-        Dim city As CityData = GameData2.World.GetCity(index)
-        Dim kind As GameEnums.CustomerType = CType(city.Kind, GameEnums.CustomerType)
+        Dim city As CityData = Game.World.GetCity(index)
+        Dim kind As GameData.CustomerType = CType(city.Kind, GameData.CustomerType)
         Dim ryoui As Double = 1 + (city.Rank - 1) / 10
         Select Case kind
-            Case GameEnums.CustomerType.Wealthy
+            Case GameData.CustomerType.Wealthy
                 ryoui += 0.6
-            Case GameEnums.CustomerType.Middle
+            Case GameData.CustomerType.Middle
                 ryoui += 0.3
-            Case GameEnums.CustomerType.Poor
+            Case GameData.CustomerType.Poor
         End Select
         Dim sitei As Integer = CInt(city.Size * 16 * ryoui)
         Dim n As Integer = 500
@@ -847,7 +847,7 @@ Partial Public Class GameState
         For Each c As CityEntry In a_cities
             If Not c.Acted Then
                 Dim item As New ListItem(20, False)
-                Dim data As CityData = GameData2.World.GetCity(c.Id)
+                Dim data As CityData = Game.World.GetCity(c.Id)
                 item.Text = CStr(0)
                 item.Text = data.Name
                 item.Text = CStr(data.Size)
@@ -858,15 +858,15 @@ Partial Public Class GameState
                 If data.Rank = 1 Then
                     item.Text = "なし"
                 Else
-                    item.Text = GameData2.ItemNames.RankName(CType(data.Rank, GameData.CityRank))
+                    item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank))
                 End If
-                item.Text = GameData2.ItemNames.TypeName(CType(data.Kind, GameEnums.CustomerType))
+                item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
                 item.Text = CStr(data.NobleRate) + "%"
                 item.Text = CStr(data.MerchantRate) + "%"
                 item.Text = CStr(data.ArtisanRate) + "%"
                 item.Text = CStr(data.FarmerRate) + "%"
-                item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-                item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+                item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+                item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
                 item.Text = CStr(GetCityIncome(data.Id))
                 item.Text = CStr(GetCityCapacity(data.Id))
                 item.Text = CStr(GetCityDefense(data.Id))
@@ -880,7 +880,7 @@ Partial Public Class GameState
 
     Public Function GetCityName(ByVal index As Integer) As String
         Dim value As String = ""
-        Dim cities As Collection = GameData2.World.GetCities()
+        Dim cities As Collection = Game.World.GetCities()
         For Each c As CityData In cities
             If c.Id = index Then
                 value = c.Name
@@ -897,7 +897,7 @@ Partial Public Class GameState
 
     Public Function GetCityRows(Optional ByVal selectedId As Integer = 0, Optional ByVal maxLevel As Integer = 0, Optional ByVal maxRank As Integer = 0) As ArrayList
         Dim al As New ArrayList
-        Dim cities As Collection = GameData2.World.GetCities()
+        Dim cities As Collection = Game.World.GetCities()
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
             If data.Id = selectedId Then
@@ -919,15 +919,15 @@ Partial Public Class GameState
             If data.Rank = 1 Then
                 item.Text = "なし"
             Else
-                item.Text = GameData2.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
+                item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
             End If
-            item.Text = GameData2.ItemNames.TypeName(CType(data.Kind, GameEnums.CustomerType))
+            item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
             item.Text = CStr(data.NobleRate) + "%"
             item.Text = CStr(data.MerchantRate) + "%"
             item.Text = CStr(data.ArtisanRate) + "%"
             item.Text = CStr(data.FarmerRate) + "%"
-            item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-            item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
             item.Text = CStr(GetCityIncome(data.Id))
             item.Text = CStr(GetCityCapacity(data.Id))
             item.Text = CStr(GetCityDefense(data.Id))
@@ -940,7 +940,7 @@ Partial Public Class GameState
 
     Public Function GetAllCityInfo() As ArrayList
         Dim al As New ArrayList
-        Dim cities As Collection = GameData2.World.GetCities()
+        Dim cities As Collection = Game.World.GetCities()
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
             item.Text = data.Name
@@ -951,15 +951,15 @@ Partial Public Class GameState
             If data.Rank = 1 Then
                 item.Text = "なし"
             Else
-                item.Text = GameData2.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
+                item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
             End If
-            item.Text = GameData2.ItemNames.TypeName(CType(data.Kind, GameEnums.CustomerType))
+            item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
             item.Text = CStr(data.NobleRate) + "%"
             item.Text = CStr(data.MerchantRate) + "%"
             item.Text = CStr(data.ArtisanRate) + "%"
             item.Text = CStr(data.FarmerRate) + "%"
-            item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-            item.Text = CStr(GameData2.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
             item.Text = CStr(GetCityIncome(data.Id))
             item.Text = CStr(GetCityCapacity(data.Id))
             item.Text = CStr(GetCityDefense(data.Id))
@@ -1015,7 +1015,7 @@ Partial Public Class GameState
 
     Public Function RollResourceKind(ByVal index As Integer) As GameData.CitySide
         Dim res As GameData.CitySide
-        Dim data As CityData = GameData2.World.GetCity(index)
+        Dim data As CityData = Game.World.GetCity(index)
         Dim roll As Integer = Dice.Roll(1, 100)
         If data.NobleRate >= roll Then
             res = GameData.CitySide.Noble
@@ -1029,36 +1029,36 @@ Partial Public Class GameState
         Return res
     End Function
 
-    Public Function RollCityType(ByVal index As Integer) As GameEnums.CustomerType
-        Dim data As CityData = GameData2.World.GetCity(index)
-        Dim res As GameEnums.CustomerType
+    Public Function RollCityType(ByVal index As Integer) As GameData.CustomerType
+        Dim data As CityData = Game.World.GetCity(index)
+        Dim res As GameData.CustomerType
         Dim roll As Integer = Dice.Roll(1, 100)
-        Dim kind As GameEnums.CustomerType = CType(data.Kind, GameEnums.CustomerType)
-        res = GameEnums.CustomerType.Poor
+        Dim kind As GameData.CustomerType = CType(data.Kind, GameData.CustomerType)
+        res = GameData.CustomerType.Poor
         Select Case kind
-            Case GameEnums.CustomerType.Wealthy
+            Case GameData.CustomerType.Wealthy
                 If roll <= 50 Then
-                    res = GameEnums.CustomerType.Wealthy
+                    res = GameData.CustomerType.Wealthy
                 ElseIf roll <= 75 Then
-                    res = GameEnums.CustomerType.Middle
+                    res = GameData.CustomerType.Middle
                 Else
-                    res = GameEnums.CustomerType.Poor
+                    res = GameData.CustomerType.Poor
                 End If
-            Case GameEnums.CustomerType.Poor
+            Case GameData.CustomerType.Poor
                 If roll <= 70 Then
-                    res = GameEnums.CustomerType.Poor
+                    res = GameData.CustomerType.Poor
                 ElseIf roll <= 90 Then
-                    res = GameEnums.CustomerType.Middle
+                    res = GameData.CustomerType.Middle
                 Else
-                    res = GameEnums.CustomerType.Wealthy
+                    res = GameData.CustomerType.Wealthy
                 End If
-            Case GameEnums.CustomerType.Middle
+            Case GameData.CustomerType.Middle
                 If roll <= 70 Then
-                    res = GameEnums.CustomerType.Middle
+                    res = GameData.CustomerType.Middle
                 ElseIf roll >= 80 Then
-                    res = GameEnums.CustomerType.Wealthy
+                    res = GameData.CustomerType.Wealthy
                 Else
-                    res = GameEnums.CustomerType.Poor
+                    res = GameData.CustomerType.Poor
                 End If
         End Select
         Return res

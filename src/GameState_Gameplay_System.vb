@@ -26,29 +26,29 @@ Partial Public Class GameState
     End Function
 
     Public Function BuildReport() As String
-        Dim str As String = Join(New String() {CStr(Turn), CStr(GameData2.Populace.Total()), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Noble)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Merchant)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Artisan)), CStr(GameData2.Populace.ClassCount(GameData.CitySide.Farmer)), _
-                                               CStr(Money), CStr(GameData2.Town.CountActiveCards()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
+        Dim str As String = Join(New String() {CStr(Turn), CStr(Game.Populace.Total()), CStr(Game.Populace.ClassCount(GameData.CitySide.Noble)), CStr(Game.Populace.ClassCount(GameData.CitySide.Merchant)), CStr(Game.Populace.ClassCount(GameData.CitySide.Artisan)), CStr(Game.Populace.ClassCount(GameData.CitySide.Farmer)), _
+                                               CStr(Money), CStr(Game.Town.CountActiveCards()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
         lap = Now
         Return str
     End Function
 
     Public ReadOnly Property CurrentYear As Integer
         Get
-            Dim value As Integer = Turn \ (GameData2.World.TurnsPerSeason() * GameData2.World.SeasonsPerYear()) + 1
+            Dim value As Integer = Turn \ (Game.World.TurnsPerSeason() * Game.World.SeasonsPerYear()) + 1
             Return value
         End Get
     End Property
 
     Public ReadOnly Property CurrentSeason As Integer
         Get
-            Dim value As Integer = (Turn \ GameData2.World.TurnsPerSeason()) Mod GameData2.World.SeasonsPerYear() + 1
+            Dim value As Integer = (Turn \ Game.World.TurnsPerSeason()) Mod Game.World.SeasonsPerYear() + 1
             Return value
         End Get
     End Property
 
     Public ReadOnly Property CurrentMonth As Integer
         Get
-            Dim value As Integer = Turn Mod GameData2.World.TurnsPerSeason() + 1
+            Dim value As Integer = Turn Mod Game.World.TurnsPerSeason() + 1
             Return value
         End Get
     End Property
@@ -63,7 +63,7 @@ Partial Public Class GameState
         AddUnits(1)
         AddFood(50)
 
-        Dim cities As Collection = GameData2.World.GetCities()
+        Dim cities As Collection = Game.World.GetCities()
         For Each p As CityData In cities
             Dim p1 As New CityEntry("僕は王国行政官")
             p1.Id = p.Id
@@ -126,7 +126,7 @@ Partial Public Class GameState
             Dim g(30) As Integer
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Turn AndAlso c.Index = e Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         g(i) = c(i)
                         If e = 0 Then
                             c(i) = 0
@@ -137,7 +137,7 @@ Partial Public Class GameState
             Next
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Turn AndAlso c.Index = e + 1 Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         c(i) = g(i)
                     Next
                     Exit For
@@ -151,7 +151,7 @@ Partial Public Class GameState
             Dim g(30) As Integer
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Season AndAlso c.Index = e Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         g(i) = c(i)
                         If e = 0 Then
                             c(i) = 0
@@ -162,7 +162,7 @@ Partial Public Class GameState
             Next
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Season AndAlso c.Index = e + 1 Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         c(i) = g(i)
                     Next
                     Exit For
@@ -176,7 +176,7 @@ Partial Public Class GameState
             Dim g(30) As Integer
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Year AndAlso c.Index = e Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         g(i) = c(i)
                         If e = 0 Then
                             c(i) = 0
@@ -187,7 +187,7 @@ Partial Public Class GameState
             Next
             For Each c As StatEntry In a_stats
                 If c.Kind = GameData.StatKind.Year AndAlso c.Index = e + 1 Then
-                    For i = 0 To GameData2.ItemNames.MaxStat()
+                    For i = 0 To Game.ItemNames.MaxStat()
                         c(i) = g(i)
                     Next
                     Exit For
@@ -211,19 +211,19 @@ Partial Public Class GameState
 
     Public Function BuildEvents() As Collection
         Dim res As New Collection
-        Dim cities As Collection = GameData2.World.GetCities()
+        Dim cities As Collection = Game.World.GetCities()
         Dim bonus As Integer = 1
         For Each c As CityData In cities
             With c
                 Dim eventcount As Integer = .Size \ 100
                 Dim rate As Integer = 4
                 rate = CInt(rate + Math.Ceiling(Math.Sqrt(CDbl(GetCitySize(.Id)))) * 2)
-                Select Case CType(c.Kind, GameEnums.CustomerType)
-                    Case GameEnums.CustomerType.Wealthy
+                Select Case CType(c.Kind, GameData.CustomerType)
+                    Case GameData.CustomerType.Wealthy
                         rate = rate - 12
-                    Case GameEnums.CustomerType.Poor
+                    Case GameData.CustomerType.Poor
                         rate = rate - 0
-                    Case GameEnums.CustomerType.Middle
+                    Case GameData.CustomerType.Middle
                         rate = rate - 5
                 End Select
                 If Hunger > 0 Then
@@ -307,12 +307,12 @@ Partial Public Class GameState
             Next
         End If
 
-        For k = GameData2.ItemNames.FirstSide() To GameData2.ItemNames.LastSide()
-            If GameData2.Populace.ClassLevel(CType(k, GameData.CitySide)) > 0 Then
+        For k = Game.ItemNames.FirstSide() To Game.ItemNames.LastSide()
+            If Game.Populace.ClassLevel(CType(k, GameData.CitySide)) > 0 Then
                 Dim side As GameData.CitySide = CType(k, GameData.CitySide)
                 For Each w As CityEntry In a_cities
                     If GetCitySize(w.Id) > 0 Then
-                        Dim data As CityData = GameData2.World.GetCity(w.Id)
+                        Dim data As CityData = Game.World.GetCity(w.Id)
                         Dim chance As Integer = 10 + Dice.Roll(1, 20)
                         Select Case side
                             Case GameData.CitySide.Noble
@@ -324,10 +324,10 @@ Partial Public Class GameState
                             Case GameData.CitySide.Merchant
                                 chance = chance + data.MerchantRate
                         End Select
-                        Select Case CType(data.Kind, GameEnums.CustomerType)
-                            Case GameEnums.CustomerType.Wealthy
+                        Select Case CType(data.Kind, GameData.CustomerType)
+                            Case GameData.CustomerType.Wealthy
                                 chance = chance - 30
-                            Case GameEnums.CustomerType.Middle
+                            Case GameData.CustomerType.Middle
                                 chance = chance - 10
                         End Select
                         If chance > 0 AndAlso chance >= Dice.Roll(1, 100) Then

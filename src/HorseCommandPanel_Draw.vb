@@ -10,11 +10,11 @@ Partial Public Class HorseCommandPanel
                     g.DrawRectangle(p, commandSlots(i).cmn)
                 End Using
                 With commandSlots(i)
-                    TextRenderer.wz(g, commandNames(i), Resources.tw, 0, .hrz + 10, .hsa, .hsb - 20, .hsc, c, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center)
+                    Dice.wz(g, commandNames(i), UiTheme.tw, 0, .hrz + 10, .hsa, .hsb - 20, .hsc, c, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center)
                 End With
             Next
-            Dim line As String = "馬車馬 " & GameData2.Stable.HorseCount() & "頭(疲労 " & (GameData2.Stable.HorseCount() - GameData2.Stable.RestedCount()) & "頭)  交易路 " & GameData2.TradeRoutes.RunCount() & "/" & GameData2.TradeRoutes.RouteCount()
-            TextRenderer.wz(g, line, Resources.tu, 0, MarginLeft, MarginTop + (SlotHeight + GapY) * 3, 600, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+            Dim line As String = "馬車馬 " & Game.Stable.HorseCount() & "頭(疲労 " & (Game.Stable.HorseCount() - Game.Stable.RestedCount()) & "頭)  交易路 " & Game.TradeRoutes.RunCount() & "/" & Game.TradeRoutes.RouteCount()
+            Dice.wz(g, line, UiTheme.tu, 0, MarginLeft, MarginTop + (SlotHeight + GapY) * 3, 600, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
         End Using
         Me.Refresh()
     End Sub

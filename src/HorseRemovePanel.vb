@@ -7,15 +7,15 @@ Public Class HorseRemovePanel
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
         gqt = "馬車馬リスト"
-        Popup.si(dwc, "迷宮へ返す", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
-        Popup.si(dwc, "迷宮へ返す馬車馬を選んでください(命令書を一枚消費します)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        Notifier.si(dwc, "迷宮へ返す", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "迷宮へ返す馬車馬を選んでください(命令書を一枚消費します)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
         hyg.Text = "迷宮へ返す"
     End Sub
 
     Public Sub gxm()
         horseId = 0
         grf()
-        grg(GameData2.Stable.GetHorseRows(False, True), GameData2.qe.aat(gqt))
+        grg(Game.Stable.GetHorseRows(False, True), Game.qe.aat(gqt))
         hyg.Visible = True
         hyg.Enabled = False
         Refresh()
@@ -28,9 +28,9 @@ Public Class HorseRemovePanel
     End Sub
 
     Private Sub OnCommit() Handles Me.hyk
-        If dxa(GameData2.Stable.GetHorse(horseId).Name & "を迷宮へ返しますか?", True, "はい", False) <> DialogResult.OK Then Return
-        GameData2.Stable.Remove(horseId)
-        GameData2.Ledger.AddWorkers(1)
+        If dxa(Game.Stable.GetHorse(horseId).Name & "を迷宮へ返しますか?", True, "はい", False) <> DialogResult.OK Then Return
+        Game.Stable.Remove(horseId)
+        Game.Ledger.AddWorkers(1)
         dwt()
     End Sub
 End Class

@@ -14,7 +14,7 @@ Public Class InformationPanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
-        Popup.si(dwc, "情報", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "情報", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
         For i As Integer = 0 To Tables.Length - 1
             Dim b As New ActionButton
             With b
@@ -45,7 +45,7 @@ Public Class InformationPanel
                 b.ForeColor = Color.White
             End If
         Next
-        grg(GetRows(Tables(index)), GameData2.qe.aat(Tables(index)))
+        grg(GetRows(Tables(index)), Game.qe.aat(Tables(index)))
         Refresh()
     End Sub
 
@@ -53,7 +53,7 @@ Public Class InformationPanel
         Dim rows As New ArrayList
         Select Case layout
             Case "情報都市"
-                rows = GameData2.Ledger.GetAllCityInfo()
+                rows = Game.Ledger.GetAllCityInfo()
             Case "情報建物"
                 rows = Game.CityMap.BuildBuildingRows()
             Case "情報建物売上"
@@ -69,16 +69,16 @@ Public Class InformationPanel
             Case "情報モンスター"
                 rows = Game.Units.BuildTrialReport()
             Case "情報馬車馬"
-                For Each h As ListItem In GameData2.Stable.GetHorseRows()
+                For Each h As ListItem In Game.Stable.GetHorseRows()
                     rows.Add(Pick(h, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, Blank, 13, 14, 15))
                 Next
             Case "情報交易"
-                For Each r As ListItem In GameData2.TradeRoutes.GetRunRows()
+                For Each r As ListItem In Game.TradeRoutes.GetRunRows()
                     rows.Add(Pick(r, 3, 1, 2, 4, 5, 6, 7, 8, 9))
                 Next
             Case "情報商品"
                 For maker As Integer = 0 To 2
-                    For Each p As ListItem In GameData2.TradeRoutes.BuildProductRows(maker, New Collection)
+                    For Each p As ListItem In Game.TradeRoutes.BuildProductRows(maker, New Collection)
                         Dim row As ListItem = Pick(p, 1, 2, 6, 8, 4, 5, 3, Blank, 10, 12, 15)
                         row.uy(7, TradeRoutes.MakerName(maker))
                         rows.Add(row)
@@ -91,11 +91,11 @@ Public Class InformationPanel
                 Dim holds, price, cost As Integer
                 For Each shop As ListItem In Game.CityMap.BuildRenovationRows()
                     Dim f As Facility = Game.CityMap.GetFacilityById(CInt(shop.Value(4)))
-                    For i As Integer = 1 To GameData2.TradeRoutes.GetSlotCount(f.hrj, f.hrk)
-                        Dim e As ShopEntry = GameData2.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
+                    For i As Integer = 1 To Game.TradeRoutes.GetSlotCount(f.hrj, f.hrk)
+                        Dim e As ShopEntry = Game.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
                         For Each g As ListItem In goods
                             If g.Value(10) = CStr(e.Number) Then
-                                GameData2.TradeRoutes.SlotTerms(Game.qj.bsj(f.hrl).hzg, e, holds, price, cost)
+                                Game.TradeRoutes.SlotTerms(Game.qj.bsj(f.hrl).hzg, e, holds, price, cost)
                                 Dim row As ListItem = Pick(g, 0, 1, 3, 4)
                                 row.Text = shop.Value(0)
                                 row.Text = shop.Value(2)

@@ -52,13 +52,13 @@ Partial Public Class ItemNames
     End Function
 
     ' Customer type of a city (客層).
-    Public Function TypeName(ByVal kind As GameEnums.CustomerType) As String
+    Public Function TypeName(ByVal kind As GameData.CustomerType) As String
         Select Case kind
-            Case GameEnums.CustomerType.Wealthy
+            Case GameData.CustomerType.Wealthy
                 Return "富裕層"
-            Case GameEnums.CustomerType.Middle
+            Case GameData.CustomerType.Middle
                 Return "中流層"
-            Case GameEnums.CustomerType.Poor
+            Case GameData.CustomerType.Poor
                 Return "庶民"
         End Select
         Return ""

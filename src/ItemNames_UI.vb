@@ -12,13 +12,13 @@ Partial Public Class ItemNames
     Public Function TerrainName(ByVal zoning As Integer) As String
         Return bdn(zoning)
     End Function
-    Public Function GetModeName(ByVal mode As GameEnums.ShopMode) As String
+    Public Function GetModeName(ByVal mode As GameData.ShopMode) As String
         Select Case mode
-            Case GameEnums.ShopMode.店の状態_仕入
+            Case GameData.ShopMode.店の状態_仕入
                 Return "商店の陳列"
-            Case GameEnums.ShopMode.店の状態_原料
+            Case GameData.ShopMode.店の状態_原料
                 Return "食堂の献立"
-            Case GameEnums.ShopMode.店の状態_売却
+            Case GameData.ShopMode.店の状態_売却
                 Return "酒場の品書き"
         End Select
         Return ""

@@ -8,8 +8,8 @@ Public Class LawDialog
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
         gqt = "条例リスト"
-        Popup.si(dwc, "条例一覧", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-        Popup.si(dwc, "制定する条例を選んでください", -10000, "", "", 20, 520, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.si(dwc, "条例一覧", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "制定する条例を選んでください", -10000, "", "", 20, 520, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
     End Sub
 
     Public Sub heo(ByVal selectedLaws() As Integer)
@@ -17,7 +17,7 @@ Public Class LawDialog
         ' Darker than the usual panel, so the law panel's own lines do not show through.
         Using dwx(True, 90)
         End Using
-        grg(GameData2.Ledger.GetProjectOptions(selectedLaws), GameData2.qe.aat(gqt))
+        grg(Game.Ledger.GetProjectOptions(selectedLaws), Game.qe.aat(gqt))
         Refresh()
     End Sub
 

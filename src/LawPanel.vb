@@ -14,12 +14,12 @@ Public Class LawPanel
         hoverIndex = 0
         ' lawCount can be below the ten slots; drawing and hit-testing use only the first
         ' lawCount, and zero shows the cannot-enact message instead.
-        lawCount = GameData2.Ledger.Ordinances
+        lawCount = Game.Ledger.Ordinances
         dwu()
         For i As Integer = 0 To selectedLaws.Count - 1
             ' Ledger positions are 1-based while the arrays are 0-based. A value of 0 means the
             ' slot has no law.
-            selectedLaws(i) = GameData2.Ledger.GetProjectLevel(i + 1)
+            selectedLaws(i) = Game.Ledger.GetProjectLevel(i + 1)
             ' The starting values are kept so DrawLaws can tell whether anything changed.
             initialLaws(i) = selectedLaws(i)
         Next
@@ -39,20 +39,20 @@ Public Class LawPanel
                     End If
                     g.DrawRectangle(p, lawSlots(i).cmn)
                     With lawSlots(i)
-                        TextRenderer.wz(g, "条例" & (i + 1), Resources.tw, 0, .hrz + 0, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                        Dice.wz(g, "条例" & (i + 1), UiTheme.tw, 0, .hrz + 0, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         If selectedLaws(i) > 0 Then
-                            TextRenderer.wz(g, GameData2.ItemNames.bdi(selectedLaws(i)), Resources.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            TextRenderer.wz(g, "費用 " & GameData2.Ledger.GetProjectCost(selectedLaws(i)), Resources.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            TextRenderer.wz(g, GameData2.Ledger.GetProjectText(selectedLaws(i)), Resources.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.wz(g, Game.ItemNames.bdi(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.wz(g, "費用 " & Game.Ledger.GetProjectCost(selectedLaws(i)), UiTheme.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.wz(g, Game.Ledger.GetProjectText(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         Else
-                            TextRenderer.wz(g, "未制定", Resources.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.wz(g, "未制定", UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         End If
                     End With
                     ' A new pen is made for each slot, so it is disposed on every pass.
                     p.Dispose()
                 Next
             Else
-                TextRenderer.xa(g, "条例を制定できません", Resources.tz, New System.Drawing.Rectangle(20, 60, 300, 20), System.Drawing.Color.White, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center, False)
+                Dice.xa(g, "条例を制定できません", UiTheme.tz, New System.Drawing.Rectangle(20, 60, 300, 20), System.Drawing.Color.White, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center, False)
             End If
         End Using
         Dim changed As Boolean = False
@@ -100,8 +100,8 @@ Public Class LawPanel
             .Visible = True
             .Enabled = False
         End With
-        Popup.si(dwc, "条例制定", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, Resources.ua, "fix")
-        Popup.si(dwc, "条例の制定、変更には命令書を一枚消費します", -10000, "", "", 20, 580, 300, 20, System.Drawing.StringAlignment.Near, Resources.tx, "fix")
+        Notifier.si(dwc, "条例制定", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "条例の制定、変更には命令書を一枚消費します", -10000, "", "", 20, 580, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.tx, "fix")
         fRegulationlist = New LawDialog(Me)
     End Sub
 
@@ -134,9 +134,9 @@ Public Class LawPanel
             ' law list.
             If selectedLaws(hoverIndex - 1) > 0 Then
                 ' リセット
-                Dim message As String = GameData2.ItemNames.bdi(selectedLaws(hoverIndex - 1)) & "をやめますか?"
+                Dim message As String = Game.ItemNames.bdi(selectedLaws(hoverIndex - 1)) & "をやめますか?"
                 dwd.Clear()
-                Popup.si(dwd, message, -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(dwd, message, -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 ' The slot number is copied before the confirmation dialog so the reset lands on
                 ' the slot that was clicked even if hoverIndex changes meanwhile.
                 Dim index = hoverIndex
@@ -161,18 +161,18 @@ Public Class LawPanel
     Private Sub OnCommit() Handles Me.hyk
         ' Nothing is written unless esp is true; otherwise only the no-order-document message is
         ' shown.
-        If GameData2.Ledger.CanHireWorker() Then
-            GameData2.Ledger.ClearProjects()
+        If Game.Ledger.CanHireWorker() Then
+            Game.Ledger.ClearProjects()
             ' Only the first lawCount slots are stored, using 1-based law positions to match how
             ' LoadState reads them.
             For i = 0 To lawCount - 1
-                GameData2.Ledger.AddProject(i + 1, selectedLaws(i))
+                Game.Ledger.AddProject(i + 1, selectedLaws(i))
             Next
-            GameData2.Ledger.AddWorkers(1)
+            Game.Ledger.AddWorkers(1)
             dwt()
         Else
             dwd.Clear()
-            Popup.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+            Notifier.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
             dxa(dwd, False, "はい")
         End If
     End Sub
@@ -215,47 +215,47 @@ Partial Public Class HorseCommandPanel
                     ' Renaming is the only command that does not check esp first.
                     fChangeName.gvy()
                 Case 2 'HorseRemove
-                    If GameData2.Ledger.CanHireWorker() Then
+                    If Game.Ledger.CanHireWorker() Then
                         fHorseRemove.gxm()
                     Else
                         dxa("命令書がありません", False, "はい", False)
                     End If
                 Case 3 'Mating
-                    If GameData2.Ledger.CanHireWorker() Then
+                    If Game.Ledger.CanHireWorker() Then
                         fMating.dbb()
                     Else
                         dwd.Clear()
-                        Popup.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                        Notifier.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                         dxa(dwd, False, "はい")
                     End If
                 Case 4 'Trade
                     ' Trade needs both esp and emx; when either is false, esp is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
-                    If GameData2.Ledger.CanHireWorker() AndAlso GameData2.TradeRoutes.emx Then
+                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.emx Then
                         fSellTrade.gyx()
                     Else
-                        If Not GameData2.Ledger.CanHireWorker() Then
+                        If Not Game.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
-                        ElseIf GameData2.TradeRoutes.emx Then
+                        ElseIf Game.TradeRoutes.emx Then
 
                         Else
                             dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     End If
                 Case 5 'Transport
-                    If GameData2.Ledger.CanHireWorker() AndAlso GameData2.TradeRoutes.emx Then
+                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.emx Then
                         fTransport.haj()
                     Else
-                        If Not GameData2.Ledger.CanHireWorker() Then
+                        If Not Game.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
-                        ElseIf GameData2.TradeRoutes.emx Then
+                        ElseIf Game.TradeRoutes.emx Then
 
                         Else
                             dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     End If
                 Case 6 'TradeAbort
-                    If GameData2.Ledger.CanHireWorker() Then
+                    If Game.Ledger.CanHireWorker() Then
                         fAbort.gqk()
                     Else
                         dxa("命令書がありません", False, "はい", False)
@@ -330,7 +330,7 @@ Partial Public Class HorseCommandPanel
             End With
         Next
         hyg.Visible = False
-        Popup.si(dwc, "馬車馬", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, Resources.ua, "fix")
+        Notifier.si(dwc, "馬車馬", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.ua, "fix")
 
         fChangeName = New ChangeNameDialog(Me)
         fMating = New MatingPanel(Me)

@@ -46,10 +46,10 @@ Public Class ListPanelBase
         gqt = layout
         grf()
         If rows.Count = 0 Then prompt = none
-        Popup.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, Resources.tw, "")
+        Notifier.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        If rows.Count > 0 Then grg(rows, GameData2.qe.aat(gqt))
+        If rows.Count > 0 Then grg(rows, Game.qe.aat(gqt))
         hyg.Visible = True
         hyg.Enabled = False
         Refresh()

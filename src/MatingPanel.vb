@@ -7,8 +7,8 @@ Public Class MatingPanel
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
         gqt = "交配リスト"
-        Popup.si(dwc, "交配", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, Resources.ua, "fix")
-        Popup.si(dwc, "交配には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, Resources.tx, "fix")
+        Notifier.si(dwc, "交配", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.si(dwc, "交配には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
         hyg.Text = "交配する"
     End Sub
 
@@ -22,14 +22,14 @@ Public Class MatingPanel
     Private Overloads Sub ShowStep(ByVal sex As Integer, ByVal prompt As String)
         Dim sexName As String = "牝馬"
         If sex = Stable.Stallion Then sexName = "牡馬"
-        MyBase.ShowStep("交配リスト", GameData2.Stable.GetMatingRows(sex), prompt, "交配できる" & sexName & "がいません")
+        MyBase.ShowStep("交配リスト", Game.Stable.GetMatingRows(sex), prompt, "交配できる" & sexName & "がいません")
     End Sub
 
     Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
         If sireId = 0 Then
             If Not iov(index) Then Return
             sireId = CInt(iov.ahr(index, "ID"))
-            ShowStep(Stable.Mare, GameData2.Stable.GetHorse(sireId).Name & "と交配する牝馬を選んでください")
+            ShowStep(Stable.Mare, Game.Stable.GetHorse(sireId).Name & "と交配する牝馬を選んでください")
         Else
             damId = 0
             If iov(index) Then damId = CInt(iov.ahr(index, "ID"))
@@ -38,8 +38,8 @@ Public Class MatingPanel
     End Sub
 
     Private Sub OnCommit() Handles Me.hyk
-        Dim foal As Horse = GameData2.Stable.Breed(sireId, damId)
-        GameData2.Ledger.AddWorkers(1)
+        Dim foal As Horse = Game.Stable.Breed(sireId, damId)
+        Game.Ledger.AddWorkers(1)
         Dim sexName As String = "牝"
         If foal.Sex = Stable.Stallion Then sexName = "牡"
         dxa(foal.Name & "(" & sexName & ")が生まれました", False, "はい", False)

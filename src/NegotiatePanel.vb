@@ -44,8 +44,8 @@ Public Class NegotiatePanel
                 Using p As New Pen(c)
                     g.DrawRectangle(p, s.cmn)
                 End Using
-                TextRenderer.wz(g, commandNames(s.hry - 1), UiTheme.tw, 0, s.hrz + 10, s.hsa + 5, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                TextRenderer.wz(g, commandNotes(s.hry - 1), UiTheme.tu, 0, s.hrz + 10, s.hsa + 27, 580, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                Dice.wz(g, commandNames(s.hry - 1), UiTheme.tw, 0, s.hrz + 10, s.hsa + 5, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                Dice.wz(g, commandNotes(s.hry - 1), UiTheme.tu, 0, s.hrz + 10, s.hsa + 27, 580, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Next
         End Using
         Refresh()
@@ -101,17 +101,17 @@ Public Class AdvertisePanel
             .Visible = True
             .Enabled = False
         End With
-        Popup.si(dwc, "宣伝費を払うと、ターン終了時にその都市での知名度が上がります", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.si(dwc, "宣伝費を払うと、ターン終了時にその都市での知名度が上がります", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
     End Sub
 
     Public Sub StartAdvertise()
         _cityId = 0
         hyg.Enabled = False
         grf()
-        Popup.si(dwc, "所持金 " & GameData2.Ledger.Money & "エニス", -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
+        Notifier.si(dwc, "所持金 " & Game.Ledger.Money & "エニス", -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        grg(GameData2.Ledger.GetCityInfoList(), GameData2.qe.aat(gqt))
+        grg(Game.Ledger.GetCityInfoList(), Game.qe.aat(gqt))
         Refresh()
     End Sub
 
@@ -129,13 +129,13 @@ Public Class AdvertisePanel
 
     ' Advertises in city cityId when the money reaches its cost; message tells what happened.
     Public Function Advertise(ByVal cityId As Integer, ByRef message As String) As Boolean
-        Dim cost As Integer = GameData2.Ledger.GetUpgradeCost(cityId)
-        If GameData2.Ledger.Money < cost Then
+        Dim cost As Integer = Game.Ledger.GetUpgradeCost(cityId)
+        If Game.Ledger.Money < cost Then
             message = "お金が足りません(宣伝費" & cost & "エニス)"
             Return False
         End If
-        GameData2.Ledger.TryUpgradeCity(cityId)
-        message = GameData2.Ledger.GetCityName(cityId) & "で宣伝しました(宣伝費" & cost & "エニス)"
+        Game.Ledger.TryUpgradeCity(cityId)
+        message = Game.Ledger.GetCityName(cityId) & "で宣伝しました(宣伝費" & cost & "エニス)"
         Return True
     End Function
 End Class

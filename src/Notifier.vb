@@ -1,5 +1,4 @@
 ' Lines of text for panels and message boxes, popup notices and random changes of a value.
-' Popup is another name for this module (an alias in App.vbproj).
 Partial Public Module Notifier
     Public Class Line
         Public Content As String

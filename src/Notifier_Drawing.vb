@@ -1,4 +1,4 @@
-' The drawing half of Notifier (= Popup): one line of a message or panel, and the pairs a production
+' The drawing half of Notifier: one line of a message or panel, and the pairs a production
 ' request carries.
 Partial Public Module Notifier
     ' One line of text in rect, aligned across (and centred down); shadow as in Dice.DrawText.

@@ -36,7 +36,7 @@ Public Class Populace
                 settled += 1
             End If
         Next
-        If settled > 0 Then GameData2.AddReport(eve, "newresidents", settled, settled & "人が町に移り住みました", False, 0, "ffffff")
+        If settled > 0 Then Game.AddReport(eve, "newresidents", settled, settled & "人が町に移り住みました", False, 0, "ffffff")
         AssignWorkers()
     End Sub
 
@@ -59,7 +59,7 @@ Public Class Populace
     ' A house is pulled down: its residents leave the town, and their jobs with them.
     Public Sub Evict(ByVal facilityId As Integer)
         homes.Remove(facilityId)
-        For side As Integer = GameData2.ItemNames.FirstSide() To GameData2.ItemNames.LastSide()
+        For side As Integer = Game.ItemNames.FirstSide() To Game.ItemNames.LastSide()
             Dim excess As Integer = Employed(side) - ClassCount(side)
             For Each id As Integer In New List(Of Integer)(jobs.Keys)
                 If excess <= 0 Then Exit For

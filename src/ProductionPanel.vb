@@ -140,14 +140,14 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotMovedForward(Index)
 			Else
 				If alert_on Then
-					Popup.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+					Notifier.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 					dxa(dwd, False, "はい")
 				End If
 			End If
 		Else
 			If alert_on Then
-				Popup.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+				Notifier.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 				dxa(dwd, False, "はい")
 			End If
@@ -178,14 +178,14 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotMovedBackward(Index)
 			Else
 				If alert_on Then
-					Popup.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+					Notifier.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 					dxa(dwd, False, "はい")
 				End If
 			End If
 		Else
 			If alert_on Then
-				Popup.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+				Notifier.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 				dxa(dwd, False, "はい")
 			End If
@@ -203,7 +203,7 @@ Partial Public Class ProductionPanel
 		If _reservations(Index).iiu > 0 Then
 			Dim str As String = Index & "を削除しますか(生産中の場合は破棄します)"
 
-			Popup.si(dwd, str, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+			Notifier.si(dwd, str, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 			If dxa(dwd, True, "はい") = DialogResult.OK Then
 				With _reservations(Index)
@@ -224,7 +224,7 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotRemoved(Index)
 			End If
 		Else
-			Popup.si(dwd, "空欄は削除できません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+			Notifier.si(dwd, "空欄は削除できません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
 			dxa(dwd, False, "はい")
 		End If
@@ -259,9 +259,9 @@ Partial Public Class ProductionPanel
 			For x As Integer = 0 To _reservations.Count - 1
 				With _reservations(x)
 					If .iiu > 0 Then
-						Dim skItem As StockItem = GameData2.qj.bsi(.iiu)
+						Dim skItem As StockItem = Game.qj.bsi(.iiu)
 
-						Popup.AddPair(clReserve, .iiu, skItem.iae * .iix)
+						Notifier.AddPair(clReserve, .iiu, skItem.iae * .iix)
 					End If
 				End With
 			Next

@@ -18,11 +18,11 @@ Partial Public Class ProductionPanel
 			r.iiv = 0
 			r.iiw = 0
 		Next
-		Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GameData2.TradeRoutes.GetQueue(_maker)
+		Dim q As List(Of KeyValuePair(Of Integer, Integer)) = Game.TradeRoutes.GetQueue(_maker)
 		For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1
 			With _reservations(i + 1)
 				.iiu = q(i).Key
-				.iix = q(i).Value \ GameData2.qj.bsi(.iiu).iae
+				.iix = q(i).Value \ Game.qj.bsi(.iiu).iae
 			End With
 		Next
 		_hoverIndex = 0
@@ -33,7 +33,7 @@ Partial Public Class ProductionPanel
 	Private Function ReservedPairs() As Collection
 		Dim list As New Collection
 		For Each r As ReservationEntry In _reservations
-			If r.iiu > 0 Then Popup.AddPair(list, r.iiu, GameData2.qj.bsi(r.iiu).iae * r.iix)
+			If r.iiu > 0 Then Notifier.AddPair(list, r.iiu, Game.qj.bsi(r.iiu).iae * r.iix)
 		Next
 		Return list
 	End Function
@@ -44,22 +44,22 @@ Partial Public Class ProductionPanel
 			For Each s As ReservationSlot In _slots
 				Dim x As Integer = s.imw + 10
 				Dim y As Integer = s.Top + 5
-				TextRenderer.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				Dice.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 				With _reservations(s.imz)
 					If .iiu > 0 Then
-						Dim it As StockItem = GameData2.qj.bsi(.iiu)
-						TextRenderer.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						TextRenderer.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						TextRenderer.wz(g, "原料費 " & GameData2.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dim it As StockItem = Game.qj.bsi(.iiu)
+						Dice.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.wz(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					Else
-						TextRenderer.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					End If
 				End With
 			Next
 			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).iiu > 0 Then
 				Dim id As Integer = _reservations(_hoverIndex).iiu
-				Dim it As StockItem = GameData2.qj.bsi(id)
-				TextRenderer.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & GameData2.TradeRoutes.GetItemReqValue(id) & "  在庫 " & GameData2.TradeRoutes.elo(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				Dim it As StockItem = Game.qj.bsi(id)
+				Dice.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.elo(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 			End If
 		End Using
 		Refresh()
@@ -131,7 +131,7 @@ Public Class ProductListPanel
 
 	Public Sub Start(ByVal maker As Integer, ByVal reserved As Collection)
 		grf()
-		grg(GameData2.TradeRoutes.BuildProductRows(maker, reserved), GameData2.qe.aat(gqt))
+		grg(Game.TradeRoutes.BuildProductRows(maker, reserved), Game.qe.aat(gqt))
 		Refresh()
 	End Sub
 

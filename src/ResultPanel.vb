@@ -72,14 +72,14 @@ Public Class ResultPanel
 
         ' The turn's change of each value goes to the turn, season, year and total stats.
         Dim current() As Integer = Totals()
-        For s As Integer = 0 To GameData2.ItemNames.MaxStat()
+        For s As Integer = 0 To Game.ItemNames.MaxStat()
             Game.Ledger.RecordStat(CType(s, GameData.StatType), current(s) - Before(s))
         Next
         Game.Ledger.AdvanceTurn(eve)
 
         After = Totals()
         ' What AdvanceTurn gave (the population bonus, the surplus sold) goes to the new turn's stats.
-        For s As Integer = 0 To GameData2.ItemNames.MaxStat()
+        For s As Integer = 0 To Game.ItemNames.MaxStat()
             Game.Ledger.RecordStat(CType(s, GameData.StatType), After(s) - current(s))
         Next
         BuildLines(eve)
@@ -122,8 +122,8 @@ Public Class ResultPanel
     Private Sub DrawPage()
         Using g As Graphics = GetGraphics(True, 60)
             Dice.DrawText(g, Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)) & "になりました", UiTheme.LabelFont, New RectangleF(200, 20, 400, 24), Color.White, StringAlignment.Near, StringAlignment.Center, False)
-            For s As Integer = 0 To GameData2.ItemNames.MaxStat()
-                Dice.DrawText(g, GameData2.ItemNames.StatName(CType(s, GameData.StatType)) & " " & Before(s) & " → " & After(s), UiTheme.ItemFont, New RectangleF(20 + s * 240, 60, 240, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            For s As Integer = 0 To Game.ItemNames.MaxStat()
+                Dice.DrawText(g, Game.ItemNames.StatName(CType(s, GameData.StatType)) & " " & Before(s) & " → " & After(s), UiTheme.ItemFont, New RectangleF(20 + s * 240, 60, 240, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             Next
             If Notices.Count > 0 Then
                 Dim names As String = ""

@@ -66,7 +66,7 @@ Public Class SaveLoadPanel
             End If
             rows.Add(row)
         Next
-        grg(rows, GameData2.qe.aat(gqt))
+        grg(rows, Game.qe.aat(gqt))
     End Sub
 
     Public Shared Function SlotPath(ByVal name As String) As String

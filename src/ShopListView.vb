@@ -9,7 +9,7 @@ Public Class ShopListView
 
     Public Const Lot As Integer = 5
 
-    Private mode As GameEnums.ShopMode
+    Private mode As GameData.ShopMode
     Private budget As Integer
 
     Public Sub New(ByVal canvas As PictureBox)
@@ -17,13 +17,13 @@ Public Class ShopListView
         Notifier.AddLine(textList, "棚に並べる商品を選んでください。右クリックで戻ります", -10000, "", "", 20, 660, 900, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
 
-    Public Sub Start(ByVal mode As GameEnums.ShopMode, ByVal budget As Integer, ByVal current As Collection, ByVal x As Integer, ByVal y As Integer, ByVal slotNo As Integer)
+    Public Sub Start(ByVal mode As GameData.ShopMode, ByVal budget As Integer, ByVal current As Collection, ByVal x As Integer, ByVal y As Integer, ByVal slotNo As Integer)
         Me.mode = mode
         Me.budget = budget
         Select Case mode
-            Case GameEnums.ShopMode.店の状態_売却
+            Case GameData.ShopMode.店の状態_売却
                 gqt = "酒場リスト"
-            Case GameEnums.ShopMode.店の状態_原料
+            Case GameData.ShopMode.店の状態_原料
                 gqt = "食堂リスト"
             Case Else
                 gqt = "商店リスト"
@@ -41,19 +41,19 @@ Public Class ShopListView
                 If e.Number = it.ID AndAlso e.ShopNumber <> slotNo Then onShelf = True
             Next
             If onShelf Then Continue For
-            Dim type As GameEnums.CustomerType = CType(it.CharaType, GameEnums.CustomerType)
+            Dim type As GameData.CustomerType = CType(it.CharaType, GameData.CustomerType)
             Dim row As New ListItem(12, False)
             row.Text = "0"
             row.Text = it.Name
             Select Case mode
-                Case GameEnums.ShopMode.店の状態_売却
+                Case GameData.ShopMode.店の状態_売却
                     If Cost(it) > budget Then row.Color = "ff0000"
                     row.Text = CStr(Cost(it))
                     row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
                     row.Text = Game.ItemNames.TypeName(type)
                     row.Text = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
                     row.Text = CStr(Game.TradeRoutes.GetCustomerCount(type))
-                Case GameEnums.ShopMode.店の状態_原料
+                Case GameData.ShopMode.店の状態_原料
                     If Cost(it) > budget Then row.Color = "ff0000"
                     row.Text = CStr(Cost(it))
                     row.Text = CStr(it.Value)
@@ -76,16 +76,16 @@ Public Class ShopListView
             row.Text = CStr(it.ID)
             rows.Add(row)
         Next
-        grg(rows, GameData2.qe.aat(gqt))
+        grg(rows, Game.qe.aat(gqt))
         Refresh()
     End Sub
 
     ' The cost of a good on the shelf, as ShopPanel counts it.
     Private Function Cost(ByVal it As ItemInfo) As Integer
         Select Case mode
-            Case GameEnums.ShopMode.店の状態_売却
+            Case GameData.ShopMode.店の状態_売却
                 Return 1
-            Case GameEnums.ShopMode.店の状態_原料
+            Case GameData.ShopMode.店の状態_原料
                 Return it.ReqFood
         End Select
         Return it.Food * Lot
@@ -97,7 +97,7 @@ Public Class ShopListView
         If Cost(Game.Catalog.GetItem(item)) > budget Then Return "最大コストを超えています"
         ClosePanel()
         Dim n As Integer = 1
-        If mode = GameEnums.ShopMode.店の状態_仕入 Then n = Lot
+        If mode = GameData.ShopMode.店の状態_仕入 Then n = Lot
         RaiseEvent ApplyChange(item, n)
         Return ""
     End Function

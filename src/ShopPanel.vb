@@ -5,7 +5,7 @@ Public Class ShopPanel
 
     Private WithEvents fShopList As ShopListView
     Private currentshopkey As Facility
-    Private currentCategory As GameEnums.ShopMode
+    Private currentCategory As GameData.ShopMode
     ''' <summary>
     ''' These are the slot width and height given to SlotGrid. The info row position assumes 80
     ''' pixel rows.
@@ -31,15 +31,15 @@ Public Class ShopPanel
                 If cp.Number > 0 Then
                     Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
                     Select Case currentCategory
-                        Case GameEnums.ShopMode.店の状態_売却
+                        Case GameData.ShopMode.店の状態_売却
                             If cp.Number > 0 Then
                                 x += 1
                                 num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True)
                             End If
-                        Case GameEnums.ShopMode.店の状態_原料
+                        Case GameData.ShopMode.店の状態_原料
                             x += it.ReqFood '総食料
                             num3 += Game.TradeRoutes.GetItemReqValue(cp.Number)
-                        Case GameEnums.ShopMode.店の状態_仕入
+                        Case GameData.ShopMode.店の状態_仕入
                             x += it.Food * cp.Value '総食料
                             num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True) * cp.Value
                         ' In any other mode nothing is added, so the total stays 0 and the
@@ -51,7 +51,7 @@ Public Class ShopPanel
             Next
             Dim s As String = "コスト　" & x & "/" & max
             Dice.DrawString(g2, s, UiTheme.LabelFont, 0, l_Fix, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
-            If currentCategory = GameEnums.ShopMode.店の状態_原料 Then
+            If currentCategory = GameData.ShopMode.店の状態_原料 Then
                 Dice.DrawString(g2, "原料費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             Else
                 Dice.DrawString(g2, "仕入費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
@@ -86,7 +86,7 @@ Public Class ShopPanel
 
         Dim k_data As Building = Game.Catalog.bsj(currentshopkey.hrl)
 
-        currentCategory = CType(k_data.Category, GameEnums.ShopMode)
+        currentCategory = CType(k_data.Category, GameData.ShopMode)
         currentlist_maxnum = currentshopkey.hrn
         ' When the facility has a Command, the count passed to GetMaxCost is one lower.
         If currentshopkey.hrq > 0 Then
@@ -180,51 +180,51 @@ Public Class ShopPanel
                 Dice.DrawString(g, item.Name, UiTheme.ItemFont, 0, left + 60, top + 1, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dim price As String = ""
                 Select Case currentCategory
-                    Case GameEnums.ShopMode.店の状態_仕入
+                    Case GameData.ShopMode.店の状態_仕入
                         price = "売値" & item.Value
-                    Case GameEnums.ShopMode.店の状態_原料
+                    Case GameData.ShopMode.店の状態_原料
                         price = "売値" & item.Value
-                    Case GameEnums.ShopMode.店の状態_売却
-                        price = "売値" & Game.TradeRoutes.GetSellPrice(item.Value, CType(item.CharaType, GameEnums.CustomerType))
+                    Case GameData.ShopMode.店の状態_売却
+                        price = "売値" & Game.TradeRoutes.GetSellPrice(item.Value, CType(item.CharaType, GameData.CustomerType))
                 End Select
                 Dice.DrawString(g, price, UiTheme.DetailFont, 0, left + 60, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
 
                 Dim price2 As String = ""
                 Select Case currentCategory
-                    Case GameEnums.ShopMode.店の状態_売却
+                    Case GameData.ShopMode.店の状態_売却
                         ' In sale mode every filled slot counts as a cost of 1, matching the total
                         ' in drawInfo.
                         price2 = "コスト" & 1
-                    Case GameEnums.ShopMode.店の状態_原料
+                    Case GameData.ShopMode.店の状態_原料
                         price2 = "コスト" & item.ReqFood
-                    Case GameEnums.ShopMode.店の状態_仕入
+                    Case GameData.ShopMode.店の状態_仕入
                         price2 = "コスト" & item.Food & "*" & cp.Value
                 End Select
                 Dice.DrawString(g, price2, UiTheme.DetailFont, 0, left + 60, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
 
                 Dim price3 As String = ""
                 Select Case currentCategory
-                    Case GameEnums.ShopMode.店の状態_原料
+                    Case GameData.ShopMode.店の状態_原料
                         price3 = "原料費" & Game.TradeRoutes.GetItemReqValue(item.ID)
-                    Case GameEnums.ShopMode.店の状態_売却
+                    Case GameData.ShopMode.店の状態_売却
                         price3 = "仕入費" & Game.TradeRoutes.GetPurchasePrice(item.ID, True)
-                    Case GameEnums.ShopMode.店の状態_仕入
+                    Case GameData.ShopMode.店の状態_仕入
                         price3 = "仕入費" & Game.TradeRoutes.GetPurchasePrice(item.ID, True)
                 End Select
                 If price3 <> "" Then
                     Dice.DrawString(g, price3, UiTheme.DetailFont, 0, left + 60, top + 61, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 End If
 
-                Dice.DrawString(g, "客層 " & Game.ItemNames.TypeName(CType(item.CharaType, GameEnums.CustomerType)), UiTheme.DetailFont, 0, left + 160, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "客層 " & Game.ItemNames.TypeName(CType(item.CharaType, GameData.CustomerType)), UiTheme.DetailFont, 0, left + 160, top + 21, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dice.DrawString(g, "売却数 " & Game.TradeRoutes.GetSoldCount(item.ID), UiTheme.DetailFont, 0, left + 160, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dim price4 As String = ""
 
                 Select Case currentCategory
-                    Case GameEnums.ShopMode.店の状態_売却
-                        price4 = "提供人数" & Game.TradeRoutes.GetCustomerCount(CType(item.CharaType, GameEnums.CustomerType))
-                    Case GameEnums.ShopMode.店の状態_原料
+                    Case GameData.ShopMode.店の状態_売却
+                        price4 = "提供人数" & Game.TradeRoutes.GetCustomerCount(CType(item.CharaType, GameData.CustomerType))
+                    Case GameData.ShopMode.店の状態_原料
                         price4 = "提供人数" & item.CharaNumber
-                    Case GameEnums.ShopMode.店の状態_仕入
+                    Case GameData.ShopMode.店の状態_仕入
                         price4 = "人気" & Game.TradeRoutes.GetPopularity(item.ID)
                 End Select
                 ' Modes without a fourth line stop here, after the other details are drawn.
@@ -267,13 +267,13 @@ Public Class ShopPanel
             If cp.Number > 0 AndAlso cp.ShopNumber <> n Then
                 Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
                 Select Case currentCategory
-                    Case GameEnums.ShopMode.店の状態_売却
+                    Case GameData.ShopMode.店の状態_売却
                         If cp.Number > 0 Then
                             num += 1
                         End If
-                    Case GameEnums.ShopMode.店の状態_原料
+                    Case GameData.ShopMode.店の状態_原料
                         num += it.ReqFood
-                    Case GameEnums.ShopMode.店の状態_仕入
+                    Case GameData.ShopMode.店の状態_仕入
                         num += it.Food * cp.Value
                     Case Else
 

@@ -140,7 +140,7 @@ Public Class Stable
             End If
             If h.Away > 0 Then
                 item.Text = "交易中"
-                item.Text = GameData2.Ledger.GetCityName(h.Away)
+                item.Text = Game.Ledger.GetCityName(h.Away)
             ElseIf h.Tired > 0 Then
                 item.Color = "ff0000"
                 item.Text = "疲労"
@@ -266,10 +266,10 @@ Public Class Stable
             If h.Retire = 0 AndAlso h.Away = 0 Then
                 horses.Remove(h)
                 retired += 1
-                GameData2.AddReport(eve, "retire" & retired, 1, h.Name & "が引退しました", False, 0, "ffffff")
+                Game.AddReport(eve, "retire" & retired, 1, h.Name & "が引退しました", False, 0, "ffffff")
             End If
         Next
-        GameData2.AddReport(eve, "retire", retired, "馬車馬が引退しました", True, 0, "ffff00")
+        Game.AddReport(eve, "retire", retired, "馬車馬が引退しました", True, 0, "ffff00")
     End Sub
 End Class
 

@@ -167,7 +167,7 @@ Public Class StatEntry
         values(stat) += value
     End Sub
     Public Function Serialize() As String
-        Dim last As Integer = GameData2.ItemNames.MaxStat()
+        Dim last As Integer = Game.ItemNames.MaxStat()
         Dim cells(last + 3) As String
         cells(0) = CStr(Id)
         cells(1) = CStr(Kind)
@@ -179,7 +179,7 @@ Public Class StatEntry
     End Function
 End Class
 
-' A foreign city (Data/cities.txt): Kind is its customer type (GameEnums.CustomerType), Size its
+' A foreign city (Data/cities.txt): Kind is its customer type (GameData.CustomerType), Size its
 ' population, Level its distance, Rank its horse-rank limit (GameData.CityRank), and the four
 ' rates the share of each class in per cent.
 Public Class CityData

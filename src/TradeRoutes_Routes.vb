@@ -54,27 +54,27 @@ Partial Public Class TradeRoutes
         For Each r As TradeRun In New List(Of TradeRun)(runs)
             r.Turns -= 1
             If r.Turns > 0 Then Continue For
-            Dim city As String = GameData2.Ledger.GetCityName(r.CityId)
+            Dim city As String = Game.Ledger.GetCityName(r.CityId)
             done += 1
             If r.Kind = SaleRun Then
                 Dim money As Integer = SalePrice(r.Goods, r.CityId) * r.Count
-                GameData2.Ledger.AddMoney(money)
-                GameData2.Ledger.SetCityLevel(r.CityId, r.Count)
-                GameData2.AddReport(eve, "trade" & done, money, city & "で" & elp(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
+                Game.Ledger.AddMoney(money)
+                Game.Ledger.SetCityLevel(r.CityId, r.Count)
+                Game.AddReport(eve, "trade" & done, money, city & "で" & elp(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
             Else
                 Dim party As New Encounter
                 party.CityId = r.CityId
-                party.CityType = GameData2.World.GetCity(r.CityId).Kind
+                party.CityType = Game.World.GetCity(r.CityId).Kind
                 party.Level = r.Count
                 visitors.Add(party)
-                GameData2.Stable.AddCoach(r.Goods, 1)
-                GameData2.AddReport(eve, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
+                Game.Stable.AddCoach(r.Goods, 1)
+                Game.AddReport(eve, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
             End If
             ' Stable.ProcessTurn follows at the same turn end, so the horse rests for Trip turns after it.
-            GameData2.Stable.ComeBack(r.HorseId, r.Trip + 1)
+            Game.Stable.ComeBack(r.HorseId, r.Trip + 1)
             runs.Remove(r)
         Next
-        GameData2.AddReport(eve, "trade", done, done & "件の交易が終わりました", True, 0, "ffff00")
+        Game.AddReport(eve, "trade", done, done & "件の交易が終わりました", True, 0, "ffff00")
     End Sub
 
     ' A trade route is free.
@@ -86,7 +86,7 @@ Partial Public Class TradeRoutes
     ' The routes: one per level of each 交易所 (a renovation counts when done).
     Public Function RouteCount() As Integer
         Dim n As Integer = 0
-        For Each f As Facility In GameData2.Town.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
+        For Each f As Facility In Game.Town.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
             If f.hrq > 0 Then
                 n += f.hrn - 1
             Else
@@ -104,24 +104,24 @@ Partial Public Class TradeRoutes
         Dim rank As Integer = 1
         Dim licences() As GameData.OptionKind = {GameData.OptionKind.Operation1, GameData.OptionKind.Operation2, GameData.OptionKind.Operation3, GameData.OptionKind.Operation4}
         For i As Integer = 0 To licences.Length - 1
-            If GameData2.Ledger(licences(i)) > 0 Then rank = i + 2
+            If Game.Ledger(licences(i)) > 0 Then rank = i + 2
         Next
         Return rank
     End Function
     ' The horse can go to the city: not too far for it, and not above the rank.
     Public Function CanReach(ByVal horseId As Integer, ByVal cityId As Integer) As Boolean
-        Dim c As CityData = GameData2.World.GetCity(cityId)
-        Return c.Level <= GameData2.Stable.Reach(GameData2.Stable.GetHorse(horseId)) AndAlso c.Rank <= MaxRank()
+        Dim c As CityData = Game.World.GetCity(cityId)
+        Return c.Level <= Game.Stable.Reach(Game.Stable.GetHorse(horseId)) AndAlso c.Rank <= MaxRank()
     End Function
     ' The turns a trip to the city takes: its distance at SP 20, at least 1.
     Public Function TripTurns(ByVal horseId As Integer, ByVal cityId As Integer) As Integer
-        Dim h As Horse = GameData2.Stable.GetHorse(horseId)
-        Return Math.Max(1, GameData2.World.GetCity(cityId).Level * 20 \ Math.Max(1, h.Sp))
+        Dim h As Horse = Game.Stable.GetHorse(horseId)
+        Return Math.Max(1, Game.World.GetCity(cityId).Level * 20 \ Math.Max(1, h.Sp))
     End Function
     ' The price a city pays for one item: what its customers pay (GetSellPrice) times its 物価.
     Public Function SalePrice(ByVal item As Integer, ByVal cityId As Integer) As Integer
-        Dim c As CityData = GameData2.World.GetCity(cityId)
-        Return CInt(GetSellPrice(Game.qj.GetItem(item).Value, CType(c.Kind, GameEnums.CustomerType)) * GameData2.Ledger.GetGrowthFactor(c.Rank))
+        Dim c As CityData = Game.World.GetCity(cityId)
+        Return CInt(GetSellPrice(Game.qj.GetItem(item).Value, CType(c.Kind, GameData.CustomerType)) * Game.Ledger.GetGrowthFactor(c.Rank))
     End Function
 
     ' 商品売却リスト rows: the goods in stock, priced for the city (売却比率 = price / value).
@@ -136,7 +136,7 @@ Partial Public Class TradeRoutes
             item.Text = CStr(elo(it.ID))
             item.Text = CStr(it.Food)
             item.Text = CStr(SalePrice(it.ID, cityId) * 100 \ Math.Max(1, it.Value)) & "%"
-            item.Text = GameData2.ItemNames.TypeName(CType(it.CharaType, GameEnums.CustomerType))
+            item.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
             item.Text = CStr(GetPopularity(it.ID))
             item.Text = CStr(it.ID)
             al.Add(item)
@@ -147,7 +147,7 @@ Partial Public Class TradeRoutes
     ' The horse sets out to sell an item in the city, loaded with as many as its 力 carries (重さ each)
     ' and the stock holds; returns the number loaded (0: nothing to load, nothing done).
     Public Function StartSale(ByVal horseId As Integer, ByVal cityId As Integer, ByVal item As Integer) As Integer
-        Dim h As Horse = GameData2.Stable.GetHorse(horseId)
+        Dim h As Horse = Game.Stable.GetHorse(horseId)
         Dim n As Integer = Math.Min(elo(item), h.Pw \ Math.Max(1, Game.qj.GetItem(item).Food))
         If n <= 0 Then Return 0
         eln(item, n)
@@ -156,8 +156,8 @@ Partial Public Class TradeRoutes
     End Function
     ' The horse sets out with a coach to bring the city's tourists (one per seat); returns their number.
     Public Function StartTransport(ByVal horseId As Integer, ByVal cityId As Integer, ByVal coachId As Integer) As Integer
-        Dim seats As Integer = Catalog.Find(Of Coach)(GameData2.Stable.Coaches(), coachId).Seats
-        GameData2.Stable.AddCoach(coachId, -1)
+        Dim seats As Integer = Catalog.Find(Of Coach)(Game.Stable.Coaches(), coachId).Seats
+        Game.Stable.AddCoach(coachId, -1)
         AddRun(TouristRun, horseId, cityId, coachId, seats)
         Return seats
     End Function
@@ -176,7 +176,7 @@ Partial Public Class TradeRoutes
         End With
         runs.Add(r)
         nextRunId += 1
-        GameData2.Stable.SendOut(horseId, cityId)
+        Game.Stable.SendOut(horseId, cityId)
     End Sub
     ' Stops a running trade: the horse comes back at once and the goods or the coach go back to stock.
     Public Sub AbortRun(ByVal id As Integer)
@@ -190,9 +190,9 @@ Partial Public Class TradeRoutes
         If r.Kind = SaleRun Then
             eln(r.Goods, -r.Count)
         Else
-            GameData2.Stable.AddCoach(r.Goods, 1)
+            Game.Stable.AddCoach(r.Goods, 1)
         End If
-        GameData2.Stable.ComeBack(r.HorseId, 0)
+        Game.Stable.ComeBack(r.HorseId, 0)
         runs.Remove(r)
     End Sub
 
@@ -201,10 +201,10 @@ Partial Public Class TradeRoutes
     Public Function GetRunRows() As ArrayList
         Dim al As New ArrayList
         For Each r As TradeRun In runs
-            Dim h As Horse = GameData2.Stable.GetHorse(r.HorseId)
+            Dim h As Horse = Game.Stable.GetHorse(r.HorseId)
             Dim item As New ListItem(9, False)
             item.Text = "0"
-            item.Text = GameData2.Ledger.GetCityName(r.CityId)
+            item.Text = Game.Ledger.GetCityName(r.CityId)
             item.Text = CStr(r.Turns)
             If r.Kind = SaleRun Then
                 item.Text = "売却"
@@ -217,7 +217,7 @@ Partial Public Class TradeRoutes
             If r.Kind = SaleRun Then
                 item.Text = elp(r.Goods) & " " & r.Count & "個"
             Else
-                item.Text = Catalog.Find(Of Coach)(GameData2.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
+                item.Text = Catalog.Find(Of Coach)(Game.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
             End If
             item.Text = CStr(r.Id)
             item.Text = CStr(r.Kind)

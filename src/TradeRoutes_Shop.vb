@@ -23,8 +23,8 @@ Partial Public Class TradeRoutes
         Return n
     End Function
     ' The cost a shelf may hold: one per slot when selling, ten per level otherwise.
-    Public Function GetMaxCost(ByVal mode As GameEnums.ShopMode, ByVal level As Integer) As Integer
-        If mode = GameEnums.ShopMode.店の状態_売却 Then Return ekv(GameData.BuildingKind.bar, level)
+    Public Function GetMaxCost(ByVal mode As GameData.ShopMode, ByVal level As Integer) As Integer
+        If mode = GameData.ShopMode.店の状態_売却 Then Return ekv(GameData.BuildingKind.bar, level)
         Return level * 10
     End Function
     ' The purchase price of an item (wholesale: half its value).
@@ -38,26 +38,26 @@ Partial Public Class TradeRoutes
         Return Game.qj.GetItem(item).ReqFood * 2
     End Function
     ' The customers of a type in the town: nobles are wealthy, merchants and artisans middle, farmers poor.
-    Public Function GetCustomerCount(ByVal type As GameEnums.CustomerType) As Integer
+    Public Function GetCustomerCount(ByVal type As GameData.CustomerType) As Integer
         Select Case type
-            Case GameEnums.CustomerType.Wealthy
+            Case GameData.CustomerType.Wealthy
                 Return Game.Populace.ClassCount(GameData.CitySide.Noble)
-            Case GameEnums.CustomerType.Middle
+            Case GameData.CustomerType.Middle
                 Return Game.Populace.ClassCount(GameData.CitySide.Merchant) + Game.Populace.ClassCount(GameData.CitySide.Artisan)
         End Select
         Return Game.Populace.ClassCount(GameData.CitySide.Farmer)
     End Function
     ' The price a customer type pays for a value.
-    Public Function GetSellPrice(ByVal value As Integer, ByVal type As GameEnums.CustomerType) As Integer
+    Public Function GetSellPrice(ByVal value As Integer, ByVal type As GameData.CustomerType) As Integer
         Select Case type
-            Case GameEnums.CustomerType.Wealthy
+            Case GameData.CustomerType.Wealthy
                 Return value * 3 \ 2
-            Case GameEnums.CustomerType.Poor
+            Case GameData.CustomerType.Poor
                 Return value * 2 \ 3
         End Select
         Return value
     End Function
-    Public Function CustomerLabel(ByVal name As String, ByVal type As GameEnums.CustomerType) As String
+    Public Function CustomerLabel(ByVal name As String, ByVal type As GameData.CustomerType) As String
         Return name & "(" & Game.qi.TypeName(type) & ")"
     End Function
     Public Function GetPicFileName(ByVal item As Integer) As String
@@ -84,7 +84,7 @@ Partial Public Class TradeRoutes
         Dim holds, price, cost As Integer
         Dim n As Integer = 0
         For Each kind As GameData.BuildingKind In New GameData.BuildingKind() {GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar}
-            For Each f As Facility In GameData2.Town.GetFacilitiesOfKind(kind)
+            For Each f As Facility In Game.Town.GetFacilitiesOfKind(kind)
                 Dim count As Integer = GetSlotCount(f.hrj, f.hrk)
                 f.hrt = 0
                 f.hru = 0
@@ -102,7 +102,7 @@ Partial Public Class TradeRoutes
                             sold(e.Number) = GetSoldCount(e.Number) + k
                             f.hru += k * price
                             guests = Math.Max(guests, k)
-                            GameData2.Ledger.SetCityLevel(v.CityId, k)
+                            Game.Ledger.SetCityLevel(v.CityId, k)
                         End If
                     Next
                     f.hrt += guests
@@ -114,20 +114,20 @@ Partial Public Class TradeRoutes
                         total += cost
                     End If
                 Next
-                GameData2.Ledger.AddMoney(f.hru - total)
+                Game.Ledger.AddMoney(f.hru - total)
                 If f.hru > 0 OrElse total > 0 Then
                     n += 1
-                    GameData2.AddReport(eve, "shop" & n, f.hru, GameData2.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
+                    Game.AddReport(eve, "shop" & n, f.hru, Game.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
                 End If
             Next
         Next
-        GameData2.AddReport(eve, "shop", n, "店の売上", True, 0, "ffff00")
+        Game.AddReport(eve, "shop", n, "店の売上", True, 0, "ffff00")
     End Sub
     ' What shelf slot e of a shop kind holds for a turn (販売数 …/holds), the price of one and the cost
     ' of its goods, as the town's hover counts them (仕入値, 原料費).
     Public Sub SlotTerms(ByVal kind As GameData.BuildingKind, ByVal e As ShopEntry, ByRef holds As Integer, ByRef price As Integer, ByRef cost As Integer)
         Dim it As ItemInfo = Game.qj.GetItem(e.Number)
-        Dim type As GameEnums.CustomerType = CType(it.CharaType, GameEnums.CustomerType)
+        Dim type As GameData.CustomerType = CType(it.CharaType, GameData.CustomerType)
         Select Case kind
             Case GameData.BuildingKind.shop
                 holds = e.Value

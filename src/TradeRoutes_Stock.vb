@@ -80,13 +80,13 @@ Partial Public Class TradeRoutes
                 Game.Ledger.SpendMoney(cost)
                 stock(item) = elo(item) + units
                 q(0) = New KeyValuePair(Of Integer, Integer)(item, q(0).Value - units)
-                GameData2.AddReport(eve, "production" & n, units, MakerName(maker) & "で" & elp(item) & "を" & units & "個生産しました(原料費" & cost & "エニス 残り" & q(0).Value & "個)", False, 0, "ffffff")
+                Game.AddReport(eve, "production" & n, units, MakerName(maker) & "で" & elp(item) & "を" & units & "個生産しました(原料費" & cost & "エニス 残り" & q(0).Value & "個)", False, 0, "ffffff")
                 If q(0).Value = 0 Then q.RemoveAt(0)
             Else
-                GameData2.AddReport(eve, "production" & n, 1, MakerName(maker) & "の" & elp(item) & "は原料費" & cost & "エニスが足りず生産できませんでした", False, 0, "ff0000")
+                Game.AddReport(eve, "production" & n, 1, MakerName(maker) & "の" & elp(item) & "は原料費" & cost & "エニスが足りず生産できませんでした", False, 0, "ff0000")
             End If
         Next
-        GameData2.AddReport(eve, "production", n, "工場と工房で" & n & "件の生産をしました", True, 0, "ffff00")
+        Game.AddReport(eve, "production", n, "工場と工房で" & n & "件の生産をしました", True, 0, "ffff00")
 
         n = 0
         For Each r As DeliveryRequest In New List(Of DeliveryRequest)(requests)
@@ -94,11 +94,11 @@ Partial Public Class TradeRoutes
             If r.Deadline <= 0 Then
                 requests.Remove(r)
                 n += 1
-                GameData2.AddReport(eve, "delivery" & n, 1, Game.Ledger.GetCityName(r.CityId) & "の" & elp(r.Item) & "の納品依頼は期限が切れました", False, 0, "ffffff")
+                Game.AddReport(eve, "delivery" & n, 1, Game.Ledger.GetCityName(r.CityId) & "の" & elp(r.Item) & "の納品依頼は期限が切れました", False, 0, "ffffff")
             End If
         Next
         n = AddRequests(eve, n)
-        GameData2.AddReport(eve, "delivery", n, "納品依頼", True, 0, "ffff00")
+        Game.AddReport(eve, "delivery", n, "納品依頼", True, 0, "ffff00")
     End Sub
 
     ' New requests up to three, each a report line after the n already there; the new count of lines.
@@ -124,7 +124,7 @@ Partial Public Class TradeRoutes
             nextRequestId += 1
             requests.Add(r)
             n += 1
-            GameData2.AddReport(eve, "delivery" & n, 1, city.Name & "から" & it.Name & r.Count & "個の納品依頼が届きました", False, 0, "ffffff")
+            Game.AddReport(eve, "delivery" & n, 1, city.Name & "から" & it.Name & r.Count & "個の納品依頼が届きました", False, 0, "ffffff")
         Loop
         Return n
     End Function
@@ -178,7 +178,7 @@ Partial Public Class TradeRoutes
             row.Text = it.Name
             row.Text = KindName(maker)
             row.Text = "なし"
-            row.Text = Game.qi.TypeName(CType(it.CharaType, GameEnums.CustomerType))
+            row.Text = Game.qi.TypeName(CType(it.CharaType, GameData.CustomerType))
             row.Text = CStr(it.Food)
             row.Text = CStr(elo(it.ID))
             row.Text = CStr(raw * it.iae)
@@ -267,7 +267,7 @@ Partial Public Class TradeRoutes
             row.Text = CStr(it.Value \ 2)
             row.Text = KindName(it.Maker)
             row.Text = CStr(it.Food)
-            row.Text = Game.qi.TypeName(CType(it.CharaType, GameEnums.CustomerType))
+            row.Text = Game.qi.TypeName(CType(it.CharaType, GameData.CustomerType))
             row.Text = CStr(GetSoldCount(it.ID))
             row.Text = "なし"
             row.Text = MakerName(it.Maker)
