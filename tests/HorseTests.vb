@@ -1,4 +1,4 @@
-' Horses (issue 7): the stable and the trade routes through the calls HorseCommandPanel's dialogs make.
+' Horses: the stable and the trade routes through the calls HorseCommandPanel's dialogs make.
 ' A new game has three horses (1 アルテ 牡 SP20 ST25 力20, 2 ベルン 牝 ST30 力15, 3 クロエ 牝 ST15 力25),
 ' one of each coach, one order a turn, no 交易所.
 Public Class HorseTests

@@ -1,4 +1,4 @@
-' Issue 9: the law panel (LawPanel with its list LawDialog) and the information tables, driven the way
+' The law panel (LawPanel with its list LawDialog) and the information tables, driven the way
 ' a user drives them: pointer on a slot, click, a row of the list, the commit button.
 Public Class LawInfoTests
 

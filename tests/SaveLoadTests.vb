@@ -1,4 +1,4 @@
-' Save, load, autosave, settings and the final score (issue 4), through the panels' own calls,
+' Save, load, autosave, settings and the final score, through the panels' own calls,
 ' with the save slots and the settings file in a fresh temporary folder.
 Public Class SaveLoadTests
     Implements IDisposable

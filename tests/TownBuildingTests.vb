@@ -1,4 +1,4 @@
-' Building the town (issue 5) through the panels' model calls: districts, construction, shop shelves,
+' Building the town through the panels' model calls: districts, construction, shop shelves,
 ' upgrade/demolish/repair and the hotkey searches with the area view.
 Public Class TownBuildingTests
 

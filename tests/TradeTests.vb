@@ -1,4 +1,4 @@
-' Trade and production (issue 8): the kingdom exchange, advertising, the factory queue, deliveries
+' Trade and production: the kingdom exchange, advertising, the factory queue, deliveries
 ' and disposal, through the panels and the model calls they make (Game.TradeRoutes, Game.Ledger).
 Public Class TradeTests
 

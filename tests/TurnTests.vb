@@ -1,4 +1,4 @@
-' The end of a turn (issue 6) through ResultPanel's own calls: ProcessTurn (what Open runs) and Open.
+' The end of a turn through ResultPanel's own calls: ProcessTurn (what Open runs) and Open.
 Public Class TurnTests
 
     ' The turn end of a new game (50 food).
@@ -18,7 +18,7 @@ Public Class TurnTests
         Return p.Lines(Array.IndexOf(Keys(p), key))
     End Function
 
-    ' Job 1: the report lists the upkeep paid and the turn's events; food is eaten; the turn label
+    ' The report lists the upkeep paid and the turn's events; food is eaten; the turn label
     ' advances and the orders used are reset.
     <Fact>
     Public Sub EndTurn_PaysUpkeepFeedsAndAdvancesTheTurn()
@@ -45,7 +45,7 @@ Public Class TurnTests
         Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 
-    ' Job 2: the 12th turn of a season pays the season's upkeep too, and the fame won by advertising
+    ' The 12th turn of a season pays the season's upkeep too, and the fame won by advertising
     ' shows with the season's best.
     <Fact>
     Public Sub EndOfSeason_PaysTheSeasonUpkeepAndShowsFameChanges()
@@ -66,7 +66,7 @@ Public Class TurnTests
         Assert.Equal("1年目夏1turn", Game.Ledger.FormatTurnLabel(CStr(Game.Ledger.Turn)))
     End Sub
 
-    ' Job 3: with too little food the alert's test holds, the hunger line shows in red and hunger rises.
+    ' With too little food the alert's test holds, the hunger line shows in red and hunger rises.
     <Fact>
     Public Sub TooLittleFood_ShowsHungerAndHungerRises()
         Dim p As ResultPanel = NewTurn()
@@ -84,7 +84,7 @@ Public Class TurnTests
         Assert.Equal(2, Game.Ledger.Hunger)
     End Sub
 
-    ' Job 4: money short of the upkeep is the alert's test; going on ends the game (GameOver) and
+    ' Money short of the upkeep is the alert's test; going on ends the game (GameOver) and
     ' nothing of the turn is processed.
     <Fact>
     Public Sub MoneyShortOfUpkeep_EndsTheGame()
