@@ -261,7 +261,7 @@ Partial Public Class City
         If Game.qk.HasProject(GameData.ItemKind.master_architect) Then plus += 5
 
         '使用可能数から引き算
-        For i = 1 To CInt(c.Count - 1)
+        For i = 1 To c.Count - 1
             c(i) -= plus
         Next
 
@@ -284,7 +284,7 @@ Partial Public Class City
                         c(shisetsu.hrj) += 3
                     Case GameData.BuildingKind.guard_hq
                         '全地区から引く
-                        For i = 1 To CInt(c.Count - 1)
+                        For i = 1 To c.Count - 1
                             c(i) -= 2 * level
                         Next
                 End Select
@@ -1140,7 +1140,7 @@ Partial Public Class City
 
                     'アイテムをすべて調べる
                     For i As Integer = 0 To 2
-                        find(i) = GetRequirementSlot(d.hyv, CInt(i + 1), o(i), o2(i))
+                        find(i) = GetRequirementSlot(d.hyv, i + 1, o(i), o2(i))
                         '見つかったならば
                         If find(i) = True Then
                             '必要数が足りないならば
@@ -1453,7 +1453,7 @@ Jump:
         Dim f_kosuu As Integer = 0
         '改修に使うアイテムを取得
         For i As Integer = 0 To 2
-            If GetRequirementSlot(d.hyv, CInt(i + 1), fuyo_id, f_kosuu) Then
+            If GetRequirementSlot(d.hyv, i + 1, fuyo_id, f_kosuu) Then
                 BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, Game.qo.elp(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.qo.elo(fuyo_id) & "個")
             End If
         Next
@@ -1481,7 +1481,7 @@ Jump:
         '全てのアイテムを照会
         For i As Integer = 1 To 3
             '見つかったならば
-            If GetRequirementSlot(d.hyv, CInt(i), fuyo_id, f_kosuu) Then
+            If GetRequirementSlot(d.hyv, i, fuyo_id, f_kosuu) Then
                 '消費数が所持数より多いならば
                 If Game.qo.elo(fuyo_id) < f_kosuu Then
                     ok = False
@@ -1494,7 +1494,7 @@ Jump:
             '資源，所持アイテムを減らす
             Game.qk.SpendMaterials(d.hyx)
             For i As Integer = 1 To 3
-                If GetRequirementSlot(d.hyv, CInt(i), fuyo_id, f_kosuu) Then
+                If GetRequirementSlot(d.hyv, i, fuyo_id, f_kosuu) Then
                     Game.qo.eln(fuyo_id, f_kosuu)
                 End If
             Next

@@ -295,7 +295,7 @@ Public Class CityScreen
                 If itg.hzt Then
 
                     tyoum = tyoum
-                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(CType(itg.hzr, GameData.BuildingCategory), preBlock.hrn)
+                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(itg.hzr, preBlock.hrn)
 
                     Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
 
@@ -613,7 +613,7 @@ Public Class CityScreen
                 .Size = New Size(40, 40)
                 .Region = New Region(pgLink2)
                 .Image = fArrememu(i)
-                .Tag = CInt(i)
+                .Tag = i
                 .Visible = True
 
                 AddHandler .MouseEnter, _
@@ -647,7 +647,7 @@ Public Class CityScreen
                 .Image = fAreaCommandImage(i)
                 .Visible = False
                 .Enabled = True
-                .Tag = CInt(i)
+                .Tag = i
 
                 AddHandler .MouseEnter, _
                     AddressOf AreaMenuMouseEntor
@@ -1368,13 +1368,13 @@ Public Class CityScreen
     Public Sub ToggleAutoSave()
         If Game.Settings("autosaveswitch") = "0" Then
             Call fSaveLoad.AutoSave("0")
-            Game.Settings("autosaveswitch") = CInt(1)
+            Game.Settings("autosaveswitch") = 1
         ElseIf Game.Settings("autosaveswitch") = "1" Then
             Call fSaveLoad.AutoSave("00")
-            Game.Settings("autosaveswitch") = CInt(2)
+            Game.Settings("autosaveswitch") = 2
         Else
             Call fSaveLoad.AutoSave("000")
-            Game.Settings("autosaveswitch") = CInt(0)
+            Game.Settings("autosaveswitch") = 0
         End If
 
     End Sub

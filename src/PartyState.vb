@@ -661,7 +661,7 @@ Public Class PartyState
         For Each p As FormationSkill In skills
             If HasPerk(p.ilc) = False Then
                 Dim earned As Boolean = False
-                Dim perk As GameData.PerkId = CType(p.ilc, GameData.PerkId)
+                Dim perk As GameData.PerkId = p.ilc
                 Select Case perk
                     Case GameData.PerkId.Defense25
                         If GetStat(GameData.StatKind.DamageTaken) >= 5000 Then
