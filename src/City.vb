@@ -1906,7 +1906,7 @@ Jump:
                 If IsSingleInstance(shisetsu.hyv) AndAlso CountBuildingsOfKind(shisetsu.hzg) > 0 Then
                     ok = False
                 End If
-                If shisetsu.hzg = 5 Then
+                If shisetsu.hzg = GameData.BuildingKind.fertile_land Then
                     ok = False
                 End If
 
@@ -1988,7 +1988,7 @@ Jump:
         BuildBuildingRows = New ArrayList
         Dim shisetsu_list As Collection = Game.qj.brc
         For Each shisetsu As Building In shisetsu_list
-            If shisetsu.hzg <> 5 Then
+            If shisetsu.hzg <> GameData.BuildingKind.fertile_land Then
                 Dim gr As ListItem = New ListItem(20, False)
                 Dim build As BuildingType = Game.qj.bsk(shisetsu.hzg)
                 With gr

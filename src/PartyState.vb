@@ -1379,7 +1379,7 @@ Public Class PartyState
     ''' bonus applies only when the tactic is neither Aggressive nor Defensive. Kinds not listed
     ''' give 0.
     ''' </summary>
-    Public Function GetActionPoints(kind As GameData.ActionKind2, Optional tactic As GameData.Tactic = 0, Optional stance As GameData.Stance = 0, Optional stageId As Integer = 0) As Integer
+    Public Function GetActionPoints(kind As GameData.ActionKind2, Optional tactic As GameData.Tactic = GameData.Tactic.None, Optional stance As GameData.Stance = GameData.Stance.None, Optional stageId As Integer = 0) As Integer
         Dim result As Integer = 0
 
         Dim level As Integer = 0
@@ -1824,7 +1824,7 @@ Public Class PartyState
     End Function
 
     Public Function GetAllyKind(id As Integer) As GameData.AllyKind
-        Dim result As GameData.AllyKind = 0
+        Dim result As GameData.AllyKind = GameData.AllyKind.None
 
         For Each p As Ally In allies
             If p.ici = id Then
