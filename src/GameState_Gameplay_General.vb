@@ -246,13 +246,11 @@ Partial Public Class GameState
     End Sub
 
     Public Function TotalUpkeep() As Integer
-        Dim value As Integer = Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.Facilities.TotalProduction() + Game.TradeRoutes.Upkeep()
-        Return value
+        Return Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.Facilities.TotalProduction() + Game.TradeRoutes.Upkeep()
     End Function
 
     Public Function BaseUpkeep() As Integer
-        Dim value As Integer = Game.Town.GetSeasonCost() + Game.Land.SeasonUpkeep()
-        Return value
+        Return Game.Town.GetSeasonCost() + Game.Land.SeasonUpkeep()
     End Function
 
     Public Sub SpawnEncounters(ByRef eve As Collection, ByRef popups As Collection)
@@ -555,8 +553,7 @@ Partial Public Class GameState
 
 
     Public Function GetOrdinanceCount() As Integer
-        Dim value As Integer = Ordinances
-        Return value
+        Return Ordinances
     End Function
 
 
@@ -891,8 +888,7 @@ Partial Public Class GameState
     End Function
 
     Public Function GetGrowthFactor(ByVal rank As Integer) As Double
-        Dim value As Double = 1 + (rank - 1) ^ 2 / 10
-        Return value
+        Return 1 + (rank - 1) ^ 2 / 10
     End Function
 
     Public Function GetCityRows(Optional ByVal selectedId As Integer = 0, Optional ByVal maxLevel As Integer = 0, Optional ByVal maxRank As Integer = 0) As ArrayList

@@ -34,22 +34,19 @@ Partial Public Class GameState
 
     Public ReadOnly Property CurrentYear As Integer
         Get
-            Dim value As Integer = Turn \ (Game.World.TurnsPerSeason() * Game.World.SeasonsPerYear()) + 1
-            Return value
+            Return Turn \ (Game.World.TurnsPerSeason() * Game.World.SeasonsPerYear()) + 1
         End Get
     End Property
 
     Public ReadOnly Property CurrentSeason As Integer
         Get
-            Dim value As Integer = (Turn \ Game.World.TurnsPerSeason()) Mod Game.World.SeasonsPerYear() + 1
-            Return value
+            Return (Turn \ Game.World.TurnsPerSeason()) Mod Game.World.SeasonsPerYear() + 1
         End Get
     End Property
 
     Public ReadOnly Property CurrentMonth As Integer
         Get
-            Dim value As Integer = Turn Mod Game.World.TurnsPerSeason() + 1
-            Return value
+            Return Turn Mod Game.World.TurnsPerSeason() + 1
         End Get
     End Property
 

@@ -1356,8 +1356,7 @@ Public Class PartyState
 
     Public Function GetUnitState(id As Integer) As GameData.UnitState
         Dim target As Unit = FindUnit(id)
-        Dim result As GameData.UnitState = target.hop
-        Return result
+        Return target.hop
     End Function
 
     Public Function GetUnitHp(id As Integer) As Integer
