@@ -63,7 +63,7 @@ Public Class AreaMap
 
     ' The name of an area.
     Public Function evl(ByVal id As Integer) As String
-        Return Game.qj.bsa(id).Name
+        Return Game.Catalog.GetStage(id).Name
     End Function
 
     ' Fields joined by "|": unit places (unit,section,block;…), explored tiles (area,y,x,value;…), ewy, exi.

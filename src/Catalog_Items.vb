@@ -7,7 +7,7 @@ Partial Public Class Catalog
     Public Function GetItem(ByVal id As Integer) As ItemInfo
         Return Find(Of ItemInfo)(Items, id)
     End Function
-    Public Function bsi(ByVal id As Integer) As StockItem
+    Public Function GetStockItem(ByVal id As Integer) As StockItem
         Return Find(Of StockItem)(Items, id)
     End Function
 End Class

@@ -23,7 +23,7 @@ Public Class ChangeNameDialog
     Public Sub gvy()
         horseId = 0
         grf()
-        grg(Game.Stable.GetHorseRows(), Game.qe.aat(gqt))
+        grg(Game.Stable.GetHorseRows(), Game.Columns.aat(gqt))
         nameBox.Visible = False
         hyg.Visible = True
         hyg.Enabled = False

@@ -54,7 +54,7 @@ Partial Public Class City
 
         '施設:適用リスト(建設設定)
         For Each teki As Policy In policyList
-            ari(2) = ari(2) & teki.fmi & ":"
+            ari(2) = ari(2) & teki.Serialized & ":"
             teki = Nothing
         Next
         ari(2) = Dice.wd(ari(2))
@@ -100,7 +100,7 @@ Partial Public Class City
             '各要素の復元
             For i = 0 To ar.Length - 1
                 Dim tekiyou As Policy = New Policy("僕は王国行政官", ar(i))
-                policyList.Add(tekiyou, "ID" & tekiyou.ifl)
+                policyList.Add(tekiyou, "ID" & tekiyou.BuildingId)
             Next
         End If
 
@@ -116,10 +116,10 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Sub ApplyPrisonBonus(ByRef list As Collection)
         '刑務所があるならば
-        If Game.qk.CurrentMonth = 1 AndAlso GetMaxLevel(GameData.BuildingKind.prison) > 0 Then
+        If Game.Ledger.CurrentMonth = 1 AndAlso GetMaxLevel(GameData.BuildingKind.prison) > 0 Then
             Dim number As Integer = GetMaxLevel(GameData.BuildingKind.prison)
-            Game.qk.AddKnowledge(number * 10)
-            Game.qv(list, "prisonbonus", number * 10, "刑務所があるため" & number * 10 & "王国ポイントをもらいました", False, 0, "ffff00")
+            Game.Ledger.AddKnowledge(number * 10)
+            Game.AddReport(list, "prisonbonus", number * 10, "刑務所があるため" & number * 10 & "王国ポイントをもらいました", False, 0, "ffff00")
         End If
 
         '使用可能行動力の更新
@@ -138,7 +138,7 @@ Partial Public Class City
                 Dim level As Integer = ti.hrn
                 If ti.hrq > 0 Then level -= 1
 
-                Dim shisetsu As Building = Game.qj.bsj(ti.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(ti.hrl)
                 TotalProduction += GetBuildingYield(shisetsu.hzg, level)
             End If
         Next
@@ -155,10 +155,10 @@ Partial Public Class City
                 Dim level As Integer = .hrn
                 If .hrq > 0 Then level -= 1
 
-                Dim shisetsu As Building = Game.qj.bsj(.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(.hrl)
                 Dim s_data As Building = FindBuilding(shisetsu.hzg, level)
                 If s_data.hzi > 0 Then
-                    Dim zipno As Integer = Game.Residents.ejf(ID)
+                    Dim zipno As Integer = Game.Populace.ejf(ID)
                     kakuritsu += Fix(zipno / s_data.hzi * 50)
                 End If
             End If
@@ -172,7 +172,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function GetBuildingYield(ByVal type As GameData.BuildingKind, ByVal level As Integer) As Integer
         GetBuildingYield = 0
-        For Each shisetsu As Building In Game.qj.brc
+        For Each shisetsu As Building In Game.Catalog.Buildings
             If shisetsu.hzg = type AndAlso shisetsu.hzj = level Then
                 GetBuildingYield = shisetsu.hze
                 Exit For
@@ -191,11 +191,11 @@ Partial Public Class City
                 If ti.hrq > 0 Then level -= 1
 
                 '文字化
-                Dim shisetsu As Building = Game.qj.bsj(ti.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(ti.hrl)
                 If GetBuildingYield(shisetsu.hzg, level) > 0 Then
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
-                        .hiu(0) = Game.qi.bcx(shisetsu.hzg)
+                        .hiu(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
                         .hiu(1) = level
                         .hiu(2) = GetDistrictName(ti.hrj) & "地区" & ti.hrk & "番地"
                         .hiu(3) = GetBuildingYield(shisetsu.hzg, level)
@@ -211,7 +211,7 @@ Partial Public Class City
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub RecalculateStats()
-        Dim c_list As Collection = Game.qj.bqr '地形リスト
+        Dim c_list As Collection = Game.Catalog.Districts '地形リスト
         Dim c() As Integer = New Integer(c_list.Count) {} '各地区の使用可能数リスト
         Dim i As Integer '繰り返し用
 
@@ -255,10 +255,10 @@ Partial Public Class City
 
         '所持アイテムによる数値を検索
         Dim plus As Integer = 0
-        If Game.qk.HasProject(GameData.ItemKind.assembly) Then plus += 2 '集会所
-        If Game.qk.HasProject(GameData.ItemKind.mirror_of_dimensions) Then plus += 4 '次元の鏡
-        If Game.qk.HasProject(GameData.ItemKind.famous_philosopher) Then plus += 3 '高名な哲学者
-        If Game.qk.HasProject(GameData.ItemKind.master_architect) Then plus += 5
+        If Game.Ledger.HasProject(GameData.ItemKind.assembly) Then plus += 2 '集会所
+        If Game.Ledger.HasProject(GameData.ItemKind.mirror_of_dimensions) Then plus += 4 '次元の鏡
+        If Game.Ledger.HasProject(GameData.ItemKind.famous_philosopher) Then plus += 3 '高名な哲学者
+        If Game.Ledger.HasProject(GameData.ItemKind.master_architect) Then plus += 5
 
         '使用可能数から引き算
         For i = 1 To c.Count - 1
@@ -269,7 +269,7 @@ Partial Public Class City
         '各施設からの数値を設定
         For Each shisetsu As Facility In facilityList
             If shisetsu.hrl > 0 Then
-                Dim t As GameData.BuildingKind = Game.qj.bsj(shisetsu.hrl).hzg
+                Dim t As GameData.BuildingKind = Game.Catalog.GetBuilding(shisetsu.hrl).hzg
                 Dim level As Integer = shisetsu.hrn
                 If shisetsu.hrq > 0 Then level -= 1
 
@@ -297,7 +297,7 @@ Partial Public Class City
 
             '建設しているならば建物の数値も加える
             If shisetsu.hrl > 0 Then
-                Dim sisetsu_data As Building = Game.qj.bsj(shisetsu.hrl)
+                Dim sisetsu_data As Building = Game.Catalog.GetBuilding(shisetsu.hrl)
                 shisetsu.hrs = c(shisetsu.hrj) + tochi.hyt + sisetsu_data.ActionBonus
             Else
                 shisetsu.hrs = c(shisetsu.hrj) + tochi.hyt
@@ -314,7 +314,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Private Function GetPlotRule(ByVal Index As Integer, ByVal zone As Integer) As UpgradeRule
         GetPlotRule = New UpgradeRule
-        For Each td As UpgradeRule In Game.qj.brf
+        For Each td As UpgradeRule In Game.Catalog.UpgradeRules
             With td
                 If .hyo = Index AndAlso .hyp = zone Then
                     GetPlotRule = td
@@ -332,7 +332,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Sub ImportDrafts()
         '各用地を回す
-        Dim js As Collection = Game.qj.brt
+        Dim js As Collection = Game.Catalog.DraftCards
         For Each jo As DraftCard In js
             '状態変数作製
             Dim ti As Card = New Card("僕は王国行政官")
@@ -435,7 +435,7 @@ Partial Public Class City
     Public Function GetProjectLevel(ByVal ID As Integer) As Integer
         GetProjectLevel = 1
         Try
-            GetProjectLevel = Game.qj.bsv(ID).igf
+            GetProjectLevel = Game.Catalog.GetDraftCard(ID).igf
         Catch ex As Exception
 
         End Try
@@ -464,24 +464,24 @@ Partial Public Class City
             '地区が一致したならば
             If td.hrd = ID Then
                 td.hrg = now_id
-                td.hrf = Game.qk.Turn
+                td.hrf = Game.Ledger.Turn
                 td.hre = True
                 td.hrh = point
 
                 '修了時間の調整を行う
-                Dim shisetsu As Project = Game.qj.bsl(now_id)
-                Dim t As Integer = Game.qj.bpc
+                Dim shisetsu As Project = Game.Catalog.GetProject(now_id)
+                Dim t As Integer = Game.Catalog.BaseDevelopTurns
                 Dim after_kosuu As Integer
                 Dim zen_kosuu As Integer
                 '必要なアイテムがあるならば
                 If TryGetRequirement(ID, after_kosuu, zen_kosuu) Then
-                    Dim nokori As Integer = Game.qo.elo(after_kosuu)
+                    Dim nokori As Integer = Game.TradeRoutes.GetStockCount(after_kosuu)
                     '所有数が必要数より少ないならば
                     If nokori < zen_kosuu Then
                         '二倍
                         t = t * 2
                     Else
-                        Game.qo.eln(after_kosuu, zen_kosuu)
+                        Game.TradeRoutes.RemoveStock(after_kosuu, zen_kosuu)
                     End If
                 End If
                 t = t + shisetsu.igk
@@ -489,7 +489,7 @@ Partial Public Class City
                 If no_cost = True Then
                     t = 0
                 Else
-                    Game.qk.SpendMaterials(shisetsu.igj)
+                    Game.Ledger.SpendMaterials(shisetsu.igj)
                 End If
 
                 '空き地作製
@@ -521,7 +521,7 @@ Partial Public Class City
             Dim last_bango As Integer = CountDistrictPlots(c_id) '最後の番地を指定
 
             '資源を減らす
-            Game.qk.SpendMaterials(zen_kosuu)
+            Game.Ledger.SpendMaterials(zen_kosuu)
             si.hrg = c_id
 
             For i As Integer = 1 To c_bango
@@ -577,7 +577,7 @@ Partial Public Class City
             Dim zone As Integer = GetCardId(i)
             With list
                 .hiu(0) = "0"
-                .hiu(1) = Game.qj.brz(i).hzm
+                .hiu(1) = Game.Catalog.GetDistrict(i).hzm
                 If IsCardActive(zone) Then
                     .hiu(2) = "済み"
                 ElseIf CanUnlock(i) Then
@@ -588,7 +588,7 @@ Partial Public Class City
                 '整備済みならば
                 If IsCardActive(zone) Then
                     Dim id As Integer = GetDistrictOf(i)
-                    Dim chiku As Project = Game.qj.bsl(id)
+                    Dim chiku As Project = Game.Catalog.GetProject(id)
                     .hiu(3) = chiku.igi
                 Else
                     .hiu(3) = "未整備"
@@ -600,10 +600,10 @@ Partial Public Class City
                 '必要なアイテムがあり、未整備ならば
                 If ss <> 0 AndAlso IsCardActive(zone) = False Then
                     '足りない場合
-                    If Game.qo.elo(ss) < ss_kosuu Then
+                    If Game.TradeRoutes.GetStockCount(ss) < ss_kosuu Then
                         .hiv(4) = "ff0000"
                     End If
-                    .hiu(4) = Game.qo.elp(ss) & ss_kosuu & "個"
+                    .hiu(4) = Game.TradeRoutes.ItemName(ss) & ss_kosuu & "個"
                 ElseIf IsCardActive(zone) = False Then
                     .hiu(4) = "なし"
                 Else
@@ -625,7 +625,7 @@ Partial Public Class City
         need_honkin = 0
 
         Dim id_ As Integer = GetCardId(ID)
-        For Each ta As Unlock In Game.qj.bru
+        For Each ta As Unlock In Game.Catalog.Unlocks
             If ta.ign = id_ Then
                 need_honkin = ta.igo
                 zenkosuu = ta.igp
@@ -643,7 +643,7 @@ Partial Public Class City
     Public Function GetDistrictName(ByVal ID As Integer) As String
         GetDistrictName = ""
         Try
-            GetDistrictName = Game.qj.brz(ID).hzm
+            GetDistrictName = Game.Catalog.GetDistrict(ID).hzm
         Catch ex As Exception
 
         End Try
@@ -673,10 +673,10 @@ Partial Public Class City
         If HasPendingUpgrade() Then
             BuildWarnings = Dice.wf(BuildWarnings, "改修命令書が残っています")
         End If
-        If Game.qk.CanHireWorker() = False Then
+        If Game.Ledger.CanHireWorker() = False Then
             BuildWarnings = Dice.wf(BuildWarnings, "行動力が0です")
         End If
-        If type = Phase.Running AndAlso CountActiveCards() >= Game.qk(GameData.df.total_guard_branch) + 1 Then
+        If type = Phase.Running AndAlso CountActiveCards() >= Game.Ledger(GameData.LimitKind.total_guard_branch) + 1 Then
             BuildWarnings = Dice.wf(BuildWarnings, "駐在所の数が最大値に達しています")
         End If
     End Function
@@ -743,7 +743,7 @@ Partial Public Class City
     Public Function BuildProjectRows() As ArrayList
         BuildProjectRows = New ArrayList
 
-        Dim chiku_list As Collection = Game.qj.bre
+        Dim chiku_list As Collection = Game.Catalog.Projects
         For Each ti As Project In chiku_list
             Dim gr As ListItem = New ListItem(10, False)
             With gr
@@ -751,7 +751,7 @@ Partial Public Class City
                 .hiu(1) = ti.igi
 
                 '所持資源が必要数より小さいならば
-                If Game.qk.Materials < ti.igj Then
+                If Game.Ledger.Materials < ti.igj Then
                     .hiv(2) = "ff0000"
                 End If
                 .hiu(2) = ti.igj
@@ -773,7 +773,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function GetProjectName(ByVal ID As Integer) As String
         Try
-            GetProjectName = Game.qj.bsl(ID).igi
+            GetProjectName = Game.Catalog.GetProject(ID).igi
         Catch ex As Exception
             GetProjectName = ""
         End Try
@@ -813,7 +813,7 @@ Partial Public Class City
     Public Function CanAffordProject(ByVal ID As Integer) As Boolean
         CanAffordProject = False
         Try
-            If Game.qj.bsl(ID).igj <= Game.qk.Materials Then
+            If Game.Catalog.GetProject(ID).igj <= Game.Ledger.Materials Then
                 CanAffordProject = True
             End If
         Catch ex As Exception
@@ -828,7 +828,7 @@ Partial Public Class City
     Public Function HasProject(ByVal ID As Integer) As Boolean
         HasProject = False
         Try
-            Dim th As Collection = Game.qj.bre
+            Dim th As Collection = Game.Catalog.Projects
             'すべての計画を調べる
             For Each ti As Project In th
                 '存在すれば
@@ -847,9 +847,9 @@ Partial Public Class City
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub GetProjectCostDelta(ByVal ID As Integer, ByRef zen_kosuu As Integer, ByRef gen_kosuu As Integer)
-        Dim ul As Project = Game.qj.bsl(ID)
+        Dim ul As Project = Game.Catalog.GetProject(ID)
         'すべての計画を調べる
-        For Each ti As Project In Game.qj.bre
+        For Each ti As Project In Game.Catalog.Projects
             '同じならば
             If ti.igl = ID Then
                 zen_kosuu = ti.igj - ul.igj
@@ -866,7 +866,7 @@ Partial Public Class City
     Public Function GetProjectTurns(ByVal ID As Integer) As Integer
         GetProjectTurns = 0
         '計画を探す
-        For Each ti As Project In Game.qj.bre
+        For Each ti As Project In Game.Catalog.Projects
             '同じならば
             If ti.igl = ID Then
                 GetProjectTurns = ti.igh
@@ -917,11 +917,11 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function BuildZoningRows() As ArrayList
         BuildZoningRows = New ArrayList
-        For i As Integer = Game.qi.bfy To Game.qi.bfz
+        For i As Integer = Game.ItemNames.FirstZoning To Game.ItemNames.LastZoning
             Dim gr As ListItem = New ListItem(10, False)
             With gr
                 .hiu(0) = 0
-                .hiu(1) = Game.qi.bdn(i) '制限名
+                .hiu(1) = Game.ItemNames.ZoningName(i) '制限名
                 .hiu(2) = GetZoningDescription(i) '説明
                 .hiu(3) = CountZoneBuildings(i) '個数
                 .hiu(4) = i '列挙体
@@ -950,7 +950,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function CountDistrictPlots(ByVal ID As Integer) As Integer
         CountDistrictPlots = 0
-        Dim am As Collection = Game.qj.brf
+        Dim am As Collection = Game.Catalog.UpgradeRules
         For Each ta As UpgradeRule In am
             If ta.hyo = ID Then CountDistrictPlots += 1
         Next
@@ -1048,7 +1048,7 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function FindUpgradeRule(ByVal ID As Integer, ByVal ri As Integer) As UpgradeRule
         FindUpgradeRule = New UpgradeRule
-        Dim am As Collection = Game.qj.brf
+        Dim am As Collection = Game.Catalog.UpgradeRules
         For Each ta As UpgradeRule In am
             With ta
                 If .hyo = ID AndAlso .hyp = ri Then
@@ -1111,13 +1111,13 @@ Partial Public Class City
     Public Function GetActionMessage(ByVal x As GameData.ActionKind, ByVal shisetsu As Integer, ByVal banchi As Integer) As String
         GetActionMessage = ""
 
-        If Game.qk.CanHireWorker() = True Then
+        If Game.Ledger.CanHireWorker() = True Then
             Dim si As Facility = GetFacilityAt(shisetsu, banchi)
             Select Case x
                 Case GameData.ActionKind.build
                 Case GameData.ActionKind.assign
                 Case GameData.ActionKind.demolish
-                    Dim type As GameData.BuildingKind = Game.qj.bsj(si.hrl).hzg
+                    Dim type As GameData.BuildingKind = Game.Catalog.GetBuilding(si.hrl).hzg
                     If type = GameData.BuildingKind.hq Then
                         GetActionMessage = "行政府は解体できません"
                         Exit Function
@@ -1129,7 +1129,7 @@ Partial Public Class City
                     End If
                 Case GameData.ActionKind.upgrade
                     '改修情報を取得
-                    Dim b As Building = Game.qj.bsj(si.hrl)
+                    Dim b As Building = Game.Catalog.GetBuilding(si.hrl)
                     Dim d As Building = FindBuilding(b.hzg, si.hrn + 1)
 
                     '条件を満たすならば改修可能
@@ -1144,14 +1144,14 @@ Partial Public Class City
                         '見つかったならば
                         If find(i) = True Then
                             '必要数が足りないならば
-                            If Game.qo.elo(o(i)) < o2(i) Then
+                            If Game.TradeRoutes.GetStockCount(o(i)) < o2(i) Then
                                 ok = False
                             End If
                         End If
                     Next i
 
                     '資源が足りないならば
-                    If d.hyx > Game.qk.Materials Then
+                    If d.hyx > Game.Ledger.Materials Then
                         ok = False
                     End If
 
@@ -1160,7 +1160,7 @@ Partial Public Class City
                         Exit Function
                     Else
                         GetActionMessage = "改修に必要なものが足りません"
-                        If d.hyx > Game.qk.Materials Then
+                        If d.hyx > Game.Ledger.Materials Then
                             '資源が足りないならば
                             GetActionMessage = Dice.wf(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
                         Else
@@ -1169,11 +1169,11 @@ Partial Public Class City
                         '全てのアイテムを照会
                         For j As Integer = 0 To 2
                             If find(j) Then
-                                If Game.qo.elo(o(j)) < o2(j) Then
+                                If Game.TradeRoutes.GetStockCount(o(j)) < o2(j) Then
                                     '必要数が持っているより大きい場合
-                                    GetActionMessage = Dice.wf(GetActionMessage, Game.qo.elp(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.qo.elo(o(j)) & "個")
+                                    GetActionMessage = Dice.wf(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
                                 Else
-                                    GetActionMessage = Dice.wf(GetActionMessage, Game.qo.elp(o(j)) & " " & o2(j) & "個 所持" & Game.qo.elo(o(j)) & "個")
+                                    GetActionMessage = Dice.wf(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " " & o2(j) & "個 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
                                 End If
                             End If
                         Next j
@@ -1186,7 +1186,7 @@ Partial Public Class City
 
                     Dim ok As Boolean = False
                     '資源とお金が足りているならば
-                    If Game.qk.Materials >= honkin AndAlso Game.qk.Money >= gold Then
+                    If Game.Ledger.Materials >= honkin AndAlso Game.Ledger.Money >= gold Then
                         ok = True
                     End If
 
@@ -1214,20 +1214,20 @@ Partial Public Class City
             '建物ID,地区ID,地区名,番地,状態ID
             If ss.hrl > 0 Then
                 If ss.hrn > 1 OrElse ss.hrq = 0 Then
-                    Dim kind As GameData.BuildingKind = Game.qj.bsj(ss.hrl).hzg
+                    Dim kind As GameData.BuildingKind = Game.Catalog.GetBuilding(ss.hrl).hzg
                     Select Case kind
                         Case GameData.BuildingKind.casino, GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar, GameData.BuildingKind.landmark, GameData.BuildingKind.arena, GameData.BuildingKind.garden, GameData.BuildingKind.museum, GameData.BuildingKind.lodge, GameData.BuildingKind.hotel
                         Case Else
                             GoTo Jump
                     End Select
 
-                    Dim chiku As District = Game.qj.brz(ss.hrj)
+                    Dim chiku As District = Game.Catalog.GetDistrict(ss.hrj)
                     Dim cost As Integer = ss.hrn
                     If ss.hrq > 0 Then cost -= 1
 
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
-                        .hiu(0) = Game.qi.bcx(kind)
+                        .hiu(0) = Game.ItemNames.BuildingName(kind)
                         .hiu(1) = cost
                         .hiu(2) = chiku.hzm & "地区" & ss.hrk & "番地"
                         .hiu(3) = ss.hru
@@ -1246,15 +1246,15 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Sub AddPolicyOptions(ByVal type As GameData.BuildingCategory, ByVal depth As Integer)
         '改修情報を取得
-        Dim d As Collection = Game.qj.brc
+        Dim d As Collection = Game.Catalog.Buildings
         For Each di As Building In d
-            Dim mai As BuildingType = Game.qj.bsk(di.hzg)
+            Dim mai As BuildingType = Game.Catalog.GetBuildingType(di.hzg)
             '同じものが取得されていないならば
             If mai.hzr = type AndAlso di.hzj = depth AndAlso IsPolicyChosen(di.hyv) = False Then
                 Dim t As Policy = New Policy("僕は王国行政官")
                 With t
-                    .ifl = di.hyv
-                    .ifm = True
+                    .BuildingId = di.hyv
+                    .Chosen = True
                 End With
                 policyList.Add(t, "ID" & di.hyv)
             End If
@@ -1269,8 +1269,8 @@ Jump:
         '適用リストを取得
         IsPolicyChosen = False
         For Each t As Policy In policyList
-            If t.ifl = honn_ID Then
-                IsPolicyChosen = t.ifm
+            If t.BuildingId = honn_ID Then
+                IsPolicyChosen = t.Chosen
                 Exit For
             End If
         Next
@@ -1322,7 +1322,7 @@ Jump:
         GetMaxLevel = 0
         For Each ss As Facility In facilityList
             If ss.hrl > 0 Then
-                Dim sss As Building = Game.qj.bsj(ss.hrl)
+                Dim sss As Building = Game.Catalog.GetBuilding(ss.hrl)
                 '指定したタイプならば
                 If sss.hzg = now Then
                     'レベルを取得
@@ -1401,8 +1401,8 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function HasDistrictBonus(ByVal ID As Integer) As Boolean
         HasDistrictBonus = False
-        Dim k As Building = Game.qj.bsj(ID)
-        HasDistrictBonus = Game.qj.bsk(k.hzg).hzu
+        Dim k As Building = Game.Catalog.GetBuilding(ID)
+        HasDistrictBonus = Game.Catalog.GetBuildingType(k.hzg).hzu
     End Function
     '================================================================================
     '　説　明：施設が改修可能かどうかを取得
@@ -1414,11 +1414,11 @@ Jump:
         With ta
             Dim id As Integer = GetDistrictOf(ta.hrj)
             Dim p As UpgradeRule = FindUpgradeRule(id, ta.hrk)
-            If ta.hrl > 0 AndAlso ta.hrq = 0 AndAlso ta.hro = 0 AndAlso ta.hrn < 4 AndAlso FindBuilding(Game.qj.bsj(ta.hrl).hzg, ta.hrn + 1).hyv > 0 Then
+            If ta.hrl > 0 AndAlso ta.hrq = 0 AndAlso ta.hro = 0 AndAlso ta.hrn < 4 AndAlso FindBuilding(Game.Catalog.GetBuilding(ta.hrl).hzg, ta.hrn + 1).hyv > 0 Then
                 '改修上限に達していないならば
                 If ta.hrn < p.hyr OrElse p.hyr = 0 Then
-                    Dim t As Building = Game.qj.bsj(ta.hrl)
-                    Dim t2 As BuildingType = Game.qj.bsk(t.hzg)
+                    Dim t As Building = Game.Catalog.GetBuilding(ta.hrl)
+                    Dim t2 As BuildingType = Game.Catalog.GetBuildingType(t.hzg)
                     If t2.hzt = True Then
                         Dim naka As GameData.BuildingCategory = t2.hzr
                         If ta.hrm >= GetCategoryCost(naka, ta.hrn) Then
@@ -1441,7 +1441,7 @@ Jump:
 
         'まず施設を取得
         Dim cc As Facility = GetFacilityAt(ri, ban)
-        Dim f As Building = Game.qj.bsj(cc.hrl)
+        Dim f As Building = Game.Catalog.GetBuilding(cc.hrl)
         '改修後の建物を取得
         Dim d As Building = FindBuilding(f.hzg, cc.hrn + 1)
 
@@ -1454,7 +1454,7 @@ Jump:
         '改修に使うアイテムを取得
         For i As Integer = 0 To 2
             If GetRequirementSlot(d.hyv, i + 1, fuyo_id, f_kosuu) Then
-                BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, Game.qo.elp(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.qo.elo(fuyo_id) & "個")
+                BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, Game.TradeRoutes.ItemName(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.TradeRoutes.GetStockCount(fuyo_id) & "個")
             End If
         Next
     End Function
@@ -1465,14 +1465,14 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Sub UpgradeFacilityLevel(ByVal ri As Integer, ByVal ban As Integer)
         Dim cc As Facility = GetFacilityAt(ri, ban)
-        Dim f As Building = Game.qj.bsj(cc.hrl)
+        Dim f As Building = Game.Catalog.GetBuilding(cc.hrl)
         '改修後の建物を取得
         Dim d As Building = FindBuilding(f.hzg, cc.hrn + 1)
 
         '条件を満たすならば改修可能
         Dim ok As Boolean = True
         '資源が足りないならば
-        If d.hyx > Game.qk.Materials Then
+        If d.hyx > Game.Ledger.Materials Then
             ok = False
         End If
 
@@ -1483,7 +1483,7 @@ Jump:
             '見つかったならば
             If GetRequirementSlot(d.hyv, i, fuyo_id, f_kosuu) Then
                 '消費数が所持数より多いならば
-                If Game.qo.elo(fuyo_id) < f_kosuu Then
+                If Game.TradeRoutes.GetStockCount(fuyo_id) < f_kosuu Then
                     ok = False
                 End If
             End If
@@ -1492,10 +1492,10 @@ Jump:
         '改修可能ならば
         If ok = True Then
             '資源，所持アイテムを減らす
-            Game.qk.SpendMaterials(d.hyx)
+            Game.Ledger.SpendMaterials(d.hyx)
             For i As Integer = 1 To 3
                 If GetRequirementSlot(d.hyv, i, fuyo_id, f_kosuu) Then
-                    Game.qo.eln(fuyo_id, f_kosuu)
+                    Game.TradeRoutes.RemoveStock(fuyo_id, f_kosuu)
                 End If
             Next
 
@@ -1509,7 +1509,7 @@ Jump:
             cc.hrn += 1
             cc.hrl = d.hyv
             '行動力カードを減らす
-            Game.qk.AddWorkers(1)
+            Game.Ledger.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -1524,7 +1524,7 @@ Jump:
                 If .hrl > 0 Then
                     If .hrq = 0 OrElse .hrn > 1 Then
                         '施設タイプと建物タイプが等しいならば代入
-                        If Game.qj.bsj(.hrl).hzg = type Then
+                        If Game.Catalog.GetBuilding(.hrl).hzg = type Then
                             GetFacilitiesOfKind.Add(ta)
                         End If
                     End If
@@ -1556,7 +1556,7 @@ Jump:
         CountBuildingsOfKind = 0
         For Each ta As Facility In facilityList
             If ta.hrl > 0 Then
-                Dim shurui As GameData.BuildingKind = Game.qj.bsj(ta.hrl).hzg
+                Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(ta.hrl).hzg
                 '施設タイプと建物タイプが等しいならば
                 If type = shurui Then
                     Dim ok As Boolean = True
@@ -1577,9 +1577,9 @@ Jump:
         For Each ta As Facility In facilityList
             With ta
                 If .hrl > 0 Then
-                    Dim t As Building = Game.qj.bsj(.hrl)
+                    Dim t As Building = Game.Catalog.GetBuilding(.hrl)
                     '施設群タイプが等しいならば
-                    If Game.qj.bsk(t.hzg).hzr = type Then
+                    If Game.Catalog.GetBuildingType(t.hzg).hzr = type Then
                         Dim ok As Boolean = True
                         If entrance AndAlso t.hzi = 0 Then ok = False
                         If ok Then GetFacilitiesByCategory.Add(ta)
@@ -1598,8 +1598,8 @@ Jump:
         For Each ss As Facility In facilityList
             If ss.hrl > 0 Then
                 If ss.hrq = 0 OrElse ss.hrn > 1 Then
-                    Dim f As Building = Game.qj.bsj(ss.hrl)
-                    If Game.qj.bsk(f.hzg).hzr = type Then
+                    Dim f As Building = Game.Catalog.GetBuilding(ss.hrl)
+                    If Game.Catalog.GetBuildingType(f.hzg).hzr = type Then
                         CountByCategory += 1
                     End If
                 End If
@@ -1613,7 +1613,7 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function GetBuildingId(ByVal type As GameData.BuildingKind, ByVal level As Integer) As Integer
         GetBuildingId = 0
-        For Each so As Building In Game.qj.brc
+        For Each so As Building In Game.Catalog.Buildings
             If so.hzg = type AndAlso so.hzj = level Then
                 GetBuildingId = so.hyv
                 Exit For
@@ -1630,7 +1630,7 @@ Jump:
         For Each ss As Facility In facilityList
             If ss.hrl > 0 Then
                 If ss.hrq = 0 OrElse ss.hrn > 1 Then
-                    Dim mm As GameData.BuildingKind = Game.qj.bsj(ss.hrl).hzg
+                    Dim mm As GameData.BuildingKind = Game.Catalog.GetBuilding(ss.hrl).hzg
                     Select Case mm
                         Case GameData.BuildingKind.casino, GameData.BuildingKind.landmark, GameData.BuildingKind.arena, GameData.BuildingKind.garden, GameData.BuildingKind.museum, GameData.BuildingKind.lodge, GameData.BuildingKind.hotel
                         Case Else
@@ -1651,13 +1651,13 @@ Jump:
         CalculateScore = 1
 
         '所持アイテムから数値を取得
-        If Game.qk.HasProject(GameData.ItemKind.imported_business) Then CalculateScore += 2
-        If Game.qk.HasProject(GameData.ItemKind.revolutionary_dissertation) Then CalculateScore += 1
-        If Game.qk.HasProject(GameData.ItemKind.government_committee) Then CalculateScore += 2
+        If Game.Ledger.HasProject(GameData.ItemKind.imported_business) Then CalculateScore += 2
+        If Game.Ledger.HasProject(GameData.ItemKind.revolutionary_dissertation) Then CalculateScore += 1
+        If Game.Ledger.HasProject(GameData.ItemKind.government_committee) Then CalculateScore += 2
         '使用中の施設から数値を加算
         For Each ta As Facility In facilityList
             If ta.hrl > 0 Then
-                Dim t As Building = Game.qj.bsj(ta.hrl)
+                Dim t As Building = Game.Catalog.GetBuilding(ta.hrl)
                 Dim jihi As Integer = ta.hrn
                 If ta.hrq > 0 Then jihi -= 1
 
@@ -1719,7 +1719,7 @@ Jump:
         For Each ta As Facility In facilityList
             If ta.hrj = chiku Then
                 If ta.hrl > 0 Then
-                    Dim shurui As GameData.BuildingKind = Game.qj.bsj(ta.hrl).hzg
+                    Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(ta.hrl).hzg
                     Dim hindo As Integer = ta.hrn
                     If ta.hrq > 0 Then hindo -= 1
                     SumCardScore += GetBuildingScore(shurui, hindo)
@@ -1826,7 +1826,7 @@ Jump:
         Dim j As Facility = GetFacilityById(ID)
         If j.hrl > 0 Then
             '維持費用
-            GetFacilityCapacity = Game.qj.bsj(j.hrl).hzi
+            GetFacilityCapacity = Game.Catalog.GetBuilding(j.hrl).hzi
         End If
     End Function
     '================================================================================
@@ -1838,7 +1838,7 @@ Jump:
         GetBuildingCapacity = 0
         Try
             '建物情報を取得
-            For Each d As Building In Game.qj.brc
+            For Each d As Building In Game.Catalog.Buildings
                 If d.hzg = type AndAlso d.hzj = depth Then
                     GetBuildingCapacity = d.hzi
                     Exit For
@@ -1859,7 +1859,7 @@ Jump:
         For Each m As Facility In facilityList
             With m
                 If .hrl > 0 Then
-                    Dim nai As Building = Game.qj.bsj(.hrl)
+                    Dim nai As Building = Game.Catalog.GetBuilding(.hrl)
                     Dim n As GameData.BuildingKind = nai.hzg
                     Dim find As Boolean = False
                     If ji = GameData.CitySide.high AndAlso n = GameData.BuildingKind.noble_house Then
@@ -1874,7 +1874,7 @@ Jump:
                         If .hrq > 0 Then jihi -= 1
 
                         Dim kai As Integer = GetBuildingCapacity(nai.hzg, jihi) '上限
-                        Dim m2 As Integer = Game.Residents.eiz(.hri) '現在の人数
+                        Dim m2 As Integer = Game.Populace.eiz(.hri) '現在の人数
 
                         '上限が現在の人数より大きいならば
                         If kai > m2 Then
@@ -1897,7 +1897,7 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function BuildConstructionRows(ByVal ID As Integer) As ArrayList
         BuildConstructionRows = New ArrayList
-        Dim shisetsu_list As Collection = Game.qj.brc
+        Dim shisetsu_list As Collection = Game.Catalog.Buildings
         For Each shisetsu As Building In shisetsu_list
             'レベル1ならば
             If shisetsu.hzj = 1 Then
@@ -1911,7 +1911,7 @@ Jump:
                 End If
 
                 '建物の制限を見る
-                Dim build As BuildingType = Game.qj.bsk(shisetsu.hzg)
+                Dim build As BuildingType = Game.Catalog.GetBuildingType(shisetsu.hzg)
                 Dim b As GameData.BuildingCategory = build.hzr
                 '該当地区の制限情報を検索
                 Select Case GetZoning(ID)
@@ -1929,38 +1929,38 @@ Jump:
                     Dim gr As ListItem = New ListItem(15, False)
                     With gr
                         .hiu(0) = "0"
-                        .hiu(1) = Game.qi.bcx(shisetsu.hzg)
-                        .hiu(2) = Game.qi.bcy(build.hzr)
+                        .hiu(1) = Game.ItemNames.BuildingName(shisetsu.hzg)
+                        .hiu(2) = Game.ItemNames.CategoryName(build.hzr)
                         .hiu(3) = shisetsu.hze
-                        If Game.qk.Materials < shisetsu.hyx Then
+                        If Game.Ledger.Materials < shisetsu.hyx Then
                             .hiv(4) = "ff0000"
                         End If
                         .hiu(4) = shisetsu.hyx
                         .hiu(5) = shisetsu.hzf
                         If shisetsu.hyy > 0 Then
                             '必要数が持っているより大きい場合
-                            If Game.qo.elo(shisetsu.hyy) < shisetsu.hyz Then
+                            If Game.TradeRoutes.GetStockCount(shisetsu.hyy) < shisetsu.hyz Then
                                 .hiv(6) = "ff0000"
                             End If
-                            .hiu(6) = Game.qo.elp(shisetsu.hyy) & shisetsu.hyz & "個"
+                            .hiu(6) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
                         Else
                             .hiu(6) = "なし"
                         End If
                         If shisetsu.hza > 0 Then
                             '必要数が持っているより大きい場合
-                            If Game.qo.elo(shisetsu.hza) < shisetsu.hzb Then
+                            If Game.TradeRoutes.GetStockCount(shisetsu.hza) < shisetsu.hzb Then
                                 .hiv(7) = "ff0000"
                             End If
-                            .hiu(7) = Game.qo.elp(shisetsu.hza) & shisetsu.hzb & "個"
+                            .hiu(7) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
                         Else
                             .hiu(7) = "なし"
                         End If
                         If shisetsu.hzc > 0 Then
                             '必要数が持っているより大きい場合
-                            If Game.qo.elo(shisetsu.hzc) < shisetsu.hzd Then
+                            If Game.TradeRoutes.GetStockCount(shisetsu.hzc) < shisetsu.hzd Then
                                 .hiv(8) = "ff0000"
                             End If
-                            .hiu(8) = Game.qo.elp(shisetsu.hzc) & shisetsu.hzd & "個"
+                            .hiu(8) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
                         Else
                             .hiu(8) = "なし"
                         End If
@@ -1986,15 +1986,15 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function BuildBuildingRows() As ArrayList
         BuildBuildingRows = New ArrayList
-        Dim shisetsu_list As Collection = Game.qj.brc
+        Dim shisetsu_list As Collection = Game.Catalog.Buildings
         For Each shisetsu As Building In shisetsu_list
             If shisetsu.hzg <> GameData.BuildingKind.fertile_land Then
                 Dim gr As ListItem = New ListItem(20, False)
-                Dim build As BuildingType = Game.qj.bsk(shisetsu.hzg)
+                Dim build As BuildingType = Game.Catalog.GetBuildingType(shisetsu.hzg)
                 With gr
-                    .hiu(0) = Game.qi.bcx(shisetsu.hzg)
+                    .hiu(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
                     .hiu(1) = shisetsu.hzj
-                    .hiu(2) = Game.qi.bcy(build.hzr)
+                    .hiu(2) = Game.ItemNames.CategoryName(build.hzr)
                     .hiu(3) = shisetsu.hze
                     .hiu(4) = shisetsu.hyx
                     .hiu(5) = shisetsu.hzf
@@ -2005,18 +2005,18 @@ Jump:
                     End If
 
                     If shisetsu.hyy > 0 Then
-                        .hiu(7) = Game.qo.elp(shisetsu.hyy) & shisetsu.hyz & "個"
+                        .hiu(7) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
                     Else
                         .hiu(7) = "なし"
                     End If
 
                     If shisetsu.hza > 0 Then
-                        .hiu(8) = Game.qo.elp(shisetsu.hza) & shisetsu.hzb & "個"
+                        .hiu(8) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
                     Else
                         .hiu(8) = "なし"
                     End If
                     If shisetsu.hzc > 0 Then
-                        .hiu(9) = Game.qo.elp(shisetsu.hzc) & shisetsu.hzd & "個"
+                        .hiu(9) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
                     Else
                         .hiu(9) = "なし"
                     End If
@@ -2036,7 +2036,7 @@ Jump:
     Public Function FindBuilding(ByVal type As GameData.BuildingKind, ByVal depth As Integer) As Building
         FindBuilding = New Building
         '建物情報を取得
-        Dim d As Collection = Game.qj.brc
+        Dim d As Collection = Game.Catalog.Buildings
         For Each e As Building In d
             With e
                 If .hzg = type AndAlso .hzj = depth Then
@@ -2053,8 +2053,8 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function GetBuildingType(ByVal ID As Integer) As BuildingType
         Try
-            Dim name As Building = Game.qj.bsj(ID)
-            GetBuildingType = Game.qj.bsk(name.hzg)
+            Dim name As Building = Game.Catalog.GetBuilding(ID)
+            GetBuildingType = Game.Catalog.GetBuildingType(name.hzg)
         Catch ex As Exception
             GetBuildingType = New BuildingType
         End Try
@@ -2076,30 +2076,30 @@ Jump:
     Public Function CheckBuildRequirements(ByVal ID As Integer, ByRef list As Collection, Optional ByVal ku_x As Integer = 0, Optional ByVal ku_width As Integer = 20) As Boolean
         CheckBuildRequirements = True
         '建物情報を取得
-        Dim d As Building = Game.qj.bsj(ID)
+        Dim d As Building = Game.Catalog.GetBuilding(ID)
 
         '必要な物の数だけ繰り返し
         Dim j As Integer = 0 '次の位置
         With d
             '所有資源が消費資源より少ないならば
-            If .hyx > Game.qk.Materials Then
+            If .hyx > Game.Ledger.Materials Then
                 CheckBuildRequirements = False
                 Notifier.si(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
-            If .hyy > 0 AndAlso Game.qo.elo(.hyy) < .hyz Then
+            If .hyy > 0 AndAlso Game.TradeRoutes.GetStockCount(.hyy) < .hyz Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.qo.elp(.hyy) & "がvalue個必要です(所有" & Game.qo.elo(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.TradeRoutes.ItemName(.hyy) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
-            If .hza > 0 AndAlso Game.qo.elo(.hza) < .hzb Then
+            If .hza > 0 AndAlso Game.TradeRoutes.GetStockCount(.hza) < .hzb Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.qo.elp(.hza) & "がvalue個必要です(所有" & Game.qo.elo(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.TradeRoutes.ItemName(.hza) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
-            If .hzc > 0 AndAlso Game.qo.elo(.hzc) < .hzd Then
+            If .hzc > 0 AndAlso Game.TradeRoutes.GetStockCount(.hzc) < .hzd Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.qo.elp(.hzc) & "がvalue個必要です(所有" & Game.qo.elo(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.si(list, Game.TradeRoutes.ItemName(.hzc) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
         End With
@@ -2113,7 +2113,7 @@ Jump:
         Dim ta As Facility = GetFacilityAt(ri, ban)
 
         '建物情報を取得
-        Dim dd As Building = Game.qj.bsj(ID)
+        Dim dd As Building = Game.Catalog.GetBuilding(ID)
 
         '必要な量を確認
         Dim ok As Boolean = True
@@ -2121,16 +2121,16 @@ Jump:
         With dd
             '必要な物が足りずかつコストを発生させるならば失敗
             If no_cost = False Then
-                If .hyx > Game.qk.Materials Then
+                If .hyx > Game.Ledger.Materials Then
                     ok = False
                 End If
-                If .hyy > 0 AndAlso .hyz > Game.qo.elo(.hyy) Then
+                If .hyy > 0 AndAlso .hyz > Game.TradeRoutes.GetStockCount(.hyy) Then
                     ok = False
                 End If
-                If .hza > 0 AndAlso .hzb > Game.qo.elo(.hza) Then
+                If .hza > 0 AndAlso .hzb > Game.TradeRoutes.GetStockCount(.hza) Then
                     ok = False
                 End If
-                If .hzc > 0 AndAlso .hzd > Game.qo.elo(.hzc) Then
+                If .hzc > 0 AndAlso .hzd > Game.TradeRoutes.GetStockCount(.hzc) Then
                     ok = False
                 End If
             End If
@@ -2142,19 +2142,19 @@ Jump:
         If ok Then
             Select Case rank
                 Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
-                    For i As Integer = 1 To Game.qo.ekv(rank, 1)
-                        Game.qo.ekr(ri, ban, i)
+                    For i As Integer = 1 To Game.TradeRoutes.SlotCountAtLevel(rank, 1)
+                        Game.TradeRoutes.AddSlot(ri, ban, i)
                     Next
             End Select
             With dd
                 '必要な量を減らす
                 If no_cost = False Then
-                    Game.qk.SpendMaterials(.hyx)
-                    If .hyy > 0 Then Game.qo.eln(.hyy, .hyz)
-                    If .hza > 0 Then Game.qo.eln(.hza, .hzb)
-                    If .hzc > 0 Then Game.qo.eln(.hzc, .hzd)
+                    Game.Ledger.SpendMaterials(.hyx)
+                    If .hyy > 0 Then Game.TradeRoutes.RemoveStock(.hyy, .hyz)
+                    If .hza > 0 Then Game.TradeRoutes.RemoveStock(.hza, .hzb)
+                    If .hzc > 0 Then Game.TradeRoutes.RemoveStock(.hzc, .hzd)
                     '行動力を一減らす
-                    Game.qk.AddWorkers(1)
+                    Game.Ledger.AddWorkers(1)
                 End If
             End With
 
@@ -2177,27 +2177,27 @@ Jump:
         Dim ta As Facility = GetFacilityAt(ri, ban)
 
         '建物情報取得
-        Dim ss As Building = Game.qj.bsj(ta.hrl)
+        Dim ss As Building = Game.Catalog.GetBuilding(ta.hrl)
         Dim type As GameData.BuildingKind = ss.hzg
-        Dim nintai As GameData.BuildingCategory = Game.qj.bsk(ss.hzg).hzr
+        Dim nintai As GameData.BuildingCategory = Game.Catalog.GetBuildingType(ss.hzg).hzr
 
         Select Case type
             Case GameData.BuildingKind.house
-                Game.Residents.ejh(ta.hri)
+                Game.Populace.ejh(ta.hri)
             Case GameData.BuildingKind.noble_house
-                Game.Residents.ejh(ta.hri)
+                Game.Populace.ejh(ta.hri)
             Case Else
                 '維持費のある商業系，工業系の建物ならば移動
                 If nintai = GameData.BuildingCategory.trade AndAlso ss.hzi > 0 Then
-                    Game.Residents.ejg(GameData.CitySide.center, ta.hri)
+                    Game.Populace.ejg(GameData.CitySide.center, ta.hri)
                 ElseIf nintai = GameData.BuildingCategory.industry AndAlso ss.hzi > 0 Then
-                    Game.Residents.ejg(GameData.CitySide.great, ta.hri)
+                    Game.Populace.ejg(GameData.CitySide.great, ta.hri)
                 End If
         End Select
 
         Select Case type
             Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
-                Game.qo.eku(ri, ban)
+                Game.TradeRoutes.SetSlotCount(ri, ban)
         End Select
 
         '状態を初期化
@@ -2211,7 +2211,7 @@ Jump:
 
         '行動力を一減らす
         If no_cost = False Then
-            Game.qk.AddWorkers(1)
+            Game.Ledger.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -2222,8 +2222,8 @@ Jump:
     Public Function GetBuildingName(ByVal ID As Integer) As String
         GetBuildingName = ""
         '建物を取得
-        Dim d As Building = Game.qj.bsj(ID)
-        GetBuildingName = Game.qi.bcx(d.hzg)
+        Dim d As Building = Game.Catalog.GetBuilding(ID)
+        GetBuildingName = Game.ItemNames.BuildingName(d.hzg)
     End Function
     '================================================================================
     '　説　明：修理に必要な量を取得する
@@ -2236,7 +2236,7 @@ Jump:
         With si
             '建物が存在し、損傷があるならば
             If .hrl > 0 AndAlso .hro > 0 Then
-                Game.qj.bsj(.hrl)
+                Game.Catalog.GetBuilding(.hrl)
                 '必要な量
                 honkin = .hro
                 kin = .hro * 5
@@ -2256,14 +2256,14 @@ Jump:
         GetRepairCost(total, honkin, kin)
 
         '所持量が足りているならば
-        If Game.qk.Materials >= honkin AndAlso Game.qk.Money >= kin Then
+        If Game.Ledger.Materials >= honkin AndAlso Game.Ledger.Money >= kin Then
             '所持量を消費
-            Game.qk.SpendMaterials(honkin)
-            Game.qk.SpendMoney(kin)
+            Game.Ledger.SpendMaterials(honkin)
+            Game.Ledger.SpendMoney(kin)
             '修理処理
             total.hro = 0
             '行動力を一減らす
-            Game.qk.AddWorkers(1)
+            Game.Ledger.AddWorkers(1)
         End If
     End Sub
     '================================================================================
@@ -2277,7 +2277,7 @@ Jump:
         '番兵を設定
         FuyoID = 0
         FuyoKosuu = 0
-        Dim m As Building = Game.qj.bsj(ID)
+        Dim m As Building = Game.Catalog.GetBuilding(ID)
         Select Case fuyo
             Case 1
                 If m.hyy > 0 Then
@@ -2391,14 +2391,14 @@ Jump:
     Public Function CalculateCommerceIncome() As Integer
         Dim kaku As Double
 
-        CalculateCommerceIncome = Game.qj.bpg
+        CalculateCommerceIncome = Game.Catalog.BaseProductionPower
         '商業施設数
         For Each ta As Facility In facilityList
-            If ta.hrl > 0 AndAlso Game.qj.bsj(ta.hrl).hzg = GameData.BuildingKind.food_guild Then
+            If ta.hrl > 0 AndAlso Game.Catalog.GetBuilding(ta.hrl).hzg = GameData.BuildingKind.food_guild Then
                 Dim level As Integer = ta.hrn
                 If ta.hrq > 0 Then level -= 1
 
-                CalculateCommerceIncome = CalculateCommerceIncome + GetIncome(level, Game.Residents.ejf(ta.hri))
+                CalculateCommerceIncome = CalculateCommerceIncome + GetIncome(level, Game.Populace.ejf(ta.hri))
             End If
         Next
         kaku = GetIndustryRate()
@@ -2412,14 +2412,14 @@ Jump:
     Public Function CalculateIndustryIncome() As Integer
         Dim kaku As Double
 
-        CalculateIndustryIncome = Game.qj.bpg
+        CalculateIndustryIncome = Game.Catalog.BaseProductionPower
         '工業施設数
         For Each ta As Facility In facilityList
-            If ta.hrl > 0 AndAlso Game.qj.bsj(ta.hrl).hzg = GameData.BuildingKind.workshop_guild Then
+            If ta.hrl > 0 AndAlso Game.Catalog.GetBuilding(ta.hrl).hzg = GameData.BuildingKind.workshop_guild Then
                 Dim level As Integer = ta.hrn
                 If ta.hrq > 0 Then level -= 1
 
-                CalculateIndustryIncome = CalculateIndustryIncome + GetIncome(level, Game.Residents.ejf(ta.hri))
+                CalculateIndustryIncome = CalculateIndustryIncome + GetIncome(level, Game.Populace.ejf(ta.hri))
             End If
         Next
         kaku = GetIndustryRate()
@@ -2483,7 +2483,7 @@ Jump:
     Public Sub UpdateSlotLevels()
         For Each tate As Facility In facilityList
             If tate.hrl > 0 AndAlso tate.hrn > 1 Then
-                Dim t As Building = Game.qj.bsj(tate.hrl)
+                Dim t As Building = Game.Catalog.GetBuilding(tate.hrl)
                 tate.hrl = GetBuildingId(t.hzg, tate.hrn)
             End If
         Next
@@ -2496,13 +2496,13 @@ Jump:
     Public Sub ApplyStorageBonuses()
         For Each ss As Facility In facilityList
             If ss.hrl > 0 AndAlso ss.hrn > 1 Then
-                Dim d As Building = Game.qj.bsj(ss.hrl)
-                Dim sisetsu As BuildingType = Game.qj.bsk(d.hzg)
+                Dim d As Building = Game.Catalog.GetBuilding(ss.hrl)
+                Dim sisetsu As BuildingType = Game.Catalog.GetBuildingType(d.hzg)
                 If sisetsu.hzr = GameData.BuildingCategory.trade Then
                     Dim depth As Integer = ss.hrn
                     If ss.hrq > 0 Then depth -= 1
-                    Dim fuyo As Integer = Game.qo.ekv(sisetsu.hzp, depth)
-                    Game.qo.eku(ss.hrj, ss.hrk, fuyo)
+                    Dim fuyo As Integer = Game.TradeRoutes.SlotCountAtLevel(sisetsu.hzp, depth)
+                    Game.TradeRoutes.SetSlotCount(ss.hrj, ss.hrk, fuyo)
                 End If
             End If
         Next
@@ -2563,7 +2563,7 @@ Jump:
             Case 2
                 Return f.hrl > 0 AndAlso f.hro > 0
         End Select
-        Return f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.qj.bsj(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.qj.bsj(f.hrl).hzi > 0 AndAlso Game.Residents.ejf(f.hri) = 0
+        Return f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.Catalog.GetBuilding(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.Catalog.GetBuilding(f.hrl).hzi > 0 AndAlso Game.Populace.ejf(f.hri) = 0
     End Function
     Public Function NextBuildable(ByRef sec As Integer, ByRef plot As Integer) As Boolean
         Return FindNext(sec, plot, 1)

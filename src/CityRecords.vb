@@ -83,8 +83,8 @@ End Class
 ' One entry of the policy list (適用リスト), kept under "ID" & ifl.
 Public Class Policy
     Private ReadOnly key As String
-    Public ifl As Integer      ' building id
-    Public ifm As Boolean      ' chosen
+    Public BuildingId As Integer      ' building id
+    Public Chosen As Boolean      ' chosen
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -92,13 +92,13 @@ Public Class Policy
     Public Sub New(ByVal key As String, ByVal data As String)
         Me.key = key
         Dim v() As String = data.Split(","c)
-        ifl = CInt(v(0))
-        ifm = (v(1) = "1")
+        BuildingId = CInt(v(0))
+        Chosen = (v(1) = "1")
     End Sub
-    Public ReadOnly Property fmi As String
+    Public ReadOnly Property Serialized As String
         Get
-            If ifm Then Return CStr(ifl) & ",1"
-            Return CStr(ifl) & ",0"
+            If Chosen Then Return CStr(BuildingId) & ",1"
+            Return CStr(BuildingId) & ",0"
         End Get
     End Property
 End Class

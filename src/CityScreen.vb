@@ -217,7 +217,7 @@ Public Class CityScreen
 
                                 newPosY = newPosY - 160
 
-                                Dim factoryType As Building = Game.Catalog.bsj(blockValue.hrl)
+                                Dim factoryType As Building = Game.Catalog.GetBuilding(blockValue.hrl)
 
                                 g.DrawImage(Game.Images.GetImage(factoryType.hzg & "_" & blockValue.hrn), _
                                             newPosX, _
@@ -250,7 +250,7 @@ Public Class CityScreen
             Dice.FillPanel(Dialoggrafic, New Point(0, Disp.Height - DIALOG_HEIGHT), New Size(DIALOG_WIDTH, DIALOG_HEIGHT), Color.Black, 50)
 
             Dim preBlock As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
-            Dim preFactory As District = Game.Catalog.brz(iSelectedSectionNumber)
+            Dim preFactory As District = Game.Catalog.GetDistrict(iSelectedSectionNumber)
 
             Dim _temp As Collection = New Collection
 
@@ -267,13 +267,13 @@ Public Class CityScreen
             Call Notifier.AddLine(_temp, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
 
             If preBlock.hrl > 0 Then
-                Dim ifw As Building = Game.Catalog.bsj(preBlock.hrl)
-                Dim itg As BuildingType = Game.Catalog.bsk(ifw.hzg)
+                Dim ifw As Building = Game.Catalog.GetBuilding(preBlock.hrl)
+                Dim itg As BuildingType = Game.Catalog.GetBuildingType(ifw.hzg)
 
                 If itg.hzr = GameData.BuildingCategory.Unique Then
-                    tyoum = Game.qi.bcx(itg.hzp)
+                    tyoum = Game.ItemNames.BuildingName(itg.hzp)
                 Else
-                    tyoum = Game.qi.bcx(itg.hzp)
+                    tyoum = Game.ItemNames.BuildingName(itg.hzp)
                 End If
 
                 Dim lv As Integer = preBlock.hrn
@@ -319,9 +319,9 @@ Public Class CityScreen
                 If ifw.hzi > 0 AndAlso lv > 0 Then
                     Dim blockInfomation As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
                     If ifw.hzg = GameData.ShopMode.Inn OrElse ifw.hzg = GameData.ShopMode.Lodge Then
-                        refpop = "居住者 " & Game.Population.Residents(preBlock.hri) & " / " & blockInfomation.hzi & "人"
+                        refpop = "居住者 " & Game.Populace.Residents(preBlock.hri) & " / " & blockInfomation.hzi & "人"
                     Else
-                        refpop = "労働者 " & Game.Population.Workers(preBlock.hri) & " / " & blockInfomation.hzi & "人"
+                        refpop = "労働者 " & Game.Populace.Workers(preBlock.hri) & " / " & blockInfomation.hzi & "人"
                     End If
                 End If
 
@@ -352,7 +352,7 @@ Public Class CityScreen
 
 
                             Dim total As Integer = 0
-                            For objNum As Integer = 1 To Game.TradeRoutes.ekv(ifw.hzg, lv)
+                            For objNum As Integer = 1 To Game.TradeRoutes.SlotCountAtLevel(ifw.hzg, lv)
 
 
                                 objPosX = 240 + ((objNum - 1) \ 4) * slotWidth
@@ -502,11 +502,11 @@ Public Class CityScreen
 
         Game.CityMap.StartNewGame()
 
-        Game.Population.Initialize()
+        Game.Populace.Initialize()
 
         Game.Stable.Initialize()
 
-        Game.ql.Initialize()
+        Game.AreaMap.Initialize()
         Game.Land.Initialize()
         Game.Staff.Initialize()
 
@@ -1019,7 +1019,7 @@ Public Class CityScreen
                     End If
                 End If
                 If Game.Settings("alertfood") = "0" Then
-                    If Game.Ledger.Food < Game.Population.FoodNeeded() Then
+                    If Game.Ledger.Food < Game.Populace.FoodNeeded() Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "食料がありません")
                     End If
                 End If

@@ -16,20 +16,20 @@ Partial Public Class City
         Dim n As Integer = 0
         For Each f As Facility In facilityList
             If f.hrl > 0 AndAlso f.hrq = 0 Then
-                Dim kind As GameData.BuildingKind = Game.qj.bsj(f.hrl).hzg
-                If Game.qj.bsk(kind).hzt Then
+                Dim kind As GameData.BuildingKind = Game.Catalog.GetBuilding(f.hrl).hzg
+                If Game.Catalog.GetBuildingType(kind).hzt Then
                     f.hrm += GetSupply(f.hrj, f.hrk)
                     grown += 1
                 End If
                 If Dice.Roll(1, 10) <= f.hrs Then
                     f.hro += 1
                     n += 1
-                    Game.qv(eve, "crime" & n, f.hro, GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & "が犯罪で損傷しました(損傷" & f.hro & ")", False, 0, "ff0000")
+                    Game.AddReport(eve, "crime" & n, f.hro, GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.ItemNames.BuildingName(kind) & "が犯罪で損傷しました(損傷" & f.hro & ")", False, 0, "ff0000")
                 End If
             End If
         Next
-        Game.qv(eve, "growth", grown, grown & "軒の建物が経験値を得ました", False, 0, "ffffff")
-        Game.qv(eve, "crime", n, "犯罪で" & n & "軒の建物が損傷しました", True, 0, "ff0000")
+        Game.AddReport(eve, "growth", grown, grown & "軒の建物が経験値を得ました", False, 0, "ffffff")
+        Game.AddReport(eve, "crime", n, "犯罪で" & n & "軒の建物が損傷しました", True, 0, "ff0000")
     End Sub
 
     ' The inns lodge the turn's visitors (Encounter parties of Level visitors), each inn up to its
@@ -39,7 +39,7 @@ Partial Public Class City
         Dim left As Integer = 0
         For Each v As Encounter In visitors
             left += v.Level
-            Game.qk.SetCityCount(v.CityId, v.Level)
+            Game.Ledger.SetCityCount(v.CityId, v.Level)
         Next
         Dim n As Integer = 0
         For Each kind As GameData.BuildingKind In New GameData.BuildingKind() {GameData.BuildingKind.lodge, GameData.BuildingKind.hotel}
@@ -49,13 +49,13 @@ Partial Public Class City
                 f.hrt = Math.Min(left, GetTourismValue(kind, lv))
                 f.hru = f.hrt * GetEntertainmentValue(kind, lv)
                 left -= f.hrt
-                Game.qk.AddMoney(f.hru)
+                Game.Ledger.AddMoney(f.hru)
                 If f.hrt > 0 Then
                     n += 1
-                    Game.qv(eve, "inn" & n, f.hru, GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & "に" & f.hrt & "人が泊まりました(売上" & f.hru & "エニス)", False, 0, "ffffff")
+                    Game.AddReport(eve, "inn" & n, f.hru, GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.ItemNames.BuildingName(kind) & "に" & f.hrt & "人が泊まりました(売上" & f.hru & "エニス)", False, 0, "ffffff")
                 End If
             Next
         Next
-        Game.qv(eve, "inn", n, n & "軒の宿に客が泊まりました", True, 0, "ffff00")
+        Game.AddReport(eve, "inn", n, n & "軒の宿に客が泊まりました", True, 0, "ffff00")
     End Sub
 End Class

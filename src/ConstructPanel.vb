@@ -20,7 +20,7 @@ Public Class ConstructPanel
         Notifier.AddLine(textList, Game.CityMap.GetDistrictName(section) & "地区" & block & "番地", -10000, "", "", 200, 20, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildConstructionRows(section), Game.qe.aat(gqt))
+        grg(Game.CityMap.BuildConstructionRows(section), Game.Columns.aat(gqt))
         Refresh()
     End Sub
 
@@ -31,7 +31,7 @@ Public Class ConstructPanel
             ShowPopup(lines, False, "はい")
             Exit Sub
         End If
-        Dim b As Building = Game.qj.bsj(id)
+        Dim b As Building = Game.Catalog.GetBuilding(id)
         If ShowPopup(Game.CityMap.GetBuildingName(id) & "を建設しますか?" & vbCrLf & "資源" & b.hyx & "と命令書を一枚消費します" & vbCrLf & "建設には" & b.hzf & "ターンかかります", True, "はい", False) <> DialogResult.OK Then Exit Sub
         Game.CityMap.ConstructBuilding(section, block, id)
         Game.Sound.Play("建設")

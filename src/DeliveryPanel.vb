@@ -16,10 +16,10 @@ Public Class DeliveryPanel
 
 		RedrawSummary()
 
-		Dim clTitle As ArrayList = Game.TradeRoutes.enw()
+		Dim clTitle As ArrayList = Game.TradeRoutes.BuildRequestRows()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, Game.qe.aat(gqt))
+			grg(clTitle, Game.Columns.aat(gqt))
 		End If
 	End Sub
 
@@ -46,12 +46,12 @@ Public Class DeliveryPanel
 		If iov(index) Then
 			_requestId = CInt(iov.ahr(index, "ID"))
 
-			hyg.Enabled = Game.TradeRoutes.enx(_requestId)
+			hyg.Enabled = Game.TradeRoutes.CanDeliver(_requestId)
 		End If
 	End Sub
 
 	Private Sub OnDeliver() Handles Me.hyk
-		Dim str As String = Game.TradeRoutes.eny(_requestId)
+		Dim str As String = Game.TradeRoutes.Deliver(_requestId)
 
 		dxa(str, False, "はい", False)
 

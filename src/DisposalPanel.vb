@@ -38,10 +38,10 @@ Public Class DisposalPanel
 
 		End Using
 
-		Dim clTitle As ArrayList = Game.TradeRoutes.ema()
+		Dim clTitle As ArrayList = Game.TradeRoutes.BuildStockRows()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, Game.qe.aat(gqt))
+			grg(clTitle, Game.Columns.aat(gqt))
 		Else
 			Notifier.si(dwc, "処分できる商品がありません", -10000, "", "", iow, iox, 300, 20, StringAlignment.Near, UiTheme.ua, "")
 		End If
@@ -81,7 +81,7 @@ Public Class DisposalPanel
 			count = CInt(iov.ahr(i, "処分数"))
 
 			If count > 0 Then
-				price = Game.TradeRoutes.elz(CInt(iov.ahr(i, "ID")), count)
+				price = Game.TradeRoutes.DisposeStock(CInt(iov.ahr(i, "ID")), count)
 
 				cash += price
 				num += count

@@ -31,7 +31,7 @@ Public Class DistrictPanel
         Next
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildStatusRows(), Game.qe.aat(gqt))
+        grg(Game.CityMap.BuildStatusRows(), Game.Columns.aat(gqt))
         Refresh()
     End Sub
 
@@ -76,7 +76,7 @@ Public Class DistrictPanel
             Notifier.AddLine(textList, city.GetDistrictName(sec) & "地区を整備する区画を選んでください", -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "")
             Using GetGraphics(True, 50)
             End Using
-            grg(city.BuildProjectRows(), Game.qe.aat(gqt))
+            grg(city.BuildProjectRows(), Game.Columns.aat(gqt))
             Refresh()
         End If
     End Sub
@@ -85,7 +85,7 @@ Public Class DistrictPanel
     Private Sub ChoosePlan(ByVal plan As Integer)
         Dim city As City = Game.CityMap
         Me.plan = plan
-        ShowStep("特区リスト", city.BuildZoningRows(), city.GetDistrictName(section) & "地区を" & city.GetProjectName(plan) & "で整備します(資源" & Game.qj.bsl(plan).igj & ")。特区を選んでください", "")
+        ShowStep("特区リスト", city.BuildZoningRows(), city.GetDistrictName(section) & "地区を" & city.GetProjectName(plan) & "で整備します(資源" & Game.Catalog.GetProject(plan).igj & ")。特区を選んでください", "")
     End Sub
 
     ' OK: opens the district with the plan and the checked zoning.
@@ -102,7 +102,7 @@ Public Class DistrictPanel
     ' else why not.
     Public Function OpenDistrict(ByVal sec As Integer, ByVal plan As Integer, ByVal zoning As Integer) As String
         If Not Game.Ledger.CanHireWorker() Then Return "命令書がありません"
-        If Not Game.CityMap.CanAffordProject(plan) Then Return "資源が" & Game.qj.bsl(plan).igj & "必要です"
+        If Not Game.CityMap.CanAffordProject(plan) Then Return "資源が" & Game.Catalog.GetProject(plan).igj & "必要です"
         Game.CityMap.PlaceBuilding(sec, plan, zoning)
         Game.Ledger.AddWorkers(1)
         Return ""

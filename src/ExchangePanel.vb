@@ -24,7 +24,7 @@ Public Class ExchangePanel
         Notifier.si(dwc, "王国ポイント " & Game.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        grg(Game.Ledger.GetAvailableOptions(), Game.qe.aat(gqt))
+        grg(Game.Ledger.GetAvailableOptions(), Game.Columns.aat(gqt))
         Refresh()
     End Sub
 

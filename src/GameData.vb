@@ -47,7 +47,7 @@ Public Class GameData
         UnitSlot
     End Enum
 
-    Public Enum df
+    Public Enum LimitKind
         total_guard_branch = OptionKind.License
         UnlockRank2 = OptionKind.Operation1
         UnlockRank3 = OptionKind.Operation2
@@ -334,7 +334,7 @@ Public Class GameData
         Resting
     End Enum
 
-    Public Enum ActionKind2
+    Public Enum PartyActionKind
         Search = 1
         Expedition
         Rest

@@ -12,16 +12,16 @@ Partial Public Class GameState
         End If
         Return res
     End Function
-    Public Sub PayUpkeep(ByRef eve As Collection)
-        Dim tb As Integer = 0
+    Public Sub PayUpkeep(ByRef messages As Collection)
+        Dim paid As Integer = 0
         If CurrentMonth = Game.World.TurnsPerSeason() Then
             a_money.Minus(BaseUpkeep() + TotalUpkeep())
-            tb = BaseUpkeep() + TotalUpkeep()
+            paid = BaseUpkeep() + TotalUpkeep()
         Else
             a_money.Minus(TotalUpkeep())
-            tb = TotalUpkeep()
+            paid = TotalUpkeep()
         End If
-        Game.AddReport(eve, "pay", tb, "維持費として" + CStr(tb) + "エニスを支払いました", False, 0, "ffffff")
+        Game.AddReport(messages, "pay", paid, "維持費として" + CStr(paid) + "エニスを支払いました", False, 0, "ffffff")
 
         Dim maxadvertise As Integer = 0
         For Each p As CityEntry In a_cities
@@ -58,27 +58,27 @@ Partial Public Class GameState
                 p.Grow(value)
 
                 maxadvertise = maxadvertise + 1
-                Game.AddReport(eve, "advertise" + CStr(maxadvertise), value, "都市" + GetCityName(p.Id) + "で知名度が" + CStr(value) + "上がりました", False, 0, "ffffff")
+                Game.AddReport(messages, "advertise" + CStr(maxadvertise), value, "都市" + GetCityName(p.Id) + "で知名度が" + CStr(value) + "上がりました", False, 0, "ffffff")
             End If
         Next
-        Game.AddReport(eve, "advertise", maxadvertise, CStr(maxadvertise) + "都市で宣伝しました", True, 0, "ffff00")
+        Game.AddReport(messages, "advertise", maxadvertise, CStr(maxadvertise) + "都市で宣伝しました", True, 0, "ffff00")
     End Sub
 
-    Public Sub FeedPopulation(ByRef eve As Collection)
+    Public Sub FeedPopulation(ByRef messages As Collection)
         If Food >= Game.Populace.FoodNeed() Then
             RemoveFood(Game.Populace.FoodNeed())
             Hunger = 0
         Else
             Food = 0
-            Game.AddReport(eve, "nofood", 1, "食料が足りないので住民の不満が高まっています", False, 0, "ff0000")
+            Game.AddReport(messages, "nofood", 1, "食料が足りないので住民の不満が高まっています", False, 0, "ff0000")
             AddHunger(1)
         End If
 
     End Sub
-    Public Sub AdvanceTurn(ByRef eve As Collection)
+    Public Sub AdvanceTurn(ByRef messages As Collection)
         a_turn.Plus(1)
         a_workers.SetValue(0)
-        If Game.Town.HasExtraWorker() Then
+        If Game.CityMap.HasExtraWorker() Then
             a_workers.Plus(1)
         End If
 
@@ -110,12 +110,12 @@ Partial Public Class GameState
                         End Select
                     End With
                     a_cursor.Plus(1)
-                    Game.AddReport(eve, "popbonus" + CStr(bonuscount + 1), 0, tbstr, False, 0, "ffffff")
+                    Game.AddReport(messages, "popbonus" + CStr(bonuscount + 1), 0, tbstr, False, 0, "ffffff")
                     bonuscount = bonuscount + 1
                 End If
             Next
         End If
-        Game.AddReport(eve, "popbonus", bonuscount, "人口増加ボーナスがあります", True, 0, "00ffff")
+        Game.AddReport(messages, "popbonus", bonuscount, "人口増加ボーナスがあります", True, 0, "00ffff")
 
 
         'ターンベストの更新チェック
@@ -130,11 +130,11 @@ Partial Public Class GameState
             If currentturn(p1) > turnbest(p1) Then
                 turnbest(p1) = currentturn(p1)
                 turnupdated = turnupdated + 1
-                Game.AddReport(eve, "turnbest" + CStr(turnupdated), turnupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(turnbest(p1)), False, 0, "ffffff")
+                Game.AddReport(messages, "turnbest" + CStr(turnupdated), turnupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(turnbest(p1)), False, 0, "ffffff")
             End If
         Next
 
-        Game.AddReport(eve, "turnbest", turnupdated, "ターンベストを更新しています", True, 0, "00ffff")
+        Game.AddReport(messages, "turnbest", turnupdated, "ターンベストを更新しています", True, 0, "00ffff")
 
         ShiftTurnStats()
 
@@ -196,10 +196,10 @@ Partial Public Class GameState
                 If seasonbest(p1) < currentseason(p1) Then
                     seasonbest(p1) = currentseason(p1)
                     seasonupdated = seasonupdated + 1
-                    Game.AddReport(eve, "seasonbest" + CStr(seasonupdated), seasonupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(currentseason(p1)), False, 0, "ffffff")
+                    Game.AddReport(messages, "seasonbest" + CStr(seasonupdated), seasonupdated, Game.ItemNames.StatName(CType(p1, GameData.StatType)) + " " + CStr(currentseason(p1)), False, 0, "ffffff")
                 End If
             Next
-            Game.AddReport(eve, "seasonbest", seasonupdated, "季節ベストを更新しています", True, 0, "00ffff")
+            Game.AddReport(messages, "seasonbest", seasonupdated, "季節ベストを更新しています", True, 0, "00ffff")
 
             ShiftSeasonStats()
         End If
@@ -216,20 +216,20 @@ Partial Public Class GameState
         End If
 
         '食料の保管上限チェック
-        Dim maxstockfood As Integer = Game.Town.MaxFoodStock()
+        Dim maxstockfood As Integer = Game.CityMap.MaxFoodStock()
         If Food > maxstockfood Then
             Dim diff As Integer = Food - maxstockfood
             Food = maxstockfood
             AddMoney(diff * 2)
-            Game.AddReport(eve, "surplusfood", diff, "保管数を超えた食料" & diff & "を売却しました(金+" & diff * 2 & ")", False, 0, "ffffff")
+            Game.AddReport(messages, "surplusfood", diff, "保管数を超えた食料" & diff & "を売却しました(金+" & diff * 2 & ")", False, 0, "ffffff")
         End If
         '資源の保管上限チェック
-        Dim maxstockres As Integer = Game.Town.MaxMaterialStock()
+        Dim maxstockres As Integer = Game.CityMap.MaxMaterialStock()
         If Materials > maxstockres Then
             Dim diff As Integer = Materials - maxstockres
             Materials = maxstockres
             AddMoney(diff * 5)
-            Game.AddReport(eve, "surplusmaterial", diff, "保管数を超えた資源" & diff & "を売却しました(金+" & diff * 5 & ")", False, 0, "ffffff")
+            Game.AddReport(messages, "surplusmaterial", diff, "保管数を超えた資源" & diff & "を売却しました(金+" & diff * 5 & ")", False, 0, "ffffff")
         End If
 
         For Each w As CityEntry In a_cities
@@ -246,22 +246,22 @@ Partial Public Class GameState
     End Sub
 
     Public Function TotalUpkeep() As Integer
-        Return Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.Facilities.TotalProduction() + Game.TradeRoutes.Upkeep()
+        Return Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.CityMap.TotalProduction() + Game.TradeRoutes.Upkeep()
     End Function
 
     Public Function BaseUpkeep() As Integer
-        Return Game.Town.GetSeasonCost() + Game.Land.SeasonUpkeep()
+        Return Game.CityMap.GetSeasonCost() + Game.Land.SeasonUpkeep()
     End Function
 
-    Public Sub SpawnEncounters(ByRef eve As Collection, ByRef popups As Collection)
+    Public Sub SpawnEncounters(ByRef encounters As Collection, ByRef popups As Collection)
         Dim cities As Collection = Game.World.GetCities()
-        Dim bonus As Integer = Game.Town.GetMaxLevel(GameData.BuildingKind.Barracks)
+        Dim bonus As Integer = Game.CityMap.GetMaxLevel(GameData.BuildingKind.Barracks)
         For Each c As CityData In cities
             With c
                 Dim encountercount As Integer = .Size \ 100
                 Dim rate As Integer = 4
                 rate = CInt(rate + Math.Ceiling(Math.Sqrt(CDbl(GetCitySize(.Id))) * 4))
-                rate = rate + Game.Town.EncounterBonus
+                rate = rate + Game.CityMap.EncounterBonus
                 Dim kind As GameData.CustomerType = CType(c.Kind, GameData.CustomerType)
                 Select Case kind
                     Case GameData.CustomerType.Wealthy
@@ -279,12 +279,12 @@ Partial Public Class GameState
                 For i = 1 To encountercount
                     If Dice.Roll(1, 100) <= rate Then
                         rate = rate - Dice.Roll(1, 5)
-                        Dim enc As New Encounter
-                        enc.CityId = .Id
-                        enc.CityType = CInt(RollCityType(.Id))
-                        enc.Side = CInt(RollResourceKind(.Id))
-                        enc.Level = Dice.Roll(2 + bonus, 4 + bonus)
-                        eve.Add(enc)
+                        Dim encounter As New Encounter
+                        encounter.CityId = .Id
+                        encounter.CityType = CInt(RollCityType(.Id))
+                        encounter.Side = CInt(RollResourceKind(.Id))
+                        encounter.Level = Dice.Roll(2 + bonus, 4 + bonus)
+                        encounters.Add(encounter)
                         Notifier.Push(popups, c.Name, 2, 1)
                     End If
                 Next
@@ -436,50 +436,50 @@ Partial Public Class GameState
     End Function
 
     Public Function GetAvailableOptions() As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         If Me(GameData.OptionKind.License) < 8 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.License, Me(GameData.OptionKind.License)))
+            rows.Add(MakeOptionItem(GameData.OptionKind.License, Me(GameData.OptionKind.License)))
         End If
         If Me(GameData.OptionKind.UnitSlot) < 5 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.UnitSlot, Me(GameData.OptionKind.UnitSlot)))
+            rows.Add(MakeOptionItem(GameData.OptionKind.UnitSlot, Me(GameData.OptionKind.UnitSlot)))
         End If
         If Me(GameData.OptionKind.DecreeCard) < 5 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.DecreeCard, Me(GameData.OptionKind.DecreeCard)))
+            rows.Add(MakeOptionItem(GameData.OptionKind.DecreeCard, Me(GameData.OptionKind.DecreeCard)))
         End If
         If Me(GameData.OptionKind.Operation1) < 1 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.Operation1, 0))
+            rows.Add(MakeOptionItem(GameData.OptionKind.Operation1, 0))
         End If
         If Me(GameData.OptionKind.Operation2) < 1 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.Operation2, 0))
+            rows.Add(MakeOptionItem(GameData.OptionKind.Operation2, 0))
         End If
         If Me(GameData.OptionKind.Operation3) < 1 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.Operation3, 0))
+            rows.Add(MakeOptionItem(GameData.OptionKind.Operation3, 0))
         End If
         If Me(GameData.OptionKind.Operation4) < 1 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.Operation4, 0))
+            rows.Add(MakeOptionItem(GameData.OptionKind.Operation4, 0))
         End If
         If Me(GameData.OptionKind.Advisor) < 3 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.Advisor, Me(GameData.OptionKind.Advisor)))
+            rows.Add(MakeOptionItem(GameData.OptionKind.Advisor, Me(GameData.OptionKind.Advisor)))
         End If
         If Me(GameData.OptionKind.OrdinanceSlot) < 5 Then
-            al.Add(MakeOptionItem(GameData.OptionKind.OrdinanceSlot, Me(GameData.OptionKind.OrdinanceSlot)))
+            rows.Add(MakeOptionItem(GameData.OptionKind.OrdinanceSlot, Me(GameData.OptionKind.OrdinanceSlot)))
         End If
         If Me(GameData.OptionKind.FoodAid) < 1 Then
             For i = 0 To 2
-                al.Add(MakeOptionItem(GameData.OptionKind.FoodAid, i))
+                rows.Add(MakeOptionItem(GameData.OptionKind.FoodAid, i))
             Next
         End If
         If Me(GameData.OptionKind.MaterialAid) < 1 Then
             For i = 0 To 2
-                al.Add(MakeOptionItem(GameData.OptionKind.MaterialAid, i))
+                rows.Add(MakeOptionItem(GameData.OptionKind.MaterialAid, i))
             Next
         End If
         If Me(GameData.OptionKind.MoneyAid) < 1 Then
             For i = 0 To 2
-                al.Add(MakeOptionItem(GameData.OptionKind.MoneyAid, i))
+                rows.Add(MakeOptionItem(GameData.OptionKind.MoneyAid, i))
             Next
         End If
-        Return al
+        Return rows
     End Function
 
     Private Function MakeOptionItem(ByVal kind As GameData.OptionKind, Optional ByVal level As Integer = 0) As ListItem
@@ -524,26 +524,26 @@ Partial Public Class GameState
     Public Function GetLevelFromElapsed() As Integer
         Dim value As Integer = 0
 
-        Dim tbf As Long = a_elapsed.GetValue()
-        If tbf >= 240 Then
+        Dim elapsedTurns As Long = a_elapsed.GetValue()
+        If elapsedTurns >= 240 Then
             value = 10
-        ElseIf tbf >= 210 Then
+        ElseIf elapsedTurns >= 210 Then
             value = 9
-        ElseIf tbf >= 180 Then
+        ElseIf elapsedTurns >= 180 Then
             value = 8
-        ElseIf tbf >= 150 Then
+        ElseIf elapsedTurns >= 150 Then
             value = 7
-        ElseIf tbf >= 120 Then
+        ElseIf elapsedTurns >= 120 Then
             value = 6
-        ElseIf tbf >= 90 Then
+        ElseIf elapsedTurns >= 90 Then
             value = 5
-        ElseIf tbf >= 60 Then
+        ElseIf elapsedTurns >= 60 Then
             value = 4
-        ElseIf tbf >= 40 Then
+        ElseIf elapsedTurns >= 40 Then
             value = 3
-        ElseIf tbf >= 24 Then
+        ElseIf elapsedTurns >= 24 Then
             value = 2
-        ElseIf tbf >= 12 Then
+        ElseIf elapsedTurns >= 12 Then
             value = 1
         End If
 
@@ -557,34 +557,34 @@ Partial Public Class GameState
     End Function
 
 
-    Public Function GetProjectCost(ByVal kari As GameData.ItemKind) As Integer
+    Public Function GetProjectCost(ByVal kind As GameData.ItemKind) As Integer
 
         Dim value As Integer = 0
-        Select Case kari
+        Select Case kind
             Case GameData.ItemKind.None
                 value = 0
             Case GameData.ItemKind.Healthcare
                 value = Game.Populace.Total() * 4
             Case GameData.ItemKind.Patrol
-                value = Game.Town.CountBuildingsOfKind(GameData.BuildingKind.Housing, True) * 10
+                value = Game.CityMap.CountBuildingsOfKind(GameData.BuildingKind.Housing, True) * 10
             Case GameData.ItemKind.TourismBoard
-                value = Game.Town.CountByCategory(GameData.BuildingCategory.Tourism) * 10
+                value = Game.CityMap.CountByCategory(GameData.BuildingCategory.Tourism) * 10
             Case GameData.ItemKind.TradeTax
                 value = 100
             Case GameData.ItemKind.Guards
-                value = Game.Town.CountActiveCards() * 15
+                value = Game.CityMap.CountActiveCards() * 15
             Case GameData.ItemKind.CraftGuild
-                value = Game.Town.CountOccupiedFacilities() * 5
+                value = Game.CityMap.CountOccupiedFacilities() * 5
             Case GameData.ItemKind.NobleSupport
-                value = Game.Town.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
+                value = Game.CityMap.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
             Case GameData.ItemKind.Reclamation
                 value = Game.Land.ImprovementCount() * 2
             Case GameData.ItemKind.CasinoBan
                 value = Game.Populace.Total() * 2
             Case GameData.ItemKind.CommerceSupport
-                value = Game.Town.CountByCategory(GameData.BuildingCategory.Commercial) * 10
+                value = Game.CityMap.CountByCategory(GameData.BuildingCategory.Commercial) * 10
             Case GameData.ItemKind.IndustrySupport
-                value = Game.Town.CountByCategory(GameData.BuildingCategory.Industrial) * 10
+                value = Game.CityMap.CountByCategory(GameData.BuildingCategory.Industrial) * 10
             Case GameData.ItemKind.FarmSupport
                 value = Game.Land.ImprovementCount() * 2
             Case GameData.ItemKind.Foraging
@@ -594,21 +594,21 @@ Partial Public Class GameState
             Case GameData.ItemKind.MonsterHunt
                 value = Game.Land.DiscoveryCostHigh()
             Case GameData.ItemKind.Festival
-                value = Game.Town.CountActiveCards() * 25
+                value = Game.CityMap.CountActiveCards() * 25
             Case GameData.ItemKind.Carrier
-                value = Game.Town.CountRenovatedFacilities() * 30
+                value = Game.CityMap.CountRenovatedFacilities() * 30
             Case GameData.ItemKind.PestControl
                 value = (Game.Land.CountFields(GameData.LandKind.Farm) + Game.Land.CountFields(GameData.LandKind.Ranch) + Game.Land.CountFields(GameData.LandKind.Orchard)) * 4
             Case GameData.ItemKind.MineSafety
                 value = Game.Land.CountFields(GameData.LandKind.Mine) * 4
             Case GameData.ItemKind.Walls
-                value = Game.Town.CountActiveCards() * 20
+                value = Game.CityMap.CountActiveCards() * 20
         End Select
         Return value
     End Function
-    Public Function GetProjectText(ByVal kari As GameData.ItemKind) As String
+    Public Function GetProjectText(ByVal kind As GameData.ItemKind) As String
         Dim str As String = ""
-        Select Case kari
+        Select Case kind
             Case GameData.ItemKind.None
                 str = "費用　なし　全職種支持-3　観光+2"
             Case GameData.ItemKind.Healthcare
@@ -655,34 +655,34 @@ Partial Public Class GameState
         Return str
     End Function
 
-    Public Function IsProjectAvailable(ByVal kari As GameData.ItemKind) As Boolean
-        Dim bl As Boolean = True
-        Select Case kari
+    Public Function IsProjectAvailable(ByVal kind As GameData.ItemKind) As Boolean
+        Dim available As Boolean = True
+        Select Case kind
             Case GameData.ItemKind.NobleSupport
-                If Game.Town.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then bl = False
+                If Game.CityMap.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then available = False
             Case GameData.ItemKind.CasinoBan
-                If Game.Town.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then bl = False
+                If Game.CityMap.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then available = False
             Case GameData.ItemKind.Festival
-                If Game.Town.CountActiveCards() = 1 Then bl = False
+                If Game.CityMap.CountActiveCards() = 1 Then available = False
             Case GameData.ItemKind.Healthcare
-                If Game.Town.GetMaxLevel(GameData.BuildingKind.Hospital) < 1 Then bl = False
+                If Game.CityMap.GetMaxLevel(GameData.BuildingKind.Hospital) < 1 Then available = False
             Case GameData.ItemKind.Carrier
             Case GameData.ItemKind.PestControl
             Case GameData.ItemKind.MineSafety
         End Select
-        Return bl
+        Return available
     End Function
-    Public Function HasProject(ByVal kari As GameData.ItemKind) As Boolean
+    Public Function HasProject(ByVal kind As GameData.ItemKind) As Boolean
 
 
-        Dim bl As Boolean = False
+        Dim found As Boolean = False
         For Each c As ProjectEntry In a_projects
-            If c.Kind = CInt(kari) AndAlso c.Kind > 0 Then ' 0 is an empty slot
-                bl = True
+            If c.Kind = CInt(kind) AndAlso c.Kind > 0 Then ' 0 is an empty slot
+                found = True
                 Exit For
             End If
         Next
-        Return bl
+        Return found
 
     End Function
 
@@ -690,17 +690,17 @@ Partial Public Class GameState
         a_projects.Clear()
     End Sub
 
-    Public Sub AddProject(ByVal ar As Integer, ByVal ue As Integer)
+    Public Sub AddProject(ByVal ar As Integer, ByVal kind As Integer)
         Dim p As New ProjectEntry("僕は王国行政官")
         p.Slot = ar
-        p.Kind = ue
+        p.Kind = kind
         a_projects.Add(p, "ID" + CStr(p.Slot))
     End Sub
 
-    Public Function GetProjectLevel(ByVal kari As Integer) As Integer
+    Public Function GetProjectLevel(ByVal slot As Integer) As Integer
         Dim value As Integer = 0
         For Each c As ProjectEntry In a_projects
-            If c.Slot = kari Then
+            If c.Slot = slot Then
                 value = c.Kind
                 Exit For
             End If
@@ -719,7 +719,7 @@ Partial Public Class GameState
     End Function
 
     Public Function GetProjectOptions(ByVal used() As Integer) As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For i = 1 To Game.ItemNames.MaxProject()
             If IsProjectAvailable(CType(i, GameData.ItemKind)) Then
                 Dim notused As Boolean = True
@@ -736,11 +736,11 @@ Partial Public Class GameState
                     item.Text = GetProjectText(CType(i, GameData.ItemKind))
                     item.Text = CStr(GetProjectCost(CType(i, GameData.ItemKind)))
                     item.Text = CStr(i)
-                    al.Add(item)
+                    rows.Add(item)
                 End If
             End If
         Next
-        Return al
+        Return rows
     End Function
 
     Public Sub SetCityLevel(ByVal index As Integer, ByVal level As Integer)
@@ -840,7 +840,7 @@ Partial Public Class GameState
     End Sub
 
     Public Function GetCityInfoList() As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For Each c As CityEntry In a_cities
             If Not c.Acted Then
                 Dim item As New ListItem(20, False)
@@ -869,10 +869,10 @@ Partial Public Class GameState
                 item.Text = CStr(GetCityDefense(data.Id))
                 item.Text = CStr(GetCityWealth(data.Id))
                 item.Text = CStr(data.Id)
-                al.Add(item)
+                rows.Add(item)
             End If
         Next
-        Return al
+        Return rows
     End Function
 
     Public Function GetCityName(ByVal index As Integer) As String
@@ -892,7 +892,7 @@ Partial Public Class GameState
     End Function
 
     Public Function GetCityRows(Optional ByVal selectedId As Integer = 0, Optional ByVal maxLevel As Integer = 0, Optional ByVal maxRank As Integer = 0) As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         Dim cities As Collection = Game.World.GetCities()
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
@@ -929,13 +929,13 @@ Partial Public Class GameState
             item.Text = CStr(GetCityDefense(data.Id))
             item.Text = CStr(GetCityWealth(data.Id))
             item.Text = CStr(data.Id)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
 
     Public Function GetAllCityInfo() As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         Dim cities As Collection = Game.World.GetCities()
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
@@ -961,9 +961,9 @@ Partial Public Class GameState
             item.Text = CStr(GetCityDefense(data.Id))
             item.Text = CStr(GetCityWealth(data.Id))
             item.Text = CStr(data.Id)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
 
     Public Function GetCitySize(ByVal index As Integer) As Integer

@@ -5,29 +5,29 @@ Partial Public Class GameState
         lap = Now
     End Sub
 
-    Public Function FormatTurnLabel(ByVal st As String) As String
-        Dim rtn As String = ""
-        Dim tbi As Integer = CInt(st)
-        rtn = CStr((tbi \ 48) + 1) + "年目"
-        Select Case (tbi \ 12) Mod 4 + 1
+    Public Function FormatTurnLabel(ByVal turnText As String) As String
+        Dim label As String = ""
+        Dim turnNumber As Integer = CInt(turnText)
+        label = CStr((turnNumber \ 48) + 1) + "年目"
+        Select Case (turnNumber \ 12) Mod 4 + 1
             Case 1
-                rtn = rtn & "春"
+                label = label & "春"
             Case 2
-                rtn = rtn & "夏"
+                label = label & "夏"
             Case 3
-                rtn = rtn & "秋"
+                label = label & "秋"
             Case 4
-                rtn = rtn & "冬"
+                label = label & "冬"
         End Select
 
-        rtn = rtn + CStr((tbi Mod 12) + 1)
-        rtn = rtn + "turn"
-        Return rtn
+        label = label + CStr((turnNumber Mod 12) + 1)
+        label = label + "turn"
+        Return label
     End Function
 
     Public Function BuildReport() As String
         Dim str As String = Join(New String() {CStr(Turn), CStr(Game.Populace.Total()), CStr(Game.Populace.ClassCount(GameData.CitySide.Noble)), CStr(Game.Populace.ClassCount(GameData.CitySide.Merchant)), CStr(Game.Populace.ClassCount(GameData.CitySide.Artisan)), CStr(Game.Populace.ClassCount(GameData.CitySide.Farmer)), _
-                                               CStr(Money), CStr(Game.Town.CountActiveCards()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
+                                               CStr(Money), CStr(Game.CityMap.CountActiveCards()), CStr(Food), CStr(Materials), a_tracker.AddSeconds(DateDiff(DateInterval.Second, lap, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)), Now.ToString("yyyy/MM/dd HH:mm:ss"), SessionInfo.Describe(False, False), "ieok"}, "\")
         lap = Now
         Return str
     End Function
@@ -69,10 +69,10 @@ Partial Public Class GameState
         AddStat(GameData.StatKind.TurnBest, 0)
         AddStat(GameData.StatKind.SeasonBest, 0)
         AddStat(GameData.StatKind.Total, 0)
-        Dim mnth As Integer = 0
-        Do While mnth <= 12
-            AddStat(GameData.StatKind.Season, mnth)
-            mnth = mnth + 1
+        Dim seasonIndex As Integer = 0
+        Do While seasonIndex <= 12
+            AddStat(GameData.StatKind.Season, seasonIndex)
+            seasonIndex = seasonIndex + 1
         Loop
         Dim mnthe As Integer = 0
         Do While mnthe <= 12
@@ -88,11 +88,11 @@ Partial Public Class GameState
 
 
     Private Sub AddStat(ByVal index As GameData.StatKind, ByVal subindex As Integer)
-        Dim oi As New StatEntry("僕は王国行政官")
-        oi.Id = a_stats.Count + 1
-        oi.Kind = CInt(index)
-        oi.Index = subindex
-        a_stats.Add(oi, "ID" + CStr(oi.Id))
+        Dim entry As New StatEntry("僕は王国行政官")
+        entry.Id = a_stats.Count + 1
+        entry.Kind = CInt(index)
+        entry.Index = subindex
+        a_stats.Add(entry, "ID" + CStr(entry.Id))
     End Sub
 
     Public Function CanHireWorker() As Boolean

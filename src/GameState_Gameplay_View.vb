@@ -2,7 +2,7 @@ Partial Public Class GameState
     ' The storage capacity of the town (PartyState's Capacity perks read it).
     Public ReadOnly Property ResourceCapacity As Integer
         Get
-            Return Game.Town.MaxMaterialStock()
+            Return Game.CityMap.MaxMaterialStock()
         End Get
     End Property
 

@@ -1,7 +1,6 @@
 ' The parts of the global module that the screens use.
 Partial Public Module Game
     Public Columns As New ColumnLayouts
-    Public ReadOnly Property qe As ColumnLayouts = Columns
     Public Images As New ImageStore
     Public ReadOnly Property Pictures As ImageStore = Images
     Public Settings As New SettingsFile(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings.txt"))
@@ -88,7 +87,7 @@ Public Class ImageStore
         Dim bmp As Bitmap = Dice.CreateBitmap(640, 320)
         Using g As Graphics = Graphics.FromImage(bmp)
             g.Clear(Color.FromArgb(255, 255, 255, 255))
-            For Each r As UpgradeRule In Game.qj.brf
+            For Each r As UpgradeRule In Game.Catalog.UpgradeRules
                 If r.hyo <> plan Then Continue For
                 Dim x As Integer = 240 + 20 * r.Column - 20 * r.Row
                 Dim y As Integer = 10 * r.Column + 10 * r.Row

@@ -15,7 +15,7 @@ Public Class HorseRemovePanel
     Public Sub gxm()
         horseId = 0
         grf()
-        grg(Game.Stable.GetHorseRows(False, True), Game.qe.aat(gqt))
+        grg(Game.Stable.GetHorseRows(False, True), Game.Columns.aat(gqt))
         hyg.Visible = True
         hyg.Enabled = False
         Refresh()

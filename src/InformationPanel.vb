@@ -45,7 +45,7 @@ Public Class InformationPanel
                 b.ForeColor = Color.White
             End If
         Next
-        grg(GetRows(Tables(index)), Game.qe.aat(Tables(index)))
+        grg(GetRows(Tables(index)), Game.Columns.aat(Tables(index)))
         Refresh()
     End Sub
 
@@ -95,7 +95,7 @@ Public Class InformationPanel
                         Dim e As ShopEntry = Game.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
                         For Each g As ListItem In goods
                             If g.Value(10) = CStr(e.Number) Then
-                                Game.TradeRoutes.SlotTerms(Game.qj.bsj(f.hrl).hzg, e, holds, price, cost)
+                                Game.TradeRoutes.SlotTerms(Game.Catalog.GetBuilding(f.hrl).hzg, e, holds, price, cost)
                                 Dim row As ListItem = Pick(g, 0, 1, 3, 4)
                                 row.Text = shop.Value(0)
                                 row.Text = shop.Value(2)

@@ -2,7 +2,7 @@
 Partial Public Class ItemNames
 
     ' The name of a building kind.
-    Public Function bcx(ByVal kind As GameData.BuildingKind) As String
+    Public Function BuildingName(ByVal kind As GameData.BuildingKind) As String
         Select Case kind
             Case GameData.BuildingKind.hq
                 Return "行政府"
@@ -75,7 +75,7 @@ Partial Public Class ItemNames
     End Function
 
     ' The name of a building category.
-    Public Function bcy(ByVal category As GameData.BuildingCategory) As String
+    Public Function CategoryName(ByVal category As GameData.BuildingCategory) As String
         Select Case category
             Case GameData.BuildingCategory.hq
                 Return "公共系"
@@ -96,7 +96,7 @@ Partial Public Class ItemNames
     End Function
 
     ' The name of a zoning rule (制限名).
-    Public Function bdn(ByVal rule As GameData.ZoningRule) As String
+    Public Function ZoningName(ByVal rule As GameData.ZoningRule) As String
         Select Case rule
             Case GameData.ZoningRule.unlimited
                 Return "制限なし"
@@ -112,10 +112,10 @@ Partial Public Class ItemNames
         Return ""
     End Function
     ' The first and the last zoning rule.
-    Public Function bfy() As Integer
+    Public Function FirstZoning() As Integer
         Return GameData.ZoningRule.unlimited
     End Function
-    Public Function bfz() As Integer
+    Public Function LastZoning() As Integer
         Return GameData.ZoningRule.to_tourist
     End Function
 End Class

@@ -1,7 +1,7 @@
 ' Names and ranges of the party's kinds: monster kinds, treasure kinds and unit stats.
 Partial Public Class ItemNames
     ' Monster kind (UnitInfo.hqr).
-    Public Function bcz(ByVal kind As Integer) As String
+    Public Function MonsterKindName(ByVal kind As Integer) As String
         Select Case kind
             Case 1
                 Return "獣"
@@ -14,7 +14,7 @@ Partial Public Class ItemNames
     End Function
 
     ' Treasure set bonus kind.
-    Public Function bdb(ByVal kind As GameData.TreasureKind) As String
+    Public Function TreasureKindName(ByVal kind As GameData.TreasureKind) As String
         Select Case kind
             Case GameData.TreasureKind.Power
                 Return "戦闘"
@@ -29,7 +29,7 @@ Partial Public Class ItemNames
     End Function
 
     ' Unit stat, as the formation lists head it.
-    Public Function bdk(ByVal kind As GameData.UnitStatKind) As String
+    Public Function UnitStatName(ByVal kind As GameData.UnitStatKind) As String
         Select Case kind
             Case GameData.UnitStatKind.Hp
                 Return "行動"
@@ -48,19 +48,19 @@ Partial Public Class ItemNames
     End Function
 
     ' First and last UnitStatKind.
-    Public ReadOnly Property bft As Integer
+    Public ReadOnly Property FirstUnitStat As Integer
         Get
             Return GameData.UnitStatKind.Hp
         End Get
     End Property
-    Public ReadOnly Property bfu As Integer
+    Public ReadOnly Property LastUnitStat As Integer
         Get
             Return GameData.UnitStatKind.Special
         End Get
     End Property
 
     ' Last index of a member's combat values (GameData.SkillTier).
-    Public Function bgd() As Integer
+    Public Function LastSkillTier() As Integer
         Return GameData.SkillTier.Accuracy
     End Function
 End Class

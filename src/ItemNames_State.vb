@@ -128,9 +128,6 @@ Partial Public Class ItemNames
         End Select
         Return ""
     End Function
-    Public Function bdi(ByVal kind As GameData.ItemKind) As String
-        Return ProjectName(kind)
-    End Function
     ' Last law (GameData.ItemKind).
     Public Function MaxProject() As Integer
         Return GameData.ItemKind.Walls

@@ -17,7 +17,7 @@ Public Class LawDialog
         ' Darker than the usual panel, so the law panel's own lines do not show through.
         Using dwx(True, 90)
         End Using
-        grg(Game.Ledger.GetProjectOptions(selectedLaws), Game.qe.aat(gqt))
+        grg(Game.Ledger.GetProjectOptions(selectedLaws), Game.Columns.aat(gqt))
         Refresh()
     End Sub
 

@@ -41,7 +41,7 @@ Public Class LawPanel
                     With lawSlots(i)
                         Dice.wz(g, "条例" & (i + 1), UiTheme.tw, 0, .hrz + 0, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         If selectedLaws(i) > 0 Then
-                            Dice.wz(g, Game.ItemNames.bdi(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.wz(g, Game.ItemNames.ProjectName(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                             Dice.wz(g, "費用 " & Game.Ledger.GetProjectCost(selectedLaws(i)), UiTheme.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                             Dice.wz(g, Game.Ledger.GetProjectText(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         Else
@@ -134,7 +134,7 @@ Public Class LawPanel
             ' law list.
             If selectedLaws(hoverIndex - 1) > 0 Then
                 ' リセット
-                Dim message As String = Game.ItemNames.bdi(selectedLaws(hoverIndex - 1)) & "をやめますか?"
+                Dim message As String = Game.ItemNames.ProjectName(selectedLaws(hoverIndex - 1)) & "をやめますか?"
                 dwd.Clear()
                 Notifier.si(dwd, message, -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 ' The slot number is copied before the confirmation dialog so the reset lands on
@@ -231,24 +231,24 @@ Partial Public Class HorseCommandPanel
                 Case 4 'Trade
                     ' Trade needs both esp and emx; when either is false, esp is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
-                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.emx Then
+                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
                         fSellTrade.gyx()
                     Else
                         If Not Game.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
-                        ElseIf Game.TradeRoutes.emx Then
+                        ElseIf Game.TradeRoutes.HasFreeRoute Then
 
                         Else
                             dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     End If
                 Case 5 'Transport
-                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.emx Then
+                    If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
                         fTransport.haj()
                     Else
                         If Not Game.Ledger.CanHireWorker() Then
                             dxa("命令書がありません", False, "はい", False)
-                        ElseIf Game.TradeRoutes.emx Then
+                        ElseIf Game.TradeRoutes.HasFreeRoute Then
 
                         Else
                             dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)

@@ -49,7 +49,7 @@ Public Class ListPanelBase
         Notifier.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        If rows.Count > 0 Then grg(rows, Game.qe.aat(gqt))
+        If rows.Count > 0 Then grg(rows, Game.Columns.aat(gqt))
         hyg.Visible = True
         hyg.Enabled = False
         Refresh()

@@ -111,7 +111,7 @@ Public Class AdvertisePanel
         Notifier.si(dwc, "所持金 " & Game.Ledger.Money & "エニス", -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
         Using dwx(True, 50)
         End Using
-        grg(Game.Ledger.GetCityInfoList(), Game.qe.aat(gqt))
+        grg(Game.Ledger.GetCityInfoList(), Game.Columns.aat(gqt))
         Refresh()
     End Sub
 

@@ -432,7 +432,7 @@ Public Class PartyState
                 Dim formationId As Integer = 0
                 Dim slotId As Integer = 0
 
-                Game.ql.ewq(nextId, formationId, slotId)
+                Game.AreaMap.ewq(nextId, formationId, slotId)
 
                 _currentFormationId = nextId
 
@@ -463,7 +463,7 @@ Public Class PartyState
         For Each p As Unit In units
             If p.hop = 1 Then
                 If p.hoi > 0 Then
-                    Game.ql.ewq(p.hof, formation, slot)
+                    Game.AreaMap.ewq(p.hof, formation, slot)
 
                     If formationId = formation Then
                         result = slot
@@ -484,14 +484,14 @@ Public Class PartyState
         Reset()
 
         Dim definitions As Collection
-        definitions = Game.qj.bri
+        definitions = Game.Catalog.UnitDefinitions
 
         For Each p As UnitDefinition In definitions
             EnsureLevelRecord(p.ikh)
         Next
 
         Dim sites As Collection
-        sites = Game.qj.bqt
+        sites = Game.Catalog.Sites
 
         For Each p As Site In sites
             Dim newAlly As Ally
@@ -519,7 +519,7 @@ Public Class PartyState
 
         For Each p As Unit In units
             Dim unitDef As UnitDefinition
-            unitDef = Game.qj.bsp(p.UnitDefId)
+            unitDef = Game.Catalog.GetUnitDefinition(p.UnitDefId)
 
             Dim state As Integer = p.hop
 
@@ -570,13 +570,13 @@ Public Class PartyState
                     ' is then set to 0 and its items are removed before the unit itself. This
                     ' keeps items from pointing at an owner id that FindFreeUnitId may later
                     ' reuse.
-                    Game.qk.AddMaterials(cost)
-                    Game.qk.AddRenown(cost)
+                    Game.Ledger.AddMaterials(cost)
+                    Game.Ledger.AddRenown(cost)
 
                     Dim formation As Integer
                     Dim slot As Integer
-                    Game.ql.ewq(p.hof, formation, slot)
-                    Game.ql.ewo(formation, slot, 0)
+                    Game.AreaMap.ewq(p.hof, formation, slot)
+                    Game.AreaMap.ewo(formation, slot, 0)
 
                     RemoveItemsOwnedBy(p.hof)
 
@@ -587,7 +587,7 @@ Public Class PartyState
             Next
         End If
 
-        Game.qv(messages, "returnunit", returnedCount, returnedCount & "体のユニットが帰還しました", False, 0, "ffffff")
+        Game.AddReport(messages, "returnunit", returnedCount, returnedCount & "体のユニットが帰還しました", False, 0, "ffffff")
 
         For Each p As Unit In units
             ' Base heal is hoi * 2. State 3 heals hoi * 6 scaled by 1 + Rest bonus / 10. Example:
@@ -631,7 +631,7 @@ Public Class PartyState
         Dim levelUps As Integer = 0
 
         For Each p As LevelRecord In levelRecords
-            Dim unitDef As UnitDefinition = Game.qj.bsp(p.ika)
+            Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.ika)
 
             ' Gives at most one level per record per turn, and nothing at level 10. The threshold
             ' for the current level is passed to gay and 1 to gau. Extra experience past the next
@@ -644,14 +644,14 @@ Public Class PartyState
 
                 ' Each level-up message uses its own key, "linelvup" plus a running number. The
                 ' summary below uses the bare key and the flag True.
-                Game.qv(messages, "linelvup" & levelUps, levelUps, unitDef.iki & "がLv" & p.ikb & "になりました", False, 0, "ffffff")
+                Game.AddReport(messages, "linelvup" & levelUps, levelUps, unitDef.iki & "がLv" & p.ikb & "になりました", False, 0, "ffffff")
             End If
         Next
 
-        Game.qv(messages, "linelvup", levelUps, "陣形がレベルアップしています", True, 0, "00ffff")
+        Game.AddReport(messages, "linelvup", levelUps, "陣形がレベルアップしています", True, 0, "00ffff")
 
         '陣形スキル取得
-        Dim skills As Collection = Game.qj.bry
+        Dim skills As Collection = Game.Catalog.FormationSkills
 
         Dim acquired As Integer = 0
 
@@ -708,7 +708,7 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.Luck1
-                        Dim definitions As Collection = Game.qj.bri
+                        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
                         Dim allLeveled As Boolean = True
 
@@ -726,7 +726,7 @@ Public Class PartyState
 
                         earned = allLeveled
                     Case GameData.PerkId.Luck2
-                        Dim definitions As Collection = Game.qj.bri
+                        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
                         Dim allLeveled As Boolean = True
 
@@ -747,7 +747,7 @@ Public Class PartyState
                             End If
                         End If
                     Case GameData.PerkId.Luck3
-                        Dim definitions As Collection = Game.qj.bri
+                        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
                         Dim allLeveled As Boolean = True
 
@@ -786,11 +786,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.Resource2
-                        If Game.qk.Renown >= 2000 Then
+                        If Game.Ledger.Renown >= 2000 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Resource5
-                        If GetPerkCount(GameData.PerkId.Resource2) >= 50 AndAlso Game.qk.Renown >= 20000 Then
+                        If GetPerkCount(GameData.PerkId.Resource2) >= 50 AndAlso Game.Ledger.Renown >= 20000 Then
                             earned = True
                         End If
                     Case GameData.PerkId.FoodFind1
@@ -826,11 +826,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.TileSearch2
-                        If GetPerkCount(GameData.PerkId.TileSearch1) >= 100 AndAlso Game.ql.ewy >= 200 Then
+                        If GetPerkCount(GameData.PerkId.TileSearch1) >= 100 AndAlso Game.AreaMap.ewy >= 200 Then
                             earned = True
                         End If
                     Case GameData.PerkId.TileSearch1
-                        If Game.ql.ewy >= 50 Then
+                        If Game.AreaMap.ewy >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.TrapTrigger40
@@ -850,19 +850,19 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.HorseFind3
-                        If Game.qk.Culture >= 50 Then
+                        If Game.Ledger.Culture >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.HorseFind10
-                        If GetPerkCount(GameData.PerkId.HorseFind3) >= 50 AndAlso Game.qk.Culture >= 250 Then
+                        If GetPerkCount(GameData.PerkId.HorseFind3) >= 50 AndAlso Game.Ledger.Culture >= 250 Then
                             earned = True
                         End If
                     Case GameData.PerkId.ForestSearch1
-                        If Game.ql.exi >= 5 Then
+                        If Game.AreaMap.exi >= 5 Then
                             earned = True
                         End If
                     Case GameData.PerkId.ForestSearch3
-                        If GetPerkCount(GameData.PerkId.ForestSearch1) >= 25 AndAlso Game.ql.exi >= 20 Then
+                        If GetPerkCount(GameData.PerkId.ForestSearch1) >= 25 AndAlso Game.AreaMap.exi >= 20 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Encounter1
@@ -904,21 +904,21 @@ Public Class PartyState
                     Case GameData.PerkId.Accuracy20
                         ' Any one of the three buildings at the level is enough: level 2 for
                         ' Accuracy20, level 4 for Accuracy40.
-                        If Game.qm.GetMaxLevel(GameData.BuildingKind.Barracks) >= 2 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 2 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.Armory) >= 2 Then
+                        If Game.CityMap.GetMaxLevel(GameData.BuildingKind.Barracks) >= 2 OrElse Game.CityMap.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 2 OrElse Game.CityMap.GetMaxLevel(GameData.BuildingKind.Armory) >= 2 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Accuracy40
                         If GetPerkCount(GameData.PerkId.Accuracy20) >= 50 Then
-                            If Game.qm.GetMaxLevel(GameData.BuildingKind.Barracks) >= 4 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 4 OrElse Game.qm.GetMaxLevel(GameData.BuildingKind.Armory) >= 4 Then
+                            If Game.CityMap.GetMaxLevel(GameData.BuildingKind.Barracks) >= 4 OrElse Game.CityMap.GetMaxLevel(GameData.BuildingKind.TrainingGround) >= 4 OrElse Game.CityMap.GetMaxLevel(GameData.BuildingKind.Armory) >= 4 Then
                                 earned = True
                             End If
                         End If
                     Case GameData.PerkId.Capacity50
-                        If Game.qk.ResourceCapacity >= 32 Then
+                        If Game.Ledger.ResourceCapacity >= 32 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Capacity150
-                        If GetPerkCount(GameData.PerkId.Capacity50) >= 50 AndAlso Game.qk.ResourceCapacity >= 160 Then
+                        If GetPerkCount(GameData.PerkId.Capacity50) >= 50 AndAlso Game.Ledger.ResourceCapacity >= 160 Then
                             earned = True
                         End If
                 End Select
@@ -926,12 +926,12 @@ Public Class PartyState
                 If earned Then
                     AddPerk(p.ilc)
                     acquired += 1
-                    Game.qv(messages, "lineskill" & acquired, acquired, p.ild & "を獲得しました", False, 0, "ffffff")
+                    Game.AddReport(messages, "lineskill" & acquired, acquired, p.ild & "を獲得しました", False, 0, "ffffff")
                 End If
             End If
         Next
 
-        Game.qv(messages, "lineskill", acquired, "陣形スキルを" & acquired & "個獲得しました", True, 0, "00ffff")
+        Game.AddReport(messages, "lineskill", acquired, "陣形スキルを" & acquired & "個獲得しました", True, 0, "00ffff")
     End Sub
 
     Public Sub RestoreUnits(ByRef messages As Collection)
@@ -955,7 +955,7 @@ Public Class PartyState
         Next
 
         For Each p As Ally In allies
-            Dim siteInfo As Site = Game.qj.bsb(p.ici)
+            Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
             ' Only allies below their site's ifg gain strength. The roll of 1 to 5 can take
             ' Strength past ifg.
             If p.Strength < siteInfo.ifg Then
@@ -1001,7 +1001,7 @@ Public Class PartyState
     Public Function GetCostOfUnit(ByVal defId As Integer) As Integer
         Dim result As Integer = 0
         Try
-            result = Game.qj.bsp(defId).ikj * 50
+            result = Game.Catalog.GetUnitDefinition(defId).ikj * 50
         Catch ex As Exception
 
         End Try
@@ -1020,9 +1020,9 @@ Public Class PartyState
         Dim unitDef As UnitDefinition
 
         level = GetLevelOfUnit(defId)
-        unitDef = Game.qj.bsp(defId)
+        unitDef = Game.Catalog.GetUnitDefinition(defId)
 
-        Game.qk.SpendMoney(unitDef.iks)
+        Game.Ledger.SpendMoney(unitDef.iks)
 
         With newUnit
             .hof = FindFreeUnitId()
@@ -1032,7 +1032,7 @@ Public Class PartyState
             .hoj = CalculateStat(defId, GameData.UnitStatKind.Stamina, level)
             .hon = .hoj
 
-            Game.qk.RemoveFood(.hon)
+            Game.Ledger.RemoveFood(.hon)
 
             .hoi = CalculateStat(defId, GameData.UnitStatKind.Hp, level)
             .hom = .hoi
@@ -1118,7 +1118,7 @@ Public Class PartyState
 
         ' Returns 0 when the unit is not found or has no definition id.
         If u.UnitDefId > 0 Then
-            result = Game.qj.bsp(u.UnitDefId).ikj
+            result = Game.Catalog.GetUnitDefinition(u.UnitDefId).ikj
         End If
 
         Return result
@@ -1150,15 +1150,15 @@ Public Class PartyState
 
         Dim newItem As New Item("僕は王国行政官")
         Dim level As Integer = GetLevelOfUnit(defId)
-        Dim unitDef As UnitDefinition = Game.qj.bsp(defId)
+        Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(defId)
 
         ' power is the Attack stat at the definition's level plus Game.qk.GetLevelFromElapsed(). Durability is power
         ' * 10. Every indexed value from 0 to Game.qi.bgd() starts at power, and then index 4 is
         ' set to 80.
-        Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.qk.GetLevelFromElapsed()
+        Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.Ledger.GetLevelFromElapsed()
 
-        Dim bonds As Collection = Game.qj.brk
-        Dim assignments As Collection = Game.qj.brj
+        Dim bonds As Collection = Game.Catalog.AbilityBonds
+        Dim assignments As Collection = Game.Catalog.SlotAssignments
 
         With newItem
 
@@ -1172,7 +1172,7 @@ Public Class PartyState
 
             .hpn = ownerId
 
-            Dim lastIndex As Integer = Game.qi.bgd()
+            Dim lastIndex As Integer = Game.ItemNames.LastSkillTier()
 
             For i As Integer = 0 To lastIndex
                 newItem(i) = power
@@ -1378,26 +1378,26 @@ Public Class PartyState
     ''' bonus applies only when the tactic is neither Aggressive nor Defensive. Kinds not listed
     ''' give 0.
     ''' </summary>
-    Public Function GetActionPoints(kind As GameData.ActionKind2, Optional tactic As GameData.Tactic = GameData.Tactic.None, Optional stance As GameData.Stance = GameData.Stance.None, Optional stageId As Integer = 0) As Integer
+    Public Function GetActionPoints(kind As GameData.PartyActionKind, Optional tactic As GameData.Tactic = GameData.Tactic.None, Optional stance As GameData.Stance = GameData.Stance.None, Optional stageId As Integer = 0) As Integer
         Dim result As Integer = 0
 
         Dim level As Integer = 0
 
         If stageId > 0 Then
-            Dim stageInfo As Stage = Game.qj.bsa(stageId)
+            Dim stageInfo As Stage = Game.Catalog.GetStage(stageId)
             level = stageInfo.ida
         End If
 
         Dim divisor As Integer = 2
 
         Select Case kind
-            Case GameData.ActionKind2.Search
+            Case GameData.PartyActionKind.Search
                 result = 5 + level \ divisor
-            Case GameData.ActionKind2.Expedition
+            Case GameData.PartyActionKind.Expedition
                 result = 10 + (level \ divisor) * 2
-            Case GameData.ActionKind2.Rest
+            Case GameData.PartyActionKind.Rest
                 result = 3
-            Case GameData.ActionKind2.Skirmish
+            Case GameData.PartyActionKind.Skirmish
                 result = 4 + level \ divisor
 
                 If tactic = GameData.Tactic.Aggressive Then
@@ -1407,7 +1407,7 @@ Public Class PartyState
                 ElseIf stance = GameData.Stance.Ambush Then
                     result += 2
                 End If
-            Case GameData.ActionKind2.Battle
+            Case GameData.PartyActionKind.Battle
                 result = 8 + (level \ divisor) * 2
 
                 If tactic = GameData.Tactic.Aggressive Then
@@ -1425,18 +1425,18 @@ Public Class PartyState
     Public Function BuildUnitList(Optional mode As Integer = 0) As ArrayList
         Dim result As New ArrayList
 
-        Dim definitions As Collection = Game.qj.bri
+        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
         Dim maxRank As Integer = 1
         ' Ranks open one after another. Without UnlockRank2, maxRank stays 1 even if later unlocks
         ' are set.
-        If Game.qk(GameData.df.UnlockRank2) > 0 Then
+        If Game.Ledger(GameData.LimitKind.UnlockRank2) > 0 Then
             maxRank = 2
-            If Game.qk(GameData.df.UnlockRank3) > 0 Then
+            If Game.Ledger(GameData.LimitKind.UnlockRank3) > 0 Then
                 maxRank = 3
-                If Game.qk(GameData.df.UnlockRank4) > 0 Then
+                If Game.Ledger(GameData.LimitKind.UnlockRank4) > 0 Then
                     maxRank = 4
-                    If Game.qk(GameData.df.UnlockRank5) > 0 Then
+                    If Game.Ledger(GameData.LimitKind.UnlockRank5) > 0 Then
                         maxRank = 5
                     End If
                 End If
@@ -1459,14 +1459,14 @@ Public Class PartyState
 
                         ' Marks the row in "ff0000" when the cost is above Game.qk.Money. The
                         ' stamina check below uses the same color for stamina above Game.qk.Food.
-                        If p.iks > Game.qk.Money Then row.hiv = "ff0000"
+                        If p.iks > Game.Ledger.Money Then row.hiv = "ff0000"
                         row.hiu = p.iks
 
                         row.hiu = GetLevelOfUnit(p.ikh)
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
 
-                        If CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) > Game.qk.Food Then
+                        If CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) > Game.Ledger.Food Then
                             row.hiv = "ff0000"
                         End If
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
@@ -1480,7 +1480,7 @@ Public Class PartyState
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
 
                         If p.ikx > 0 Then
-                            row.hiu = Game.qi.bcx(p.ikx) & "のLv*" & p.iky
+                            row.hiu = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
                         Else
                             row.hiu = ""
                         End If
@@ -1502,7 +1502,7 @@ Public Class PartyState
 
                         row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
                         If p.ikx > 0 Then
-                            row.hiu = Game.qi.bcx(p.ikx) & "のLv*" & p.iky
+                            row.hiu = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
                         Else
                             row.hiu = ""
                         End If
@@ -1527,11 +1527,11 @@ Public Class PartyState
         Dim result As Integer
 
         Dim newId As Integer = AddUnit(defId)
-        Dim slot As Integer = Game.ql.ewu(formation, False)
+        Dim slot As Integer = Game.AreaMap.ewu(formation, False)
 
-        Game.ql.ewo(formation, slot, newId)
+        Game.AreaMap.ewo(formation, slot, newId)
 
-        Game.qk.AddWorkers(1)
+        Game.Ledger.AddWorkers(1)
 
         result = newId
 
@@ -1603,7 +1603,7 @@ Public Class PartyState
 
     Public Function GetCostOfDef(defId As Integer) As Integer
         Dim result As Integer = 0
-        result = Game.qj.bsp(defId).iks
+        result = Game.Catalog.GetUnitDefinition(defId).iks
         Return result
     End Function
 
@@ -1615,7 +1615,7 @@ Public Class PartyState
     Public Function CalculateStat(defId As Integer, kind As GameData.UnitStatKind, level As Integer) As Integer
         Dim result As Integer = 0
 
-        Dim unitDef As UnitDefinition = Game.qj.bsp(defId)
+        Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(defId)
 
         Dim divisor As Integer = 4
 
@@ -1624,7 +1624,7 @@ Public Class PartyState
                 result = unitDef.ikp + (unitDef.iku * level \ divisor)
 
                 If unitDef.ikx > 0 Then
-                    result += Game.qm.GetMaxLevel(unitDef.ikx) * unitDef.iky
+                    result += Game.CityMap.GetMaxLevel(unitDef.ikx) * unitDef.iky
                 End If
             Case GameData.UnitStatKind.Stamina
                 result = unitDef.iko + (unitDef.ikt * level \ divisor)
@@ -1674,7 +1674,7 @@ Public Class PartyState
 
         For Each p As LevelRecord In levelRecords
             If p.ika = defId Then
-                Dim unitDef As UnitDefinition = Game.qj.bsp(p.ika)
+                Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.ika)
 
                 result = "経験値 " & p.ikc & "/" & GetExperienceThreshold(p.ikb, unitDef.iky)
                 Exit For
@@ -1690,7 +1690,7 @@ Public Class PartyState
     Public Function GetSpawnCost(stageId As Integer, strength As Integer, flag As Boolean) As Integer
         Dim result As Integer = 0
 
-        Dim stageInfo As Stage = Game.qj.bsa(stageId)
+        Dim stageInfo As Stage = Game.Catalog.GetStage(stageId)
         result = (strength - (stageInfo.ida - 1) * 4) \ 3
         If result < 2 Then result = 2
 
@@ -1757,7 +1757,7 @@ Public Class PartyState
 
     Public Sub RefreshAllies()
         For Each p As Ally In allies
-            Dim siteInfo As Site = Game.qj.bsb(p.ici)
+            Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
             p.Strength = siteInfo.ifg
         Next
     End Sub
@@ -1796,7 +1796,7 @@ Public Class PartyState
 
     Public Function GetSitesInRegion(region As Integer) As Collection
         Dim result As New Collection
-        Dim sites As Collection = Game.qj.bqt
+        Dim sites As Collection = Game.Catalog.Sites
 
         For Each p As Site In sites
             If p.ife = region Then
@@ -1848,8 +1848,8 @@ Public Class PartyState
     Public Function GetRegionStageLimit(siteId As Integer) As Integer
         Dim result As Integer = 1
 
-        Dim siteInfo As Site = Game.qj.bsb(siteId)
-        result = Game.qj.bsa(siteInfo.ife).ida
+        Dim siteInfo As Site = Game.Catalog.GetSite(siteId)
+        result = Game.Catalog.GetStage(siteInfo.ife).ida
 
         Return result
     End Function
@@ -1874,7 +1874,7 @@ Public Class PartyState
 
                     ok = True
 
-                    Dim siteInfo As Site = Game.qj.bsb(allyId)
+                    Dim siteInfo As Site = Game.Catalog.GetSite(allyId)
 
                     ' Fails if the treasure is already held, or if a roll of 1-100 is above icm *
                     ' 20 + Luck bonus * 5. Example: icm 2 with Luck2 fails on rolls above 50.
@@ -1949,16 +1949,16 @@ Public Class PartyState
         Dim result As New ArrayList
 
         For Each p As Ally In allies
-            Dim explored As Integer = Game.ql.ewf(p.icj, p.icl, p.ick).idj
+            Dim explored As Integer = Game.AreaMap.ewf(p.icj, p.icl, p.ick).idj
 
             ' Lists only allies whose map cell has idj of 20 or more.
             If explored >= 20 Then
-                Dim siteInfo As Site = Game.qj.bsb(p.ici)
+                Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
 
                 Dim row As New ListItem(20, False)
 
                 row.hiu = siteInfo.ifc
-                row.hiu = Game.ql.evl(p.icj)
+                row.hiu = Game.AreaMap.evl(p.icj)
                 row.hiu = p.icn
                 row.hiu = p.ico
                 row.hiu = p.icm
@@ -2005,7 +2005,7 @@ Public Class PartyState
     Public Function GetTreasureName(treasureId As Integer) As String
         Dim result As String = ""
         Try
-            result = Game.qj.bst(treasureId).ilp
+            result = Game.Catalog.GetTreasure(treasureId).ilp
         Catch ex As Exception
 
         End Try
@@ -2041,7 +2041,7 @@ Public Class PartyState
         If comboId = 0 Then
             result = False
         Else
-            Dim treasureList As Collection = Game.qj.brp
+            Dim treasureList As Collection = Game.Catalog.Treasures
 
             For Each p As Treasure In treasureList
 
@@ -2062,8 +2062,8 @@ Public Class PartyState
     Public Function SumPerkBonus(kind As GameData.TreasureKind) As Integer
         Dim result As Integer = 0
 
-        Dim combos As Collection = Game.qj.brq
-        Dim treasureList As Collection = Game.qj.brp
+        Dim combos As Collection = Game.Catalog.Combos
+        Dim treasureList As Collection = Game.Catalog.Treasures
         For Each p As Combo In combos
             If p.ilt = kind Then
                 Dim complete As Boolean = True
@@ -2118,16 +2118,16 @@ Public Class PartyState
             state.ict = True
             treasures.Add(state, "ID" & state.ics)
 
-            Dim treasureInfo As Treasure = Game.qj.bst(treasureId)
+            Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(treasureId)
 
             If treasureInfo.ilq > 0 AndAlso IsTreasureAvailable(treasureInfo.ilq) AndAlso HasLandmark(treasureInfo.ilq) = False Then
 
                 Call AddLandmark(treasureInfo.ilq)
                 result = treasureInfo.ilq
 
-                Dim comboInfo As Combo = Game.qj.bsu(treasureInfo.ilq)
+                Dim comboInfo As Combo = Game.Catalog.GetCombo(treasureInfo.ilq)
                 If comboInfo.ilt = GameData.TreasureKind.Resources Then
-                    Game.qk.AddPrestige(comboInfo.ilu)
+                    Game.Ledger.AddPrestige(comboInfo.ilu)
                 End If
             End If
         Else
@@ -2139,13 +2139,13 @@ Public Class PartyState
 
     Public Function BuildTreasureReport() As ArrayList
         Dim result As New ArrayList
-        Dim sites As Collection = Game.qj.bqt
+        Dim sites As Collection = Game.Catalog.Sites
 
         For Each p As TreasureState In treasures
             If p.ict Then
                 Dim row As New ListItem(20, False)
 
-                Dim treasureInfo As Treasure = Game.qj.bst(p.ics)
+                Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(p.ics)
                 row.hiu = treasureInfo.ilp
 
                 For Each p2 As Site In sites
@@ -2156,10 +2156,10 @@ Public Class PartyState
                 Next
 
                 If treasureInfo.ilq > 0 Then
-                    Dim comboInfo As Combo = Game.qj.bsu(treasureInfo.ilq)
+                    Dim comboInfo As Combo = Game.Catalog.GetCombo(treasureInfo.ilq)
 
                     row.hiu = comboInfo.ils & "(" & GetTreasureIndexInCombo(treasureInfo.ilo) & "/" & CountTreasuresInCombo(treasureInfo.ilq) & ")"
-                    row.hiu = Game.qi.bdb(comboInfo.ilt) & comboInfo.ilu
+                    row.hiu = Game.ItemNames.TreasureKindName(comboInfo.ilt) & comboInfo.ilu
                 Else
                     row.hiu = "なし"
                     row.hiu = ""
@@ -2179,7 +2179,7 @@ Public Class PartyState
 
     Private Function CountTreasuresInCombo(comboKind As GameData.TreasureKind) As Integer
         Dim result As Integer = 0
-        Dim treasureList As Collection = Game.qj.brp
+        Dim treasureList As Collection = Game.Catalog.Treasures
         For Each p As Treasure In treasureList
             Dim current As GameData.TreasureKind = p.ilq
             If comboKind = current Then
@@ -2197,9 +2197,9 @@ Public Class PartyState
     Private Function GetTreasureIndexInCombo(treasureId As Integer) As Integer
         Dim result As Integer = 0
 
-        Dim target As Treasure = Game.qj.bst(treasureId)
+        Dim target As Treasure = Game.Catalog.GetTreasure(treasureId)
 
-        Dim treasureList As Collection = Game.qj.brp
+        Dim treasureList As Collection = Game.Catalog.Treasures
         For Each p As Treasure In treasureList
             Dim current As GameData.TreasureKind = p.ilq
             If target.ilq = current Then
@@ -2242,7 +2242,7 @@ Public Class PartyState
     Public Function GetTrialName(trialId As Integer) As String
         Dim result As String = ""
         Try
-            result = Game.qj.bss(trialId).hqh
+            result = Game.Catalog.GetMonster(trialId).hqh
         Catch ex As Exception
 
         End Try
@@ -2255,10 +2255,10 @@ Public Class PartyState
         For Each p As Trial In trials
             Dim row As New ListItem(30, False)
 
-            Dim info As UnitInfo = Game.qj.bss(p.ikd)
+            Dim info As UnitInfo = Game.Catalog.GetMonster(p.ikd)
 
             row.hiu = info.hqh
-            row.hiu = Game.qi.bcz(info.hqr)
+            row.hiu = Game.ItemNames.MonsterKindName(info.hqr)
             row.hiu = p.ike
 
             ' Details show only above level 10. Below that, every column reads as unknown.
@@ -2351,7 +2351,7 @@ Public Class PartyState
     End Function
 
     Public Function BuildPerkReport() As ArrayList
-        Dim skills As Collection = Game.qj.bry
+        Dim skills As Collection = Game.Catalog.FormationSkills
 
         Dim result As New ArrayList
         For Each p As FormationSkill In skills
@@ -2689,24 +2689,24 @@ Public Class PartyState
     End Function
 
     Public Sub ExportRosterText()
-        Dim sites As Collection = Game.qj.bqt
+        Dim sites As Collection = Game.Catalog.Sites
 
         Dim report As String = ""
 
         For stageId As Integer = 1 To 30
 
-            Dim stageInfo As Stage = Game.qj.bsa(stageId)
+            Dim stageInfo As Stage = Game.Catalog.GetStage(stageId)
 
-            report &= "ID = " & stageId & " " & Game.ql.evl(stageId) & " Limit " & stageInfo.idd & vbCrLf & vbCrLf
+            report &= "ID = " & stageId & " " & Game.AreaMap.evl(stageId) & " Limit " & stageInfo.idd & vbCrLf & vbCrLf
 
             For Each p As Site In sites
                 If p.ife = stageId Then
-                    Dim treasureInfo As Treasure = Game.qj.bst(p.iff)
+                    Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(p.iff)
 
                     If treasureInfo.ilq > 0 Then
-                        Dim comboInfo As Combo = Game.qj.bsu(treasureInfo.ilq)
+                        Dim comboInfo As Combo = Game.Catalog.GetCombo(treasureInfo.ilq)
 
-                        report &= p.ifc & "(" & p.ifb & ") 財宝 " & treasureInfo.ilp & "(" & treasureInfo.ilo & ") Combo " & comboInfo.ils & "(" & comboInfo.ilr & ") " & Game.qi.bdb(comboInfo.ilt) & "+" & comboInfo.ilu & vbCrLf
+                        report &= p.ifc & "(" & p.ifb & ") 財宝 " & treasureInfo.ilp & "(" & treasureInfo.ilo & ") Combo " & comboInfo.ils & "(" & comboInfo.ilr & ") " & Game.ItemNames.TreasureKindName(comboInfo.ilt) & "+" & comboInfo.ilu & vbCrLf
                     Else
                         report &= p.ifc & "(" & p.ifb & ") 財宝 " & treasureInfo.ilp & "(" & treasureInfo.ilo & ") Combo なし" & vbCrLf
                     End If
@@ -2718,24 +2718,24 @@ Public Class PartyState
 
         report &= vbCrLf
 
-        Dim combos As Collection = Game.qj.brq
+        Dim combos As Collection = Game.Catalog.Combos
 
         ' A combo counts as not findable when any site holding one of its treasures is in a stage
         ' with a nonzero idd.
         For Each comboInfo As Combo In combos
             Dim discoverable As Boolean = True
             For Each p As Site In sites
-                If Game.qj.bst(p.iff).ilq = comboInfo.ilr Then
-                    If Game.qj.bsa(p.ife).idd Then
+                If Game.Catalog.GetTreasure(p.iff).ilq = comboInfo.ilr Then
+                    If Game.Catalog.GetStage(p.ife).idd Then
                         discoverable = False
                         Exit For
                     End If
                 End If
             Next
             If discoverable Then
-                report &= comboInfo.ilr & " " & Game.qi.bdb(comboInfo.ilt) & "+" & comboInfo.ilu & "は発見可能" & vbCrLf
+                report &= comboInfo.ilr & " " & Game.ItemNames.TreasureKindName(comboInfo.ilt) & "+" & comboInfo.ilu & "は発見可能" & vbCrLf
             Else
-                report &= comboInfo.ilr & " " & Game.qi.bdb(comboInfo.ilt) & "+" & comboInfo.ilu & "は発見不可" & vbCrLf
+                report &= comboInfo.ilr & " " & Game.ItemNames.TreasureKindName(comboInfo.ilt) & "+" & comboInfo.ilu & "は発見不可" & vbCrLf
             End If
         Next
 
@@ -2747,24 +2747,24 @@ Public Class PartyState
 
     Public Sub ExportUnitStats()
         Dim report As String = ""
-        Dim definitions As Collection = Game.qj.bri
+        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
         ' Groups definitions by ikj from 1 to 5. Definitions with any other ikj are left out.
         For population As Integer = 1 To 5
             For Each p As UnitDefinition In definitions
                 If p.ikj = population Then
-                    Dim maxValues(Game.qi.bfu) As Integer
+                    Dim maxValues(Game.ItemNames.LastUnitStat) As Integer
 
                     Dim i As Integer
 
-                    For i = Game.qi.bft To Game.qi.bfu
+                    For i = Game.ItemNames.FirstUnitStat To Game.ItemNames.LastUnitStat
                         maxValues(i) = CalculateStat(p.ikh, i, 10)
                     Next
 
                     Dim text As String = "ID" & p.ikh & " " & p.iki & " Count = " & p.ikj & " Rank = " & p.iky & " Cost = " & p.iks & vbCrLf
-                    For i = Game.qi.bft To Game.qi.bfu
+                    For i = Game.ItemNames.FirstUnitStat To Game.ItemNames.LastUnitStat
                         Dim initValue As Integer = CalculateStat(p.ikh, i, 0)
-                        text &= Game.qi.bdk(i) & " Max = " & maxValues(i) & "(+" & maxValues(i) - initValue & ") Init = " & initValue & " "
+                        text &= Game.ItemNames.UnitStatName(i) & " Max = " & maxValues(i) & "(+" & maxValues(i) - initValue & ") Init = " & initValue & " "
 
                         ' Breaks the line after stat index 3, so each unit prints its stats on two
                         ' lines.
@@ -2795,18 +2795,18 @@ Public Class PartyState
     End Sub
 
     Public Sub ExportActionStats()
-        Dim definitions As Collection = Game.qj.bri
+        Dim definitions As Collection = Game.Catalog.UnitDefinitions
 
         Dim report As String = ""
 
         For Each unitDef As UnitDefinition In definitions
-            Dim minValues(Game.qi.bfu) As Integer
-            Dim maxValues(Game.qi.bfu) As Integer
+            Dim minValues(Game.ItemNames.LastUnitStat) As Integer
+            Dim maxValues(Game.ItemNames.LastUnitStat) As Integer
 
             report &= unitDef.iki & " Cost = " & unitDef.iks & " Rank = " & unitDef.iky & " Person = " & unitDef.ikj & vbCrLf & vbCrLf
 
             Dim i As Integer
-            For i = Game.qi.bft To Game.qi.bfu
+            For i = Game.ItemNames.FirstUnitStat To Game.ItemNames.LastUnitStat
                 minValues(i) = CalculateStat(unitDef.ikh, i, 0)
                 maxValues(i) = CalculateStat(unitDef.ikh, i, 10)
 
@@ -2816,7 +2816,7 @@ Public Class PartyState
                     maxValues(i) += 4 * unitDef.iky
                 End If
 
-                Dim line As String = Game.qi.bdk(i) & " Lv0 = " & minValues(i) & " Lv10 = " & maxValues(i) & " +" & maxValues(i) - minValues(i)
+                Dim line As String = Game.ItemNames.UnitStatName(i) & " Lv0 = " & minValues(i) & " Lv10 = " & maxValues(i) & " +" & maxValues(i) - minValues(i)
                 If i = 3 Then
                     If unitDef.ikx > 0 Then
                         line = line & " *"

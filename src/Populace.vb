@@ -164,7 +164,7 @@ Public Class Populace
         Dim idle As Integer = ClassCount(side) - Employed(side)
         For Each f As Facility In Game.CityMap.GetFacilitiesByCategory(category, True)
             If idle <= 0 Then Exit For
-            Dim room As Integer = Capacity(Game.qj.bsj(f.hrl).hzg, f) - Workers(f.hri)
+            Dim room As Integer = Capacity(Game.Catalog.GetBuilding(f.hrl).hzg, f) - Workers(f.hri)
             If room > 0 Then
                 Dim n As Integer = Math.Min(room, idle)
                 Add(jobs, f.hri, side, n)

@@ -259,7 +259,7 @@ Partial Public Class ProductionPanel
 			For x As Integer = 0 To _reservations.Count - 1
 				With _reservations(x)
 					If .iiu > 0 Then
-						Dim skItem As StockItem = Game.qj.bsi(.iiu)
+						Dim skItem As StockItem = Game.Catalog.GetStockItem(.iiu)
 
 						Notifier.AddPair(clReserve, .iiu, skItem.iae * .iix)
 					End If

@@ -22,7 +22,7 @@ Partial Public Class ProductionPanel
 		For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1
 			With _reservations(i + 1)
 				.iiu = q(i).Key
-				.iix = q(i).Value \ Game.qj.bsi(.iiu).iae
+				.iix = q(i).Value \ Game.Catalog.GetStockItem(.iiu).iae
 			End With
 		Next
 		_hoverIndex = 0
@@ -33,7 +33,7 @@ Partial Public Class ProductionPanel
 	Private Function ReservedPairs() As Collection
 		Dim list As New Collection
 		For Each r As ReservationEntry In _reservations
-			If r.iiu > 0 Then Notifier.AddPair(list, r.iiu, Game.qj.bsi(r.iiu).iae * r.iix)
+			If r.iiu > 0 Then Notifier.AddPair(list, r.iiu, Game.Catalog.GetStockItem(r.iiu).iae * r.iix)
 		Next
 		Return list
 	End Function
@@ -47,7 +47,7 @@ Partial Public Class ProductionPanel
 				Dice.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 				With _reservations(s.imz)
 					If .iiu > 0 Then
-						Dim it As StockItem = Game.qj.bsi(.iiu)
+						Dim it As StockItem = Game.Catalog.GetStockItem(.iiu)
 						Dice.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 						Dice.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 						Dice.wz(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
@@ -58,8 +58,8 @@ Partial Public Class ProductionPanel
 			Next
 			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).iiu > 0 Then
 				Dim id As Integer = _reservations(_hoverIndex).iiu
-				Dim it As StockItem = Game.qj.bsi(id)
-				Dice.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.elo(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				Dim it As StockItem = Game.Catalog.GetStockItem(id)
+				Dice.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.GetStockCount(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 			End If
 		End Using
 		Refresh()
@@ -131,7 +131,7 @@ Public Class ProductListPanel
 
 	Public Sub Start(ByVal maker As Integer, ByVal reserved As Collection)
 		grf()
-		grg(Game.TradeRoutes.BuildProductRows(maker, reserved), Game.qe.aat(gqt))
+		grg(Game.TradeRoutes.BuildProductRows(maker, reserved), Game.Columns.aat(gqt))
 		Refresh()
 	End Sub
 

@@ -66,7 +66,7 @@ Public Class SaveLoadPanel
             End If
             rows.Add(row)
         Next
-        grg(rows, Game.qe.aat(gqt))
+        grg(rows, Game.Columns.aat(gqt))
     End Sub
 
     Public Shared Function SlotPath(ByVal name As String) As String
@@ -77,7 +77,7 @@ Public Class SaveLoadPanel
     Public Sub AutoSave(ByVal name As String)
         Dim lines() As String = {Game.Ledger.BuildReport(), Game.Ledger.Serialize(), Game.CityMap.Serialize(), Game.Units.Serialize(),
             Game.TradeRoutes.Serialize(), Game.TradeRoutes.SerializeRoutes(), Game.TradeRoutes.SerializeOrders(),
-            Game.Populace.Serialize(), Game.Land.Serialize(), Game.Staff.Serialize(), Game.Stable.Serialize(), Game.ql.Serialize()}
+            Game.Populace.Serialize(), Game.Land.Serialize(), Game.Staff.Serialize(), Game.Stable.Serialize(), Game.AreaMap.Serialize()}
         IO.File.WriteAllLines(SlotPath(name), lines, System.Text.Encoding.UTF8)
     End Sub
 
@@ -95,7 +95,7 @@ Public Class SaveLoadPanel
         Game.Land.Deserialize(lines(8))
         Game.Staff.Deserialize(lines(9))
         Game.Stable.Deserialize(lines(10))
-        Game.ql.Deserialize(lines(11))
+        Game.AreaMap.Deserialize(lines(11))
         Game.Ledger.StartTimer()
         Visible = False
         RaiseEvent Loaded()

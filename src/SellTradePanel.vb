@@ -41,7 +41,7 @@ Public Class SellTradePanel
         Dim n As Integer = Game.TradeRoutes.StartSale(horseId, cityId, itemId)
         If n = 0 Then Return
         Game.Ledger.AddWorkers(1)
-        dxa(Game.Stable.GetHorse(horseId).Name & "が" & Game.TradeRoutes.elp(itemId) & "を" & n & "個積んで" & Game.Ledger.GetCityName(cityId) & "へ出発しました", False, "はい", False)
+        dxa(Game.Stable.GetHorse(horseId).Name & "が" & Game.TradeRoutes.ItemName(itemId) & "を" & n & "個積んで" & Game.Ledger.GetCityName(cityId) & "へ出発しました", False, "はい", False)
         dwt()
     End Sub
 End Class

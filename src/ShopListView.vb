@@ -76,7 +76,7 @@ Public Class ShopListView
             row.Text = CStr(it.ID)
             rows.Add(row)
         Next
-        grg(rows, Game.qe.aat(gqt))
+        grg(rows, Game.Columns.aat(gqt))
         Refresh()
     End Sub
 

@@ -81,10 +81,10 @@ Public Class ShopPanel
 
     '更新処理
     Public Sub LoadDay(ByVal shopid As Integer, ByVal facenumber As Integer)
-        currentshopkey = Game.Facilities.GetFacilityAt(shopid, facenumber)
+        currentshopkey = Game.CityMap.GetFacilityAt(shopid, facenumber)
         changed = False
 
-        Dim k_data As Building = Game.Catalog.bsj(currentshopkey.hrl)
+        Dim k_data As Building = Game.Catalog.GetBuilding(currentshopkey.hrl)
 
         currentCategory = CType(k_data.Category, GameData.ShopMode)
         currentlist_maxnum = currentshopkey.hrn

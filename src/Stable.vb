@@ -114,7 +114,7 @@ Public Class Stable
 
     ' 馬車馬リスト rows: every horse, or only those ready to set out, or only those at home.
     Public Function GetHorseRows(Optional ByVal readyOnly As Boolean = False, Optional ByVal homeOnly As Boolean = False) As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For Each h As Horse In horses
             If readyOnly AndAlso Not IsReady(h) Then Continue For
             If homeOnly AndAlso h.Away > 0 Then Continue For
@@ -156,13 +156,13 @@ Public Class Stable
             item.Text = h.Generation & "代"
             item.Text = CStr(h.Retire)
             item.Text = CStr(h.ID)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
     ' 交配リスト rows: the grown horses at home of one sex.
     Public Function GetMatingRows(ByVal sex As Integer) As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For Each h As Horse In horses
             If h.Sex <> sex OrElse h.Away > 0 OrElse h.Growth > 0 Then Continue For
             Dim item As New ListItem(11, False)
@@ -177,13 +177,13 @@ Public Class Stable
             item.Text = Stars(h.PwFactor)
             item.Text = CStr(h.Retire)
             item.Text = CStr(h.ID)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
     ' 客車リスト rows; red where the horse is not strong enough or none is held.
     Public Function GetCoachRows(ByVal power As Integer) As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For Each c As Coach In Coaches()
             Dim item As New ListItem(6, False)
             item.Text = "0"
@@ -193,9 +193,9 @@ Public Class Stable
             item.Text = CStr(c.Seats)
             item.Text = CStr(c.Power)
             item.Text = CStr(c.ID)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
     ' A coach of this kind is held and a horse of this power can pull it.
     Public Function CanPull(ByVal coachId As Integer, ByVal power As Integer) As Boolean
@@ -257,7 +257,7 @@ Public Class Stable
     End Sub
 
     ' The horses rest and grow at the end of a turn; a horse at home whose time is up retires.
-    Public Sub ProcessTurn(ByRef eve As Collection)
+    Public Sub ProcessTurn(ByRef messages As Collection)
         Dim retired As Integer = 0
         For Each h As Horse In New List(Of Horse)(horses)
             If h.Tired > 0 AndAlso h.Away = 0 Then h.Tired -= 1
@@ -266,10 +266,10 @@ Public Class Stable
             If h.Retire = 0 AndAlso h.Away = 0 Then
                 horses.Remove(h)
                 retired += 1
-                Game.AddReport(eve, "retire" & retired, 1, h.Name & "が引退しました", False, 0, "ffffff")
+                Game.AddReport(messages, "retire" & retired, 1, h.Name & "が引退しました", False, 0, "ffffff")
             End If
         Next
-        Game.AddReport(eve, "retire", retired, "馬車馬が引退しました", True, 0, "ffff00")
+        Game.AddReport(messages, "retire", retired, "馬車馬が引退しました", True, 0, "ffff00")
     End Sub
 End Class
 

@@ -18,21 +18,21 @@ Partial Public Class TradeRoutes
     End Sub
 
     ' The number of an item held.
-    Public Function elo(ByVal item As Integer) As Integer
+    Public Function GetStockCount(ByVal item As Integer) As Integer
         If stock.ContainsKey(item) Then Return stock(item)
         Return 0
     End Function
     ' The name of an item.
-    Public Function elp(ByVal item As Integer) As String
-        Return Game.qj.GetItem(item).Name
+    Public Function ItemName(ByVal item As Integer) As String
+        Return Game.Catalog.GetItem(item).Name
     End Function
     ' Uses n of an item.
-    Public Sub eln(ByVal item As Integer, ByVal n As Integer)
-        stock(item) = elo(item) - n
+    Public Sub RemoveStock(ByVal item As Integer, ByVal n As Integer)
+        stock(item) = GetStockCount(item) - n
     End Sub
 
     ' The number of shelf slots of a shop kind at a level.
-    Public Function ekv(ByVal kind As GameData.BuildingKind, ByVal level As Integer) As Integer
+    Public Function SlotCountAtLevel(ByVal kind As GameData.BuildingKind, ByVal level As Integer) As Integer
         Select Case kind
             Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
                 Return level + 1
@@ -40,18 +40,18 @@ Partial Public Class TradeRoutes
         Return 0
     End Function
     ' Creates shelf slot i of a plot (an empty one; a slot already there is kept).
-    Public Sub ekr(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer)
+    Public Sub AddSlot(ByVal sec As Integer, ByVal plot As Integer, ByVal i As Integer)
         Dim key As String = SlotKey(sec, plot, i)
         If Not slots.ContainsKey(key) Then slots.Add(key, NewEntry(i))
     End Sub
     ' Sets the number of shelf slots of a plot to n (0: removes them all).
-    Public Sub eku(ByVal sec As Integer, ByVal plot As Integer, Optional ByVal n As Integer = 0)
+    Public Sub SetSlotCount(ByVal sec As Integer, ByVal plot As Integer, Optional ByVal n As Integer = 0)
         Dim prefix As String = SlotKey(sec, plot, 0).Substring(0, 6)
         For Each key As String In New List(Of String)(slots.Keys)
             If key.StartsWith(prefix) AndAlso CInt(key.Substring(6)) > n Then slots.Remove(key)
         Next
         For i As Integer = 1 To n
-            ekr(sec, plot, i)
+            AddSlot(sec, plot, i)
         Next
     End Sub
 

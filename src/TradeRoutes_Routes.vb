@@ -49,7 +49,7 @@ Partial Public Class TradeRoutes
     ' Settles the routes at the end of a turn: the trades that arrive sell their goods (paid at the
     ' city's price) or bring their tourists (a party of the city's customer type joins the visitors),
     ' and their horses come back.
-    Public Sub ProcessRoutes(ByRef eve As Collection, ByVal visitors As Collection)
+    Public Sub ProcessRoutes(ByRef messages As Collection, ByVal visitors As Collection)
         Dim done As Integer = 0
         For Each r As TradeRun In New List(Of TradeRun)(runs)
             r.Turns -= 1
@@ -60,7 +60,7 @@ Partial Public Class TradeRoutes
                 Dim money As Integer = SalePrice(r.Goods, r.CityId) * r.Count
                 Game.Ledger.AddMoney(money)
                 Game.Ledger.SetCityLevel(r.CityId, r.Count)
-                Game.AddReport(eve, "trade" & done, money, city & "で" & elp(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
+                Game.AddReport(messages, "trade" & done, money, city & "で" & ItemName(r.Goods) & "を" & r.Count & "個売却しました(金+" & money & ")", False, 0, "ffffff")
             Else
                 Dim party As New Encounter
                 party.CityId = r.CityId
@@ -68,17 +68,17 @@ Partial Public Class TradeRoutes
                 party.Level = r.Count
                 visitors.Add(party)
                 Game.Stable.AddCoach(r.Goods, 1)
-                Game.AddReport(eve, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
+                Game.AddReport(messages, "trade" & done, r.Count, city & "から観光客" & r.Count & "人を運びました", False, 0, "ffffff")
             End If
             ' Stable.ProcessTurn follows at the same turn end, so the horse rests for Trip turns after it.
             Game.Stable.ComeBack(r.HorseId, r.Trip + 1)
             runs.Remove(r)
         Next
-        Game.AddReport(eve, "trade", done, done & "件の交易が終わりました", True, 0, "ffff00")
+        Game.AddReport(messages, "trade", done, done & "件の交易が終わりました", True, 0, "ffff00")
     End Sub
 
     ' A trade route is free.
-    Public ReadOnly Property emx As Boolean
+    Public ReadOnly Property HasFreeRoute As Boolean
         Get
             Return runs.Count < RouteCount()
         End Get
@@ -86,7 +86,7 @@ Partial Public Class TradeRoutes
     ' The routes: one per level of each 交易所 (a renovation counts when done).
     Public Function RouteCount() As Integer
         Dim n As Integer = 0
-        For Each f As Facility In Game.Town.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
+        For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
             If f.hrq > 0 Then
                 n += f.hrn - 1
             Else
@@ -121,36 +121,36 @@ Partial Public Class TradeRoutes
     ' The price a city pays for one item: what its customers pay (GetSellPrice) times its 物価.
     Public Function SalePrice(ByVal item As Integer, ByVal cityId As Integer) As Integer
         Dim c As CityData = Game.World.GetCity(cityId)
-        Return CInt(GetSellPrice(Game.qj.GetItem(item).Value, CType(c.Kind, GameData.CustomerType)) * Game.Ledger.GetGrowthFactor(c.Rank))
+        Return CInt(GetSellPrice(Game.Catalog.GetItem(item).Value, CType(c.Kind, GameData.CustomerType)) * Game.Ledger.GetGrowthFactor(c.Rank))
     End Function
 
     ' 商品売却リスト rows: the goods in stock, priced for the city (売却比率 = price / value).
     Public Function GetSaleRows(ByVal cityId As Integer) As ArrayList
-        Dim al As New ArrayList
-        For Each it As ItemInfo In Game.qj.Items
-            If elo(it.ID) <= 0 Then Continue For
+        Dim rows As New ArrayList
+        For Each it As ItemInfo In Game.Catalog.Items
+            If GetStockCount(it.ID) <= 0 Then Continue For
             Dim item As New ListItem(9, False)
             item.Text = "0"
             item.Text = it.Name
             item.Text = CStr(it.Value)
-            item.Text = CStr(elo(it.ID))
+            item.Text = CStr(GetStockCount(it.ID))
             item.Text = CStr(it.Food)
             item.Text = CStr(SalePrice(it.ID, cityId) * 100 \ Math.Max(1, it.Value)) & "%"
             item.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
             item.Text = CStr(GetPopularity(it.ID))
             item.Text = CStr(it.ID)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
 
     ' The horse sets out to sell an item in the city, loaded with as many as its 力 carries (重さ each)
     ' and the stock holds; returns the number loaded (0: nothing to load, nothing done).
     Public Function StartSale(ByVal horseId As Integer, ByVal cityId As Integer, ByVal item As Integer) As Integer
         Dim h As Horse = Game.Stable.GetHorse(horseId)
-        Dim n As Integer = Math.Min(elo(item), h.Pw \ Math.Max(1, Game.qj.GetItem(item).Food))
+        Dim n As Integer = Math.Min(GetStockCount(item), h.Pw \ Math.Max(1, Game.Catalog.GetItem(item).Food))
         If n <= 0 Then Return 0
-        eln(item, n)
+        RemoveStock(item, n)
         AddRun(SaleRun, horseId, cityId, item, n)
         Return n
     End Function
@@ -188,7 +188,7 @@ Partial Public Class TradeRoutes
             End If
         Next
         If r.Kind = SaleRun Then
-            eln(r.Goods, -r.Count)
+            RemoveStock(r.Goods, -r.Count)
         Else
             Game.Stable.AddCoach(r.Goods, 1)
         End If
@@ -199,7 +199,7 @@ Partial Public Class TradeRoutes
     ' 中止リスト rows: the running trades (残り回数 = turn ends until the trade arrives), and after ID
     ' the trade's Kind (情報交易's CarryType).
     Public Function GetRunRows() As ArrayList
-        Dim al As New ArrayList
+        Dim rows As New ArrayList
         For Each r As TradeRun In runs
             Dim h As Horse = Game.Stable.GetHorse(r.HorseId)
             Dim item As New ListItem(9, False)
@@ -215,15 +215,15 @@ Partial Public Class TradeRoutes
             item.Text = h.Name
             item.Text = "SP" & h.Sp & " ST" & h.St & " 力" & h.Pw
             If r.Kind = SaleRun Then
-                item.Text = elp(r.Goods) & " " & r.Count & "個"
+                item.Text = ItemName(r.Goods) & " " & r.Count & "個"
             Else
                 item.Text = Catalog.Find(Of Coach)(Game.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
             End If
             item.Text = CStr(r.Id)
             item.Text = CStr(r.Kind)
-            al.Add(item)
+            rows.Add(item)
         Next
-        Return al
+        Return rows
     End Function
 
     ' The goods (Inbound, 積荷) or tourists (Outbound, 客車) on their way with a city's trades.

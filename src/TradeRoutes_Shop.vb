@@ -24,18 +24,18 @@ Partial Public Class TradeRoutes
     End Function
     ' The cost a shelf may hold: one per slot when selling, ten per level otherwise.
     Public Function GetMaxCost(ByVal mode As GameData.ShopMode, ByVal level As Integer) As Integer
-        If mode = GameData.ShopMode.店の状態_売却 Then Return ekv(GameData.BuildingKind.bar, level)
+        If mode = GameData.ShopMode.店の状態_売却 Then Return SlotCountAtLevel(GameData.BuildingKind.bar, level)
         Return level * 10
     End Function
     ' The purchase price of an item (wholesale: half its value).
     Public Function GetPurchasePrice(ByVal item As Integer, ByVal wholesale As Boolean) As Integer
-        Dim v As Integer = Game.qj.GetItem(item).Value
+        Dim v As Integer = Game.Catalog.GetItem(item).Value
         If wholesale Then Return v \ 2
         Return v
     End Function
     ' The cost of the raw materials of an item.
     Public Function GetItemReqValue(ByVal item As Integer) As Integer
-        Return Game.qj.GetItem(item).ReqFood * 2
+        Return Game.Catalog.GetItem(item).ReqFood * 2
     End Function
     ' The customers of a type in the town: nobles are wealthy, merchants and artisans middle, farmers poor.
     Public Function GetCustomerCount(ByVal type As GameData.CustomerType) As Integer
@@ -58,13 +58,13 @@ Partial Public Class TradeRoutes
         Return value
     End Function
     Public Function CustomerLabel(ByVal name As String, ByVal type As GameData.CustomerType) As String
-        Return name & "(" & Game.qi.TypeName(type) & ")"
+        Return name & "(" & Game.ItemNames.TypeName(type) & ")"
     End Function
     Public Function GetPicFileName(ByVal item As Integer) As String
         Return "t" & item.ToString("000")
     End Function
     Public Function GetItemName(ByVal item As Integer) As String
-        Return elp(item)
+        Return ItemName(item)
     End Function
     Public Function GetSoldCount(ByVal item As Integer) As Integer
         Dim n As Integer = 0
@@ -80,11 +80,11 @@ Partial Public Class TradeRoutes
     ' of every slot whose item's customer type is the party's, while the slot holds one. The slot's
     ' Sold, the shop's guests (hrt, the visitors who bought) and sales (hru) are this turn's; the sales
     ' come in less the goods' cost, and each visitor's city records what it bought.
-    Public Sub SellToVisitors(ByVal visitors As Collection, ByRef eve As Collection)
+    Public Sub SellToVisitors(ByVal visitors As Collection, ByRef messages As Collection)
         Dim holds, price, cost As Integer
         Dim n As Integer = 0
         For Each kind As GameData.BuildingKind In New GameData.BuildingKind() {GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar}
-            For Each f As Facility In Game.Town.GetFacilitiesOfKind(kind)
+            For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(kind)
                 Dim count As Integer = GetSlotCount(f.hrj, f.hrk)
                 f.hrt = 0
                 f.hru = 0
@@ -95,7 +95,7 @@ Partial Public Class TradeRoutes
                     Dim guests As Integer = 0
                     For i As Integer = 1 To count
                         Dim e As ShopEntry = GetShopEntry(f.hrj, f.hrk, i)
-                        If e.Number > 0 AndAlso Game.qj.GetItem(e.Number).CharaType = v.CityType Then
+                        If e.Number > 0 AndAlso Game.Catalog.GetItem(e.Number).CharaType = v.CityType Then
                             SlotTerms(kind, e, holds, price, cost)
                             Dim k As Integer = Math.Min(v.Level, holds - e.Sold)
                             e.Sold += k
@@ -117,16 +117,16 @@ Partial Public Class TradeRoutes
                 Game.Ledger.AddMoney(f.hru - total)
                 If f.hru > 0 OrElse total > 0 Then
                     n += 1
-                    Game.AddReport(eve, "shop" & n, f.hru, Game.Town.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.qi.bcx(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
+                    Game.AddReport(messages, "shop" & n, f.hru, Game.CityMap.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.ItemNames.BuildingName(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
                 End If
             Next
         Next
-        Game.AddReport(eve, "shop", n, "店の売上", True, 0, "ffff00")
+        Game.AddReport(messages, "shop", n, "店の売上", True, 0, "ffff00")
     End Sub
     ' What shelf slot e of a shop kind holds for a turn (販売数 …/holds), the price of one and the cost
     ' of its goods, as the town's hover counts them (仕入値, 原料費).
     Public Sub SlotTerms(ByVal kind As GameData.BuildingKind, ByVal e As ShopEntry, ByRef holds As Integer, ByRef price As Integer, ByRef cost As Integer)
-        Dim it As ItemInfo = Game.qj.GetItem(e.Number)
+        Dim it As ItemInfo = Game.Catalog.GetItem(e.Number)
         Dim type As GameData.CustomerType = CType(it.CharaType, GameData.CustomerType)
         Select Case kind
             Case GameData.BuildingKind.shop

@@ -61,7 +61,7 @@ Partial Public Class TradeRoutes
 
     ' Makes what the power allows of the first order of each queue, then ages the requests and fills
     ' them up to three.
-    Public Sub ProcessProduction(ByRef eve As Collection)
+    Public Sub ProcessProduction(ByRef messages As Collection)
         Dim n As Integer = 0
         For maker As Integer = 1 To 2
             Dim q As List(Of KeyValuePair(Of Integer, Integer)) = GetQueue(maker)
@@ -78,15 +78,15 @@ Partial Public Class TradeRoutes
             n += 1
             If Game.Ledger.Money >= cost Then
                 Game.Ledger.SpendMoney(cost)
-                stock(item) = elo(item) + units
+                stock(item) = GetStockCount(item) + units
                 q(0) = New KeyValuePair(Of Integer, Integer)(item, q(0).Value - units)
-                Game.AddReport(eve, "production" & n, units, MakerName(maker) & "で" & elp(item) & "を" & units & "個生産しました(原料費" & cost & "エニス 残り" & q(0).Value & "個)", False, 0, "ffffff")
+                Game.AddReport(messages, "production" & n, units, MakerName(maker) & "で" & ItemName(item) & "を" & units & "個生産しました(原料費" & cost & "エニス 残り" & q(0).Value & "個)", False, 0, "ffffff")
                 If q(0).Value = 0 Then q.RemoveAt(0)
             Else
-                Game.AddReport(eve, "production" & n, 1, MakerName(maker) & "の" & elp(item) & "は原料費" & cost & "エニスが足りず生産できませんでした", False, 0, "ff0000")
+                Game.AddReport(messages, "production" & n, 1, MakerName(maker) & "の" & ItemName(item) & "は原料費" & cost & "エニスが足りず生産できませんでした", False, 0, "ff0000")
             End If
         Next
-        Game.AddReport(eve, "production", n, "工場と工房で" & n & "件の生産をしました", True, 0, "ffff00")
+        Game.AddReport(messages, "production", n, "工場と工房で" & n & "件の生産をしました", True, 0, "ffff00")
 
         n = 0
         For Each r As DeliveryRequest In New List(Of DeliveryRequest)(requests)
@@ -94,17 +94,17 @@ Partial Public Class TradeRoutes
             If r.Deadline <= 0 Then
                 requests.Remove(r)
                 n += 1
-                Game.AddReport(eve, "delivery" & n, 1, Game.Ledger.GetCityName(r.CityId) & "の" & elp(r.Item) & "の納品依頼は期限が切れました", False, 0, "ffffff")
+                Game.AddReport(messages, "delivery" & n, 1, Game.Ledger.GetCityName(r.CityId) & "の" & ItemName(r.Item) & "の納品依頼は期限が切れました", False, 0, "ffffff")
             End If
         Next
-        n = AddRequests(eve, n)
-        Game.AddReport(eve, "delivery", n, "納品依頼", True, 0, "ffff00")
+        n = AddRequests(messages, n)
+        Game.AddReport(messages, "delivery", n, "納品依頼", True, 0, "ffff00")
     End Sub
 
     ' New requests up to three, each a report line after the n already there; the new count of lines.
-    Private Function AddRequests(ByVal eve As Collection, ByVal n As Integer) As Integer
+    Private Function AddRequests(ByVal messages As Collection, ByVal n As Integer) As Integer
         Dim goods As New List(Of StockItem)
-        For Each i As StockItem In Game.qj.Items
+        For Each i As StockItem In Game.Catalog.Items
             If i.Maker > 0 Then goods.Add(i)
         Next
         Dim cities As Collection = Game.World.GetCities()
@@ -124,7 +124,7 @@ Partial Public Class TradeRoutes
             nextRequestId += 1
             requests.Add(r)
             n += 1
-            Game.AddReport(eve, "delivery" & n, 1, city.Name & "から" & it.Name & r.Count & "個の納品依頼が届きました", False, 0, "ffffff")
+            Game.AddReport(messages, "delivery" & n, 1, city.Name & "から" & it.Name & r.Count & "個の納品依頼が届きました", False, 0, "ffffff")
         Loop
         Return n
     End Function
@@ -165,34 +165,34 @@ Partial Public Class TradeRoutes
     ' The goods a maker makes (生産物リスト); 予約数 counts the orders for each in reserved, the
     ' (item, units) pairs of the panel's queue.
     Public Function BuildProductRows(ByVal maker As Integer, ByVal reserved As Collection) As ArrayList
-        Dim al As New ArrayList
-        For Each it As StockItem In Game.qj.Items
+        Dim rows As New ArrayList
+        For Each it As StockItem In Game.Catalog.Items
             If it.Maker <> maker Then Continue For
             Dim orders As Integer = 0
             For Each p As KeyValuePair(Of Integer, Integer) In reserved
                 If p.Key = it.ID Then orders += p.Value \ it.iae
             Next
-            Dim raw As Integer = GetItemReqValue(it.ID)
+            Dim rawCost As Integer = GetItemReqValue(it.ID)
             Dim row As New ListItem(16, False)
             row.Text = "0"
             row.Text = it.Name
             row.Text = KindName(maker)
             row.Text = "なし"
-            row.Text = Game.qi.TypeName(CType(it.CharaType, GameData.CustomerType))
+            row.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
             row.Text = CStr(it.Food)
-            row.Text = CStr(elo(it.ID))
-            row.Text = CStr(raw * it.iae)
+            row.Text = CStr(GetStockCount(it.ID))
+            row.Text = CStr(rawCost * it.iae)
             row.Text = CStr(it.Value)
             row.Text = CStr(it.iae)
-            row.Text = CStr(raw)
-            row.Text = CStr((it.Value - raw) * it.iae)
+            row.Text = CStr(rawCost)
+            row.Text = CStr((it.Value - rawCost) * it.iae)
             row.Text = CStr(GetSoldCount(it.ID))
             row.Text = "1"
             row.Text = CStr(orders)
             row.Text = CStr(it.ID)
-            al.Add(row)
+            rows.Add(row)
         Next
-        Return al
+        Return rows
     End Function
 
     ' The units of goods held.
@@ -215,22 +215,22 @@ Partial Public Class TradeRoutes
 
     ' The open delivery requests (納品依頼リスト: check, 商品名, 納品数, 在庫, 期限, 報酬, 王国ポイント, ID);
     ' 在庫 is red while it is short of 納品数.
-    Public Function enw() As ArrayList
-        Dim al As New ArrayList
+    Public Function BuildRequestRows() As ArrayList
+        Dim rows As New ArrayList
         For Each r As DeliveryRequest In requests
             Dim row As New ListItem(8, False)
             row.Text = "0"
-            row.Text = elp(r.Item)
+            row.Text = ItemName(r.Item)
             row.Text = CStr(r.Count)
-            If elo(r.Item) < r.Count Then row.Color = "ff0000"
-            row.Text = CStr(elo(r.Item))
+            If GetStockCount(r.Item) < r.Count Then row.Color = "ff0000"
+            row.Text = CStr(GetStockCount(r.Item))
             row.Text = CStr(r.Deadline)
             row.Text = CStr(r.Reward)
             row.Text = CStr(r.Points)
             row.Text = CStr(r.Id)
-            al.Add(row)
+            rows.Add(row)
         Next
-        Return al
+        Return rows
     End Function
     ' The open request id, or Nothing.
     Private Function FindRequest(ByVal id As Integer) As DeliveryRequest
@@ -240,52 +240,52 @@ Partial Public Class TradeRoutes
         Return Nothing
     End Function
     ' Request id can be delivered: the stock holds its goods and an order (命令書) is left.
-    Public Function enx(ByVal id As Integer) As Boolean
+    Public Function CanDeliver(ByVal id As Integer) As Boolean
         Dim r As DeliveryRequest = FindRequest(id)
-        Return r IsNot Nothing AndAlso elo(r.Item) >= r.Count AndAlso Game.Ledger.CanHireWorker()
+        Return r IsNot Nothing AndAlso GetStockCount(r.Item) >= r.Count AndAlso Game.Ledger.CanHireWorker()
     End Function
     ' Delivers request id: the goods leave the stock, the reward and the points are paid, one order
     ' is used and the request goes. The message to show.
-    Public Function eny(ByVal id As Integer) As String
+    Public Function Deliver(ByVal id As Integer) As String
         Dim r As DeliveryRequest = FindRequest(id)
-        eln(r.Item, r.Count)
+        RemoveStock(r.Item, r.Count)
         Game.Ledger.AddMoney(r.Reward)
         Game.Ledger.AddKnowledge(r.Points)
         Game.Ledger.AddWorkers(1)
         requests.Remove(r)
-        Return Game.Ledger.GetCityName(r.CityId) & "に" & elp(r.Item) & "を" & r.Count & "個納品しました" & vbCrLf & "報酬" & r.Reward & "エニス 王国ポイント" & r.Points
+        Return Game.Ledger.GetCityName(r.CityId) & "に" & ItemName(r.Item) & "を" & r.Count & "個納品しました" & vbCrLf & "報酬" & r.Reward & "エニス 王国ポイント" & r.Points
     End Function
 
     ' The goods held (在庫リスト: 商品名, 値段, 種類, 重さ, 客層, 売却数, 賞味期限, レシピ, 在庫, the four
     ' buttons, 処分数, ID). 値段 is the disposal price, half the value.
-    Public Function ema() As ArrayList
-        Dim al As New ArrayList
-        For Each it As StockItem In Game.qj.Items
-            If elo(it.ID) <= 0 Then Continue For
+    Public Function BuildStockRows() As ArrayList
+        Dim rows As New ArrayList
+        For Each it As StockItem In Game.Catalog.Items
+            If GetStockCount(it.ID) <= 0 Then Continue For
             Dim row As New ListItem(15, False)
             row.Text = it.Name
             row.Text = CStr(it.Value \ 2)
             row.Text = KindName(it.Maker)
             row.Text = CStr(it.Food)
-            row.Text = Game.qi.TypeName(CType(it.CharaType, GameData.CustomerType))
+            row.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
             row.Text = CStr(GetSoldCount(it.ID))
             row.Text = "なし"
             row.Text = MakerName(it.Maker)
-            row.Text = CStr(elo(it.ID))
+            row.Text = CStr(GetStockCount(it.ID))
             For b As Integer = 1 To 4
                 row.Text = ""
             Next
             row.Text = "0"
             row.Text = CStr(it.ID)
-            al.Add(row)
+            rows.Add(row)
         Next
-        Return al
+        Return rows
     End Function
     ' Disposes of n units of an item (at most those held) at half its value; the proceeds.
-    Public Function elz(ByVal id As Integer, ByVal n As Integer) As Integer
-        n = Math.Min(n, elo(id))
-        eln(id, n)
-        Return (Game.qj.GetItem(id).Value \ 2) * n
+    Public Function DisposeStock(ByVal id As Integer, ByVal n As Integer) As Integer
+        n = Math.Min(n, GetStockCount(id))
+        RemoveStock(id, n)
+        Return (Game.Catalog.GetItem(id).Value \ 2) * n
     End Function
 End Class
 

@@ -95,7 +95,7 @@ Public Class CityTests
         city.ConstructBuilding(5, 3, 40)
 
         Assert.Equal(40, city.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(0, Game.TradeRoutes.elo(1))
+        Assert.Equal(0, Game.TradeRoutes.GetStockCount(1))
     End Sub
 
     <Fact>

@@ -57,15 +57,15 @@ Public Class HorseTests
     Public Sub SellGoods_HorseLeavesWithTheGoodsAndTheSaleIsSettledAtTheTurnEnd()
         NewGame()
         BuildTradeInn()
-        Game.TradeRoutes.eln(2, -30)                        ' 30 パン (value 20, weight 1)
-        Assert.True(Game.TradeRoutes.emx)
+        Game.TradeRoutes.RemoveStock(2, -30)                        ' 30 パン (value 20, weight 1)
+        Assert.True(Game.TradeRoutes.HasFreeRoute)
         Dim money As Integer = Game.Ledger.Money
 
         Assert.Equal(20, Game.TradeRoutes.StartSale(1, 1, 2)) ' アルテ (力20) to リーベル (distance 1)
-        Assert.Equal(10, Game.TradeRoutes.elo(2))
+        Assert.Equal(10, Game.TradeRoutes.GetStockCount(2))
         Assert.Equal(1, Game.Stable.GetHorse(1).Away)
         Assert.Equal(20, Game.TradeRoutes.GetVolume(1, GameData.RouteSide.Inbound))
-        Assert.False(Game.TradeRoutes.emx)
+        Assert.False(Game.TradeRoutes.HasFreeRoute)
 
         Dim eve As New Collection
         Game.TradeRoutes.ProcessRoutes(eve, New Collection)
@@ -75,7 +75,7 @@ Public Class HorseTests
         Assert.Equal(20, Game.Ledger.GetCityCapacity(1))
         Assert.Equal(1, CType(eve("trade"), ReportLine).Value)
         Assert.Equal(0, Game.Stable.GetHorse(1).Away)
-        Assert.True(Game.TradeRoutes.emx)
+        Assert.True(Game.TradeRoutes.HasFreeRoute)
         ' Back tired: the alert of CityScreen (RestedCount < HorseCount) shows until it has rested.
         Game.Stable.ProcessTurn(New Collection)
         Assert.Equal(2, Game.Stable.RestedCount())
@@ -94,12 +94,12 @@ Public Class HorseTests
         Assert.Equal({1, 3, 10}, {CType(visitors(1), Encounter).CityId, CType(visitors(1), Encounter).CityType, CType(visitors(1), Encounter).Level})
         Assert.Equal(1, Game.Stable.CoachCount(1))
 
-        Game.TradeRoutes.eln(2, -5)
+        Game.TradeRoutes.RemoveStock(2, -5)
         Game.TradeRoutes.StartSale(3, 1, 2)
-        Assert.Equal(0, Game.TradeRoutes.elo(2))
+        Assert.Equal(0, Game.TradeRoutes.GetStockCount(2))
         Dim runId As Integer = CInt(Cell(Game.TradeRoutes.GetRunRows()(0), 8))
         Game.TradeRoutes.AbortRun(runId)
-        Assert.Equal(5, Game.TradeRoutes.elo(2))
+        Assert.Equal(5, Game.TradeRoutes.GetStockCount(2))
         Assert.True(Game.Stable.IsReady(Game.Stable.GetHorse(3)))
         Assert.Empty(Game.TradeRoutes.GetRunRows())
 

@@ -84,7 +84,7 @@ Public Class LawInfoTests
         Game.Units.AcquireTreasure(1)
         Game.Units.IncrementTrial(1)
         Game.TradeRoutes.StartTransport(1, 1, 1)
-        Game.TradeRoutes.eln(2, -10)
+        Game.TradeRoutes.RemoveStock(2, -10)
         Dim shop As Facility = BuildFinished(5, 3, 30)
         shop.hru = 60
         Game.TradeRoutes.GetShopEntry(5, 3, 1).Number = 2

@@ -86,7 +86,7 @@ Public Module TestSetup
         Game.CityMap.StartNewGame()
         Game.Populace.Initialize()
         Game.Stable.Initialize()
-        Game.ql.Initialize()
+        Game.AreaMap.Initialize()
         Game.Land.Initialize()
         Game.Staff.Initialize()
         Call New ColumnLayoutBuilder().BuildAllColumns()

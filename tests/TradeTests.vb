@@ -73,9 +73,9 @@ Public Class TradeTests
         Assert.Equal({"3,10", "2,10"}, queued.ToArray())
 
         Game.TradeRoutes.ProcessProduction(New Collection)
-        Assert.Equal(10, Game.TradeRoutes.elo(3))
+        Assert.Equal(10, Game.TradeRoutes.GetStockCount(3))
         Assert.Equal(5000 - 60, Game.Ledger.Money)
-        Assert.Equal(0, Game.TradeRoutes.elo(2))
+        Assert.Equal(0, Game.TradeRoutes.GetStockCount(2))
         f.Open()
         Assert.Equal({2, 0, 0}, f.Rows())
     End Sub
@@ -89,7 +89,7 @@ Public Class TradeTests
         Game.Ledger.SpendMoney(4990)
 
         Game.TradeRoutes.ProcessProduction(New Collection)
-        Assert.Equal(0, Game.TradeRoutes.elo(4))
+        Assert.Equal(0, Game.TradeRoutes.GetStockCount(4))
         Assert.Single(Game.TradeRoutes.GetQueue(2))
         Assert.Equal(10, Game.Ledger.Money)
     End Sub
@@ -97,10 +97,10 @@ Public Class TradeTests
     <Fact>
     Public Sub Delivery_FromStock_PaysRewardAndPoints_WithoutStockTheButtonStaysOff()
         Dim d As New DeliveryPanel(NewGame())
-        Dim row As Object = Game.TradeRoutes.enw()(0)
+        Dim row As Object = Game.TradeRoutes.BuildRequestRows()(0)
         Dim id As Integer = CInt(Cell(row, 7))
         Dim it As StockItem = Nothing
-        For Each i As StockItem In Game.qj.Items
+        For Each i As StockItem In Game.Catalog.Items
             If it Is Nothing AndAlso i.Name = Cell(row, 1) Then it = i
         Next
         Dim count As Integer = CInt(Cell(row, 2))
@@ -127,9 +127,9 @@ Public Class TradeTests
         Assert.False(d.Visible)
         Assert.Equal(money + CInt(Cell(row, 5)), Game.Ledger.Money)     ' the row's 報酬 and 王国ポイント
         Assert.Equal(CInt(Cell(row, 6)), Game.Ledger.Knowledge)
-        Assert.Equal(0, Game.TradeRoutes.elo(it.ID))
+        Assert.Equal(0, Game.TradeRoutes.GetStockCount(it.ID))
         Assert.Equal(1, Game.Ledger.Workers)
-        Assert.DoesNotContain(CStr(id), Column(Game.TradeRoutes.enw(), 7))
+        Assert.DoesNotContain(CStr(id), Column(Game.TradeRoutes.BuildRequestRows(), 7))
     End Sub
 
     ' 売却する sells what is chosen at half price for the turn's order; a second sale is refused.
@@ -141,7 +141,7 @@ Public Class TradeTests
         Game.TradeRoutes.SetQueue(1, orders)
         Game.TradeRoutes.ProcessProduction(New Collection)
         ' a town with no guild makes one run (10) a turn; the rest goes on next turn
-        Assert.Equal({10, 10}, {Game.TradeRoutes.elo(2), Game.TradeRoutes.GetQueue(1)(0).Value})
+        Assert.Equal({10, 10}, {Game.TradeRoutes.GetStockCount(2), Game.TradeRoutes.GetQueue(1)(0).Value})
         Game.TradeRoutes.ProcessProduction(New Collection)
         Dim money As Integer = Game.Ledger.Money
         Dim boxes As New Messages
@@ -155,14 +155,14 @@ Public Class TradeTests
         Assert.Equal("11", d.iov.ahr(0, "処分数"))
         User.Click(d.hyg)
         Assert.Equal(money + 110, Game.Ledger.Money)
-        Assert.Equal(9, Game.TradeRoutes.elo(2))
+        Assert.Equal(9, Game.TradeRoutes.GetStockCount(2))
         Assert.False(d.Visible)
 
         d.StartDisposal()
         User.ClickAt(d.iov, 790, 30)
         User.Click(d.hyg)
         boxes.Stop()
-        Assert.Equal(9, Game.TradeRoutes.elo(2))
+        Assert.Equal(9, Game.TradeRoutes.GetStockCount(2))
         Assert.Equal(money + 110, Game.Ledger.Money)
         Assert.Equal(2, boxes.Lines.Count)
     End Sub
