@@ -7,8 +7,8 @@ Public Class AreaMap
 
     Private ReadOnly positions As New Dictionary(Of Integer, Integer())
     Private cells(Areas, Side - 1, Side - 1) As MapCell
-    Public ewy As Integer
-    Public exi As Integer
+    Public ExploredTiles As Integer
+    Public ForestTiles As Integer
 
     Public Sub New()
         Initialize()
@@ -23,12 +23,12 @@ Public Class AreaMap
                 Next
             Next
         Next
-        ewy = 0
-        exi = 0
+        ExploredTiles = 0
+        ForestTiles = 0
     End Sub
 
     ' Where the unit stands; 0, 0 when it is not on the map.
-    Public Sub ewq(ByVal unitId As Integer, ByRef section As Integer, ByRef block As Integer)
+    Public Sub GetUnitPosition(ByVal unitId As Integer, ByRef section As Integer, ByRef block As Integer)
         section = 0
         block = 0
         If positions.ContainsKey(unitId) Then
@@ -38,7 +38,7 @@ Public Class AreaMap
     End Sub
 
     ' Puts the unit at (section, block), taking off whoever stood there; unit 0 only clears it.
-    Public Sub ewo(ByVal section As Integer, ByVal block As Integer, ByVal unitId As Integer)
+    Public Sub PlaceUnit(ByVal section As Integer, ByVal block As Integer, ByVal unitId As Integer)
         For Each id As Integer In New List(Of Integer)(positions.Keys)
             If positions(id)(0) = section AndAlso positions(id)(1) = block Then positions.Remove(id)
         Next
@@ -46,7 +46,7 @@ Public Class AreaMap
     End Sub
 
     ' The first free block (1 to Blocks) of a section, or 0 when all are taken.
-    Public Function ewu(ByVal section As Integer, ByVal flag As Boolean) As Integer
+    Public Function FindFreeBlock(ByVal section As Integer, ByVal flag As Boolean) As Integer
         For block As Integer = 1 To Blocks
             Dim taken As Boolean = False
             For Each p As Integer() In positions.Values
@@ -57,12 +57,12 @@ Public Class AreaMap
         Return 0
     End Function
 
-    Public Function ewf(ByVal region As Integer, ByVal y As Integer, ByVal x As Integer) As MapCell
+    Public Function GetCell(ByVal region As Integer, ByVal y As Integer, ByVal x As Integer) As MapCell
         Return cells(region, y, x)
     End Function
 
     ' The name of an area.
-    Public Function evl(ByVal id As Integer) As String
+    Public Function GetAreaName(ByVal id As Integer) As String
         Return Game.Catalog.GetStage(id).Name
     End Function
 
@@ -76,11 +76,11 @@ Public Class AreaMap
         For a As Integer = 0 To Areas
             For y As Integer = 0 To Side - 1
                 For x As Integer = 0 To Side - 1
-                    If cells(a, y, x).idj <> 0 Then explored.Add(a & "," & y & "," & x & "," & cells(a, y, x).idj)
+                    If cells(a, y, x).Exploration <> 0 Then explored.Add(a & "," & y & "," & x & "," & cells(a, y, x).Exploration)
                 Next
             Next
         Next
-        Return String.Join(";", places) & "|" & String.Join(";", explored) & "|" & ewy & "|" & exi
+        Return String.Join(";", places) & "|" & String.Join(";", explored) & "|" & ExploredTiles & "|" & ForestTiles
     End Function
 
     Public Sub Deserialize(ByVal code As String)
@@ -92,9 +92,9 @@ Public Class AreaMap
         Next
         For Each s As String In parts(1).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim f() As String = s.Split(","c)
-            cells(CInt(f(0)), CInt(f(1)), CInt(f(2))).idj = CInt(f(3))
+            cells(CInt(f(0)), CInt(f(1)), CInt(f(2))).Exploration = CInt(f(3))
         Next
-        ewy = CInt(parts(2))
-        exi = CInt(parts(3))
+        ExploredTiles = CInt(parts(2))
+        ForestTiles = CInt(parts(3))
     End Sub
 End Class

@@ -55,11 +55,11 @@ Public Class AreaPanel
 
     ' The name and level of what stands on a plot.
     Private Function PlotText(ByVal f As Facility) As String
-        If f.hrl > 0 Then
-            Dim lv As Integer = f.hrn
-            If f.hrq > 0 Then lv -= 1
-            Return Game.CityMap.GetBuildingName(f.hrl) & " Lv" & lv
-        ElseIf f.hrr > 0 Then
+        If f.BuildingId > 0 Then
+            Dim lv As Integer = f.Level
+            If f.BuildTurnsLeft > 0 Then lv -= 1
+            Return Game.CityMap.GetBuildingName(f.BuildingId) & " Lv" & lv
+        ElseIf f.DevelopmentTurnsLeft > 0 Then
             Return "造成中"
         End If
         Return "空地"
@@ -87,16 +87,16 @@ Public Class AreaPanel
                 Dim lines As New List(Of String)
                 lines.Add(Selected & "番地 " & PlotText(f))
                 lines.Add("最大Lv" & Game.CityMap.GetRequiredCount(section, Selected))
-                lines.Add("犯罪発生率" & f.hrs)
-                If f.hrl > 0 AndAlso f.hrq > 0 Then
-                    If f.hrn = 1 Then
-                        lines.Add("建設中 " & f.hrq & "Turn")
+                lines.Add("犯罪発生率" & f.CrimeRate)
+                If f.BuildingId > 0 AndAlso f.BuildTurnsLeft > 0 Then
+                    If f.Level = 1 Then
+                        lines.Add("建設中 " & f.BuildTurnsLeft & "Turn")
                     Else
-                        lines.Add("改修中 " & f.hrq & "Turn")
+                        lines.Add("改修中 " & f.BuildTurnsLeft & "Turn")
                     End If
                 End If
-                If f.hrr > 0 Then lines.Add("造成中 あと" & f.hrr & "turn")
-                If f.hro > 0 Then lines.Add("損傷 " & f.hro)
+                If f.DevelopmentTurnsLeft > 0 Then lines.Add("造成中 あと" & f.DevelopmentTurnsLeft & "turn")
+                If f.Damage > 0 Then lines.Add("損傷 " & f.Damage)
                 For i As Integer = 0 To lines.Count - 1
                     Dice.DrawText(g, lines(i), UiTheme.LabelFont, New RectangleF(1000, 80 + i * 22, 260, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                 Next

@@ -36,32 +36,32 @@ Partial Public Class City
     '　戻り値：保存用に書き出した都市リスト(String)
     '--------------------------------------------------------------------------------
     Public Function Serialize() As String
-        Dim ari(3) As String '各リスト用配列(0:地区,1:施設,2:適用リスト,3:ポイント)
+        Dim parts(3) As String '各リスト用配列(0:地区,1:施設,2:適用リスト,3:ポイント)
 
         '地区
-        For Each ti As Card In cardList
-            ari(0) = ari(0) & ti.bwg & ":"
-            ti = Nothing
+        For Each c As Card In cardList
+            parts(0) = parts(0) & c.bwg & ":"
+            c = Nothing
         Next
-        ari(0) = Dice.wd(ari(0))
+        parts(0) = Dice.wd(parts(0))
 
         '施設
-        For Each si As Facility In facilityList
-            ari(1) = ari(1) & si.Serialize() & ":"
-            si = Nothing
+        For Each f As Facility In facilityList
+            parts(1) = parts(1) & f.Serialize() & ":"
+            f = Nothing
         Next
-        ari(1) = Dice.wd(ari(1))
+        parts(1) = Dice.wd(parts(1))
 
         '施設:適用リスト(建設設定)
-        For Each teki As Policy In policyList
-            ari(2) = ari(2) & teki.Serialized & ":"
-            teki = Nothing
+        For Each p As Policy In policyList
+            parts(2) = parts(2) & p.Serialized & ":"
+            p = Nothing
         Next
-        ari(2) = Dice.wd(ari(2))
+        parts(2) = Dice.wd(parts(2))
 
         'ポイント
-        ari(3) = pointCounter.GetValue()
-        Serialize = Join(ari, "/")
+        parts(3) = pointCounter.GetValue()
+        Serialize = Join(parts, "/")
     End Function
 
     '================================================================================
@@ -70,33 +70,33 @@ Partial Public Class City
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub Deserialize(ByVal data As String)
-        Dim tosi() As String = data.Split("/") 'リストごとに分割
+        Dim parts() As String = data.Split("/") 'リストごとに分割
         Dim i As Integer '繰り返し用
 
         'リストをクリア
         ClearAll()
 
         '地区があるならば
-        If UBound(tosi) >= 0 AndAlso tosi(0) <> "" Then
-            Dim ar() As String = tosi(0).Split(":") '配列化
+        If UBound(parts) >= 0 AndAlso parts(0) <> "" Then
+            Dim ar() As String = parts(0).Split(":") '配列化
             '各要素の復元
             For i = 0 To ar.Length - 1
-                Dim ti As Card = New Card("僕は王国行政官", ar(i))
-                cardList.Add(ti, "ID" & ti.hrc)
+                Dim c As Card = New Card("僕は王国行政官", ar(i))
+                cardList.Add(c, "ID" & c.hrc)
             Next
         End If
         '施設があるならば
-        If UBound(tosi) >= 1 AndAlso tosi(1) <> "" Then
-            Dim ar() As String = tosi(1).Split(":") '配列化
+        If UBound(parts) >= 1 AndAlso parts(1) <> "" Then
+            Dim ar() As String = parts(1).Split(":") '配列化
             '各要素の復元
             For i = 0 To ar.Length - 1
-                Dim si As Facility = New Facility("僕は王国行政官", ar(i))
-                facilityList.Add(si, "ID" & si.hri)
+                Dim f As Facility = New Facility("僕は王国行政官", ar(i))
+                facilityList.Add(f, "ID" & f.Id)
             Next
         End If
         '適用リストがあるならば
-        If UBound(tosi) >= 2 AndAlso tosi(2) <> "" Then
-            Dim ar() As String = tosi(2).Split(":") '配列化
+        If UBound(parts) >= 2 AndAlso parts(2) <> "" Then
+            Dim ar() As String = parts(2).Split(":") '配列化
             '各要素の復元
             For i = 0 To ar.Length - 1
                 Dim tekiyou As Policy = New Policy("僕は王国行政官", ar(i))
@@ -105,8 +105,8 @@ Partial Public Class City
         End If
 
         'ポイント
-        If UBound(tosi) >= 3 Then
-            pointCounter.SetValue(CInt(tosi(3)))
+        If UBound(parts) >= 3 Then
+            pointCounter.SetValue(CInt(parts(3)))
         End If
     End Sub
     '================================================================================
@@ -133,12 +133,12 @@ Partial Public Class City
     '　戻り値：住民の市民になれる可能性(Integer)
     '--------------------------------------------------------------------------------
     Public Function TotalProduction() As Integer
-        For Each ti As Facility In facilityList
-            If ti.hrl > 0 Then
-                Dim level As Integer = ti.hrn
-                If ti.hrq > 0 Then level -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then level -= 1
 
-                Dim shisetsu As Building = Game.Catalog.GetBuilding(ti.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(f.BuildingId)
                 TotalProduction += GetBuildingYield(shisetsu.hzg, level)
             End If
         Next
@@ -151,14 +151,14 @@ Partial Public Class City
     Private Function GetCitizenChance(ByVal ID As Integer) As Integer
         Dim kakuritsu As Integer = 50
         With GetFacilityById(ID)
-            If .hrl > 0 Then
-                Dim level As Integer = .hrn
-                If .hrq > 0 Then level -= 1
+            If .BuildingId > 0 Then
+                Dim level As Integer = .Level
+                If .BuildTurnsLeft > 0 Then level -= 1
 
-                Dim shisetsu As Building = Game.Catalog.GetBuilding(.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(.BuildingId)
                 Dim s_data As Building = FindBuilding(shisetsu.hzg, level)
                 If s_data.hzi > 0 Then
-                    Dim zipno As Integer = Game.Populace.ejf(ID)
+                    Dim zipno As Integer = Game.Populace.Workers(ID)
                     kakuritsu += Fix(zipno / s_data.hzi * 50)
                 End If
             End If
@@ -185,19 +185,19 @@ Partial Public Class City
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub FillFacilityRows(ByRef list As ArrayList)
-        For Each ti As Facility In facilityList
-            If ti.hrl > 0 Then
-                Dim level As Integer = ti.hrn
-                If ti.hrq > 0 Then level -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then level -= 1
 
                 '文字化
-                Dim shisetsu As Building = Game.Catalog.GetBuilding(ti.hrl)
+                Dim shisetsu As Building = Game.Catalog.GetBuilding(f.BuildingId)
                 If GetBuildingYield(shisetsu.hzg, level) > 0 Then
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
                         .hiu(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
                         .hiu(1) = level
-                        .hiu(2) = GetDistrictName(ti.hrj) & "地区" & ti.hrk & "番地"
+                        .hiu(2) = GetDistrictName(f.Section) & "地区" & f.Plot & "番地"
                         .hiu(3) = GetBuildingYield(shisetsu.hzg, level)
                     End With
                     list.Add(gr)
@@ -268,20 +268,20 @@ Partial Public Class City
 
         '各施設からの数値を設定
         For Each shisetsu As Facility In facilityList
-            If shisetsu.hrl > 0 Then
-                Dim t As GameData.BuildingKind = Game.Catalog.GetBuilding(shisetsu.hrl).hzg
-                Dim level As Integer = shisetsu.hrn
-                If shisetsu.hrq > 0 Then level -= 1
+            If shisetsu.BuildingId > 0 Then
+                Dim t As GameData.BuildingKind = Game.Catalog.GetBuilding(shisetsu.BuildingId).hzg
+                Dim level As Integer = shisetsu.Level
+                If shisetsu.BuildTurnsLeft > 0 Then level -= 1
 
                 Select Case t
                     Case GameData.BuildingKind.guard_branch
-                        c(shisetsu.hrj) -= level * 1
+                        c(shisetsu.Section) -= level * 1
                     Case GameData.BuildingKind.guard_tower
-                        c(shisetsu.hrj) -= level * 1
+                        c(shisetsu.Section) -= level * 1
                     Case GameData.BuildingKind.guard_gate
-                        c(shisetsu.hrj) -= level * 1
+                        c(shisetsu.Section) -= level * 1
                     Case GameData.BuildingKind.casino
-                        c(shisetsu.hrj) += 3
+                        c(shisetsu.Section) += 3
                     Case GameData.BuildingKind.guard_hq
                         '全地区から引く
                         For i = 1 To c.Count - 1
@@ -293,18 +293,18 @@ Partial Public Class City
 
         '各施設の使用可能行動力を設定
         For Each shisetsu As Facility In facilityList
-            Dim tochi As UpgradeRule = GetPlotRule(GetDistrictOf(shisetsu.hrj), shisetsu.hrk) '土地数値取得
+            Dim tochi As UpgradeRule = GetPlotRule(GetDistrictOf(shisetsu.Section), shisetsu.Plot) '土地数値取得
 
             '建設しているならば建物の数値も加える
-            If shisetsu.hrl > 0 Then
-                Dim sisetsu_data As Building = Game.Catalog.GetBuilding(shisetsu.hrl)
-                shisetsu.hrs = c(shisetsu.hrj) + tochi.hyt + sisetsu_data.ActionBonus
+            If shisetsu.BuildingId > 0 Then
+                Dim sisetsu_data As Building = Game.Catalog.GetBuilding(shisetsu.BuildingId)
+                shisetsu.CrimeRate = c(shisetsu.Section) + tochi.hyt + sisetsu_data.ActionBonus
             Else
-                shisetsu.hrs = c(shisetsu.hrj) + tochi.hyt
+                shisetsu.CrimeRate = c(shisetsu.Section) + tochi.hyt
             End If
 
             '基本の使用可能行動力は1とする
-            If shisetsu.hrs < 1 Then shisetsu.hrs = 1
+            If shisetsu.CrimeRate < 1 Then shisetsu.CrimeRate = 1
         Next
     End Sub
     '================================================================================
@@ -332,23 +332,23 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Sub ImportDrafts()
         '各用地を回す
-        Dim js As Collection = Game.Catalog.DraftCards
-        For Each jo As DraftCard In js
+        Dim drafts As Collection = Game.Catalog.DraftCards
+        For Each draft As DraftCard In drafts
             '状態変数作製
-            Dim ti As Card = New Card("僕は王国行政官")
+            Dim c As Card = New Card("僕は王国行政官")
 
-            With ti
-                .hrc = jo.ige
-                .hrd = jo.igg
+            With c
+                .hrc = draft.ige
+                .hrd = draft.igg
                 .hre = False
                 .hrf = 0
             End With
 
             '川だったら開始時点から使える状態にする
-            If ti.hrc = 20 Then ti.hre = True
+            If c.hrc = 20 Then c.hre = True
 
             '追加
-            cardList.Add(ti, "ID" & ti.hrc)
+            cardList.Add(c, "ID" & c.hrc)
         Next
     End Sub
     '================================================================================
@@ -447,8 +447,8 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function HasPendingUpgrade() As Boolean
         HasPendingUpgrade = False
-        For Each ni As Facility In facilityList
-            If ni.hrr > 0 Then
+        For Each f As Facility In facilityList
+            If f.DevelopmentTurnsLeft > 0 Then
                 HasPendingUpgrade = True
                 Exit For
             End If
@@ -507,7 +507,7 @@ Partial Public Class City
     Public Sub CompleteProject(ByVal ID As Integer)
         'ID逆引き
         Dim sisetsu_id As Integer = GetDistrictOf(ID)
-        Dim si As Card = GetCard(GetCardId(ID))
+        Dim districtCard As Card = GetCard(GetCardId(ID))
 
         '次の計画がある場合
         If HasProject(sisetsu_id) = True Then
@@ -522,12 +522,12 @@ Partial Public Class City
 
             '資源を減らす
             Game.Ledger.SpendMaterials(zen_kosuu)
-            si.hrg = c_id
+            districtCard.hrg = c_id
 
             For i As Integer = 1 To c_bango
-                Dim aki As Facility = GetFacilityAt(ID, i)
+                Dim f As Facility = GetFacilityAt(ID, i)
                 Dim t As UpgradeRule = FindUpgradeRule(c_id, i)
-                aki.PlotLevel = t.hyu
+                f.PlotLevel = t.hyu
             Next
 
             For j As Integer = c_bango + 1 To last_bango
@@ -594,16 +594,16 @@ Partial Public Class City
                     .hiu(3) = "未整備"
                 End If
 
-                Dim ss As Integer = 0
+                Dim itemId As Integer = 0
                 Dim ss_kosuu As Integer = 0
-                TryGetRequirement(i, ss, ss_kosuu)
+                TryGetRequirement(i, itemId, ss_kosuu)
                 '必要なアイテムがあり、未整備ならば
-                If ss <> 0 AndAlso IsCardActive(zone) = False Then
+                If itemId <> 0 AndAlso IsCardActive(zone) = False Then
                     '足りない場合
-                    If Game.TradeRoutes.GetStockCount(ss) < ss_kosuu Then
+                    If Game.TradeRoutes.GetStockCount(itemId) < ss_kosuu Then
                         .hiv(4) = "ff0000"
                     End If
-                    .hiu(4) = Game.TradeRoutes.ItemName(ss) & ss_kosuu & "個"
+                    .hiu(4) = Game.TradeRoutes.ItemName(itemId) & ss_kosuu & "個"
                 ElseIf IsCardActive(zone) = False Then
                     .hiu(4) = "なし"
                 Else
@@ -625,10 +625,10 @@ Partial Public Class City
         need_honkin = 0
 
         Dim id_ As Integer = GetCardId(ID)
-        For Each ta As Unlock In Game.Catalog.Unlocks
-            If ta.ign = id_ Then
-                need_honkin = ta.igo
-                zenkosuu = ta.igp
+        For Each requirement As Unlock In Game.Catalog.Unlocks
+            If requirement.ign = id_ Then
+                need_honkin = requirement.igo
+                zenkosuu = requirement.igp
 
                 TryGetRequirement = True
                 Exit For
@@ -744,24 +744,24 @@ Partial Public Class City
         BuildProjectRows = New ArrayList
 
         Dim chiku_list As Collection = Game.Catalog.Projects
-        For Each ti As Project In chiku_list
+        For Each plan As Project In chiku_list
             Dim gr As ListItem = New ListItem(10, False)
             With gr
                 .hiu(0) = "0"
-                .hiu(1) = ti.igi
+                .hiu(1) = plan.igi
 
                 '所持資源が必要数より小さいならば
-                If Game.Ledger.Materials < ti.igj Then
+                If Game.Ledger.Materials < plan.igj Then
                     .hiv(2) = "ff0000"
                 End If
-                .hiu(2) = ti.igj
-                .hiu(3) = ti.igk
-                If ti.igl > 0 Then
-                    .hiu(4) = GetProjectName(ti.igl)
+                .hiu(2) = plan.igj
+                .hiu(3) = plan.igk
+                If plan.igl > 0 Then
+                    .hiu(4) = GetProjectName(plan.igl)
                 Else
                     .hiu(4) = "なし"
                 End If
-                .hiu(5) = ti.igh
+                .hiu(5) = plan.igh
             End With
             BuildProjectRows.Add(gr)
         Next
@@ -797,10 +797,10 @@ Partial Public Class City
     '　引　数：施設ID(Integer),番地(Integer)
     '　戻り値：供給値(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetSupply(ByVal ID As Integer, ByVal ri As Integer) As Integer
+    Public Function GetSupply(ByVal ID As Integer, ByVal plot As Integer) As Integer
         GetSupply = 0
         Try
-            GetSupply = FindUpgradeRule(GetDistrictOf(ID), ri).hys
+            GetSupply = FindUpgradeRule(GetDistrictOf(ID), plot).hys
         Catch ex As Exception
 
         End Try
@@ -828,11 +828,11 @@ Partial Public Class City
     Public Function HasProject(ByVal ID As Integer) As Boolean
         HasProject = False
         Try
-            Dim th As Collection = Game.Catalog.Projects
+            Dim plans As Collection = Game.Catalog.Projects
             'すべての計画を調べる
-            For Each ti As Project In th
+            For Each plan As Project In plans
                 '存在すれば
-                If ti.igl = ID Then
+                If plan.igl = ID Then
                     HasProject = True
                     Exit For
                 End If
@@ -847,13 +847,13 @@ Partial Public Class City
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub GetProjectCostDelta(ByVal ID As Integer, ByRef zen_kosuu As Integer, ByRef gen_kosuu As Integer)
-        Dim ul As Project = Game.Catalog.GetProject(ID)
+        Dim currentPlan As Project = Game.Catalog.GetProject(ID)
         'すべての計画を調べる
-        For Each ti As Project In Game.Catalog.Projects
+        For Each nextPlan As Project In Game.Catalog.Projects
             '同じならば
-            If ti.igl = ID Then
-                zen_kosuu = ti.igj - ul.igj
-                gen_kosuu = ti.igk - ul.igk
+            If nextPlan.igl = ID Then
+                zen_kosuu = nextPlan.igj - currentPlan.igj
+                gen_kosuu = nextPlan.igk - currentPlan.igk
                 Exit For
             End If
         Next
@@ -866,10 +866,10 @@ Partial Public Class City
     Public Function GetProjectTurns(ByVal ID As Integer) As Integer
         GetProjectTurns = 0
         '計画を探す
-        For Each ti As Project In Game.Catalog.Projects
+        For Each plan As Project In Game.Catalog.Projects
             '同じならば
-            If ti.igl = ID Then
-                GetProjectTurns = ti.igh
+            If plan.igl = ID Then
+                GetProjectTurns = plan.igh
                 Exit For
             End If
         Next
@@ -899,12 +899,12 @@ Partial Public Class City
     '　引　数：制限タイプ(ZoningRule)
     '　戻り値：制限タイプの個数(Integer)
     '--------------------------------------------------------------------------------
-    Public Function CountZoneBuildings(ByVal fast As GameData.ZoningRule) As Integer
+    Public Function CountZoneBuildings(ByVal zoning As GameData.ZoningRule) As Integer
         CountZoneBuildings = 0
         For Each b As Card In cardList
             If b.hrd > 0 AndAlso b.hrg > 0 AndAlso b.hre Then
-                Dim ty As GameData.ZoningRule = b.hrh
-                If fast = ty Then
+                Dim districtZoning As GameData.ZoningRule = b.hrh
+                If zoning = districtZoning Then
                     CountZoneBuildings += 1
                 End If
             End If
@@ -950,9 +950,9 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function CountDistrictPlots(ByVal ID As Integer) As Integer
         CountDistrictPlots = 0
-        Dim am As Collection = Game.Catalog.UpgradeRules
-        For Each ta As UpgradeRule In am
-            If ta.hyo = ID Then CountDistrictPlots += 1
+        Dim layouts As Collection = Game.Catalog.UpgradeRules
+        For Each rule As UpgradeRule In layouts
+            If rule.hyo = ID Then CountDistrictPlots += 1
         Next
     End Function
     '================================================================================
@@ -964,8 +964,8 @@ Partial Public Class City
         Dim i As Integer = 0
         For j As Integer = 1 To 10000
             Dim k As Boolean = False
-            For Each ta As Facility In facilityList
-                If ta.hri = j Then
+            For Each f As Facility In facilityList
+                If f.Id = j Then
                     k = True
                     Exit For
                 End If
@@ -983,16 +983,16 @@ Partial Public Class City
     '　引　数：施設ID(Integer),計画ID(Integer),番地(Integer),残りターン(Integer)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub AddFacility(ByVal zone As Integer, ByVal tate As Integer, ByVal ban As Integer, ByVal point As Integer)
-        Dim ni As Facility = New Facility("僕は王国行政官")
-        Dim ha As UpgradeRule = FindUpgradeRule(tate, ban)
-        With ni
-            .hrj = zone
-            .hrk = ban
-            .PlotLevel = ha.hyu
-            .hrr = point
-            .hri = NextFacilityId()
-            facilityList.Add(ni, "ID" & .hri)
+    Public Sub AddFacility(ByVal zone As Integer, ByVal planId As Integer, ByVal plot As Integer, ByVal point As Integer)
+        Dim f As Facility = New Facility("僕は王国行政官")
+        Dim rule As UpgradeRule = FindUpgradeRule(planId, plot)
+        With f
+            .Section = zone
+            .Plot = plot
+            .PlotLevel = rule.hyu
+            .DevelopmentTurnsLeft = point
+            .Id = NextFacilityId()
+            facilityList.Add(f, "ID" & .Id)
         End With
     End Sub
     '================================================================================
@@ -1004,7 +1004,7 @@ Partial Public Class City
         GetFacilityAt = New Facility("僕は王国行政官")
         For Each shisetu As Facility In facilityList
             With shisetu
-                If .hrj = ID AndAlso .hrk = banchi Then
+                If .Section = ID AndAlso .Plot = banchi Then
                     GetFacilityAt = shisetu
                     Exit For
                 End If
@@ -1018,9 +1018,9 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function GetFacilityById(ByVal ID As Integer) As Facility
         GetFacilityById = New Facility("僕は王国行政官")
-        For Each ta As Facility In facilityList
-            If ta.hri = ID Then
-                GetFacilityById = ta
+        For Each f As Facility In facilityList
+            If f.Id = ID Then
+                GetFacilityById = f
                 Exit For
             End If
         Next
@@ -1030,12 +1030,12 @@ Partial Public Class City
     '　引　数：施設ID(Integer),レベル(Integer)
     '　戻り値：施設(Facility)
     '--------------------------------------------------------------------------------
-    Public Function GetFacilityByLevel(ByVal ID As Integer, ByVal ri As Integer) As Facility
+    Public Function GetFacilityByLevel(ByVal ID As Integer, ByVal plotLevel As Integer) As Facility
         GetFacilityByLevel = New Facility("僕は王国行政官")
-        For Each ta As Facility In facilityList
-            With ta
-                If .hrj = ID AndAlso .PlotLevel = ri Then
-                    GetFacilityByLevel = ta
+        For Each f As Facility In facilityList
+            With f
+                If .Section = ID AndAlso .PlotLevel = plotLevel Then
+                    GetFacilityByLevel = f
                     Exit For
                 End If
             End With
@@ -1046,13 +1046,13 @@ Partial Public Class City
     '　引　数：計画ID(Integer),番地(Integer)
     '　戻り値：土地データ(UpgradeRule)
     '--------------------------------------------------------------------------------
-    Public Function FindUpgradeRule(ByVal ID As Integer, ByVal ri As Integer) As UpgradeRule
+    Public Function FindUpgradeRule(ByVal ID As Integer, ByVal plot As Integer) As UpgradeRule
         FindUpgradeRule = New UpgradeRule
-        Dim am As Collection = Game.Catalog.UpgradeRules
-        For Each ta As UpgradeRule In am
-            With ta
-                If .hyo = ID AndAlso .hyp = ri Then
-                    FindUpgradeRule = ta
+        Dim layouts As Collection = Game.Catalog.UpgradeRules
+        For Each rule As UpgradeRule In layouts
+            With rule
+                If .hyo = ID AndAlso .hyp = plot Then
+                    FindUpgradeRule = rule
                     Exit For
                 End If
             End With
@@ -1078,26 +1078,26 @@ Partial Public Class City
     '--------------------------------------------------------------------------------
     Public Function GetAvailableActions(ByVal zone As Integer, ByVal banchi As Integer) As Collection
         GetAvailableActions = New Collection
-        Dim si As Facility = GetFacilityAt(zone, banchi)
-        With si
-            If .hrr = 0 Then
-                If .hrl = 0 Then
+        Dim f As Facility = GetFacilityAt(zone, banchi)
+        With f
+            If .DevelopmentTurnsLeft = 0 Then
+                If .BuildingId = 0 Then
                     AddAction(GetAvailableActions, GameData.ActionKind.build)
-                ElseIf .hrq = 0 Then
+                ElseIf .BuildTurnsLeft = 0 Then
                     AddAction(GetAvailableActions, GameData.ActionKind.demolish)
                 End If
 
-                If .hrl > 0 Then
-                    If .hrn > 1 OrElse .hrq = 0 Then
-                        If HasDistrictBonus(.hrl) Then
+                If .BuildingId > 0 Then
+                    If .Level > 1 OrElse .BuildTurnsLeft = 0 Then
+                        If HasDistrictBonus(.BuildingId) Then
                             AddAction(GetAvailableActions, GameData.ActionKind.assign)
                         End If
                     End If
                 End If
 
-                If .hro > 0 Then
+                If .Damage > 0 Then
                     AddAction(GetAvailableActions, GameData.ActionKind.repair)
-                ElseIf CanUpgradeFacility(si) Then
+                ElseIf CanUpgradeFacility(f) Then
                     AddAction(GetAvailableActions, GameData.ActionKind.upgrade)
                 End If
             End If
@@ -1112,12 +1112,12 @@ Partial Public Class City
         GetActionMessage = ""
 
         If Game.Ledger.CanHireWorker() = True Then
-            Dim si As Facility = GetFacilityAt(shisetsu, banchi)
+            Dim f As Facility = GetFacilityAt(shisetsu, banchi)
             Select Case x
                 Case GameData.ActionKind.build
                 Case GameData.ActionKind.assign
                 Case GameData.ActionKind.demolish
-                    Dim type As GameData.BuildingKind = Game.Catalog.GetBuilding(si.hrl).hzg
+                    Dim type As GameData.BuildingKind = Game.Catalog.GetBuilding(f.BuildingId).hzg
                     If type = GameData.BuildingKind.hq Then
                         GetActionMessage = "行政府は解体できません"
                         Exit Function
@@ -1129,8 +1129,8 @@ Partial Public Class City
                     End If
                 Case GameData.ActionKind.upgrade
                     '改修情報を取得
-                    Dim b As Building = Game.Catalog.GetBuilding(si.hrl)
-                    Dim d As Building = FindBuilding(b.hzg, si.hrn + 1)
+                    Dim b As Building = Game.Catalog.GetBuilding(f.BuildingId)
+                    Dim d As Building = FindBuilding(b.hzg, f.Level + 1)
 
                     '条件を満たすならば改修可能
                     Dim ok As Boolean = True
@@ -1182,7 +1182,7 @@ Partial Public Class City
                     '修理に必要な量を取得
                     Dim honkin As Integer = 0
                     Dim gold As Integer = 0
-                    GetRepairCost(si, honkin, gold)
+                    GetRepairCost(f, honkin, gold)
 
                     Dim ok As Boolean = False
                     '資源とお金が足りているならば
@@ -1210,28 +1210,28 @@ Partial Public Class City
         BuildRenovationRows = New ArrayList
 
         '施設が存在するならば
-        For Each ss As Facility In facilityList
+        For Each f As Facility In facilityList
             '建物ID,地区ID,地区名,番地,状態ID
-            If ss.hrl > 0 Then
-                If ss.hrn > 1 OrElse ss.hrq = 0 Then
-                    Dim kind As GameData.BuildingKind = Game.Catalog.GetBuilding(ss.hrl).hzg
+            If f.BuildingId > 0 Then
+                If f.Level > 1 OrElse f.BuildTurnsLeft = 0 Then
+                    Dim kind As GameData.BuildingKind = Game.Catalog.GetBuilding(f.BuildingId).hzg
                     Select Case kind
                         Case GameData.BuildingKind.casino, GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar, GameData.BuildingKind.landmark, GameData.BuildingKind.arena, GameData.BuildingKind.garden, GameData.BuildingKind.museum, GameData.BuildingKind.lodge, GameData.BuildingKind.hotel
                         Case Else
                             GoTo Jump
                     End Select
 
-                    Dim chiku As District = Game.Catalog.GetDistrict(ss.hrj)
-                    Dim cost As Integer = ss.hrn
-                    If ss.hrq > 0 Then cost -= 1
+                    Dim chiku As District = Game.Catalog.GetDistrict(f.Section)
+                    Dim cost As Integer = f.Level
+                    If f.BuildTurnsLeft > 0 Then cost -= 1
 
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
                         .hiu(0) = Game.ItemNames.BuildingName(kind)
                         .hiu(1) = cost
-                        .hiu(2) = chiku.hzm & "地区" & ss.hrk & "番地"
-                        .hiu(3) = ss.hru
-                        .hiu(4) = ss.hri
+                        .hiu(2) = chiku.hzm & "地区" & f.Plot & "番地"
+                        .hiu(3) = f.Sales
+                        .hiu(4) = f.Id
                     End With
                     BuildRenovationRows.Add(gr)
                 End If
@@ -1247,16 +1247,16 @@ Jump:
     Public Sub AddPolicyOptions(ByVal type As GameData.BuildingCategory, ByVal depth As Integer)
         '改修情報を取得
         Dim d As Collection = Game.Catalog.Buildings
-        For Each di As Building In d
-            Dim mai As BuildingType = Game.Catalog.GetBuildingType(di.hzg)
+        For Each b As Building In d
+            Dim kindInfo As BuildingType = Game.Catalog.GetBuildingType(b.hzg)
             '同じものが取得されていないならば
-            If mai.hzr = type AndAlso di.hzj = depth AndAlso IsPolicyChosen(di.hyv) = False Then
+            If kindInfo.hzr = type AndAlso b.hzj = depth AndAlso IsPolicyChosen(b.hyv) = False Then
                 Dim t As Policy = New Policy("僕は王国行政官")
                 With t
-                    .BuildingId = di.hyv
+                    .BuildingId = b.hyv
                     .Chosen = True
                 End With
-                policyList.Add(t, "ID" & di.hyv)
+                policyList.Add(t, "ID" & b.hyv)
             End If
         Next
     End Sub
@@ -1318,17 +1318,17 @@ Jump:
     '　引　数：施設タイプ(BuildingKind)
     '　戻り値：最大レベル(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetMaxLevel(ByVal now As GameData.BuildingKind) As Integer
+    Public Function GetMaxLevel(ByVal kind As GameData.BuildingKind) As Integer
         GetMaxLevel = 0
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 Then
-                Dim sss As Building = Game.Catalog.GetBuilding(ss.hrl)
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim b As Building = Game.Catalog.GetBuilding(f.BuildingId)
                 '指定したタイプならば
-                If sss.hzg = now Then
+                If b.hzg = kind Then
                     'レベルを取得
-                    Dim level As Integer = ss.hrn
+                    Dim level As Integer = f.Level
                     '改修中ならば
-                    If ss.hrq > 0 Then level -= 1
+                    If f.BuildTurnsLeft > 0 Then level -= 1
 
                     '最大値を取得
                     If GetMaxLevel < level Then GetMaxLevel = level
@@ -1386,10 +1386,10 @@ Jump:
     Public Function SumFacilityLevels() As Integer
         SumFacilityLevels = 0
 
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 Then
-                Dim Level As Integer = ss.hrn
-                If ss.hrq > 0 Then Level -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim Level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then Level -= 1
                 SumFacilityLevels += Level
             End If
         Next
@@ -1409,19 +1409,19 @@ Jump:
     '　引　数：施設(Facility)
     '　戻り値：改修が可能な条件に当てはまっているかどうか(Boolean)
     '--------------------------------------------------------------------------------
-    Public Function CanUpgradeFacility(ByVal ta As Facility) As Boolean
+    Public Function CanUpgradeFacility(ByVal f As Facility) As Boolean
         CanUpgradeFacility = False
-        With ta
-            Dim id As Integer = GetDistrictOf(ta.hrj)
-            Dim p As UpgradeRule = FindUpgradeRule(id, ta.hrk)
-            If ta.hrl > 0 AndAlso ta.hrq = 0 AndAlso ta.hro = 0 AndAlso ta.hrn < 4 AndAlso FindBuilding(Game.Catalog.GetBuilding(ta.hrl).hzg, ta.hrn + 1).hyv > 0 Then
+        With f
+            Dim id As Integer = GetDistrictOf(f.Section)
+            Dim p As UpgradeRule = FindUpgradeRule(id, f.Plot)
+            If f.BuildingId > 0 AndAlso f.BuildTurnsLeft = 0 AndAlso f.Damage = 0 AndAlso f.Level < 4 AndAlso FindBuilding(Game.Catalog.GetBuilding(f.BuildingId).hzg, f.Level + 1).hyv > 0 Then
                 '改修上限に達していないならば
-                If ta.hrn < p.hyr OrElse p.hyr = 0 Then
-                    Dim t As Building = Game.Catalog.GetBuilding(ta.hrl)
+                If f.Level < p.hyr OrElse p.hyr = 0 Then
+                    Dim t As Building = Game.Catalog.GetBuilding(f.BuildingId)
                     Dim t2 As BuildingType = Game.Catalog.GetBuildingType(t.hzg)
                     If t2.hzt = True Then
-                        Dim naka As GameData.BuildingCategory = t2.hzr
-                        If ta.hrm >= GetCategoryCost(naka, ta.hrn) Then
+                        Dim category As GameData.BuildingCategory = t2.hzr
+                        If f.Experience >= GetCategoryCost(category, f.Level) Then
                             CanUpgradeFacility = True
                         End If
                     Else
@@ -1436,14 +1436,14 @@ Jump:
     '　引　数：施設ID(Integer),番地(Integer)
     '　戻り値：メッセージ(String)
     '--------------------------------------------------------------------------------
-    Public Function BuildUpgradeMessage(ByVal ri As Integer, ByVal ban As Integer) As String
+    Public Function BuildUpgradeMessage(ByVal section As Integer, ByVal plot As Integer) As String
         BuildUpgradeMessage = "命令書一枚と以下のものを消費して改修しますか?"
 
         'まず施設を取得
-        Dim cc As Facility = GetFacilityAt(ri, ban)
-        Dim f As Building = Game.Catalog.GetBuilding(cc.hrl)
+        Dim cc As Facility = GetFacilityAt(section, plot)
+        Dim f As Building = Game.Catalog.GetBuilding(cc.BuildingId)
         '改修後の建物を取得
-        Dim d As Building = FindBuilding(f.hzg, cc.hrn + 1)
+        Dim d As Building = FindBuilding(f.hzg, cc.Level + 1)
 
         BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "改修には" & d.hzf & "ターンかかります")
         BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "維持費 " & f.hze & " ⇒ " & d.hze)
@@ -1463,11 +1463,11 @@ Jump:
     '　引　数：施設ID(Integer),番地(Integer)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub UpgradeFacilityLevel(ByVal ri As Integer, ByVal ban As Integer)
-        Dim cc As Facility = GetFacilityAt(ri, ban)
-        Dim f As Building = Game.Catalog.GetBuilding(cc.hrl)
+    Public Sub UpgradeFacilityLevel(ByVal section As Integer, ByVal plot As Integer)
+        Dim cc As Facility = GetFacilityAt(section, plot)
+        Dim f As Building = Game.Catalog.GetBuilding(cc.BuildingId)
         '改修後の建物を取得
-        Dim d As Building = FindBuilding(f.hzg, cc.hrn + 1)
+        Dim d As Building = FindBuilding(f.hzg, cc.Level + 1)
 
         '条件を満たすならば改修可能
         Dim ok As Boolean = True
@@ -1500,14 +1500,14 @@ Jump:
             Next
 
             '改修ターンを設定
-            cc.hrp = d.hzf
-            cc.hrq = d.hzf
+            cc.BuildTurns = d.hzf
+            cc.BuildTurnsLeft = d.hzf
             '経験値
-            cc.hrm = 0
+            cc.Experience = 0
 
             'レベル，建物IDを更新
-            cc.hrn += 1
-            cc.hrl = d.hyv
+            cc.Level += 1
+            cc.BuildingId = d.hyv
             '行動力カードを減らす
             Game.Ledger.AddWorkers(1)
         End If
@@ -1519,13 +1519,13 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function GetFacilitiesOfKind(ByVal type As GameData.BuildingKind) As Collection
         GetFacilitiesOfKind = New Collection
-        For Each ta As Facility In facilityList
-            With ta
-                If .hrl > 0 Then
-                    If .hrq = 0 OrElse .hrn > 1 Then
+        For Each f As Facility In facilityList
+            With f
+                If .BuildingId > 0 Then
+                    If .BuildTurnsLeft = 0 OrElse .Level > 1 Then
                         '施設タイプと建物タイプが等しいならば代入
-                        If Game.Catalog.GetBuilding(.hrl).hzg = type Then
-                            GetFacilitiesOfKind.Add(ta)
+                        If Game.Catalog.GetBuilding(.BuildingId).hzg = type Then
+                            GetFacilitiesOfKind.Add(f)
                         End If
                     End If
                 End If
@@ -1539,9 +1539,9 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function CountOccupiedFacilities() As Integer
         CountOccupiedFacilities = 0
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 Then
-                If ss.hrq = 0 OrElse ss.hrn > 1 Then
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                If f.BuildTurnsLeft = 0 OrElse f.Level > 1 Then
                     CountOccupiedFacilities += 1
                 End If
             End If
@@ -1554,14 +1554,14 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function CountBuildingsOfKind(ByVal type As GameData.BuildingKind, Optional ByVal h As Boolean = True) As Integer
         CountBuildingsOfKind = 0
-        For Each ta As Facility In facilityList
-            If ta.hrl > 0 Then
-                Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(ta.hrl).hzg
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(f.BuildingId).hzg
                 '施設タイプと建物タイプが等しいならば
                 If type = shurui Then
                     Dim ok As Boolean = True
                     '建設中でレベルが1ならば
-                    If h = False AndAlso ta.hrq > 0 AndAlso ta.hrn = 1 Then ok = False
+                    If h = False AndAlso f.BuildTurnsLeft > 0 AndAlso f.Level = 1 Then ok = False
                     If ok Then CountBuildingsOfKind += 1
                 End If
             End If
@@ -1574,15 +1574,15 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function GetFacilitiesByCategory(ByVal type As GameData.BuildingCategory, Optional ByVal entrance As Boolean = True) As Collection
         GetFacilitiesByCategory = New Collection
-        For Each ta As Facility In facilityList
-            With ta
-                If .hrl > 0 Then
-                    Dim t As Building = Game.Catalog.GetBuilding(.hrl)
+        For Each f As Facility In facilityList
+            With f
+                If .BuildingId > 0 Then
+                    Dim t As Building = Game.Catalog.GetBuilding(.BuildingId)
                     '施設群タイプが等しいならば
                     If Game.Catalog.GetBuildingType(t.hzg).hzr = type Then
                         Dim ok As Boolean = True
                         If entrance AndAlso t.hzi = 0 Then ok = False
-                        If ok Then GetFacilitiesByCategory.Add(ta)
+                        If ok Then GetFacilitiesByCategory.Add(f)
                     End If
                 End If
             End With
@@ -1595,10 +1595,10 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function CountByCategory(ByVal type As GameData.BuildingCategory) As Integer
         CountByCategory = 0
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 Then
-                If ss.hrq = 0 OrElse ss.hrn > 1 Then
-                    Dim f As Building = Game.Catalog.GetBuilding(ss.hrl)
+        For Each plot As Facility In facilityList
+            If plot.BuildingId > 0 Then
+                If plot.BuildTurnsLeft = 0 OrElse plot.Level > 1 Then
+                    Dim f As Building = Game.Catalog.GetBuilding(plot.BuildingId)
                     If Game.Catalog.GetBuildingType(f.hzg).hzr = type Then
                         CountByCategory += 1
                     End If
@@ -1613,9 +1613,9 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function GetBuildingId(ByVal type As GameData.BuildingKind, ByVal level As Integer) As Integer
         GetBuildingId = 0
-        For Each so As Building In Game.Catalog.Buildings
-            If so.hzg = type AndAlso so.hzj = level Then
-                GetBuildingId = so.hyv
+        For Each b As Building In Game.Catalog.Buildings
+            If b.hzg = type AndAlso b.hzj = level Then
+                GetBuildingId = b.hyv
                 Exit For
             End If
         Next
@@ -1627,11 +1627,11 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function CountWorkers() As Integer
         CountWorkers = 0
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 Then
-                If ss.hrq = 0 OrElse ss.hrn > 1 Then
-                    Dim mm As GameData.BuildingKind = Game.Catalog.GetBuilding(ss.hrl).hzg
-                    Select Case mm
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                If f.BuildTurnsLeft = 0 OrElse f.Level > 1 Then
+                    Dim kind As GameData.BuildingKind = Game.Catalog.GetBuilding(f.BuildingId).hzg
+                    Select Case kind
                         Case GameData.BuildingKind.casino, GameData.BuildingKind.landmark, GameData.BuildingKind.arena, GameData.BuildingKind.garden, GameData.BuildingKind.museum, GameData.BuildingKind.lodge, GameData.BuildingKind.hotel
                         Case Else
                             GoTo Jump
@@ -1655,14 +1655,14 @@ Jump:
         If Game.Ledger.HasProject(GameData.ItemKind.revolutionary_dissertation) Then CalculateScore += 1
         If Game.Ledger.HasProject(GameData.ItemKind.government_committee) Then CalculateScore += 2
         '使用中の施設から数値を加算
-        For Each ta As Facility In facilityList
-            If ta.hrl > 0 Then
-                Dim t As Building = Game.Catalog.GetBuilding(ta.hrl)
-                Dim jihi As Integer = ta.hrn
-                If ta.hrq > 0 Then jihi -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 Then
+                Dim t As Building = Game.Catalog.GetBuilding(f.BuildingId)
+                Dim level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then level -= 1
 
                 Dim type As GameData.BuildingKind = t.hzg
-                CalculateScore += GetBuildingScore(type, jihi)
+                CalculateScore += GetBuildingScore(type, level)
             End If
         Next
     End Function
@@ -1671,9 +1671,9 @@ Jump:
     '　引　数：施設タイプ(BuildingKind),レベル(Integer)
     '　戻り値：数値(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetBuildingScore(ByVal naka As GameData.BuildingKind, ByVal way As Integer) As Integer
+    Public Function GetBuildingScore(ByVal kind As GameData.BuildingKind, ByVal way As Integer) As Integer
         GetBuildingScore = 0
-        Select Case naka
+        Select Case kind
             '社交場ならば
             Case GameData.BuildingKind.shakou_a, GameData.BuildingKind.shakou_b, GameData.BuildingKind.shakou_c, GameData.BuildingKind.shakou_d
                 GetBuildingScore = way * 3
@@ -1716,12 +1716,12 @@ Jump:
     '--------------------------------------------------------------------------------
     Public Function SumCardScore(ByVal chiku As Integer) As Integer
         SumCardScore = 0
-        For Each ta As Facility In facilityList
-            If ta.hrj = chiku Then
-                If ta.hrl > 0 Then
-                    Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(ta.hrl).hzg
-                    Dim hindo As Integer = ta.hrn
-                    If ta.hrq > 0 Then hindo -= 1
+        For Each f As Facility In facilityList
+            If f.Section = chiku Then
+                If f.BuildingId > 0 Then
+                    Dim shurui As GameData.BuildingKind = Game.Catalog.GetBuilding(f.BuildingId).hzg
+                    Dim hindo As Integer = f.Level
+                    If f.BuildTurnsLeft > 0 Then hindo -= 1
                     SumCardScore += GetBuildingScore(shurui, hindo)
                 End If
             End If
@@ -1752,20 +1752,20 @@ Jump:
 
         '倍率を取得
         temp = GetMaxLevel(GameData.BuildingKind.sign)
-        Dim bai As Double = 1
+        Dim multiplier As Double = 1
         Select Case temp
             Case 1
-                bai += 0.1
+                multiplier += 0.1
             Case 2
-                bai += 0.2
+                multiplier += 0.2
             Case 3
-                bai += 0.3
+                multiplier += 0.3
             Case 4
-                bai += 0.5
+                multiplier += 0.5
         End Select
 
         '数値を倍加
-        GetProduction = CInt(GetProduction * bai)
+        GetProduction = CInt(GetProduction * multiplier)
     End Function
     '================================================================================
     '　説　明：建造物タイプから宿泊数を取得
@@ -1801,20 +1801,20 @@ Jump:
 
         '倍率を取得
         temp = GetMaxLevel(GameData.BuildingKind.sign)
-        Dim bai As Double = 1
+        Dim multiplier As Double = 1
         Select Case temp
             Case 1
-                bai += 0.1
+                multiplier += 0.1
             Case 2
-                bai += 0.2
+                multiplier += 0.2
             Case 3
-                bai += 0.3
+                multiplier += 0.3
             Case 4
-                bai += 0.5
+                multiplier += 0.5
         End Select
 
         '数値を倍加
-        GetEntertainmentValue = CInt(GetEntertainmentValue * bai)
+        GetEntertainmentValue = CInt(GetEntertainmentValue * multiplier)
     End Function
     '================================================================================
     '　説　明：施設の維持費用を取得
@@ -1824,9 +1824,9 @@ Jump:
     Public Function GetFacilityCapacity(ByVal ID As Integer) As Integer
         GetFacilityCapacity = 0
         Dim j As Facility = GetFacilityById(ID)
-        If j.hrl > 0 Then
+        If j.BuildingId > 0 Then
             '維持費用
-            GetFacilityCapacity = Game.Catalog.GetBuilding(j.hrl).hzi
+            GetFacilityCapacity = Game.Catalog.GetBuilding(j.BuildingId).hzi
         End If
     End Function
     '================================================================================
@@ -1853,31 +1853,31 @@ Jump:
     '　引　数：都市区分(CitySide)
     '　戻り値：施設ID(Integer)
     '--------------------------------------------------------------------------------
-    Public Function FindReplaceableFacility(ByVal ji As GameData.CitySide) As Integer
+    Public Function FindReplaceableFacility(ByVal side As GameData.CitySide) As Integer
         FindReplaceableFacility = 0
         Dim list As Collection = New Collection
         For Each m As Facility In facilityList
             With m
-                If .hrl > 0 Then
-                    Dim nai As Building = Game.Catalog.GetBuilding(.hrl)
-                    Dim n As GameData.BuildingKind = nai.hzg
+                If .BuildingId > 0 Then
+                    Dim b As Building = Game.Catalog.GetBuilding(.BuildingId)
+                    Dim n As GameData.BuildingKind = b.hzg
                     Dim find As Boolean = False
-                    If ji = GameData.CitySide.high AndAlso n = GameData.BuildingKind.noble_house Then
+                    If side = GameData.CitySide.high AndAlso n = GameData.BuildingKind.noble_house Then
                         find = True
-                    ElseIf ji <> GameData.CitySide.high AndAlso n = GameData.BuildingKind.house Then
+                    ElseIf side <> GameData.CitySide.high AndAlso n = GameData.BuildingKind.house Then
                         find = True
                     End If
 
                     If find Then
                         'レベル
-                        Dim jihi As Integer = .hrn
-                        If .hrq > 0 Then jihi -= 1
+                        Dim level As Integer = .Level
+                        If .BuildTurnsLeft > 0 Then level -= 1
 
-                        Dim kai As Integer = GetBuildingCapacity(nai.hzg, jihi) '上限
-                        Dim m2 As Integer = Game.Populace.eiz(.hri) '現在の人数
+                        Dim capacity As Integer = GetBuildingCapacity(b.hzg, level) '上限
+                        Dim m2 As Integer = Game.Populace.Residents(.Id) '現在の人数
 
                         '上限が現在の人数より大きいならば
-                        If kai > m2 Then
+                        If capacity > m2 Then
                             list.Add(m)
                         End If
                     End If
@@ -1887,7 +1887,7 @@ Jump:
 
         If list.Count > 0 Then
             Dim t As Facility = list(Dice.vv(1, list.Count))
-            FindReplaceableFacility = t.hri
+            FindReplaceableFacility = t.Id
         End If
     End Function
     '================================================================================
@@ -2109,16 +2109,16 @@ Jump:
     '　引　数：施設ID(Integer),番地(Integer),建物ID(Integer),コストなし(Boolean)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub ConstructBuilding(ByVal ri As Integer, ByVal ban As Integer, ByVal ID As Integer, Optional ByVal no_cost As Boolean = False)
-        Dim ta As Facility = GetFacilityAt(ri, ban)
+    Public Sub ConstructBuilding(ByVal section As Integer, ByVal plot As Integer, ByVal ID As Integer, Optional ByVal no_cost As Boolean = False)
+        Dim f As Facility = GetFacilityAt(section, plot)
 
         '建物情報を取得
-        Dim dd As Building = Game.Catalog.GetBuilding(ID)
+        Dim b As Building = Game.Catalog.GetBuilding(ID)
 
         '必要な量を確認
         Dim ok As Boolean = True
         Dim rank As GameData.BuildingKind
-        With dd
+        With b
             '必要な物が足りずかつコストを発生させるならば失敗
             If no_cost = False Then
                 If .hyx > Game.Ledger.Materials Then
@@ -2143,10 +2143,10 @@ Jump:
             Select Case rank
                 Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
                     For i As Integer = 1 To Game.TradeRoutes.SlotCountAtLevel(rank, 1)
-                        Game.TradeRoutes.AddSlot(ri, ban, i)
+                        Game.TradeRoutes.AddSlot(section, plot, i)
                     Next
             End Select
-            With dd
+            With b
                 '必要な量を減らす
                 If no_cost = False Then
                     Game.Ledger.SpendMaterials(.hyx)
@@ -2159,11 +2159,11 @@ Jump:
             End With
 
             '情報を更新
-            With ta
-                .hrl = ID
-                .hrn = 1
-                .hrp = dd.hzf
-                If no_cost = False Then .hrq = dd.hzf
+            With f
+                .BuildingId = ID
+                .Level = 1
+                .BuildTurns = b.hzf
+                If no_cost = False Then .BuildTurnsLeft = b.hzf
             End With
         End If
     End Sub
@@ -2172,42 +2172,42 @@ Jump:
     '　引　数：施設ID(Integer),番地(Integer),コストなし(Boolean)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub DemolishFacility(ByVal ri As Integer, ByVal ban As Integer, Optional ByVal no_cost As Boolean = False)
+    Public Sub DemolishFacility(ByVal section As Integer, ByVal plot As Integer, Optional ByVal no_cost As Boolean = False)
         '状態変数を取得
-        Dim ta As Facility = GetFacilityAt(ri, ban)
+        Dim f As Facility = GetFacilityAt(section, plot)
 
         '建物情報取得
-        Dim ss As Building = Game.Catalog.GetBuilding(ta.hrl)
-        Dim type As GameData.BuildingKind = ss.hzg
-        Dim nintai As GameData.BuildingCategory = Game.Catalog.GetBuildingType(ss.hzg).hzr
+        Dim b As Building = Game.Catalog.GetBuilding(f.BuildingId)
+        Dim type As GameData.BuildingKind = b.hzg
+        Dim nintai As GameData.BuildingCategory = Game.Catalog.GetBuildingType(b.hzg).hzr
 
         Select Case type
             Case GameData.BuildingKind.house
-                Game.Populace.ejh(ta.hri)
+                Game.Populace.Evict(f.Id)
             Case GameData.BuildingKind.noble_house
-                Game.Populace.ejh(ta.hri)
+                Game.Populace.Evict(f.Id)
             Case Else
                 '維持費のある商業系，工業系の建物ならば移動
-                If nintai = GameData.BuildingCategory.trade AndAlso ss.hzi > 0 Then
-                    Game.Populace.ejg(GameData.CitySide.center, ta.hri)
-                ElseIf nintai = GameData.BuildingCategory.industry AndAlso ss.hzi > 0 Then
-                    Game.Populace.ejg(GameData.CitySide.great, ta.hri)
+                If nintai = GameData.BuildingCategory.trade AndAlso b.hzi > 0 Then
+                    Game.Populace.ReleaseWorkers(GameData.CitySide.center, f.Id)
+                ElseIf nintai = GameData.BuildingCategory.industry AndAlso b.hzi > 0 Then
+                    Game.Populace.ReleaseWorkers(GameData.CitySide.great, f.Id)
                 End If
         End Select
 
         Select Case type
             Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
-                Game.TradeRoutes.SetSlotCount(ri, ban)
+                Game.TradeRoutes.SetSlotCount(section, plot)
         End Select
 
         '状態を初期化
-        ta.hro = 0
-        ta.hrm = 0
-        ta.hrl = 0
-        ta.hrn = 0
-        ta.hrp = 0
-        ta.hrq = 0
-        ta.hrt = 0
+        f.Damage = 0
+        f.Experience = 0
+        f.BuildingId = 0
+        f.Level = 0
+        f.BuildTurns = 0
+        f.BuildTurnsLeft = 0
+        f.Guests = 0
 
         '行動力を一減らす
         If no_cost = False Then
@@ -2230,16 +2230,16 @@ Jump:
     '　引　数：施設(Facility),資源(Integer),お金(Integer)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub GetRepairCost(ByVal si As Facility, ByRef honkin As Integer, ByRef kin As Integer)
+    Public Sub GetRepairCost(ByVal f As Facility, ByRef honkin As Integer, ByRef money As Integer)
         honkin = 0
-        kin = 0
-        With si
+        money = 0
+        With f
             '建物が存在し、損傷があるならば
-            If .hrl > 0 AndAlso .hro > 0 Then
-                Game.Catalog.GetBuilding(.hrl)
+            If .BuildingId > 0 AndAlso .Damage > 0 Then
+                Game.Catalog.GetBuilding(.BuildingId)
                 '必要な量
-                honkin = .hro
-                kin = .hro * 5
+                honkin = .Damage
+                money = .Damage * 5
             End If
         End With
     End Sub
@@ -2248,20 +2248,20 @@ Jump:
     '　引　数：施設ID(Integer),番地(Integer)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub RepairFacility(ByVal ri As Integer, ByVal ban As Integer)
-        Dim total As Facility = GetFacilityAt(ri, ban)
+    Public Sub RepairFacility(ByVal section As Integer, ByVal plot As Integer)
+        Dim total As Facility = GetFacilityAt(section, plot)
         Dim honkin As Integer = 0
-        Dim kin As Integer = 0
+        Dim money As Integer = 0
         '必要な量を取得
-        GetRepairCost(total, honkin, kin)
+        GetRepairCost(total, honkin, money)
 
         '所持量が足りているならば
-        If Game.Ledger.Materials >= honkin AndAlso Game.Ledger.Money >= kin Then
+        If Game.Ledger.Materials >= honkin AndAlso Game.Ledger.Money >= money Then
             '所持量を消費
             Game.Ledger.SpendMaterials(honkin)
-            Game.Ledger.SpendMoney(kin)
+            Game.Ledger.SpendMoney(money)
             '修理処理
-            total.hro = 0
+            total.Damage = 0
             '行動力を一減らす
             Game.Ledger.AddWorkers(1)
         End If
@@ -2271,14 +2271,14 @@ Jump:
     '　引　数：建物ID(Integer),何番目(Integer),アイテムID(ref Integer),個数(ref Integer)
     '　戻り値：必要アイテムがあるかどうか(Boolean)
     '--------------------------------------------------------------------------------
-    Public Function GetRequirementSlot(ByVal ID As Integer, ByVal fuyo As Integer, ByRef FuyoID As Integer, ByRef FuyoKosuu As Integer) As Boolean
+    Public Function GetRequirementSlot(ByVal ID As Integer, ByVal slotNumber As Integer, ByRef FuyoID As Integer, ByRef FuyoKosuu As Integer) As Boolean
         GetRequirementSlot = False
 
         '番兵を設定
         FuyoID = 0
         FuyoKosuu = 0
         Dim m As Building = Game.Catalog.GetBuilding(ID)
-        Select Case fuyo
+        Select Case slotNumber
             Case 1
                 If m.hyy > 0 Then
                     GetRequirementSlot = True
@@ -2301,8 +2301,8 @@ Jump:
     End Function
     Public Function CountRenovatedFacilities() As Integer
         CountRenovatedFacilities = 0
-        For Each ta As Facility In facilityList
-            If ta.hrq > 0 Then
+        For Each f As Facility In facilityList
+            If f.BuildTurnsLeft > 0 Then
                 CountRenovatedFacilities += 1
             End If
         Next
@@ -2389,20 +2389,20 @@ Jump:
     '　戻り値：収入(Integer)
     '--------------------------------------------------------------------------------
     Public Function CalculateCommerceIncome() As Integer
-        Dim kaku As Double
+        Dim rate As Double
 
         CalculateCommerceIncome = Game.Catalog.BaseProductionPower
         '商業施設数
-        For Each ta As Facility In facilityList
-            If ta.hrl > 0 AndAlso Game.Catalog.GetBuilding(ta.hrl).hzg = GameData.BuildingKind.food_guild Then
-                Dim level As Integer = ta.hrn
-                If ta.hrq > 0 Then level -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 AndAlso Game.Catalog.GetBuilding(f.BuildingId).hzg = GameData.BuildingKind.food_guild Then
+                Dim level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then level -= 1
 
-                CalculateCommerceIncome = CalculateCommerceIncome + GetIncome(level, Game.Populace.ejf(ta.hri))
+                CalculateCommerceIncome = CalculateCommerceIncome + GetIncome(level, Game.Populace.Workers(f.Id))
             End If
         Next
-        kaku = GetIndustryRate()
-        CalculateCommerceIncome = CInt(CalculateCommerceIncome * kaku)
+        rate = GetIndustryRate()
+        CalculateCommerceIncome = CInt(CalculateCommerceIncome * rate)
     End Function
     '================================================================================
     '　説　明：工業系施設から収入を求める
@@ -2410,32 +2410,32 @@ Jump:
     '　戻り値：収入(Integer)
     '--------------------------------------------------------------------------------
     Public Function CalculateIndustryIncome() As Integer
-        Dim kaku As Double
+        Dim rate As Double
 
         CalculateIndustryIncome = Game.Catalog.BaseProductionPower
         '工業施設数
-        For Each ta As Facility In facilityList
-            If ta.hrl > 0 AndAlso Game.Catalog.GetBuilding(ta.hrl).hzg = GameData.BuildingKind.workshop_guild Then
-                Dim level As Integer = ta.hrn
-                If ta.hrq > 0 Then level -= 1
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 AndAlso Game.Catalog.GetBuilding(f.BuildingId).hzg = GameData.BuildingKind.workshop_guild Then
+                Dim level As Integer = f.Level
+                If f.BuildTurnsLeft > 0 Then level -= 1
 
-                CalculateIndustryIncome = CalculateIndustryIncome + GetIncome(level, Game.Populace.ejf(ta.hri))
+                CalculateIndustryIncome = CalculateIndustryIncome + GetIncome(level, Game.Populace.Workers(f.Id))
             End If
         Next
-        kaku = GetIndustryRate()
-        CalculateIndustryIncome = CInt(CalculateIndustryIncome * kaku)
+        rate = GetIndustryRate()
+        CalculateIndustryIncome = CInt(CalculateIndustryIncome * rate)
     End Function
-    Private Function GetIncome(ByVal level As Integer, ByVal jin As Integer) As Integer
+    Private Function GetIncome(ByVal level As Integer, ByVal workers As Integer) As Integer
         GetIncome = 0
         Select Case level
             Case 1
-                GetIncome = 2 + jin
+                GetIncome = 2 + workers
             Case 2
-                GetIncome = 4 + jin * 2
+                GetIncome = 4 + workers * 2
             Case 3
-                GetIncome = 9 + jin * 3
+                GetIncome = 9 + workers * 3
             Case 4
-                GetIncome = 16 + jin * 4
+                GetIncome = 16 + workers * 4
         End Select
     End Function
     Private Function GetIndustryRate() As Double
@@ -2463,11 +2463,11 @@ Jump:
 
         '初期施設を設定
         Dim y As Facility = GetFacilityAt(5, 1)
-        y.hrl = 1
-        y.hrn = 1
+        y.BuildingId = 1
+        y.Level = 1
         Dim m As Facility = GetFacilityAt(5, 2)
-        m.hrl = 90
-        m.hrn = 1
+        m.BuildingId = 90
+        m.Level = 1
 
 
         '使用可能行動力の更新
@@ -2481,10 +2481,10 @@ Jump:
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub UpdateSlotLevels()
-        For Each tate As Facility In facilityList
-            If tate.hrl > 0 AndAlso tate.hrn > 1 Then
-                Dim t As Building = Game.Catalog.GetBuilding(tate.hrl)
-                tate.hrl = GetBuildingId(t.hzg, tate.hrn)
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 AndAlso f.Level > 1 Then
+                Dim t As Building = Game.Catalog.GetBuilding(f.BuildingId)
+                f.BuildingId = GetBuildingId(t.hzg, f.Level)
             End If
         Next
     End Sub
@@ -2494,15 +2494,15 @@ Jump:
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
     Public Sub ApplyStorageBonuses()
-        For Each ss As Facility In facilityList
-            If ss.hrl > 0 AndAlso ss.hrn > 1 Then
-                Dim d As Building = Game.Catalog.GetBuilding(ss.hrl)
+        For Each f As Facility In facilityList
+            If f.BuildingId > 0 AndAlso f.Level > 1 Then
+                Dim d As Building = Game.Catalog.GetBuilding(f.BuildingId)
                 Dim sisetsu As BuildingType = Game.Catalog.GetBuildingType(d.hzg)
                 If sisetsu.hzr = GameData.BuildingCategory.trade Then
-                    Dim depth As Integer = ss.hrn
-                    If ss.hrq > 0 Then depth -= 1
-                    Dim fuyo As Integer = Game.TradeRoutes.SlotCountAtLevel(sisetsu.hzp, depth)
-                    Game.TradeRoutes.SetSlotCount(ss.hrj, ss.hrk, fuyo)
+                    Dim depth As Integer = f.Level
+                    If f.BuildTurnsLeft > 0 Then depth -= 1
+                    Dim slotCount As Integer = Game.TradeRoutes.SlotCountAtLevel(sisetsu.hzp, depth)
+                    Game.TradeRoutes.SetSlotCount(f.Section, f.Plot, slotCount)
                 End If
             End If
         Next
@@ -2546,8 +2546,8 @@ Jump:
             Dim f As Facility = facilityList((nextCursor + n - 1) Mod facilityList.Count + 1)
             If IsNextKind(f, kind) Then
                 nextCursor = (nextCursor + n) Mod facilityList.Count
-                sec = f.hrj
-                plot = f.hrk
+                sec = f.Section
+                plot = f.Plot
                 CurrentSection = sec
                 Return True
             End If
@@ -2559,11 +2559,11 @@ Jump:
     Private Function IsNextKind(ByVal f As Facility, ByVal kind As Integer) As Boolean
         Select Case kind
             Case 1
-                Return f.hrl = 0 AndAlso f.hrr = 0
+                Return f.BuildingId = 0 AndAlso f.DevelopmentTurnsLeft = 0
             Case 2
-                Return f.hrl > 0 AndAlso f.hro > 0
+                Return f.BuildingId > 0 AndAlso f.Damage > 0
         End Select
-        Return f.hrl > 0 AndAlso f.hrq = 0 AndAlso Game.Catalog.GetBuilding(f.hrl).hzg <> GameData.BuildingKind.house AndAlso Game.Catalog.GetBuilding(f.hrl).hzi > 0 AndAlso Game.Populace.ejf(f.hri) = 0
+        Return f.BuildingId > 0 AndAlso f.BuildTurnsLeft = 0 AndAlso Game.Catalog.GetBuilding(f.BuildingId).hzg <> GameData.BuildingKind.house AndAlso Game.Catalog.GetBuilding(f.BuildingId).hzi > 0 AndAlso Game.Populace.Workers(f.Id) = 0
     End Function
     Public Function NextBuildable(ByRef sec As Integer, ByRef plot As Integer) As Boolean
         Return FindNext(sec, plot, 1)
@@ -2577,7 +2577,7 @@ Jump:
     ' Some building can be renovated (改修) now.
     Public Function HasNewPolicy() As Boolean
         For Each f As Facility In facilityList
-            If f.hrl > 0 AndAlso f.hrq = 0 AndAlso CanUpgradeFacility(f) Then Return True
+            If f.BuildingId > 0 AndAlso f.BuildTurnsLeft = 0 AndAlso CanUpgradeFacility(f) Then Return True
         Next
         Return False
     End Function

@@ -38,19 +38,19 @@ End Class
 ' One plot (施設) of a section, kept under "ID" & hri.
 Public Class Facility
     Private ReadOnly key As String
-    Public hri As Integer      ' facility id
-    Public hrj As Integer      ' section
-    Public hrk As Integer      ' plot no. (番地)
-    Public hrl As Integer      ' building id, 0 = empty
-    Public hrm As Integer      ' experience
-    Public hrn As Integer      ' level
-    Public hro As Integer      ' damage
-    Public hrp As Integer      ' turns of the current build/renovation
-    Public hrq As Integer      ' turns left of the build/renovation
-    Public hrr As Integer      ' turns left of the plot development (造成)
-    Public hrs As Integer      ' crime rate
-    Public hrt As Integer
-    Public hru As Integer
+    Public Id As Integer      ' facility id
+    Public Section As Integer      ' section
+    Public Plot As Integer      ' plot no. (番地)
+    Public BuildingId As Integer      ' building id, 0 = empty
+    Public Experience As Integer      ' experience
+    Public Level As Integer      ' level
+    Public Damage As Integer      ' damage
+    Public BuildTurns As Integer      ' turns of the current build/renovation
+    Public BuildTurnsLeft As Integer      ' turns left of the build/renovation
+    Public DevelopmentTurnsLeft As Integer      ' turns left of the plot development (造成)
+    Public CrimeRate As Integer      ' crime rate
+    Public Guests As Integer
+    Public Sales As Integer
     Public PlotLevel As Integer
 
     Public Sub New(ByVal key As String)
@@ -59,24 +59,24 @@ Public Class Facility
     Public Sub New(ByVal key As String, ByVal data As String)
         Me.key = key
         Dim v() As String = data.Split(","c)
-        hri = CInt(v(0))
-        hrj = CInt(v(1))
-        hrk = CInt(v(2))
-        hrl = CInt(v(3))
-        hrm = CInt(v(4))
-        hrn = CInt(v(5))
-        hro = CInt(v(6))
-        hrp = CInt(v(7))
-        hrq = CInt(v(8))
-        hrr = CInt(v(9))
-        hrs = CInt(v(10))
-        hrt = CInt(v(11))
-        hru = CInt(v(12))
+        Id = CInt(v(0))
+        Section = CInt(v(1))
+        Plot = CInt(v(2))
+        BuildingId = CInt(v(3))
+        Experience = CInt(v(4))
+        Level = CInt(v(5))
+        Damage = CInt(v(6))
+        BuildTurns = CInt(v(7))
+        BuildTurnsLeft = CInt(v(8))
+        DevelopmentTurnsLeft = CInt(v(9))
+        CrimeRate = CInt(v(10))
+        Guests = CInt(v(11))
+        Sales = CInt(v(12))
         PlotLevel = CInt(v(13))
     End Sub
     Public Function Serialize() As String
-        Return Join(New String() {CStr(hri), CStr(hrj), CStr(hrk), CStr(hrl), CStr(hrm), CStr(hrn), CStr(hro), _
-                                  CStr(hrp), CStr(hrq), CStr(hrr), CStr(hrs), CStr(hrt), CStr(hru), CStr(PlotLevel)}, ",")
+        Return Join(New String() {CStr(Id), CStr(Section), CStr(Plot), CStr(BuildingId), CStr(Experience), CStr(Level), CStr(Damage), _
+                                  CStr(BuildTurns), CStr(BuildTurnsLeft), CStr(DevelopmentTurnsLeft), CStr(CrimeRate), CStr(Guests), CStr(Sales), CStr(PlotLevel)}, ",")
     End Function
 End Class
 

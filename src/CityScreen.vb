@@ -195,7 +195,7 @@ Public Class CityScreen
                     If fwNum > 0 Then
                         For iBlockNo As Integer = 1 To Game.CityMap.CountDistrictPlots(fwNum)
                             Dim blockValue As Facility = Game.CityMap.GetFacilityAt(eaiNum, iBlockNo)
-                            Dim factoryValue As UpgradeRule = Game.CityMap.FindUpgradeRule(fwNum, blockValue.hrk)
+                            Dim factoryValue As UpgradeRule = Game.CityMap.FindUpgradeRule(fwNum, blockValue.Plot)
 
                             Dim newPosX As Integer = 240 + 20 * factoryValue.Column - factoryValue.Row * 20 + posX - 320
                             Dim newPosY As Integer = (factoryValue.Column * 10) + (factoryValue.Row * 10) + posY - 160
@@ -213,13 +213,13 @@ Public Class CityScreen
                             Call Color.FromArgb(255, 255, 255, 255)
                             g.DrawPolygon(Pens.White, block_Point)
 
-                            If blockValue.hrl > 0 Then
+                            If blockValue.BuildingId > 0 Then
 
                                 newPosY = newPosY - 160
 
-                                Dim factoryType As Building = Game.Catalog.GetBuilding(blockValue.hrl)
+                                Dim factoryType As Building = Game.Catalog.GetBuilding(blockValue.BuildingId)
 
-                                g.DrawImage(Game.Images.GetImage(factoryType.hzg & "_" & blockValue.hrn), _
+                                g.DrawImage(Game.Images.GetImage(factoryType.hzg & "_" & blockValue.Level), _
                                             newPosX, _
                                             newPosY, _
                                             New Rectangle(0, 0, 160, 240), _
@@ -266,8 +266,8 @@ Public Class CityScreen
 
             Call Notifier.AddLine(_temp, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
 
-            If preBlock.hrl > 0 Then
-                Dim ifw As Building = Game.Catalog.GetBuilding(preBlock.hrl)
+            If preBlock.BuildingId > 0 Then
+                Dim ifw As Building = Game.Catalog.GetBuilding(preBlock.BuildingId)
                 Dim itg As BuildingType = Game.Catalog.GetBuildingType(ifw.hzg)
 
                 If itg.hzr = GameData.BuildingCategory.Unique Then
@@ -276,18 +276,18 @@ Public Class CityScreen
                     tyoum = Game.ItemNames.BuildingName(itg.hzp)
                 End If
 
-                Dim lv As Integer = preBlock.hrn
-                If preBlock.hrq > 0 Then
+                Dim lv As Integer = preBlock.Level
+                If preBlock.BuildTurnsLeft > 0 Then
                     lv = lv - 1
                 End If
 
                 tyoum = tyoum
-                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
+                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
 
-                If preBlock.hrq > 0 AndAlso preBlock.hrn = 1 Then
-                    stateCenterText = stateCenterText & " 建設中" & preBlock.hrq & "Turn"
-                ElseIf preBlock.hrq > 0 AndAlso preBlock.hrn > 1 Then
-                    stateCenterText = stateCenterText & " 改修中" & preBlock.hrq & "Turn"
+                If preBlock.BuildTurnsLeft > 0 AndAlso preBlock.Level = 1 Then
+                    stateCenterText = stateCenterText & " 建設中" & preBlock.BuildTurnsLeft & "Turn"
+                ElseIf preBlock.BuildTurnsLeft > 0 AndAlso preBlock.Level > 1 Then
+                    stateCenterText = stateCenterText & " 改修中" & preBlock.BuildTurnsLeft & "Turn"
                 End If
 
                 '-------------------------------------------
@@ -295,9 +295,9 @@ Public Class CityScreen
                 If itg.hzt Then
 
                     tyoum = tyoum
-                    reflevel = "経験値 " & preBlock.hrm & "/" & Game.CityMap.GetCategoryCost(itg.hzr, preBlock.hrn)
+                    reflevel = "経験値 " & preBlock.Experience & "/" & Game.CityMap.GetCategoryCost(itg.hzr, preBlock.Level)
 
-                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
+                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.Section, preBlock.Plot)
 
                     reflevel = reflevel & "(成長率" & grouth & ")"
 
@@ -310,18 +310,18 @@ Public Class CityScreen
                 Select Case itg.hzr
 
                     Case GameData.BuildingCategory.Shop, GameData.BuildingCategory.Tavern
-                        sellCentertext = "客" & preBlock.hrt & "人"
+                        sellCentertext = "客" & preBlock.Guests & "人"
                     Case GameData.BuildingCategory.Inn
-                        sellCentertext = "宿泊客" & preBlock.hrt & "/" & Game.CityMap.GetTourismValue(ifw.hzg, lv) & "人"
+                        sellCentertext = "宿泊客" & preBlock.Guests & "/" & Game.CityMap.GetTourismValue(ifw.hzg, lv) & "人"
                 End Select
 
 
                 If ifw.hzi > 0 AndAlso lv > 0 Then
                     Dim blockInfomation As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
                     If ifw.hzg = GameData.ShopMode.Inn OrElse ifw.hzg = GameData.ShopMode.Lodge Then
-                        refpop = "居住者 " & Game.Populace.Residents(preBlock.hri) & " / " & blockInfomation.hzi & "人"
+                        refpop = "居住者 " & Game.Populace.Residents(preBlock.Id) & " / " & blockInfomation.hzi & "人"
                     Else
-                        refpop = "労働者 " & Game.Populace.Workers(preBlock.hri) & " / " & blockInfomation.hzi & "人"
+                        refpop = "労働者 " & Game.Populace.Workers(preBlock.Id) & " / " & blockInfomation.hzi & "人"
                     End If
                 End If
 
@@ -348,7 +348,7 @@ Public Class CityScreen
                     Select Case ifw.hzg
                         Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
 
-                            salesText = "売上" & preBlock.hru
+                            salesText = "売上" & preBlock.Sales
 
 
                             Dim total As Integer = 0
@@ -358,7 +358,7 @@ Public Class CityScreen
                                 objPosX = 240 + ((objNum - 1) \ 4) * slotWidth
                                 objPosY = 720 - py + ((objNum - 1) Mod 4) * 60
                                 Call Dialoggrafic.DrawImage(Game.Images.GetImage("枠船アイテム"), objPosX, objPosY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                                Dim objPosSale As ShopEntry = Game.TradeRoutes.GetShopEntry(preBlock.hrj, preBlock.hrk, objNum)
+                                Dim objPosSale As ShopEntry = Game.TradeRoutes.GetShopEntry(preBlock.Section, preBlock.Plot, objNum)
                                 If objPosSale.Number > 0 Then
 
                                     Call Dialoggrafic.DrawImage( _
@@ -407,7 +407,7 @@ Public Class CityScreen
 
                     End Select
                     If itg.hzr = GameData.BuildingCategory.Tavern OrElse itg.hzr = GameData.BuildingCategory.Inn Then
-                        salesText = "売上" & preBlock.hru
+                        salesText = "売上" & preBlock.Sales
                     End If
                 End If
 
@@ -418,22 +418,22 @@ Public Class CityScreen
 
             Else
 
-                If preBlock.hrr > 0 Then
-                    tyoum = "造成中 あと" & preBlock.hrr & "turn"
-                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
+                If preBlock.DevelopmentTurnsLeft > 0 Then
+                    tyoum = "造成中 あと" & preBlock.DevelopmentTurnsLeft & "turn"
+                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
                 Else
-                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.hrj, preBlock.hrk)
+                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
 
-                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.hrj, preBlock.hrk)
+                    Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.Section, preBlock.Plot)
 
                     reflevel = reflevel & "成長率" & grouth & ""
                 End If
             End If
 
-            tyoum = tyoum & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.hrj)) & ")"
+            tyoum = tyoum & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.Section)) & ")"
 
             Call Notifier.AddLine(_temp, tyoum, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            Call Notifier.AddLine(_temp, "犯罪発生率" & preBlock.hrs, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            Call Notifier.AddLine(_temp, "犯罪発生率" & preBlock.CrimeRate, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If stateCenterText <> "" Then Call Notifier.AddLine(_temp, stateCenterText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If reflevel <> "" Then Call Notifier.AddLine(_temp, reflevel, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             If sellCentertext <> "" Then Call Notifier.AddLine(_temp, sellCentertext, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
@@ -1161,7 +1161,7 @@ Public Class CityScreen
                     Dim fbgInt As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
                     Dim comand As String
 
-                    comand = Game.CityMap.GetBuildingName(fbgInt.hrl) & " Lv" & fbgInt.hrn & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
+                    comand = Game.CityMap.GetBuildingName(fbgInt.BuildingId) & " Lv" & fbgInt.Level & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
                     If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
                         Call Game.CityMap.DemolishFacility(iSelectedSectionNumber, iSelectedBlockNum, False)
 

@@ -91,11 +91,11 @@ Public Class InformationPanel
                 Dim holds, price, cost As Integer
                 For Each shop As ListItem In Game.CityMap.BuildRenovationRows()
                     Dim f As Facility = Game.CityMap.GetFacilityById(CInt(shop.Value(4)))
-                    For i As Integer = 1 To Game.TradeRoutes.GetSlotCount(f.hrj, f.hrk)
-                        Dim e As ShopEntry = Game.TradeRoutes.GetShopEntry(f.hrj, f.hrk, i)
+                    For i As Integer = 1 To Game.TradeRoutes.GetSlotCount(f.Section, f.Plot)
+                        Dim e As ShopEntry = Game.TradeRoutes.GetShopEntry(f.Section, f.Plot, i)
                         For Each g As ListItem In goods
                             If g.Value(10) = CStr(e.Number) Then
-                                Game.TradeRoutes.SlotTerms(Game.Catalog.GetBuilding(f.hrl).hzg, e, holds, price, cost)
+                                Game.TradeRoutes.SlotTerms(Game.Catalog.GetBuilding(f.BuildingId).hzg, e, holds, price, cost)
                                 Dim row As ListItem = Pick(g, 0, 1, 3, 4)
                                 row.Text = shop.Value(0)
                                 row.Text = shop.Value(2)

@@ -232,8 +232,8 @@ End Class
 ' A completed treasure set (icu combo id).
 Public Class Landmark
     Private ReadOnly key As String
-    Public icu As Integer
-    Public icv As Boolean
+    Public ComboId As Integer
+    Public Completed As Boolean
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -241,11 +241,11 @@ Public Class Landmark
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        icu = CInt(f(0))
-        icv = CBool(f(1))
+        ComboId = CInt(f(0))
+        Completed = CBool(f(1))
     End Sub
-    Public Function fda() As String
-        Return icu & "," & icv
+    Public Function ToSaveString() As String
+        Return ComboId & "," & Completed
     End Function
 End Class
 
@@ -386,5 +386,5 @@ End Class
 
 ' One tile of the area map: idj = how far it is explored.
 Public Class MapCell
-    Public idj As Integer
+    Public Exploration As Integer
 End Class

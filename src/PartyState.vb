@@ -171,7 +171,7 @@ Public Class PartyState
         Condition(6) = Dice.wd(Condition(6))
 
         For Each p As Landmark In landmarks
-            Condition(7) &= p.fda & ":"
+            Condition(7) &= p.ToSaveString & ":"
         Next
         Condition(7) = Dice.wd(Condition(7))
 
@@ -284,7 +284,7 @@ Public Class PartyState
                 values = parts(7).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New Landmark("僕は王国行政官", values(i))
-                    landmarks.Add(d, "ID" & d.icu)
+                    landmarks.Add(d, "ID" & d.ComboId)
                 Next
             End If
         End If
@@ -432,7 +432,7 @@ Public Class PartyState
                 Dim formationId As Integer = 0
                 Dim slotId As Integer = 0
 
-                Game.AreaMap.ewq(nextId, formationId, slotId)
+                Game.AreaMap.GetUnitPosition(nextId, formationId, slotId)
 
                 _currentFormationId = nextId
 
@@ -463,7 +463,7 @@ Public Class PartyState
         For Each p As Unit In units
             If p.hop = 1 Then
                 If p.hoi > 0 Then
-                    Game.AreaMap.ewq(p.hof, formation, slot)
+                    Game.AreaMap.GetUnitPosition(p.hof, formation, slot)
 
                     If formationId = formation Then
                         result = slot
@@ -575,8 +575,8 @@ Public Class PartyState
 
                     Dim formation As Integer
                     Dim slot As Integer
-                    Game.AreaMap.ewq(p.hof, formation, slot)
-                    Game.AreaMap.ewo(formation, slot, 0)
+                    Game.AreaMap.GetUnitPosition(p.hof, formation, slot)
+                    Game.AreaMap.PlaceUnit(formation, slot, 0)
 
                     RemoveItemsOwnedBy(p.hof)
 
@@ -826,11 +826,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.TileSearch2
-                        If GetPerkCount(GameData.PerkId.TileSearch1) >= 100 AndAlso Game.AreaMap.ewy >= 200 Then
+                        If GetPerkCount(GameData.PerkId.TileSearch1) >= 100 AndAlso Game.AreaMap.ExploredTiles >= 200 Then
                             earned = True
                         End If
                     Case GameData.PerkId.TileSearch1
-                        If Game.AreaMap.ewy >= 50 Then
+                        If Game.AreaMap.ExploredTiles >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.TrapTrigger40
@@ -858,11 +858,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.ForestSearch1
-                        If Game.AreaMap.exi >= 5 Then
+                        If Game.AreaMap.ForestTiles >= 5 Then
                             earned = True
                         End If
                     Case GameData.PerkId.ForestSearch3
-                        If GetPerkCount(GameData.PerkId.ForestSearch1) >= 25 AndAlso Game.AreaMap.exi >= 20 Then
+                        If GetPerkCount(GameData.PerkId.ForestSearch1) >= 25 AndAlso Game.AreaMap.ForestTiles >= 20 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Encounter1
@@ -1527,9 +1527,9 @@ Public Class PartyState
         Dim result As Integer
 
         Dim newId As Integer = AddUnit(defId)
-        Dim slot As Integer = Game.AreaMap.ewu(formation, False)
+        Dim slot As Integer = Game.AreaMap.FindFreeBlock(formation, False)
 
-        Game.AreaMap.ewo(formation, slot, newId)
+        Game.AreaMap.PlaceUnit(formation, slot, newId)
 
         Game.Ledger.AddWorkers(1)
 
@@ -1949,7 +1949,7 @@ Public Class PartyState
         Dim result As New ArrayList
 
         For Each p As Ally In allies
-            Dim explored As Integer = Game.AreaMap.ewf(p.icj, p.icl, p.ick).idj
+            Dim explored As Integer = Game.AreaMap.GetCell(p.icj, p.icl, p.ick).Exploration
 
             ' Lists only allies whose map cell has idj of 20 or more.
             If explored >= 20 Then
@@ -1958,7 +1958,7 @@ Public Class PartyState
                 Dim row As New ListItem(20, False)
 
                 row.hiu = siteInfo.ifc
-                row.hiu = Game.AreaMap.evl(p.icj)
+                row.hiu = Game.AreaMap.GetAreaName(p.icj)
                 row.hiu = p.icn
                 row.hiu = p.ico
                 row.hiu = p.icm
@@ -2014,16 +2014,16 @@ Public Class PartyState
 
     Public Sub AddLandmark(comboId As Integer)
         Dim mark As New Landmark("僕は王国行政官")
-        mark.icu = comboId
-        mark.icv = True
-        landmarks.Add(mark, "ID" & mark.icu)
+        mark.ComboId = comboId
+        mark.Completed = True
+        landmarks.Add(mark, "ID" & mark.ComboId)
     End Sub
 
     Public Function HasLandmark(comboId As Integer) As Boolean
         Dim result As Boolean = False
 
         For Each p As Landmark In landmarks
-            If p.icu = comboId Then
+            If p.ComboId = comboId Then
                 result = True
                 Exit For
             End If
@@ -2697,7 +2697,7 @@ Public Class PartyState
 
             Dim stageInfo As Stage = Game.Catalog.GetStage(stageId)
 
-            report &= "ID = " & stageId & " " & Game.AreaMap.evl(stageId) & " Limit " & stageInfo.idd & vbCrLf & vbCrLf
+            report &= "ID = " & stageId & " " & Game.AreaMap.GetAreaName(stageId) & " Limit " & stageInfo.idd & vbCrLf & vbCrLf
 
             For Each p As Site In sites
                 If p.ife = stageId Then

@@ -12,13 +12,13 @@ Public Class Populace
         homes.Clear()
         jobs.Clear()
         For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(GameData.BuildingKind.noble_house)
-            Add(homes, f.hri, GameData.CitySide.Noble, Capacity(GameData.BuildingKind.noble_house, f))
+            Add(homes, f.Id, GameData.CitySide.Noble, Capacity(GameData.BuildingKind.noble_house, f))
         Next
         Dim commoners() As GameData.CitySide = {GameData.CitySide.Merchant, GameData.CitySide.Artisan, GameData.CitySide.Farmer}
         Dim n As Integer = 0
         For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(GameData.BuildingKind.house)
             For i As Integer = 1 To Capacity(GameData.BuildingKind.house, f)
-                Add(homes, f.hri, commoners(n Mod 3), 1)
+                Add(homes, f.Id, commoners(n Mod 3), 1)
                 n += 1
             Next
         Next
@@ -27,7 +27,7 @@ Public Class Populace
 
     ' The end of a turn: each newcomer (GameState.BuildEvents) moves into a house of its class with
     ' room left, if there is one; then the staff places are filled.
-    Public Sub ProcessTurn(ByVal incidents As Collection, ByRef eve As Collection)
+    Public Sub ProcessTurn(ByVal incidents As Collection, ByRef messages As Collection)
         Dim settled As Integer = 0
         For Each inc As Incident In incidents
             Dim house As Integer = Game.CityMap.FindReplaceableFacility(CType(inc.Kind, GameData.CitySide))
@@ -36,7 +36,7 @@ Public Class Populace
                 settled += 1
             End If
         Next
-        If settled > 0 Then Game.AddReport(eve, "newresidents", settled, settled & "人が町に移り住みました", False, 0, "ffffff")
+        If settled > 0 Then Game.AddReport(messages, "newresidents", settled, settled & "人が町に移り住みました", False, 0, "ffffff")
         AssignWorkers()
     End Sub
 
@@ -44,16 +44,10 @@ Public Class Populace
     Public Function Residents(ByVal facilityId As Integer) As Integer
         Return Sum(homes, facilityId)
     End Function
-    Public Function eiz(ByVal facilityId As Integer) As Integer
-        Return Residents(facilityId)
-    End Function
 
     ' Workers of a facility.
     Public Function Workers(ByVal facilityId As Integer) As Integer
         Return Sum(jobs, facilityId)
-    End Function
-    Public Function ejf(ByVal facilityId As Integer) As Integer
-        Return Workers(facilityId)
     End Function
 
     ' A house is pulled down: its residents leave the town, and their jobs with them.
@@ -70,18 +64,12 @@ Public Class Populace
             Next
         Next
     End Sub
-    Public Sub ejh(ByVal facilityId As Integer)
-        Evict(facilityId)
-    End Sub
 
     ' A facility is pulled down: its workers of class side are out of work (they stay residents).
     Public Sub ReleaseWorkers(ByVal side As GameData.CitySide, ByVal facilityId As Integer)
         If Not jobs.ContainsKey(facilityId) Then Return
         jobs(facilityId)(side) = 0
         If Sum(jobs, facilityId) = 0 Then jobs.Remove(facilityId)
-    End Sub
-    Public Sub ejg(ByVal side As GameData.CitySide, ByVal facilityId As Integer)
-        ReleaseWorkers(side, facilityId)
     End Sub
 
     Public Function Total() As Integer
@@ -164,10 +152,10 @@ Public Class Populace
         Dim idle As Integer = ClassCount(side) - Employed(side)
         For Each f As Facility In Game.CityMap.GetFacilitiesByCategory(category, True)
             If idle <= 0 Then Exit For
-            Dim room As Integer = Capacity(Game.Catalog.GetBuilding(f.hrl).hzg, f) - Workers(f.hri)
+            Dim room As Integer = Capacity(Game.Catalog.GetBuilding(f.BuildingId).hzg, f) - Workers(f.Id)
             If room > 0 Then
                 Dim n As Integer = Math.Min(room, idle)
-                Add(jobs, f.hri, side, n)
+                Add(jobs, f.Id, side, n)
                 idle -= n
             End If
         Next
@@ -181,8 +169,8 @@ Public Class Populace
     End Function
     ' Places of a facility at its working level (one lower while it is being renovated).
     Private Function Capacity(ByVal kind As GameData.BuildingKind, ByVal f As Facility) As Integer
-        Dim level As Integer = f.hrn
-        If f.hrq > 0 Then level -= 1
+        Dim level As Integer = f.Level
+        If f.BuildTurnsLeft > 0 Then level -= 1
         Return Game.CityMap.GetBuildingCapacity(kind, level)
     End Function
     Private Shared Sub Add(ByVal table As Dictionary(Of Integer, Integer()), ByVal id As Integer, ByVal side As GameData.CitySide, ByVal n As Integer)

@@ -84,12 +84,12 @@ Public Class ShopPanel
         currentshopkey = Game.CityMap.GetFacilityAt(shopid, facenumber)
         changed = False
 
-        Dim k_data As Building = Game.Catalog.GetBuilding(currentshopkey.hrl)
+        Dim k_data As Building = Game.Catalog.GetBuilding(currentshopkey.BuildingId)
 
         currentCategory = CType(k_data.Category, GameData.ShopMode)
-        currentlist_maxnum = currentshopkey.hrn
+        currentlist_maxnum = currentshopkey.Level
         ' When the facility has a Command, the count passed to GetMaxCost is one lower.
-        If currentshopkey.hrq > 0 Then
+        If currentshopkey.BuildTurnsLeft > 0 Then
             currentlist_maxnum -= 1
         End If
 
@@ -98,13 +98,13 @@ Public Class ShopPanel
         Using GetGraphics(True, 50)
         End Using
         currentlist.Clear()
-        Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentshopkey.hrj, currentshopkey.hrk)
+        Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentshopkey.Section, currentshopkey.Plot)
         ' Slots are numbered from 1. When max is 0 the array is empty, no slots are shown and
         ' drawInfo is skipped.
         Dim ls4(max - 1) As Integer
         Dim ls5(ls4.Count - 1) As Integer
         For i As Integer = 1 To max
-            Dim k_work2 As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.hrj, currentshopkey.hrk, i)
+            Dim k_work2 As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, i)
             ' Each stored entry is copied into a new ShopEntry, so picks and removals edit only
             ' these copies until Commit writes them back.
             Dim k_work3 As New ShopEntry("僕は王国行政官")
@@ -280,7 +280,7 @@ Public Class ShopPanel
                 End Select
             End If
         Next
-        fShopList.Start(currentCategory, max - num, currentlist, currentshopkey.hrj, currentshopkey.hrk, clickedID)
+        fShopList.Start(currentCategory, max - num, currentlist, currentshopkey.Section, currentshopkey.Plot, clickedID)
 
     End Sub
 
@@ -315,7 +315,7 @@ Public Class ShopPanel
 
     Private Sub Refresh_ExecuteButtonClick() Handles MyBase.Commit
         For Each cp As ShopEntry In Me.currentlist
-            Dim kp As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.hrj, currentshopkey.hrk, cp.ShopNumber)
+            Dim kp As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, cp.ShopNumber)
             ' The item number is compared before being overwritten. SellType is reset to 0 only
             ' where the slot now holds a different item than the stored entry, so slots whose item
             ' stays the same keep their SellType.

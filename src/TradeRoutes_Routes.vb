@@ -87,10 +87,10 @@ Partial Public Class TradeRoutes
     Public Function RouteCount() As Integer
         Dim n As Integer = 0
         For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(GameData.BuildingKind.trade_inn)
-            If f.hrq > 0 Then
-                n += f.hrn - 1
+            If f.BuildTurnsLeft > 0 Then
+                n += f.Level - 1
             Else
-                n += f.hrn
+                n += f.Level
             End If
         Next
         Return n

@@ -85,39 +85,39 @@ Partial Public Class TradeRoutes
         Dim n As Integer = 0
         For Each kind As GameData.BuildingKind In New GameData.BuildingKind() {GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar}
             For Each f As Facility In Game.CityMap.GetFacilitiesOfKind(kind)
-                Dim count As Integer = GetSlotCount(f.hrj, f.hrk)
-                f.hrt = 0
-                f.hru = 0
+                Dim count As Integer = GetSlotCount(f.Section, f.Plot)
+                f.Guests = 0
+                f.Sales = 0
                 For i As Integer = 1 To count
-                    GetShopEntry(f.hrj, f.hrk, i).Sold = 0
+                    GetShopEntry(f.Section, f.Plot, i).Sold = 0
                 Next
                 For Each v As Encounter In visitors
                     Dim guests As Integer = 0
                     For i As Integer = 1 To count
-                        Dim e As ShopEntry = GetShopEntry(f.hrj, f.hrk, i)
+                        Dim e As ShopEntry = GetShopEntry(f.Section, f.Plot, i)
                         If e.Number > 0 AndAlso Game.Catalog.GetItem(e.Number).CharaType = v.CityType Then
                             SlotTerms(kind, e, holds, price, cost)
                             Dim k As Integer = Math.Min(v.Level, holds - e.Sold)
                             e.Sold += k
                             sold(e.Number) = GetSoldCount(e.Number) + k
-                            f.hru += k * price
+                            f.Sales += k * price
                             guests = Math.Max(guests, k)
                             Game.Ledger.SetCityLevel(v.CityId, k)
                         End If
                     Next
-                    f.hrt += guests
+                    f.Guests += guests
                 Next
                 Dim total As Integer = 0
                 For i As Integer = 1 To count
-                    If GetShopEntry(f.hrj, f.hrk, i).Number > 0 Then
-                        SlotTerms(kind, GetShopEntry(f.hrj, f.hrk, i), holds, price, cost)
+                    If GetShopEntry(f.Section, f.Plot, i).Number > 0 Then
+                        SlotTerms(kind, GetShopEntry(f.Section, f.Plot, i), holds, price, cost)
                         total += cost
                     End If
                 Next
-                Game.Ledger.AddMoney(f.hru - total)
-                If f.hru > 0 OrElse total > 0 Then
+                Game.Ledger.AddMoney(f.Sales - total)
+                If f.Sales > 0 OrElse total > 0 Then
                     n += 1
-                    Game.AddReport(messages, "shop" & n, f.hru, Game.CityMap.GetDistrictName(f.hrj) & "地区" & f.hrk & "番地の" & Game.ItemNames.BuildingName(kind) & " 客" & f.hrt & "人 売上" & f.hru & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
+                    Game.AddReport(messages, "shop" & n, f.Sales, Game.CityMap.GetDistrictName(f.Section) & "地区" & f.Plot & "番地の" & Game.ItemNames.BuildingName(kind) & " 客" & f.Guests & "人 売上" & f.Sales & "エニス(仕入値" & total & "エニス)", False, 0, "ffffff")
                 End If
             Next
         Next

@@ -21,12 +21,12 @@ Public Class CityTests
         Assert.Equal(1, city.CountActiveCards())
         Assert.Equal(16, city.GetDistrictOf(5))
         Assert.Equal(3, city.CountDistrictPlots(16))
-        Assert.Equal(1, city.GetFacilityAt(5, 1).hrl)
-        Assert.Equal(1, city.GetFacilityAt(5, 1).hrn)
-        Assert.Equal(90, city.GetFacilityAt(5, 2).hrl)
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrr)
-        Assert.Equal(1, city.GetFacilityAt(5, 3).hrs)
+        Assert.Equal(1, city.GetFacilityAt(5, 1).BuildingId)
+        Assert.Equal(1, city.GetFacilityAt(5, 1).Level)
+        Assert.Equal(90, city.GetFacilityAt(5, 2).BuildingId)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).BuildingId)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).DevelopmentTurnsLeft)
+        Assert.Equal(1, city.GetFacilityAt(5, 3).CrimeRate)
         Assert.Equal(0, Game.Ledger.Materials)
         Assert.Equal(1, city.Points)
         Assert.False(city.HasExtraWorker())
@@ -66,8 +66,8 @@ Public Class CityTests
 
         city.ApplyPrisonBonus(New Collection)
 
-        Assert.Equal(3, city.GetFacilityAt(5, 1).hrs)
-        Assert.Equal(2, city.GetFacilityAt(2, 1).hrs)
+        Assert.Equal(3, city.GetFacilityAt(5, 1).CrimeRate)
+        Assert.Equal(2, city.GetFacilityAt(2, 1).CrimeRate)
     End Sub
 
     <Fact>
@@ -80,7 +80,7 @@ Public Class CityTests
         Assert.Equal("資源が10必要です", CType(lines(1), Notifier.Line).Text())
         city.ConstructBuilding(5, 3, 30)
 
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).BuildingId)
         Assert.True(Game.Ledger.CanHireWorker())
         Assert.Equal("//", Game.TradeRoutes.Serialize())
     End Sub
@@ -94,7 +94,7 @@ Public Class CityTests
         Assert.True(city.CheckBuildRequirements(40, New Collection))
         city.ConstructBuilding(5, 3, 40)
 
-        Assert.Equal(40, city.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(40, city.GetFacilityAt(5, 3).BuildingId)
         Assert.Equal(0, Game.TradeRoutes.GetStockCount(1))
     End Sub
 
@@ -124,7 +124,7 @@ Public Class CityTests
         Assert.Equal("改修に必要なものが足りません" & vbCrLf & "資源 <color ff0000>20</color>", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
         city.UpgradeFacilityLevel(5, 2)
 
-        Assert.Equal(90, city.GetFacilityAt(5, 2).hrl)
+        Assert.Equal(90, city.GetFacilityAt(5, 2).BuildingId)
         Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 
@@ -135,7 +135,7 @@ Public Class CityTests
         Game.Ledger.Materials = 100
         Game.Ledger.Prestige = 5
         city.UpgradeFacilityLevel(5, 1)
-        city.GetFacilityAt(5, 1).hrq = 0
+        city.GetFacilityAt(5, 1).BuildTurnsLeft = 0
 
         Assert.Equal(2, city.GetMaxLevel(GameData.BuildingKind.hq))
         Assert.Equal(1000, city.MaxMaterialStock())
@@ -151,12 +151,12 @@ Public Class CityTests
         Dim shop As Facility = BuildFinished(5, 3, 30)
 
         Assert.False(city.CanUpgradeFacility(shop))
-        shop.hrm = 100
+        shop.Experience = 100
         Assert.True(city.CanUpgradeFacility(shop))
 
         city.CompleteProject(5)
         Dim plot4 As Facility = city.GetFacilityAt(5, 4)
-        plot4.hrr = 0
+        plot4.DevelopmentTurnsLeft = 0
         BuildFinished(5, 4, 90)
         Assert.Equal(1, city.GetRequiredCount(5, 4))
         Assert.False(city.CanUpgradeFacility(plot4))
@@ -169,7 +169,7 @@ Public Class CityTests
         Game.Ledger.Materials = 100
         Game.Ledger.Money = 10
         Dim house As Facility = city.GetFacilityAt(5, 2)
-        house.hro = 4
+        house.Damage = 4
 
         Assert.Contains(GameData.ActionKind.repair, Actions(5, 2))
         Assert.DoesNotContain(GameData.ActionKind.upgrade, Actions(5, 2))
@@ -179,7 +179,7 @@ Public Class CityTests
         Assert.Equal(20, money)
         Assert.Equal("修理にはお金20と資源4が必要です", city.GetActionMessage(GameData.ActionKind.repair, 5, 2))
         city.RepairFacility(5, 2)
-        Assert.Equal(4, house.hro)
+        Assert.Equal(4, house.Damage)
         Assert.True(Game.Ledger.CanHireWorker())
     End Sub
 End Class

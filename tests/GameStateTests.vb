@@ -141,7 +141,7 @@ Public Class GameStateTests
     <Fact>
     Public Sub Populace_HousesTheNewcomersWhereThereIsRoom()
         NewGame()
-        Dim house As Integer = Game.CityMap.GetFacilityAt(5, 2).hri
+        Dim house As Integer = Game.CityMap.GetFacilityAt(5, 2).Id
         Dim newcomers As New Collection
         For i As Integer = 1 To 3
             Dim newcomer As New Incident("僕は王国行政官")

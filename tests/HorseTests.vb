@@ -6,8 +6,8 @@ Public Class HorseTests
     ' A finished 交易所 (building 60) of level 1 on plot (5, 3): one trade route.
     Private Shared Sub BuildTradeInn()
         Dim f As Facility = Game.CityMap.GetFacilityAt(5, 3)
-        f.hrl = 60
-        f.hrn = 1
+        f.BuildingId = 60
+        f.Level = 1
     End Sub
 
     <Fact>

@@ -86,7 +86,7 @@ Public Class LawInfoTests
         Game.TradeRoutes.StartTransport(1, 1, 1)
         Game.TradeRoutes.RemoveStock(2, -10)
         Dim shop As Facility = BuildFinished(5, 3, 30)
-        shop.hru = 60
+        shop.Sales = 60
         Game.TradeRoutes.GetShopEntry(5, 3, 1).Number = 2
         Game.TradeRoutes.GetShopEntry(5, 3, 1).Sold = 3
         Dim p As New InformationPanel(host)

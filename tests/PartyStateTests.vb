@@ -62,7 +62,7 @@ Public Class PartyStateTests
         Assert.Equal(0, Game.Units.CountActiveUnits())
         Assert.Equal(0, Game.Units.GetItemsForUnit(id).Count)
         Assert.Equal(materials + 7, Game.Ledger.Materials)
-        Assert.Equal(1, Game.AreaMap.ewu(2, False))
+        Assert.Equal(1, Game.AreaMap.FindFreeBlock(2, False))
         Assert.Equal(1, CType(messages("returnunit"), ReportLine).Value)
     End Sub
 
@@ -197,7 +197,7 @@ Public Class PartyStateTests
         Assert.Equal(1, Game.Units.FindAllyByDetails(1, 2, 3))
         Assert.Empty(Game.Units.BuildAllyReport())
 
-        Game.AreaMap.ewf(1, 3, 2).idj = 20
+        Game.AreaMap.GetCell(1, 3, 2).Exploration = 20
         Dim row As ListItem = Game.Units.BuildAllyReport()(0)
         Assert.Equal("古代の迷宮", row.Value(0))
         Assert.Equal("黄金の剣", row.Value(5))

@@ -59,7 +59,7 @@ Public Class SaveLoadTests
         Game.CityMap.AddPolicyOptions(GameData.BuildingCategory.trade, 2)
         Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
         Game.Ledger.SetCounter(GameData.OptionKind.License)
-        Game.AreaMap.ewo(4, 7, Game.Units.AddUnit(2))
+        Game.AreaMap.PlaceUnit(4, 7, Game.Units.AddUnit(2))
         Game.Units.AcquireTreasure(1)
         Dim orders As New Collection
         Notifier.AddPair(orders, 3, 5)

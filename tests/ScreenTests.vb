@@ -53,7 +53,7 @@ Public Class ScreenTests
         TitleButton("はじめから")
         Assert.IsType(Of ScenePanel)(Shown())
         Assert.Equal(5000, Game.Ledger.Money)
-        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 1).hrl)
+        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 1).BuildingId)
         For i As Integer = 1 To 6
             User.Press(window, Keys.Enter)
         Next
@@ -115,8 +115,8 @@ Public Class ScreenTests
         User.Press(window, Keys.Escape)
         Game.Ledger.Materials = 10
         Game.CityMap.ConstructBuilding(5, 3, 30)
-        Game.CityMap.GetFacilityAt(5, 3).hrq = 0
-        Game.CityMap.GetFacilityAt(5, 2).hro = 2
+        Game.CityMap.GetFacilityAt(5, 3).BuildTurnsLeft = 0
+        Game.CityMap.GetFacilityAt(5, 2).Damage = 2
         Game.Units.AssignFormationUnit(1, 5)
         Dim jumps() As Keys = {Keys.H, Keys.J, Keys.N, Keys.Space}
         Dim plots() As Integer = {3, 2, 1, 1}
@@ -144,7 +144,7 @@ Public Class ScreenTests
             End If
         Next
         User.ClickAt(icon, 15, 15)
-        Assert.Equal(91, Game.CityMap.GetFacilityAt(5, 2).hrl)
+        Assert.Equal(91, Game.CityMap.GetFacilityAt(5, 2).BuildingId)
 
         User.Drag(Town(), 600, 300, 500, 250)
         Assert.Equal({520, 320}, {Game.Ledger.ViewX, Game.Ledger.ViewY})

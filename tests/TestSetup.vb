@@ -99,7 +99,7 @@ Public Module TestSetup
     ' A finished building on an empty plot, paid for.
     Public Function BuildFinished(ByVal sec As Integer, ByVal plot As Integer, ByVal id As Integer) As Facility
         Game.CityMap.ConstructBuilding(sec, plot, id, True)
-        Game.CityMap.GetFacilityAt(sec, plot).hrq = 0
+        Game.CityMap.GetFacilityAt(sec, plot).BuildTurnsLeft = 0
         Return Game.CityMap.GetFacilityAt(sec, plot)
     End Function
 

@@ -22,7 +22,7 @@ Public Class TownBuildingTests
         Assert.True(Game.CityMap.IsCardActive(16))
         Assert.Equal("済み", Game.CityMap.BuildStatusRows()(1).hiu(2))
         Assert.Equal(3, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(2)))
-        Assert.Equal(2, Game.CityMap.GetFacilityAt(2, 1).hrr)
+        Assert.Equal(2, Game.CityMap.GetFacilityAt(2, 1).DevelopmentTurnsLeft)
         Assert.Equal(20, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
         Assert.Equal("命令書がありません", panel.OpenDistrict(4, 16, 0))
@@ -67,7 +67,7 @@ Public Class TownBuildingTests
         User.ClickAt(panel.iov, 60, 30 + 20 * ids.IndexOf("30"))
         boxes.Stop()
         Assert.False(panel.Visible)
-        Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).BuildingId)
         Assert.Equal(0, Game.Ledger.Materials)
         Assert.False(Game.Ledger.CanHireWorker())
         Assert.Equal(2, Game.TradeRoutes.GetSlotCount(5, 3))
@@ -104,7 +104,7 @@ Public Class TownBuildingTests
 
         Assert.Equal("", city.GetActionMessage(GameData.ActionKind.upgrade, 5, 2))
         city.UpgradeFacilityLevel(5, 2)
-        Assert.Equal({91, 2, 2}, {city.GetFacilityAt(5, 2).hrl, city.GetFacilityAt(5, 2).hrn, city.GetFacilityAt(5, 2).hrq})
+        Assert.Equal({91, 2, 2}, {city.GetFacilityAt(5, 2).BuildingId, city.GetFacilityAt(5, 2).Level, city.GetFacilityAt(5, 2).BuildTurnsLeft})
         Assert.Equal(20, Game.Ledger.Materials)
         For Each k As GameData.ActionKind In {GameData.ActionKind.upgrade, GameData.ActionKind.demolish, GameData.ActionKind.repair}
             Assert.Equal("命令書がありません", city.GetActionMessage(k, 5, 1))
@@ -112,17 +112,17 @@ Public Class TownBuildingTests
 
         NextTurn()
         BuildFinished(5, 3, 30)
-        city.GetFacilityAt(5, 3).hro = 3
+        city.GetFacilityAt(5, 3).Damage = 3
         Assert.Equal("", city.GetActionMessage(GameData.ActionKind.repair, 5, 3))
         Dim money As Integer = Game.Ledger.Money
         city.RepairFacility(5, 3)
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hro)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).Damage)
         Assert.Equal({money - 15, 17}, {Game.Ledger.Money, Game.Ledger.Materials})
         Assert.False(Game.Ledger.CanHireWorker())
 
         NextTurn()
         city.DemolishFacility(5, 3, False)
-        Assert.Equal(0, city.GetFacilityAt(5, 3).hrl)
+        Assert.Equal(0, city.GetFacilityAt(5, 3).BuildingId)
         Assert.Equal(0, Game.TradeRoutes.GetSlotCount(5, 3))
         Assert.False(Game.Ledger.CanHireWorker())
     End Sub

@@ -133,16 +133,16 @@ Public Class TurnTests
         Game.Ledger.AddMaterials(100)
         Game.CityMap.ConstructBuilding(sec, plot, 50)
         Dim site As Facility = Game.CityMap.GetFacilityAt(sec, plot)
-        Assert.Equal(2, site.hrq)
+        Assert.Equal(2, site.BuildTurnsLeft)
         Game.CityMap.PlaceBuilding(6, 16, 0)
         Dim plan As Facility = Game.CityMap.GetFacilityAt(6, 1)
-        Assert.Equal(2, plan.hrr)
+        Assert.Equal(2, plan.DevelopmentTurnsLeft)
 
         p.ProcessTurn()
-        Assert.Equal({1, 1, 1}, {site.hrq, plan.hrr, Game.Ledger.Workers})
+        Assert.Equal({1, 1, 1}, {site.BuildTurnsLeft, plan.DevelopmentTurnsLeft, Game.Ledger.Workers})
         Assert.Equal(0, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
         p.ProcessTurn()
-        Assert.Equal({0, 0, 0}, {site.hrq, plan.hrr, Game.Ledger.Workers})
+        Assert.Equal({0, 0, 0}, {site.BuildTurnsLeft, plan.DevelopmentTurnsLeft, Game.Ledger.Workers})
         Assert.Equal(1, Game.CityMap.GetMaxLevel(GameData.BuildingKind.prison))
     End Sub
 
@@ -180,22 +180,22 @@ Public Class TurnTests
         Game.TradeRoutes.GetShopEntry(4, 2, 1).Number = 3
         Game.TradeRoutes.GetShopEntry(4, 2, 1).Value = ShopListView.Lot
         Game.TradeRoutes.StartTransport(1, 1, 2)
-        Game.CityMap.GetFacilityAt(5, 2).hrs = 10
+        Game.CityMap.GetFacilityAt(5, 2).CrimeRate = 10
         Dim money As Integer = Game.Ledger.Money - Game.Ledger.TotalUpkeep()
         Dice.Reseed(0, 0, 0, 1)                        ' no visitors of its own from リーベル
 
         p.ProcessTurn()
 
-        Assert.Equal({5, 5, 5, 150}, {Game.TradeRoutes.GetShopEntry(4, 1, 1).Sold, Game.TradeRoutes.GetShopEntry(4, 1, 2).Sold, shop.hrt, shop.hru})
-        Assert.Equal({0, 0, 0}, {Game.TradeRoutes.GetShopEntry(4, 2, 1).Sold, other.hrt, other.hru})
-        Assert.Equal({10, 80}, {inn.hrt, inn.hru})
+        Assert.Equal({5, 5, 5, 150}, {Game.TradeRoutes.GetShopEntry(4, 1, 1).Sold, Game.TradeRoutes.GetShopEntry(4, 1, 2).Sold, shop.Guests, shop.Sales})
+        Assert.Equal({0, 0, 0}, {Game.TradeRoutes.GetShopEntry(4, 2, 1).Sold, other.Guests, other.Sales})
+        Assert.Equal({10, 80}, {inn.Guests, inn.Sales})
         ' sales 150 less the goods: 食材 is paid by the lot (5 x 5), パン as sold (5 x 10)
         Assert.Equal(money + 150 - 75 + 80, Game.Ledger.Money)
         Assert.Equal({10, 30}, {Game.Ledger.GetCityIncome(1), Game.Ledger.GetCityDefense(1)})
         Game.TradeRoutes.Deserialize(Game.TradeRoutes.Serialize())   ' as a save and load do
         Assert.Equal(5, Game.TradeRoutes.GetSoldCount(1))
-        Assert.Equal({1, 0}, {shop.hrm, Game.CityMap.GetFacilityAt(5, 2).hrm})
-        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).hro)
+        Assert.Equal({1, 0}, {shop.Experience, Game.CityMap.GetFacilityAt(5, 2).Experience})
+        Assert.Equal(1, Game.CityMap.GetFacilityAt(5, 2).Damage)
         Assert.Equal("西地区1番地の商店 客5人 売上150エニス(仕入値75エニス)", Line(p, "shop1").Text)
         Assert.Contains("inn1", Keys(p))
         Assert.Contains("crime1", Keys(p))
