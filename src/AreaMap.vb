@@ -1,4 +1,4 @@
-' The area map (Game.ql): where each unit stands (section = area, block = place in it) and how far
+' The area map (Game.AreaMap): where each unit stands (section = area, block = place in it) and how far
 ' each tile of each area is explored, with the running counts of explored tiles and forest tiles.
 Public Class AreaMap
     Public Const Areas As Integer = 30
@@ -66,7 +66,7 @@ Public Class AreaMap
         Return Game.Catalog.GetStage(id).Name
     End Function
 
-    ' Fields joined by "|": unit places (unit,section,block;…), explored tiles (area,y,x,value;…), ewy, exi.
+    ' Fields joined by "|": unit places (unit,section,block;…), explored tiles (area,y,x,value;…), ExploredTiles, ForestTiles.
     Public Function Serialize() As String
         Dim places As New List(Of String)
         For Each kv As KeyValuePair(Of Integer, Integer()) In positions

@@ -40,7 +40,7 @@ Partial Public Class City
 
         '地区
         For Each c As Card In cardList
-            parts(0) = parts(0) & c.bwg & ":"
+            parts(0) = parts(0) & c.SaveString & ":"
             c = Nothing
         Next
         parts(0) = Dice.wd(parts(0))
@@ -82,7 +82,7 @@ Partial Public Class City
             '各要素の復元
             For i = 0 To ar.Length - 1
                 Dim c As Card = New Card("僕は王国行政官", ar(i))
-                cardList.Add(c, "ID" & c.hrc)
+                cardList.Add(c, "ID" & c.Id)
             Next
         End If
         '施設があるならば
@@ -338,17 +338,17 @@ Partial Public Class City
             Dim c As Card = New Card("僕は王国行政官")
 
             With c
-                .hrc = draft.ige
-                .hrd = draft.igg
-                .hre = False
-                .hrf = 0
+                .Id = draft.ige
+                .Section = draft.igg
+                .Active = False
+                .ActivatedTurn = 0
             End With
 
             '川だったら開始時点から使える状態にする
-            If c.hrc = 20 Then c.hre = True
+            If c.Id = 20 Then c.Active = True
 
             '追加
-            cardList.Add(c, "ID" & c.hrc)
+            cardList.Add(c, "ID" & c.Id)
         Next
     End Sub
     '================================================================================
@@ -374,7 +374,7 @@ Partial Public Class City
     Public Function IsCardActive(ByVal ID As Integer) As Boolean
         IsCardActive = False
         Try
-            IsCardActive = cardList("ID" & ID).hre
+            IsCardActive = cardList("ID" & ID).Active
         Catch ex As Exception
         End Try
     End Function
@@ -462,11 +462,11 @@ Partial Public Class City
     Public Sub PlaceBuilding(ByVal ID As Integer, ByVal now_id As Integer, ByVal point As Integer, Optional ByVal no_cost As Boolean = False)
         For Each td As Card In cardList
             '地区が一致したならば
-            If td.hrd = ID Then
-                td.hrg = now_id
-                td.hrf = Game.Ledger.Turn
-                td.hre = True
-                td.hrh = point
+            If td.Section = ID Then
+                td.ProjectId = now_id
+                td.ActivatedTurn = Game.Ledger.Turn
+                td.Active = True
+                td.Zoning = point
 
                 '修了時間の調整を行う
                 Dim shisetsu As Project = Game.Catalog.GetProject(now_id)
@@ -493,8 +493,8 @@ Partial Public Class City
                 End If
 
                 '空き地作製
-                For j As Integer = 1 To CountDistrictPlots(td.hrg)
-                    AddFacility(ID, td.hrg, j, t)
+                For j As Integer = 1 To CountDistrictPlots(td.ProjectId)
+                    AddFacility(ID, td.ProjectId, j, t)
                 Next
             End If
         Next
@@ -522,7 +522,7 @@ Partial Public Class City
 
             '資源を減らす
             Game.Ledger.SpendMaterials(zen_kosuu)
-            districtCard.hrg = c_id
+            districtCard.ProjectId = c_id
 
             For i As Integer = 1 To c_bango
                 Dim f As Facility = GetFacilityAt(ID, i)
@@ -543,8 +543,8 @@ Partial Public Class City
     Public Function GetCardSlot(ByVal ID As Integer) As Integer
         GetCardSlot = 0
         For Each b As Card In cardList
-            If b.hrc = ID Then
-                GetCardSlot = b.hrd
+            If b.Id = ID Then
+                GetCardSlot = b.Section
                 Exit For
             End If
         Next
@@ -557,8 +557,8 @@ Partial Public Class City
     Public Function GetCardId(ByVal ID As Integer) As Integer
         GetCardId = 0
         For Each b As Card In cardList
-            If b.hrd = ID Then
-                GetCardId = b.hrc
+            If b.Section = ID Then
+                GetCardId = b.Id
                 Exit For
             End If
         Next
@@ -656,7 +656,7 @@ Partial Public Class City
     Public Function CountActiveCards() As Integer
         CountActiveCards = 0
         For Each q As Card In cardList
-            If q.hre = True Then
+            If q.Active = True Then
                 CountActiveCards += 1
             End If
         Next
@@ -786,8 +786,8 @@ Partial Public Class City
     Public Function GetDistrictOf(ByVal ID As Integer) As Integer
         GetDistrictOf = 0
         For Each b As Card In cardList
-            If b.hrd = ID Then
-                GetDistrictOf = b.hrg
+            If b.Section = ID Then
+                GetDistrictOf = b.ProjectId
                 Exit For
             End If
         Next
@@ -902,8 +902,8 @@ Partial Public Class City
     Public Function CountZoneBuildings(ByVal zoning As GameData.ZoningRule) As Integer
         CountZoneBuildings = 0
         For Each b As Card In cardList
-            If b.hrd > 0 AndAlso b.hrg > 0 AndAlso b.hre Then
-                Dim districtZoning As GameData.ZoningRule = b.hrh
+            If b.Section > 0 AndAlso b.ProjectId > 0 AndAlso b.Active Then
+                Dim districtZoning As GameData.ZoningRule = b.Zoning
                 If zoning = districtZoning Then
                     CountZoneBuildings += 1
                 End If
@@ -937,8 +937,8 @@ Partial Public Class City
     Public Function GetZoning(ByVal ID As Integer) As GameData.ZoningRule
         GetZoning = GameData.ZoningRule.unlimited
         For Each b As Card In cardList
-            If b.hrd = ID Then
-                GetZoning = b.hrh
+            If b.Section = ID Then
+                GetZoning = b.Zoning
                 Exit For
             End If
         Next

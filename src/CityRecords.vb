@@ -3,15 +3,15 @@
 ' plans and unlock requirements). Saved records write their fields joined with "," (never ":" or "/",
 ' which City.Serialize uses between records and lists).
 
-' State of one district card (地区情報), kept under "ID" & hrc.
+' State of one district card (地区情報), kept under "ID" & Id.
 Public Class Card
     Private ReadOnly key As String
-    Public hrc As Integer      ' hex id (地区ID)
-    Public hrd As Integer      ' section 1..9 (施設ID)
-    Public hre As Boolean      ' opened (整備済み)
-    Public hrf As Integer      ' turn it was opened
-    Public hrg As Integer      ' current plan id
-    Public hrh As Integer      ' zoning rule (ZoningRule)
+    Public Id As Integer      ' hex id (地区ID)
+    Public Section As Integer      ' section 1..9 (施設ID)
+    Public Active As Boolean      ' opened (整備済み)
+    Public ActivatedTurn As Integer      ' turn it was opened
+    Public ProjectId As Integer      ' current plan id
+    Public Zoning As Integer      ' zoning rule (ZoningRule)
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -19,23 +19,23 @@ Public Class Card
     Public Sub New(ByVal key As String, ByVal data As String)
         Me.key = key
         Dim v() As String = data.Split(","c)
-        hrc = CInt(v(0))
-        hrd = CInt(v(1))
-        hre = (v(2) = "1")
-        hrf = CInt(v(3))
-        hrg = CInt(v(4))
-        hrh = CInt(v(5))
+        Id = CInt(v(0))
+        Section = CInt(v(1))
+        Active = (v(2) = "1")
+        ActivatedTurn = CInt(v(3))
+        ProjectId = CInt(v(4))
+        Zoning = CInt(v(5))
     End Sub
-    Public ReadOnly Property bwg As String
+    Public ReadOnly Property SaveString As String
         Get
             Dim flag As String = "0"
-            If hre Then flag = "1"
-            Return Join(New String() {CStr(hrc), CStr(hrd), flag, CStr(hrf), CStr(hrg), CStr(hrh)}, ",")
+            If Active Then flag = "1"
+            Return Join(New String() {CStr(Id), CStr(Section), flag, CStr(ActivatedTurn), CStr(ProjectId), CStr(Zoning)}, ",")
         End Get
     End Property
 End Class
 
-' One plot (施設) of a section, kept under "ID" & hri.
+' One plot (施設) of a section, kept under "ID" & Id.
 Public Class Facility
     Private ReadOnly key As String
     Public Id As Integer      ' facility id
@@ -80,7 +80,7 @@ Public Class Facility
     End Function
 End Class
 
-' One entry of the policy list (適用リスト), kept under "ID" & ifl.
+' One entry of the policy list (適用リスト), kept under "ID" & BuildingId.
 Public Class Policy
     Private ReadOnly key As String
     Public BuildingId As Integer      ' building id

@@ -1,5 +1,5 @@
-' City's part of the end of a turn (ResultPanel): every build or renovation (hrq) and every plot
-' development (hrr) under way comes one turn nearer to done; finished buildings gain experience and
+' City's part of the end of a turn (ResultPanel): every build or renovation (BuildTurnsLeft) and every plot
+' development (DevelopmentTurnsLeft) under way comes one turn nearer to done; finished buildings gain experience and
 ' suffer crime; the inns lodge the turn's visitors.
 Partial Public Class City
     Public Sub AdvanceConstruction()
@@ -10,7 +10,7 @@ Partial Public Class City
     End Sub
 
     ' Each finished building whose type has experience gains its plot's growth rate (GetSupply), and
-    ' crime, at the plot's crime rate (hrs in tenths: 1 is one turn in ten), damages it by one (hro).
+    ' crime, at the plot's crime rate (CrimeRate in tenths: 1 is one turn in ten), damages it by one (Damage).
     Public Sub ApplyGrowthAndCrime(ByRef messages As Collection)
         Dim grown As Integer = 0
         Dim n As Integer = 0
@@ -34,7 +34,7 @@ Partial Public Class City
 
     ' The inns lodge the turn's visitors (Encounter parties of Level visitors), each inn up to its
     ' rooms (GetTourismValue) while any are left, each guest paying its fee (GetEntertainmentValue):
-    ' the inn's guests (hrt) and sales (hru). Every visitor's city records them as its tourists.
+    ' the inn's guests (Guests) and sales (Sales). Every visitor's city records them as its tourists.
     Public Sub LodgeVisitors(ByVal visitors As Collection, ByRef messages As Collection)
         Dim left As Integer = 0
         For Each v As Encounter In visitors

@@ -1,5 +1,5 @@
 ' The column layouts of the list tables, declared by ColumnLayoutBuilder.BuildAllColumns at start and
-' looked up by name (Game.Columns = Game.qe).
+' looked up by name (Game.Columns).
 Public Class ColumnLayouts
     Public Class Column
         Public Title As String

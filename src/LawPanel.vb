@@ -229,7 +229,7 @@ Partial Public Class HorseCommandPanel
                         dxa(dwd, False, "はい")
                     End If
                 Case 4 'Trade
-                    ' Trade needs both esp and emx; when either is false, esp is checked first, so
+                    ' Trade needs both esp and HasFreeRoute; when either is false, esp is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
                     If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
                         fSellTrade.gyx()

@@ -1,22 +1,22 @@
 ' The records of PartyState (units, their members, formation levels, sites, treasures, monster
-' records, skills) and the static party tables that Game.qj serves. Each saved record is written as
+' records, skills) and the static party tables that Game.Catalog serves. Each saved record is written as
 ' its fields joined by "," (never ":" or "/", which PartyState uses between records and fields).
 
-' A hired formation (陣形). hoi/hom are its action points (行動), hoj/hon its carried food.
+' A hired formation (陣形). ActionPoints/MaxActionPoints are its action points (行動), Food/MaxFood its carried food.
 Public Class Unit
     Private ReadOnly key As String
-    Public hof As Integer
+    Public Id As Integer
     Public UnitDefId As Integer
-    Public hox As Integer
-    Public hoi As Integer
-    Public hom As Integer
-    Public hoj As Integer
-    Public hon As Integer
-    Public hok As Integer
-    Public hol As Integer
+    Public Level As Integer
+    Public ActionPoints As Integer
+    Public MaxActionPoints As Integer
+    Public Food As Integer
+    Public MaxFood As Integer
+    Public Exploration As Integer
+    Public Stealth As Integer
     Public hoo As Boolean
-    Public hop As Integer
-    Public hou As Integer
+    Public State As Integer
+    Public Materials As Integer
     Public hov As Integer
     Private ReadOnly perks(5) As Integer
 
@@ -26,18 +26,18 @@ Public Class Unit
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        hof = CInt(f(0))
+        Id = CInt(f(0))
         UnitDefId = CInt(f(1))
-        hox = CInt(f(2))
-        hoi = CInt(f(3))
-        hom = CInt(f(4))
-        hoj = CInt(f(5))
-        hon = CInt(f(6))
-        hok = CInt(f(7))
-        hol = CInt(f(8))
+        Level = CInt(f(2))
+        ActionPoints = CInt(f(3))
+        MaxActionPoints = CInt(f(4))
+        Food = CInt(f(5))
+        MaxFood = CInt(f(6))
+        Exploration = CInt(f(7))
+        Stealth = CInt(f(8))
         hoo = CBool(f(9))
-        hop = CInt(f(10))
-        hou = CInt(f(11))
+        State = CInt(f(10))
+        Materials = CInt(f(11))
         hov = CInt(f(12))
         For i As Integer = 0 To 5
             perks(i) = CInt(f(13 + i))
@@ -54,36 +54,36 @@ Public Class Unit
         End Set
     End Property
 
-    ' Action points: awp adds, awq spends.
-    Public Sub awp(ByVal n As Integer)
-        hoi += n
+    ' Action points: AddActionPoints adds, SpendActionPoints spends.
+    Public Sub AddActionPoints(ByVal n As Integer)
+        ActionPoints += n
     End Sub
-    Public Sub awq(ByVal n As Integer)
-        hoi -= n
+    Public Sub SpendActionPoints(ByVal n As Integer)
+        ActionPoints -= n
     End Sub
-    ' Carried food: awu spends.
-    Public Sub awu(ByVal n As Integer)
-        hoj -= n
+    ' Carried food: ConsumeFood spends.
+    Public Sub ConsumeFood(ByVal n As Integer)
+        Food -= n
     End Sub
 
     Public Function ToSaveString() As String
-        Return String.Join(",", New String() {hof, UnitDefId, hox, hoi, hom, hoj, hon, hok, hol, hoo, hop, hou, hov}) & "," & String.Join(",", perks)
+        Return String.Join(",", New String() {Id, UnitDefId, Level, ActionPoints, MaxActionPoints, Food, MaxFood, Exploration, Stealth, hoo, State, Materials, hov}) & "," & String.Join(",", perks)
     End Function
 End Class
 
-' One member of a unit, standing on the unit's 5x5 grid. hpc/Durability are its current/full HP;
+' One member of a unit, standing on the unit's 5x5 grid. Hp/Durability are its current/full HP;
 ' the default property holds its combat values by GameData.SkillTier.
 Public Class Item
     Private ReadOnly key As String
-    Public hpb As Integer
-    Public hpc As Integer
+    Public Id As Integer
+    Public Hp As Integer
     Public Durability As Integer
     Public hpd As Integer
-    Public hpe As Integer
-    Public hpg As Integer
-    Public hph As Integer
-    Public hpn As Integer
-    Public hpp As Integer
+    Public GridOrder As Integer
+    Public Column As Integer
+    Public Row As Integer
+    Public OwnerId As Integer
+    Public Slot As Integer
     Private ReadOnly values(GameData.SkillTier.Accuracy) As Integer
 
     Public Sub New(ByVal key As String)
@@ -92,15 +92,15 @@ Public Class Item
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        hpb = CInt(f(0))
-        hpc = CInt(f(1))
+        Id = CInt(f(0))
+        Hp = CInt(f(1))
         Durability = CInt(f(2))
         hpd = CInt(f(3))
-        hpe = CInt(f(4))
-        hpg = CInt(f(5))
-        hph = CInt(f(6))
-        hpn = CInt(f(7))
-        hpp = CInt(f(8))
+        GridOrder = CInt(f(4))
+        Column = CInt(f(5))
+        Row = CInt(f(6))
+        OwnerId = CInt(f(7))
+        Slot = CInt(f(8))
         For i As Integer = 0 To values.Length - 1
             values(i) = CInt(f(9 + i))
         Next
@@ -115,22 +115,22 @@ Public Class Item
         End Set
     End Property
 
-    ' Heals (adds to hpc).
-    Public Sub azg(ByVal n As Integer)
-        hpc += n
+    ' Heals (adds to Hp).
+    Public Sub Heal(ByVal n As Integer)
+        Hp += n
     End Sub
 
-    Public Function bal() As String
-        Return String.Join(",", New String() {hpb, hpc, Durability, hpd, hpe, hpg, hph, hpn, hpp}) & "," & String.Join(",", values)
+    Public Function ToSaveString() As String
+        Return String.Join(",", New String() {Id, Hp, Durability, hpd, GridOrder, Column, Row, OwnerId, Slot}) & "," & String.Join(",", values)
     End Function
 End Class
 
-' The formation level (ikb) and experience (ikc) of one unit definition (ika).
+' The formation level (Level) and experience (Experience) of one unit definition (UnitDefId).
 Public Class LevelRecord
     Private ReadOnly key As String
-    Public ika As Integer
-    Public ikb As Integer
-    Public ikc As Integer
+    Public UnitDefId As Integer
+    Public Level As Integer
+    Public Experience As Integer
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -138,39 +138,38 @@ Public Class LevelRecord
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ika = CInt(f(0))
-        ikb = CInt(f(1))
-        ikc = CInt(f(2))
+        UnitDefId = CInt(f(0))
+        Level = CInt(f(1))
+        Experience = CInt(f(2))
     End Sub
-    Public Sub gau(ByVal n As Integer)
-        ikb += n
+    Public Sub AddLevels(ByVal n As Integer)
+        Level += n
     End Sub
-    Public Sub gax(ByVal n As Integer)
-        ikc += n
+    Public Sub AddExperience(ByVal n As Integer)
+        Experience += n
     End Sub
-    Public Sub gay(ByVal n As Integer)
-        ikc -= n
+    Public Sub RemoveExperience(ByVal n As Integer)
+        Experience -= n
     End Sub
-    Public Function gba() As String
-        Return ika & "," & ikb & "," & ikc
+    Public Function ToSaveString() As String
+        Return UnitDefId & "," & Level & "," & Experience
     End Function
 End Class
 
-' The state of one site (迷宮), keyed by its site id ici: region icj and place (ick, icl), times
-' cleared icm (踏破数), exploration icn (探索値), visits ico (回数), monster rate Strength, kind icq
-' and horses found icr (馬車馬発見数).
+' The state of one site (迷宮), keyed by SiteId: its Region and place (X, Y), ClearCount (踏破数),
+' Exploration (探索値), VisitCount (回数), monster rate Strength, Kind and HorsesFound (馬車馬発見数).
 Public Class Ally
     Private ReadOnly key As String
-    Public ici As Integer
-    Public icj As Integer
-    Public ick As Integer
-    Public icl As Integer
-    Public icm As Integer
-    Public icn As Integer
-    Public ico As Integer
+    Public SiteId As Integer
+    Public Region As Integer
+    Public X As Integer
+    Public Y As Integer
+    Public ClearCount As Integer
+    Public Exploration As Integer
+    Public VisitCount As Integer
     Public Strength As Integer
-    Public icq As GameData.AllyKind
-    Public icr As Integer
+    Public Kind As GameData.AllyKind
+    Public HorsesFound As Integer
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -178,42 +177,42 @@ Public Class Ally
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ici = CInt(f(0))
-        icj = CInt(f(1))
-        ick = CInt(f(2))
-        icl = CInt(f(3))
-        icm = CInt(f(4))
-        icn = CInt(f(5))
-        ico = CInt(f(6))
+        SiteId = CInt(f(0))
+        Region = CInt(f(1))
+        X = CInt(f(2))
+        Y = CInt(f(3))
+        ClearCount = CInt(f(4))
+        Exploration = CInt(f(5))
+        VisitCount = CInt(f(6))
         Strength = CInt(f(7))
-        icq = CInt(f(8))
-        icr = CInt(f(9))
+        Kind = CInt(f(8))
+        HorsesFound = CInt(f(9))
     End Sub
-    Public Sub fbo(ByVal n As Integer)
-        icm += n
+    Public Sub AddClears(ByVal n As Integer)
+        ClearCount += n
     End Sub
-    Public Sub fbs(ByVal n As Integer)
-        icn += n
+    Public Sub AddExploration(ByVal n As Integer)
+        Exploration += n
     End Sub
-    Public Sub fbw(ByVal n As Integer)
-        ico += n
+    Public Sub AddVisits(ByVal n As Integer)
+        VisitCount += n
     End Sub
-    Public Sub fce(ByVal n As Integer)
-        icq += n
+    Public Sub IncreaseKind(ByVal n As Integer)
+        Kind += n
     End Sub
-    Public Sub fci(ByVal n As Integer)
-        icr += n
+    Public Sub AddHorsesFound(ByVal n As Integer)
+        HorsesFound += n
     End Sub
-    Public Function fck() As String
-        Return String.Join(",", New String() {ici, icj, ick, icl, icm, icn, ico, Strength, CInt(icq), icr})
+    Public Function ToSaveString() As String
+        Return String.Join(",", New String() {SiteId, Region, X, Y, ClearCount, Exploration, VisitCount, Strength, CInt(Kind), HorsesFound})
     End Function
 End Class
 
-' A treasure found (ics id, ict held).
+' A treasure found (TreasureId id, Acquired held).
 Public Class TreasureState
     Private ReadOnly key As String
-    Public ics As Integer
-    Public ict As Boolean
+    Public TreasureId As Integer
+    Public Acquired As Boolean
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -221,15 +220,15 @@ Public Class TreasureState
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ics = CInt(f(0))
-        ict = CBool(f(1))
+        TreasureId = CInt(f(0))
+        Acquired = CBool(f(1))
     End Sub
-    Public Function fcs() As String
-        Return ics & "," & ict
+    Public Function ToSaveString() As String
+        Return TreasureId & "," & Acquired
     End Function
 End Class
 
-' A completed treasure set (icu combo id).
+' A completed treasure set (ComboId combo id).
 Public Class Landmark
     Private ReadOnly key As String
     Public ComboId As Integer
@@ -249,11 +248,11 @@ Public Class Landmark
     End Function
 End Class
 
-' The record of one monster (ikd = UnitInfo id): ike times defeated.
+' The record of one monster (MonsterId = UnitInfo id): DefeatCount times defeated.
 Public Class Trial
     Private ReadOnly key As String
-    Public ikd As Integer
-    Public ike As Integer
+    Public MonsterId As Integer
+    Public DefeatCount As Integer
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -261,22 +260,22 @@ Public Class Trial
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ikd = CInt(f(0))
-        ike = CInt(f(1))
+        MonsterId = CInt(f(0))
+        DefeatCount = CInt(f(1))
     End Sub
-    Public Sub gbg(ByVal n As Integer)
-        ike += n
+    Public Sub AddDefeats(ByVal n As Integer)
+        DefeatCount += n
     End Sub
-    Public Function gbj() As String
-        Return ikd & "," & ike
+    Public Function ToSaveString() As String
+        Return MonsterId & "," & DefeatCount
     End Function
 End Class
 
-' A formation skill earned (ikf) and how often it was equipped (ikg).
+' A formation skill earned (Perk) and how often it was equipped (UseCount).
 Public Class PerkRecord
     Private ReadOnly key As String
-    Public ikf As GameData.PerkId
-    Public ikg As Integer
+    Public Perk As GameData.PerkId
+    Public UseCount As Integer
 
     Public Sub New(ByVal key As String)
         Me.key = key
@@ -284,14 +283,14 @@ Public Class PerkRecord
     Public Sub New(ByVal key As String, ByVal saveString As String)
         Me.New(key)
         Dim f() As String = saveString.Split(","c)
-        ikf = CInt(f(0))
-        ikg = CInt(f(1))
+        Perk = CInt(f(0))
+        UseCount = CInt(f(1))
     End Sub
-    Public Sub gbp(ByVal n As Integer)
-        ikg += n
+    Public Sub AddUses(ByVal n As Integer)
+        UseCount += n
     End Sub
-    Public Function gbs() As String
-        Return CInt(ikf) & "," & ikg
+    Public Function ToSaveString() As String
+        Return CInt(Perk) & "," & UseCount
     End Function
 End Class
 
@@ -384,7 +383,7 @@ Public Class UnitInfo
     Public hqm As Integer
 End Class
 
-' One tile of the area map: idj = how far it is explored.
+' One tile of the area map: Exploration = how far it is explored.
 Public Class MapCell
     Public Exploration As Integer
 End Class

@@ -148,17 +148,17 @@ Public Class PartyState
         Condition(0) = Dice.wd(Condition(0))
 
         For Each p As LevelRecord In levelRecords
-            Condition(1) &= p.gba & ":"
+            Condition(1) &= p.ToSaveString & ":"
         Next
         Condition(1) = Dice.wd(Condition(1))
 
         For Each p As Ally In allies
-            Condition(2) &= p.fck & ":"
+            Condition(2) &= p.ToSaveString & ":"
         Next
         Condition(2) = Dice.wd(Condition(2))
 
         For Each p As Item In items
-            Condition(3) &= p.bal & ":"
+            Condition(3) &= p.ToSaveString & ":"
         Next
         Condition(3) = Dice.wd(Condition(3))
 
@@ -166,7 +166,7 @@ Public Class PartyState
         Condition(5) = suppliesCounter.GetValue
 
         For Each p As TreasureState In treasures
-            Condition(6) &= p.fcs & ":"
+            Condition(6) &= p.ToSaveString & ":"
         Next
         Condition(6) = Dice.wd(Condition(6))
 
@@ -176,12 +176,12 @@ Public Class PartyState
         Condition(7) = Dice.wd(Condition(7))
 
         For Each p As Trial In trials
-            Condition(8) &= p.gbj & ":"
+            Condition(8) &= p.ToSaveString & ":"
         Next
         Condition(8) = Dice.wd(Condition(8))
 
         For Each p As PerkRecord In perks
-            Condition(9) &= p.gbs & ":"
+            Condition(9) &= p.ToSaveString & ":"
         Next
         Condition(9) = Dice.wd(Condition(9))
 
@@ -226,7 +226,7 @@ Public Class PartyState
                 values = parts(0).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New Unit("僕は王国行政官", values(i))
-                    units.Add(d, "ID" & d.hof)
+                    units.Add(d, "ID" & d.Id)
                 Next
             End If
         End If
@@ -236,7 +236,7 @@ Public Class PartyState
                 values = parts(1).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New LevelRecord("僕は王国行政官", values(i))
-                    levelRecords.Add(d, "ID" & d.ika)
+                    levelRecords.Add(d, "ID" & d.UnitDefId)
                 Next
             End If
         End If
@@ -246,7 +246,7 @@ Public Class PartyState
                 values = parts(2).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New Ally("僕は王国行政官", values(i))
-                    allies.Add(d, "ID" & d.ici)
+                    allies.Add(d, "ID" & d.SiteId)
                 Next
             End If
         End If
@@ -256,7 +256,7 @@ Public Class PartyState
                 values = parts(3).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New Item("僕は王国行政官", values(i))
-                    items.Add(d, "ID" & d.hpb)
+                    items.Add(d, "ID" & d.Id)
                 Next
             End If
         End If
@@ -274,7 +274,7 @@ Public Class PartyState
                 values = parts(6).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New TreasureState("僕は王国行政官", values(i))
-                    treasures.Add(d, "ID" & d.ics)
+                    treasures.Add(d, "ID" & d.TreasureId)
                 Next
             End If
         End If
@@ -294,7 +294,7 @@ Public Class PartyState
                 values = parts(8).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New Trial("僕は王国行政官", values(i))
-                    trials.Add(d, "ID" & d.ikd)
+                    trials.Add(d, "ID" & d.MonsterId)
                 Next
             End If
         End If
@@ -304,7 +304,7 @@ Public Class PartyState
                 values = parts(9).Split(":")
                 For i = 0 To values.Length - 1
                     Dim d As New PerkRecord("僕は王国行政官", values(i))
-                    perks.Add(d, "ID" & d.ikf)
+                    perks.Add(d, "ID" & d.Perk)
                 Next
             End If
         End If
@@ -373,8 +373,8 @@ Public Class PartyState
     End Sub
 
     ''' <summary>
-    ''' Moves to the next ready unit after _currentFormationId, a ready unit being one with hop = 1
-    ''' and hoi &gt; 0. It returns that unit's formation and puts its slot into slot. Example: ready
+    ''' Moves to the next ready unit after _currentFormationId, a ready unit being one with State = 1
+    ''' and ActionPoints &gt; 0. It returns that unit's formation and puts its slot into slot. Example: ready
     ''' ids 3, 5, 8 in collection order. Current 5 gives 8, current 8 wraps to 3, and current 0
     ''' gives 3.
     ''' </summary>
@@ -385,12 +385,12 @@ Public Class PartyState
 
         Dim firstId As Integer = 0
         For Each p As Unit In units
-            If p.hop = 1 Then
-                If p.hoi > 0 Then
+            If p.State = 1 Then
+                If p.ActionPoints > 0 Then
                     readyCount += 1
 
                     If firstId = 0 Then
-                        firstId = p.hof
+                        firstId = p.Id
                     End If
                 End If
             End If
@@ -401,18 +401,18 @@ Public Class PartyState
 
             Dim nextId As Integer = 0
             For Each p As Unit In units
-                If p.hop = 1 Then
-                    If p.hoi > 0 Then
+                If p.State = 1 Then
+                    If p.ActionPoints > 0 Then
                         If _currentFormationId = 0 Then
-                            nextId = p.hof
+                            nextId = p.Id
                             Exit For
                         End If
 
-                        If p.hof = _currentFormationId Then
+                        If p.Id = _currentFormationId Then
                             passedCurrent = True
                         Else
                             If passedCurrent Then
-                                nextId = p.hof
+                                nextId = p.Id
                                 Exit For
                             End If
                         End If
@@ -461,9 +461,9 @@ Public Class PartyState
         Dim slot As Integer = 0
 
         For Each p As Unit In units
-            If p.hop = 1 Then
-                If p.hoi > 0 Then
-                    Game.AreaMap.GetUnitPosition(p.hof, formation, slot)
+            If p.State = 1 Then
+                If p.ActionPoints > 0 Then
+                    Game.AreaMap.GetUnitPosition(p.Id, formation, slot)
 
                     If formationId = formation Then
                         result = slot
@@ -497,8 +497,8 @@ Public Class PartyState
             Dim newAlly As Ally
 
             newAlly = New Ally("僕は王国行政官")
-            newAlly.ici = p.ifb
-            newAlly.icj = p.ife
+            newAlly.SiteId = p.ifb
+            newAlly.Region = p.ife
             newAlly.Strength = p.ifg
 
             allies.Add(newAlly, "ID" & p.ifb)
@@ -521,27 +521,27 @@ Public Class PartyState
             Dim unitDef As UnitDefinition
             unitDef = Game.Catalog.GetUnitDefinition(p.UnitDefId)
 
-            Dim state As Integer = p.hop
+            Dim state As Integer = p.State
 
             ' Upkeep is ikj + 1, less the unit's FoodSaving bonus, and never below 1. Example: ikj
             ' 3 with FoodSaving2 (2) gives 3 + 1 - 2 = 2. With FoodSaving1 and FoodSaving2 both
             ' equipped on ikj 1, it gives 1 + 1 - 3 = -1, which is raised to 1.
-            Dim consumption As Integer = unitDef.ikj + 1 - CalculatePerkBonus(p.hof, GameData.PerkCategory.FoodSaving)
+            Dim consumption As Integer = unitDef.ikj + 1 - CalculatePerkBonus(p.Id, GameData.PerkCategory.FoodSaving)
             If consumption < 1 Then consumption = 1
 
             If state <> 2 Then
-                ' A unit short of hoj adds the shortfall to hov and drops hoj to 0. A unit that
-                ' can pay clears hov. Example: hoj 1 against consumption 3 adds 2 to hov. State 2
-                ' always goes through awu and clears hov, even when it runs short.
-                If p.hoj < consumption Then
-                    p.hov += consumption - p.hoj
-                    p.hoj = 0
+                ' A unit short of Food adds the shortfall to hov and drops Food to 0. A unit that
+                ' can pay clears hov. Example: Food 1 against consumption 3 adds 2 to hov. State 2
+                ' always goes through ConsumeFood and clears hov, even when it runs short.
+                If p.Food < consumption Then
+                    p.hov += consumption - p.Food
+                    p.Food = 0
                 Else
-                    p.awu(consumption)
+                    p.ConsumeFood(consumption)
                     p.hov = 0
                 End If
             Else
-                p.awu(consumption)
+                p.ConsumeFood(consumption)
                 p.hov = 0
             End If
         Next
@@ -554,7 +554,7 @@ Public Class PartyState
             For index = units.Count To 1 Step -1
                 Dim p As Unit = units(index)
 
-                Dim state As Integer = p.hop
+                Dim state As Integer = p.State
                 Dim leaving As Boolean = False
                 If state = 2 Then
                     leaving = True
@@ -564,9 +564,9 @@ Public Class PartyState
 
                 If leaving Then
                     Dim cost As Integer
-                    cost = p.hou
+                    cost = p.Materials
 
-                    ' The unit's hou is handed to Game.qk.AddMaterials and Game.qk.AddRenown. Its formation slot
+                    ' The unit's Materials is handed to Game.Ledger.AddMaterials and Game.Ledger.AddRenown. Its formation slot
                     ' is then set to 0 and its items are removed before the unit itself. This
                     ' keeps items from pointing at an owner id that FindFreeUnitId may later
                     ' reuse.
@@ -575,10 +575,10 @@ Public Class PartyState
 
                     Dim formation As Integer
                     Dim slot As Integer
-                    Game.AreaMap.GetUnitPosition(p.hof, formation, slot)
+                    Game.AreaMap.GetUnitPosition(p.Id, formation, slot)
                     Game.AreaMap.PlaceUnit(formation, slot, 0)
 
-                    RemoveItemsOwnedBy(p.hof)
+                    RemoveItemsOwnedBy(p.Id)
 
                     units.Remove(index)
 
@@ -590,22 +590,22 @@ Public Class PartyState
         Game.AddReport(messages, "returnunit", returnedCount, returnedCount & "体のユニットが帰還しました", False, 0, "ffffff")
 
         For Each p As Unit In units
-            ' Base heal is hoi * 2. State 3 heals hoi * 6 scaled by 1 + Rest bonus / 10. Example:
-            ' hoi 10 with Rest20 (bonus 2) gives Fix(60 * 1.2) = 72. With Rest50 (bonus 5) it
+            ' Base heal is ActionPoints * 2. State 3 heals ActionPoints * 6 scaled by 1 + Rest bonus / 10. Example:
+            ' ActionPoints 10 with Rest20 (bonus 2) gives Fix(60 * 1.2) = 72. With Rest50 (bonus 5) it
             ' gives 90.
-            Dim heal As Integer = p.hoi * 2
-            Dim state As Integer = p.hop
+            Dim heal As Integer = p.ActionPoints * 2
+            Dim state As Integer = p.State
 
             If state = 3 Then
-                heal = p.hoi * 6
+                heal = p.ActionPoints * 6
 
-                Dim rate As Double = 1 + CalculatePerkBonus(p.hof, GameData.PerkCategory.Rest) / 10
+                Dim rate As Double = 1 + CalculatePerkBonus(p.Id, GameData.PerkCategory.Rest) / 10
 
                 heal = Fix(heal * rate)
 
-                ' SetStat adds to the total, so HpRested grows by hoi each turn a unit rests, not
+                ' SetStat adds to the total, so HpRested grows by ActionPoints each turn a unit rests, not
                 ' by the amount healed.
-                SetStat(GameData.StatKind.HpRested, p.hoi)
+                SetStat(GameData.StatKind.HpRested, p.ActionPoints)
             End If
 
             ' Any unit still short of upkeep heals nothing this turn, even when resting.
@@ -613,15 +613,15 @@ Public Class PartyState
                 heal = 0
             End If
 
-            ' Every item owned by the unit gets the full heal. hpc is then held at or below
+            ' Every item owned by the unit gets the full heal. Hp is then held at or below
             ' Durability, the same bound CreateItem sets.
             For Each u As Item In items
-                If u.hpn = p.hof Then
-                    u.azg(heal)
+                If u.OwnerId = p.Id Then
+                    u.Heal(heal)
 
 
-                    If u.Durability < u.hpc Then
-                        u.hpc = u.Durability
+                    If u.Durability < u.Hp Then
+                        u.Hp = u.Durability
                     End If
                 End If
             Next
@@ -631,20 +631,20 @@ Public Class PartyState
         Dim levelUps As Integer = 0
 
         For Each p As LevelRecord In levelRecords
-            Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.ika)
+            Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.UnitDefId)
 
             ' Gives at most one level per record per turn, and nothing at level 10. The threshold
-            ' for the current level is passed to gay and 1 to gau. Extra experience past the next
+            ' for the current level is passed to RemoveExperience and 1 to AddLevels. Extra experience past the next
             ' threshold waits for later turns.
-            If p.ikb < 10 AndAlso p.ikc >= GetExperienceThreshold(p.ikb, unitDef.iky) Then
-                p.gay(GetExperienceThreshold(p.ikb, unitDef.iky))
-                p.gau(1)
+            If p.Level < 10 AndAlso p.Experience >= GetExperienceThreshold(p.Level, unitDef.iky) Then
+                p.RemoveExperience(GetExperienceThreshold(p.Level, unitDef.iky))
+                p.AddLevels(1)
 
                 levelUps += 1
 
                 ' Each level-up message uses its own key, "linelvup" plus a running number. The
                 ' summary below uses the bare key and the flag True.
-                Game.AddReport(messages, "linelvup" & levelUps, levelUps, unitDef.iki & "がLv" & p.ikb & "になりました", False, 0, "ffffff")
+                Game.AddReport(messages, "linelvup" & levelUps, levelUps, unitDef.iki & "がLv" & p.Level & "になりました", False, 0, "ffffff")
             End If
         Next
 
@@ -935,27 +935,27 @@ Public Class PartyState
     End Sub
 
     Public Sub RestoreUnits(ByRef messages As Collection)
-        ' Brings every unit back to state 1 with hoi at hom. A unit still short of upkeep comes
-        ' back at hom \ 2 instead, for example 15 gives 7. Units with no shortfall give 1 to gax
+        ' Brings every unit back to state 1 with ActionPoints at MaxActionPoints. A unit still short of upkeep comes
+        ' back at MaxActionPoints \ 2 instead, for example 15 gives 7. Units with no shortfall give 1 to AddExperience
         ' on each level record of their definition.
         For Each p As Unit In units
             p.hoo = False
-            p.hop = 1
-            p.hoi = p.hom
+            p.State = 1
+            p.ActionPoints = p.MaxActionPoints
 
             If p.hov > 0 Then
-                p.hoi = p.hom \ 2
+                p.ActionPoints = p.MaxActionPoints \ 2
             Else
                 For Each u As LevelRecord In levelRecords
-                    If u.ika = p.UnitDefId Then
-                        u.gax(1)
+                    If u.UnitDefId = p.UnitDefId Then
+                        u.AddExperience(1)
                     End If
                 Next
             End If
         Next
 
         For Each p As Ally In allies
-            Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
+            Dim siteInfo As Site = Game.Catalog.GetSite(p.SiteId)
             ' Only allies below their site's ifg gain strength. The roll of 1 to 5 can take
             ' Strength past ifg.
             If p.Strength < siteInfo.ifg Then
@@ -980,7 +980,7 @@ Public Class PartyState
             Dim used As Boolean = False
 
             For Each p As Unit In units
-                If p.hof = i Then
+                If p.Id = i Then
                     used = True
                     Exit For
                 End If
@@ -1009,7 +1009,7 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Pays iks through Game.qk.SpendMoney before building anything, and passes hon to Game.qk.RemoveFood. It
+    ''' Pays iks through Game.Ledger.SpendMoney before building anything, and passes MaxFood to Game.Ledger.RemoveFood. It
     ''' then creates ikj items in slots 1 to ikj. The unit is added last, so FindFreeUnitId does not
     ''' yet see its own id while its items are made.
     ''' </summary>
@@ -1025,44 +1025,44 @@ Public Class PartyState
         Game.Ledger.SpendMoney(unitDef.iks)
 
         With newUnit
-            .hof = FindFreeUnitId()
+            .Id = FindFreeUnitId()
             .UnitDefId = defId
-            .hox = level
+            .Level = level
 
-            .hoj = CalculateStat(defId, GameData.UnitStatKind.Stamina, level)
-            .hon = .hoj
+            .Food = CalculateStat(defId, GameData.UnitStatKind.Stamina, level)
+            .MaxFood = .Food
 
-            Game.Ledger.RemoveFood(.hon)
+            Game.Ledger.RemoveFood(.MaxFood)
 
-            .hoi = CalculateStat(defId, GameData.UnitStatKind.Hp, level)
-            .hom = .hoi
+            .ActionPoints = CalculateStat(defId, GameData.UnitStatKind.Hp, level)
+            .MaxActionPoints = .ActionPoints
             ' Exploration includes the Exploration combo bonus from completed treasure sets. That
             ' same total is also added to the Exploration stat.
-            .hok = CalculateStat(defId, GameData.UnitStatKind.Exploration, level) + SumPerkBonus(GameData.TreasureKind.Exploration)
-            .hol = CalculateStat(defId, GameData.UnitStatKind.Agility, level)
+            .Exploration = CalculateStat(defId, GameData.UnitStatKind.Exploration, level) + SumPerkBonus(GameData.TreasureKind.Exploration)
+            .Stealth = CalculateStat(defId, GameData.UnitStatKind.Agility, level)
 
-            .hop = 1
+            .State = 1
 
-            Call SetStat(GameData.StatKind.Exploration, .hok)
+            Call SetStat(GameData.StatKind.Exploration, .Exploration)
         End With
 
         Dim slot As Integer
         For slot = 1 To unitDef.ikj
-            CreateItem(defId, newUnit.hof, slot)
+            CreateItem(defId, newUnit.Id, slot)
         Next
 
         Dim order As Integer = 0
 
-        ' Numbers this unit's items in hpe, row by row over the 5x5 grid of hph (row) and hpg
+        ' Numbers this unit's items in GridOrder, row by row over the 5x5 grid of Row (row) and Column
         ' (column). Example: items at (0,1), (0,3) and (2,0) get 0, 1 and 2. Only the first item
-        ' in each cell is numbered. Items outside 0-4 keep their hpe.
+        ' in each cell is numbered. Items outside 0-4 keep their GridOrder.
         For row As Integer = 0 To 4
             For col As Integer = 0 To 4
                 For Each u As Item In items
-                    If u.hpn = newUnit.hof Then
-                        If u.hph = row AndAlso u.hpg = col Then
+                    If u.OwnerId = newUnit.Id Then
+                        If u.Row = row AndAlso u.Column = col Then
 
-                            u.hpe = order
+                            u.GridOrder = order
                             order += 1
 
                             Exit For
@@ -1072,9 +1072,9 @@ Public Class PartyState
             Next
         Next
 
-        units.Add(newUnit, "ID" & newUnit.hof)
+        units.Add(newUnit, "ID" & newUnit.Id)
 
-        result = newUnit.hof
+        result = newUnit.Id
 
         Me.SetStat(GameData.StatKind.UnitsRecruited, 1)
 
@@ -1094,7 +1094,7 @@ Public Class PartyState
     End Sub
 
     ''' <summary>
-    ''' Items are keyed by their slot number hpp, so two items of one owner with the same slot would
+    ''' Items are keyed by their slot number Slot, so two items of one owner with the same slot would
     ''' make Add throw.
     ''' </summary>
     Public Function GetItemsForUnit(id As Integer) As Collection
@@ -1102,8 +1102,8 @@ Public Class PartyState
 
         For Each p As Item In items
             With p
-                If .hpn = id Then
-                    result.Add(p, "ID" & .hpp)
+                If .OwnerId = id Then
+                    result.Add(p, "ID" & .Slot)
                 End If
             End With
         Next
@@ -1126,7 +1126,7 @@ Public Class PartyState
 
     ''' <summary>
     ''' Takes the smallest free item id from 1 to 10000, or 0 when none is free. The item stores the
-    ''' slot in both hpd and hpp. GetItemsForUnit keys on hpp, so slots must stay unique per owner.
+    ''' slot in both hpd and Slot. GetItemsForUnit keys on Slot, so slots must stay unique per owner.
     ''' </summary>
     Private Sub CreateItem(defId As Integer, ownerId As Integer, slot As Integer)
         Dim itemId As Integer = 0
@@ -1136,7 +1136,7 @@ Public Class PartyState
             Dim free As Boolean = True
 
             For Each w As Item In items
-                If w.hpb = candidate Then
+                If w.Id = candidate Then
                     free = False
                     Exit For
                 End If
@@ -1152,8 +1152,8 @@ Public Class PartyState
         Dim level As Integer = GetLevelOfUnit(defId)
         Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(defId)
 
-        ' power is the Attack stat at the definition's level plus Game.qk.GetLevelFromElapsed(). Durability is power
-        ' * 10. Every indexed value from 0 to Game.qi.bgd() starts at power, and then index 4 is
+        ' power is the Attack stat at the definition's level plus Game.Ledger.GetLevelFromElapsed(). Durability is power
+        ' * 10. Every indexed value from 0 to Game.ItemNames.LastSkillTier() starts at power, and then index 4 is
         ' set to 80.
         Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.Ledger.GetLevelFromElapsed()
 
@@ -1162,15 +1162,15 @@ Public Class PartyState
 
         With newItem
 
-            .hpb = itemId
+            .Id = itemId
 
             .hpd = slot
-            .hpp = slot
+            .Slot = slot
 
             .Durability = power * 10
-            .hpc = .Durability
+            .Hp = .Durability
 
-            .hpn = ownerId
+            .OwnerId = ownerId
 
             Dim lastIndex As Integer = Game.ItemNames.LastSkillTier()
 
@@ -1208,12 +1208,12 @@ Public Class PartyState
             End If
 
             ' Grid position comes from the SlotAssignment for this definition and slot. If several
-            ' match, the last one wins. With none, hpg and hph keep their defaults.
+            ' match, the last one wins. With none, Column and Row keep their defaults.
             For Each p As SlotAssignment In assignments
                 If p.ilg = defId Then
                     If p.ilh = slot Then
-                        .hpg = p.ili
-                        .hph = p.ilj
+                        .Column = p.ili
+                        .Row = p.ilj
                     End If
                 End If
             Next
@@ -1272,7 +1272,7 @@ Public Class PartyState
 
         End With
 
-        items.Add(newItem, "ID" & newItem.hpb)
+        items.Add(newItem, "ID" & newItem.Id)
     End Sub
 
 
@@ -1281,7 +1281,7 @@ Public Class PartyState
     ''' </summary>
     Public Sub RemoveItemsOwnedBy(ownerId As Integer)
         For index As Integer = items.Count To 1 Step -1
-            If DirectCast(items(index), Item).hpn = ownerId Then
+            If DirectCast(items(index), Item).OwnerId = ownerId Then
                 items.Remove(index)
             End If
         Next
@@ -1295,7 +1295,7 @@ Public Class PartyState
     Public Function FindUnit(id As Integer) As Unit
         Dim found As New Unit("僕は王国行政官")
         For Each p As Unit In units
-            If p.hof = id Then
+            If p.Id = id Then
                 found = p
                 Exit For
             End If
@@ -1305,7 +1305,7 @@ Public Class PartyState
     Public Function CountActiveUnits() As Integer
         Dim result As Integer = 0
         For Each u As Unit In units
-            If u.hop <> 2 Then
+            If u.State <> 2 Then
                 result += 1
             End If
         Next
@@ -1315,8 +1315,8 @@ Public Class PartyState
     Public Function CountAvailableUnits() As Integer
         Dim result As Integer = 0
         For Each u As Unit In units
-            If u.hop = 1 Then
-                If u.hoi > 0 Then
+            If u.State = 1 Then
+                If u.ActionPoints > 0 Then
                     result += 1
                 End If
             End If
@@ -1333,36 +1333,36 @@ Public Class PartyState
         Dim target As Unit = FindUnit(id)
 
         If hp < 0 Then hp = 0
-        target.awq(hp)
+        target.SpendActionPoints(hp)
 
     End Sub
 
     Public Sub HealUnit(id As Integer, amount As Integer)
         Dim target As Unit = FindUnit(id)
 
-        target.awp(amount)
+        target.AddActionPoints(amount)
     End Sub
 
     Public Function GetCurrentHp(id As Integer) As Integer
         Dim result As Integer = 0
-        result = FindUnit(id).hoi
+        result = FindUnit(id).ActionPoints
         Return result
     End Function
 
     Public Sub SetUnitState(id As Integer, state As GameData.UnitState)
         Dim target As Unit = FindUnit(id)
-        target.hop = state
+        target.State = state
     End Sub
 
     Public Function GetUnitState(id As Integer) As GameData.UnitState
         Dim target As Unit = FindUnit(id)
-        Return target.hop
+        Return target.State
     End Function
 
     Public Function GetUnitHp(id As Integer) As Integer
         Dim result As Integer
 
-        result = FindUnit(id).hoi
+        result = FindUnit(id).ActionPoints
 
         Return result
     End Function
@@ -1457,8 +1457,8 @@ Public Class PartyState
                         row.hiu = p.iki
                         row.hiu = p.ikj
 
-                        ' Marks the row in "ff0000" when the cost is above Game.qk.Money. The
-                        ' stamina check below uses the same color for stamina above Game.qk.Food.
+                        ' Marks the row in "ff0000" when the cost is above Game.Ledger.Money. The
+                        ' stamina check below uses the same color for stamina above Game.Ledger.Food.
                         If p.iks > Game.Ledger.Money Then row.hiv = "ff0000"
                         row.hiu = p.iks
 
@@ -1519,8 +1519,8 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Adds the unit, places it in the slot Game.ql.ewu gives for that formation, and calls
-    ''' Game.qk.AddWorkers(1). It then makes the new unit current, so the next ChooseFormation starts after
+    ''' Adds the unit, places it in the slot Game.AreaMap.FindFreeBlock gives for that formation, and calls
+    ''' Game.Ledger.AddWorkers(1). It then makes the new unit current, so the next ChooseFormation starts after
     ''' it.
     ''' </summary>
     Public Function AssignFormationUnit(defId As Integer, formation As Integer) As Integer
@@ -1544,9 +1544,9 @@ Public Class PartyState
         Dim result As Boolean = False
         Dim target As Unit = FindUnit(id)
 
-        ' True for a unit with a shortfall whose hoi is at least half of hom. Example: hom 15
+        ' True for a unit with a shortfall whose ActionPoints is at least half of MaxActionPoints. Example: MaxActionPoints 15
         ' gives a bar of 7. This is the same half RestoreUnits gives such units.
-        If target.hov > 0 AndAlso target.hoi >= target.hom \ 2 Then
+        If target.hov > 0 AndAlso target.ActionPoints >= target.MaxActionPoints \ 2 Then
             result = True
         End If
 
@@ -1560,7 +1560,7 @@ Public Class PartyState
     Private Sub EnsureLevelRecord(defId As Integer)
         Dim exists As Boolean = False
         For Each p As LevelRecord In levelRecords
-            If p.ika = defId Then
+            If p.UnitDefId = defId Then
                 exists = True
                 Exit For
             End If
@@ -1569,7 +1569,7 @@ Public Class PartyState
         If exists = False Then
             Dim record As New LevelRecord("僕は王国行政官")
 
-            record.ika = defId
+            record.UnitDefId = defId
             levelRecords.Add(record, "ID" & defId)
         End If
     End Sub
@@ -1578,7 +1578,7 @@ Public Class PartyState
         Dim exists As Boolean = False
 
         For Each p As LevelRecord In levelRecords
-            If p.ika = defId Then
+            If p.UnitDefId = defId Then
                 exists = True
                 Exit For
             End If
@@ -1591,9 +1591,9 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As LevelRecord In levelRecords
-            If p.ika = defId Then
+            If p.UnitDefId = defId Then
                 Dim record As LevelRecord = p
-                result = record.ikb
+                result = record.Level
                 Exit For
             End If
         Next
@@ -1647,12 +1647,12 @@ Public Class PartyState
     ''' </summary>
     Public Sub AddExperience(unitId As Integer, amount As Integer, Optional showMessage As Boolean = True)
         For Each u As Unit In units
-            If u.hof = unitId Then
+            If u.Id = unitId Then
                 For Each p As LevelRecord In levelRecords
-                    If p.ika = u.UnitDefId Then
-                        amount += CalculatePerkBonus(u.hof, GameData.PerkCategory.FormationExp)
+                    If p.UnitDefId = u.UnitDefId Then
+                        amount += CalculatePerkBonus(u.Id, GameData.PerkCategory.FormationExp)
 
-                        p.gax(amount)
+                        p.AddExperience(amount)
 
                         Exit Sub
                     End If
@@ -1663,8 +1663,8 @@ Public Class PartyState
     End Sub
     Public Sub SetLevelExperience(defId As Integer, amount As Integer)
         For Each p As LevelRecord In levelRecords
-            If p.ika = defId Then
-                p.gax(amount)
+            If p.UnitDefId = defId Then
+                p.AddExperience(amount)
                 Exit For
             End If
         Next
@@ -1673,10 +1673,10 @@ Public Class PartyState
         Dim result As String = ""
 
         For Each p As LevelRecord In levelRecords
-            If p.ika = defId Then
-                Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.ika)
+            If p.UnitDefId = defId Then
+                Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(p.UnitDefId)
 
-                result = "経験値 " & p.ikc & "/" & GetExperienceThreshold(p.ikb, unitDef.iky)
+                result = "経験値 " & p.Experience & "/" & GetExperienceThreshold(p.Level, unitDef.iky)
                 Exit For
             End If
         Next
@@ -1738,7 +1738,7 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Ally In allies
-            If p.ici = id Then
+            If p.SiteId = id Then
                 result = p.Strength
                 Exit For
             End If
@@ -1748,8 +1748,8 @@ Public Class PartyState
 
     Public Sub SetAllyStatus(id As Integer, value As Integer)
         For Each p As Ally In allies
-            If p.ici = id Then
-                p.fci(value)
+            If p.SiteId = id Then
+                p.AddHorsesFound(value)
                 Exit For
             End If
         Next
@@ -1757,15 +1757,15 @@ Public Class PartyState
 
     Public Sub RefreshAllies()
         For Each p As Ally In allies
-            Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
+            Dim siteInfo As Site = Game.Catalog.GetSite(p.SiteId)
             p.Strength = siteInfo.ifg
         Next
     End Sub
 
     Public Sub IncrementAllyCounter(id As Integer)
         For Each p As Ally In allies
-            If p.ici = id Then
-                p.fce(1)
+            If p.SiteId = id Then
+                p.IncreaseKind(1)
                 Exit For
             End If
         Next
@@ -1775,8 +1775,8 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Ally In allies
-            If p.ici = id Then
-                result = p.icr
+            If p.SiteId = id Then
+                result = p.HorsesFound
                 Exit For
             End If
         Next
@@ -1786,10 +1786,10 @@ Public Class PartyState
 
     Public Sub SetAllyDetails(id As Integer, region As Integer, x As Integer, y As Integer)
         For Each p As Ally In allies
-            If p.ici = id Then
-                p.icj = region
-                p.ick = x
-                p.icl = y
+            If p.SiteId = id Then
+                p.Region = region
+                p.X = x
+                p.Y = y
             End If
         Next
     End Sub
@@ -1809,10 +1809,10 @@ Public Class PartyState
     Public Function FindAllyByDetails(region As Integer, x As Integer, y As Integer) As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
-            If p.icj = region Then
-                If p.ick = x Then
-                    If p.icl = y Then
-                        result = p.ici
+            If p.Region = region Then
+                If p.X = x Then
+                    If p.Y = y Then
+                        result = p.SiteId
                         Exit For
                     End If
                 End If
@@ -1826,8 +1826,8 @@ Public Class PartyState
         Dim result As GameData.AllyKind = GameData.AllyKind.None
 
         For Each p As Ally In allies
-            If p.ici = id Then
-                result = p.icq
+            If p.SiteId = id Then
+                result = p.Kind
                 Exit For
             End If
         Next
@@ -1837,8 +1837,8 @@ Public Class PartyState
 
     Public Sub SetAllyKind(id As Integer, kind As GameData.AllyKind)
         For Each p As Ally In allies
-            If p.ici = id Then
-                p.icq = kind
+            If p.SiteId = id Then
+                p.Kind = kind
                 Exit For
             End If
         Next
@@ -1855,7 +1855,7 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Adds amount to the ally's icn. At 100 or more it calls fbo(1), resets icn to 0 and sets ok.
+    ''' Adds amount to the ally's Exploration. At 100 or more it calls AddClears(1), resets Exploration to 0 and sets ok.
     ''' It sets ok even when no treasure is given, and never clears it, so the caller must start ok
     ''' as False. Returns the treasure id, or 0.
     ''' </summary>
@@ -1863,22 +1863,22 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Ally In allies
-            If p.ici = allyId Then
-                p.fbs(amount)
+            If p.SiteId = allyId Then
+                p.AddExploration(amount)
 
-                If p.icn < 100 Then
+                If p.Exploration < 100 Then
                     Exit For
                 Else
-                    p.fbo(1)
-                    p.icn = 0
+                    p.AddClears(1)
+                    p.Exploration = 0
 
                     ok = True
 
                     Dim siteInfo As Site = Game.Catalog.GetSite(allyId)
 
-                    ' Fails if the treasure is already held, or if a roll of 1-100 is above icm *
-                    ' 20 + Luck bonus * 5. Example: icm 2 with Luck2 fails on rolls above 50.
-                    If IsTreasureAcquired(siteInfo.iff) OrElse Dice.vv(1, 100) > p.icm * 20 + CalculatePerkBonus(unitId, GameData.PerkCategory.Luck) * 5 Then
+                    ' Fails if the treasure is already held, or if a roll of 1-100 is above ClearCount *
+                    ' 20 + Luck bonus * 5. Example: ClearCount 2 with Luck2 fails on rolls above 50.
+                    If IsTreasureAcquired(siteInfo.iff) OrElse Dice.vv(1, 100) > p.ClearCount * 20 + CalculatePerkBonus(unitId, GameData.PerkCategory.Luck) * 5 Then
                         Exit For
                     End If
 
@@ -1894,8 +1894,8 @@ Public Class PartyState
 
     Public Sub IncrementAllyTally(id As Integer)
         For Each p As Ally In allies
-            If p.ici = id Then
-                p.fbw(1)
+            If p.SiteId = id Then
+                p.AddVisits(1)
             End If
         Next
     End Sub
@@ -1903,7 +1903,7 @@ Public Class PartyState
     Public Function CountAwakenedAllies() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
-            If p.icm > 0 Then
+            If p.ClearCount > 0 Then
                 result += 1
             End If
         Next
@@ -1913,7 +1913,7 @@ Public Class PartyState
     Public Function SumAllyLevels() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
-            result += p.icm
+            result += p.ClearCount
         Next
         Return result
     End Function
@@ -1923,8 +1923,8 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Ally In allies
-            If p.ici = id Then
-                result = p.icn
+            If p.SiteId = id Then
+                result = p.Exploration
                 Exit For
             End If
         Next
@@ -1936,8 +1936,8 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Ally In allies
-            If p.ici = id Then
-                result = p.icm
+            If p.SiteId = id Then
+                result = p.ClearCount
                 Exit For
             End If
         Next
@@ -1949,19 +1949,19 @@ Public Class PartyState
         Dim result As New ArrayList
 
         For Each p As Ally In allies
-            Dim explored As Integer = Game.AreaMap.GetCell(p.icj, p.icl, p.ick).Exploration
+            Dim explored As Integer = Game.AreaMap.GetCell(p.Region, p.Y, p.X).Exploration
 
-            ' Lists only allies whose map cell has idj of 20 or more.
+            ' Lists only allies whose map cell has Exploration of 20 or more.
             If explored >= 20 Then
-                Dim siteInfo As Site = Game.Catalog.GetSite(p.ici)
+                Dim siteInfo As Site = Game.Catalog.GetSite(p.SiteId)
 
                 Dim row As New ListItem(20, False)
 
                 row.hiu = siteInfo.ifc
-                row.hiu = Game.AreaMap.GetAreaName(p.icj)
-                row.hiu = p.icn
-                row.hiu = p.ico
-                row.hiu = p.icm
+                row.hiu = Game.AreaMap.GetAreaName(p.Region)
+                row.hiu = p.Exploration
+                row.hiu = p.VisitCount
+                row.hiu = p.ClearCount
 
                 If IsTreasureAcquired(siteInfo.iff) Then
                     row.hiu = GetTreasureName(siteInfo.iff)
@@ -1969,10 +1969,10 @@ Public Class PartyState
                     row.hiu = "未発見"
                 End If
 
-                row.hiu = p.icr
+                row.hiu = p.HorsesFound
                 row.hiu = p.Strength
 
-                row.hiu = p.ici
+                row.hiu = p.SiteId
 
                 result.Add(row)
             End If
@@ -1984,7 +1984,7 @@ Public Class PartyState
     Public Function SumAllyScore() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
-            result += p.ico
+            result += p.VisitCount
         Next
         Return result
     End Function
@@ -1992,7 +1992,7 @@ Public Class PartyState
     Public Function CountAcquiredTreasures() As Integer
         Dim result As Integer = 0
         For Each p As TreasureState In treasures
-            If p.ict Then
+            If p.Acquired Then
 
                 result += 1
 
@@ -2088,8 +2088,8 @@ Public Class PartyState
     Public Function IsTreasureAcquired(treasureId As Integer) As Boolean
         Dim result As Boolean = False
         For Each p As TreasureState In treasures
-            If p.ics = treasureId Then
-                result = p.ict
+            If p.TreasureId = treasureId Then
+                result = p.Acquired
                 Exit For
             End If
         Next
@@ -2098,7 +2098,7 @@ Public Class PartyState
 
     ''' <summary>
     ''' Returns the combo id when this treasure completes a set, and 0 otherwise. The landmark check
-    ''' means each combo completes once, so a Resources combo pays through Game.qk.AddPrestige only once. A
+    ''' means each combo completes once, so a Resources combo pays through Game.Ledger.AddPrestige only once. A
     ''' treasure already held goes to Dice.xi and changes nothing.
     ''' </summary>
     Public Function AcquireTreasure(treasureId As Integer) As Integer
@@ -2106,7 +2106,7 @@ Public Class PartyState
 
         Dim exists As Boolean = False
         For Each p As TreasureState In treasures
-            If p.ics = treasureId Then
+            If p.TreasureId = treasureId Then
                 exists = True
                 Exit For
             End If
@@ -2114,9 +2114,9 @@ Public Class PartyState
 
         If exists = False Then
             Dim state As New TreasureState("僕は王国行政官")
-            state.ics = treasureId
-            state.ict = True
-            treasures.Add(state, "ID" & state.ics)
+            state.TreasureId = treasureId
+            state.Acquired = True
+            treasures.Add(state, "ID" & state.TreasureId)
 
             Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(treasureId)
 
@@ -2142,14 +2142,14 @@ Public Class PartyState
         Dim sites As Collection = Game.Catalog.Sites
 
         For Each p As TreasureState In treasures
-            If p.ict Then
+            If p.Acquired Then
                 Dim row As New ListItem(20, False)
 
-                Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(p.ics)
+                Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(p.TreasureId)
                 row.hiu = treasureInfo.ilp
 
                 For Each p2 As Site In sites
-                    If p2.iff = p.ics Then
+                    If p2.iff = p.TreasureId Then
                         row.hiu = p2.ifc
                         Exit For
                     End If
@@ -2165,7 +2165,7 @@ Public Class PartyState
                     row.hiu = ""
                 End If
 
-                row.hiu = p.ics
+                row.hiu = p.TreasureId
 
                 result.Add(row)
             End If
@@ -2215,16 +2215,16 @@ Public Class PartyState
     Public Sub AddTrial(trialId As Integer, Optional level As Integer = 0)
         Dim exists As Boolean = False
         For Each p As Trial In trials
-            If p.ikd = trialId Then
+            If p.MonsterId = trialId Then
                 exists = True
                 Exit For
             End If
         Next
         If exists = False Then
             Dim entry As New Trial("僕は王国行政官")
-            entry.ikd = trialId
-            entry.ike = level
-            trials.Add(entry, "ID" & entry.ikd)
+            entry.MonsterId = trialId
+            entry.DefeatCount = level
+            trials.Add(entry, "ID" & entry.MonsterId)
         End If
     End Sub
 
@@ -2233,7 +2233,7 @@ Public Class PartyState
     ''' </summary>
     Public Sub IncrementTrial(trialId As Integer)
         Try
-            DirectCast(trials("ID" & trialId), Trial).gbg(1)
+            DirectCast(trials("ID" & trialId), Trial).AddDefeats(1)
         Catch ex As Exception
             AddTrial(trialId, 1)
         End Try
@@ -2255,14 +2255,14 @@ Public Class PartyState
         For Each p As Trial In trials
             Dim row As New ListItem(30, False)
 
-            Dim info As UnitInfo = Game.Catalog.GetMonster(p.ikd)
+            Dim info As UnitInfo = Game.Catalog.GetMonster(p.MonsterId)
 
             row.hiu = info.hqh
             row.hiu = Game.ItemNames.MonsterKindName(info.hqr)
-            row.hiu = p.ike
+            row.hiu = p.DefeatCount
 
             ' Details show only above level 10. Below that, every column reads as unknown.
-            If p.ike > 10 Then
+            If p.DefeatCount > 10 Then
                 row.hiu = info.hqi
                 row.hiu = info.hqj
                 row.hiu = info.hqk
@@ -2276,7 +2276,7 @@ Public Class PartyState
                 row.hiu = "不明"
             End If
 
-            row.hiu = p.ikd
+            row.hiu = p.MonsterId
             result.Add(row)
         Next
 
@@ -2287,7 +2287,7 @@ Public Class PartyState
         Dim result As Integer = 0
 
         For Each p As Trial In trials
-            result += p.ike
+            result += p.DefeatCount
         Next
 
         Return result
@@ -2296,7 +2296,7 @@ Public Class PartyState
     Public Function HasPerk(perk As GameData.PerkId) As Boolean
         Dim result As Boolean = False
         For Each p As PerkRecord In perks
-            If p.ikf = perk Then
+            If p.Perk = perk Then
                 result = True
                 Exit For
             End If
@@ -2311,9 +2311,9 @@ Public Class PartyState
     ''' </summary>
     Public Sub AddPerk(perk As GameData.PerkId)
         Dim record As New PerkRecord("僕は王国行政官")
-        record.ikf = perk
+        record.Perk = perk
         Try
-            perks.Add(record, "ID" & CStr(record.ikf))
+            perks.Add(record, "ID" & CStr(record.Perk))
 
         Catch ex As Exception
 
@@ -2330,7 +2330,7 @@ Public Class PartyState
         Try
             record = perks("ID" & CStr(perk))
 
-            record.gbp(1)
+            record.AddUses(1)
 
         Catch ex As Exception
 
@@ -2344,7 +2344,7 @@ Public Class PartyState
         Dim result As Integer = 0
 
         If HasPerk(perk) Then
-            result = DirectCast(perks("ID" & CStr(perk)), PerkRecord).ikg
+            result = DirectCast(perks("ID" & CStr(perk)), PerkRecord).UseCount
         End If
 
         Return result

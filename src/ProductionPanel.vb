@@ -29,18 +29,18 @@ Partial Public Class ProductionPanel
 		For i = _slots.Count - 1 To 0 Step -1
 			_slots(i) = New ReservationSlot(Me)
 			With _slots(i)
-				.imw = _slotOriginX + (i Mod 2) * (_slotGapX + _slotWidth)
+				.Left = _slotOriginX + (i Mod 2) * (_slotGapX + _slotWidth)
 				.Top = _slotOriginY + (i \ 2) * (_slotHeight + _slotGapY)
-				.imz = i + 1	'1起算
-				.imx = _slotWidth
-				.imy = _slotHeight
+				.Number = i + 1	'1起算
+				.Width = _slotWidth
+				.Height = _slotHeight
 
-				AddHandler .ind, AddressOf OnSlotSelect
-				AddHandler .ine, AddressOf OnSlotClear
-				AddHandler .inh, AddressOf OnSlotMoveForward
-				AddHandler .ing, AddressOf OnSlotMoveBackward
-				AddHandler .inf, AddressOf OnSlotRemove
-				AddHandler .ini, AddressOf hdh
+				AddHandler .Selected, AddressOf OnSlotSelect
+				AddHandler .ClearClicked, AddressOf OnSlotClear
+				AddHandler .MoveForwardClicked, AddressOf OnSlotMoveForward
+				AddHandler .MoveBackwardClicked, AddressOf OnSlotMoveBackward
+				AddHandler .RemoveClicked, AddressOf OnSlotRemove
+				AddHandler .Hovered, AddressOf hdh
 			End With
 		Next
 
@@ -95,23 +95,23 @@ Partial Public Class ProductionPanel
 
 		temp.iiw = _reservations(Index1).iiw
 		temp.iit = _reservations(Index1).iit
-		temp.iix = _reservations(Index1).iix
-		temp.iiu = _reservations(Index1).iiu
+		temp.OrderCount = _reservations(Index1).OrderCount
+		temp.ItemId = _reservations(Index1).ItemId
 		temp.iiv = _reservations(Index1).iiv
 
 		With _reservations(Index1)
 			.iiw = _reservations(Index2).iiw
 			.iit = _reservations(Index2).iit
-			.iix = _reservations(Index2).iix
-			.iiu = _reservations(Index2).iiu
+			.OrderCount = _reservations(Index2).OrderCount
+			.ItemId = _reservations(Index2).ItemId
 			.iiv = _reservations(Index2).iiv
 		End With
 
 		With _reservations(Index2)
 			.iiw = temp.iiw
 			.iit = temp.iit
-			.iix = temp.iix
-			.iiu = temp.iiu
+			.OrderCount = temp.OrderCount
+			.ItemId = temp.ItemId
 			.iiv = temp.iiv
 		End With
 	End Sub
@@ -132,7 +132,7 @@ Partial Public Class ProductionPanel
 		dwd.Clear()
 
 		If Index < _reservations.Count - 1 Then
-			If _reservations(Index + 1).iiu > 0 Then
+			If _reservations(Index + 1).ItemId > 0 Then
 				SwapReservations(Index, Index + 1)
 
 				_hasReordered = True
@@ -170,7 +170,7 @@ Partial Public Class ProductionPanel
 		dwd.Clear()
 
 		If Index > 1 Then
-			If _reservations(Index - 1).iiu > 0 AndAlso _reservations(Index).iiu > 0 Then
+			If _reservations(Index - 1).ItemId > 0 AndAlso _reservations(Index).ItemId > 0 Then
 				SwapReservations(Index, Index - 1)
 
 				_hasReordered = True
@@ -200,7 +200,7 @@ Partial Public Class ProductionPanel
 
 		dwd.Clear()
 
-		If _reservations(Index).iiu > 0 Then
+		If _reservations(Index).ItemId > 0 Then
 			Dim str As String = Index & "を削除しますか(生産中の場合は破棄します)"
 
 			Notifier.si(dwd, str, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
@@ -208,8 +208,8 @@ Partial Public Class ProductionPanel
 			If dxa(dwd, True, "はい") = DialogResult.OK Then
 				With _reservations(Index)
 					.iiw = 0
-					.iix = 0
-					.iiu = 0
+					.OrderCount = 0
+					.ItemId = 0
 					.iiv = 0
 				End With
 
@@ -253,15 +253,15 @@ Partial Public Class ProductionPanel
 	''' 新しい生産項目
 	''' </summary>
 	Private Sub OnSubmitClick(ByVal sender As Object, ByVal e As EventArgs) Handles SubmitButton.Click
-		If _reservations(10).iiu = 0 Then
+		If _reservations(10).ItemId = 0 Then
 
 			Dim clReserve As Collection = New Collection
 			For x As Integer = 0 To _reservations.Count - 1
 				With _reservations(x)
-					If .iiu > 0 Then
-						Dim skItem As StockItem = Game.Catalog.GetStockItem(.iiu)
+					If .ItemId > 0 Then
+						Dim skItem As StockItem = Game.Catalog.GetStockItem(.ItemId)
 
-						Notifier.AddPair(clReserve, .iiu, skItem.iae * .iix)
+						Notifier.AddPair(clReserve, .ItemId, skItem.iae * .OrderCount)
 					End If
 				End With
 			Next

@@ -13,16 +13,16 @@ Partial Public Class ProductionPanel
 	' Fills the rows from the maker's queue in the model.
 	Protected Sub LoadReservations()
 		For Each r As ReservationEntry In _reservations
-			r.iiu = 0
-			r.iix = 0
+			r.ItemId = 0
+			r.OrderCount = 0
 			r.iiv = 0
 			r.iiw = 0
 		Next
 		Dim q As List(Of KeyValuePair(Of Integer, Integer)) = Game.TradeRoutes.GetQueue(_maker)
 		For i As Integer = 0 To Math.Min(q.Count, _slots.Count) - 1
 			With _reservations(i + 1)
-				.iiu = q(i).Key
-				.iix = q(i).Value \ Game.Catalog.GetStockItem(.iiu).iae
+				.ItemId = q(i).Key
+				.OrderCount = q(i).Value \ Game.Catalog.GetStockItem(.ItemId).iae
 			End With
 		Next
 		_hoverIndex = 0
@@ -33,7 +33,7 @@ Partial Public Class ProductionPanel
 	Private Function ReservedPairs() As Collection
 		Dim list As New Collection
 		For Each r As ReservationEntry In _reservations
-			If r.iiu > 0 Then Notifier.AddPair(list, r.iiu, Game.Catalog.GetStockItem(r.iiu).iae * r.iix)
+			If r.ItemId > 0 Then Notifier.AddPair(list, r.ItemId, Game.Catalog.GetStockItem(r.ItemId).iae * r.OrderCount)
 		Next
 		Return list
 	End Function
@@ -42,22 +42,22 @@ Partial Public Class ProductionPanel
 	Protected Sub DrawSlots()
 		Using g As Graphics = dwx(True, 50)
 			For Each s As ReservationSlot In _slots
-				Dim x As Integer = s.imw + 10
+				Dim x As Integer = s.Left + 10
 				Dim y As Integer = s.Top + 5
-				Dice.wz(g, CStr(s.imz), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-				With _reservations(s.imz)
-					If .iiu > 0 Then
-						Dim it As StockItem = Game.Catalog.GetStockItem(.iiu)
+				Dice.wz(g, CStr(s.Number), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				With _reservations(s.Number)
+					If .ItemId > 0 Then
+						Dim it As StockItem = Game.Catalog.GetStockItem(.ItemId)
 						Dice.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						Dice.wz(g, "生産数 " & it.iae * .iix & "個(" & .iix & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						Dice.wz(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.iiu) * it.iae * .iix & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.wz(g, "生産数 " & it.iae * .OrderCount & "個(" & .OrderCount & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.wz(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.ItemId) * it.iae * .OrderCount & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					Else
 						Dice.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					End If
 				End With
 			Next
-			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).iiu > 0 Then
-				Dim id As Integer = _reservations(_hoverIndex).iiu
+			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).ItemId > 0 Then
+				Dim id As Integer = _reservations(_hoverIndex).ItemId
 				Dim it As StockItem = Game.Catalog.GetStockItem(id)
 				Dice.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.GetStockCount(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 			End If
@@ -87,17 +87,17 @@ Partial Public Class ProductionPanel
 
 	' Puts one order of itemId on row Index (see the top of the file).
 	Protected Sub SetProduct(ByVal Index As Integer, ByVal itemId As Integer)
-		If _reservations(Index).iiu = itemId Then
-			_reservations(Index).iix += 1
+		If _reservations(Index).ItemId = itemId Then
+			_reservations(Index).OrderCount += 1
 		Else
-			If _reservations(Index).iiu = 0 Then
-				Do While Index > 1 AndAlso _reservations(Index - 1).iiu = 0
+			If _reservations(Index).ItemId = 0 Then
+				Do While Index > 1 AndAlso _reservations(Index - 1).ItemId = 0
 					Index -= 1
 				Loop
 			End If
 			With _reservations(Index)
-				.iiu = itemId
-				.iix = 1
+				.ItemId = itemId
+				.OrderCount = 1
 				.iiv = 0
 			End With
 		End If
@@ -106,8 +106,8 @@ Partial Public Class ProductionPanel
 	End Sub
 
 	Private Sub OnSlotCleared(ByVal Index As Integer) Handles Me.SlotCleared
-		If _reservations(Index).iix > 1 Then
-			_reservations(Index).iix -= 1
+		If _reservations(Index).OrderCount > 1 Then
+			_reservations(Index).OrderCount -= 1
 			_hasReordered = True
 		End If
 		DrawSlots()

@@ -78,7 +78,7 @@ Partial Public Class TradeRoutes
 
     ' The shops sell to the turn's visitors (Encounter parties of Level visitors): each visitor buys one
     ' of every slot whose item's customer type is the party's, while the slot holds one. The slot's
-    ' Sold, the shop's guests (hrt, the visitors who bought) and sales (hru) are this turn's; the sales
+    ' Sold, the shop's guests (Guests, the visitors who bought) and sales (Sales) are this turn's; the sales
     ' come in less the goods' cost, and each visitor's city records what it bought.
     Public Sub SellToVisitors(ByVal visitors As Collection, ByRef messages As Collection)
         Dim holds, price, cost As Integer

@@ -160,18 +160,18 @@ Public Class SlotGrid
 End Class
 
 ' One row of the production queue on its owner panel: a frame (aqua under the pointer) and the small
-' buttons 上にあげる (inh), 下げる (ing), 消す (inf) and 破棄 (ine) at its right. A left click on the row
-' raises ind; the pointer coming onto the row raises ini. Every event passes the row number imz.
+' buttons 上にあげる (MoveForwardClicked), 下げる (MoveBackwardClicked), 消す (RemoveClicked) and 破棄 (ClearClicked) at its right. A left click on the row
+' raises Selected; the pointer coming onto the row raises Hovered. Every event passes the row number Number.
 ' The owner draws the row's content on its own image.
 Public Class ReservationSlot
-    Public Event ind(ByVal e As Object)
-    Public Event ine(ByVal e As Object)
-    Public Event inh(ByVal e As Object)
-    Public Event ing(ByVal e As Object)
-    Public Event inf(ByVal e As Object)
-    Public Event ini(ByVal e As Object)
+    Public Event Selected(ByVal e As Object)
+    Public Event ClearClicked(ByVal e As Object)
+    Public Event MoveForwardClicked(ByVal e As Object)
+    Public Event MoveBackwardClicked(ByVal e As Object)
+    Public Event RemoveClicked(ByVal e As Object)
+    Public Event Hovered(ByVal e As Object)
 
-    Public imz As Integer
+    Public Number As Integer
     Private ReadOnly owner As ScreenBase
     Private ReadOnly buttons(3) As ActionButton
     Private x, y, w, h As Integer
@@ -196,7 +196,7 @@ Public Class ReservationSlot
         AddHandler owner.Paint, AddressOf OnOwnerPaint
     End Sub
 
-    Public Property imw As Integer
+    Public Property Left As Integer
         Get
             Return x
         End Get
@@ -214,7 +214,7 @@ Public Class ReservationSlot
             Place()
         End Set
     End Property
-    Public Property imx As Integer
+    Public Property Width As Integer
         Get
             Return w
         End Get
@@ -223,7 +223,7 @@ Public Class ReservationSlot
             Place()
         End Set
     End Property
-    Public Property imy As Integer
+    Public Property Height As Integer
         Get
             Return h
         End Get
@@ -248,24 +248,24 @@ Public Class ReservationSlot
     Private Sub OnButton(ByVal sender As Object, ByVal e As EventArgs)
         Select Case CInt(CType(sender, ActionButton).Tag)
             Case 0
-                RaiseEvent inh(imz)
+                RaiseEvent MoveForwardClicked(Number)
             Case 1
-                RaiseEvent ing(imz)
+                RaiseEvent MoveBackwardClicked(Number)
             Case 2
-                RaiseEvent inf(imz)
+                RaiseEvent RemoveClicked(Number)
             Case 3
-                RaiseEvent ine(imz)
+                RaiseEvent ClearClicked(Number)
         End Select
     End Sub
     Private Sub OnOwnerClick(ByVal sender As Object, ByVal e As MouseEventArgs)
-        If e.Button = MouseButtons.Left AndAlso Bounds.Contains(e.Location) Then RaiseEvent ind(imz)
+        If e.Button = MouseButtons.Left AndAlso Bounds.Contains(e.Location) Then RaiseEvent Selected(Number)
     End Sub
     Private Sub OnOwnerMove(ByVal sender As Object, ByVal e As MouseEventArgs)
         Dim inside As Boolean = Bounds.Contains(e.Location)
         If inside = hot Then Return
         hot = inside
         owner.Invalidate(New Rectangle(x, y, w + 1, h + 1))
-        If hot Then RaiseEvent ini(imz)
+        If hot Then RaiseEvent Hovered(Number)
     End Sub
     Private Sub OnOwnerPaint(ByVal sender As Object, ByVal e As PaintEventArgs)
         If Not owner.Visible Then Return
@@ -277,12 +277,12 @@ Public Class ReservationSlot
     End Sub
 End Class
 
-' A queued production order: iiu item id (0 = empty), iix quantity, iiv, iiw and iit the rest of its
+' A queued production order: ItemId item id (0 = empty), OrderCount quantity, iiv, iiw and iit the rest of its
 ' state (kept and swapped with it by ProductionPanel).
 Public Class ReservationEntry
     Private ReadOnly key As String
-    Public iiu As Integer
-    Public iix As Integer
+    Public ItemId As Integer
+    Public OrderCount As Integer
     Public iiv As Integer
     Public iiw As Integer
     Public iit As Integer

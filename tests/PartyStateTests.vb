@@ -32,15 +32,15 @@ Public Class PartyStateTests
         NewGame()
         Dim id As Integer = Game.Units.AddUnit(1)
         Dim member As Item = FirstItem(id)
-        member.hpc = 1
+        member.Hp = 1
         Game.Units.SetLevelExperience(1, 10)
         Game.Units.SetStat(GameData.StatKind.DamageTaken, 5000)
         Dim messages As New Collection
 
         Game.Units.ProcessTurnEnd(messages)
 
-        Assert.Equal(12 - 2, Game.Units.FindUnit(id).hoj)
-        Assert.Equal(1 + 10 * 2, member.hpc)
+        Assert.Equal(12 - 2, Game.Units.FindUnit(id).Food)
+        Assert.Equal(1 + 10 * 2, member.Hp)
         Assert.Equal(1, Game.Units.GetLevelOfUnit(1))
         Assert.Equal("経験値 0/20", Game.Units.DescribeExperience(1))
         Assert.True(Game.Units.HasPerk(GameData.PerkId.Defense25))
@@ -52,7 +52,7 @@ Public Class PartyStateTests
     Public Sub ProcessTurnEnd_LeavingUnitBringsItsLoadHomeAndLeavesTheMap()
         NewGame()
         Dim id As Integer = Game.Units.AssignFormationUnit(1, 2)
-        Game.Units.FindUnit(id).hou = 7
+        Game.Units.FindUnit(id).Materials = 7
         Game.Units.SetUnitState(id, GameData.UnitState.Leaving)
         Dim materials As Integer = Game.Ledger.Materials
         Dim messages As New Collection
@@ -72,13 +72,13 @@ Public Class PartyStateTests
         Dim ready As Integer = Game.Units.AddUnit(1)
         Dim resting As Integer = Game.Units.AddUnit(1)
         Game.Units.SetUnitState(resting, GameData.UnitState.Resting)
-        FirstItem(ready).hpc = 1
-        FirstItem(resting).hpc = 1
+        FirstItem(ready).Hp = 1
+        FirstItem(resting).Hp = 1
 
         Game.Units.ProcessTurnEnd(New Collection)
 
-        Assert.Equal(1 + 10 * 2, FirstItem(ready).hpc)
-        Assert.Equal(1 + 10 * 6, FirstItem(resting).hpc)
+        Assert.Equal(1 + 10 * 2, FirstItem(ready).Hp)
+        Assert.Equal(1 + 10 * 6, FirstItem(resting).Hp)
         Assert.Equal(10, Game.Units.GetStat(GameData.StatKind.HpRested))
     End Sub
 
@@ -116,7 +116,7 @@ Public Class PartyStateTests
         Assert.Equal(1, Game.Units.GetStat(GameData.StatKind.UnitsRecruited))
         Dim members As Collection = Game.Units.GetItemsForUnit(id)
         Assert.Equal(150, CType(members("ID1"), Item).Durability)
-        Assert.Equal(1, CType(members("ID2"), Item).hpe)
+        Assert.Equal(1, CType(members("ID2"), Item).GridOrder)
 
         Game.Units.RemoveUnit(id)
 

@@ -12,7 +12,7 @@ Public Class TradeTests
             SetProduct(row, item)
         End Sub
         Public Function Rows() As Integer()
-            Return {_reservations(1).iiu, _reservations(2).iiu, _reservations(3).iiu}
+            Return {_reservations(1).ItemId, _reservations(2).ItemId, _reservations(3).ItemId}
         End Function
     End Class
 
