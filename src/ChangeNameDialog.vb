@@ -13,37 +13,37 @@ Public Class ChangeNameDialog
             .MaxLength = 20
             .Visible = False
         End With
-        gqt = "馬車馬リスト"
-        Notifier.si(dwc, "馬名変更", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-        Notifier.si(dwc, "名前を変える馬車馬を選び、新しい名前を入力してください", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        LayoutName = "馬車馬リスト"
+        Notifier.AddLine(textList, "馬名変更", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
+        Notifier.AddLine(textList, "名前を変える馬車馬を選び、新しい名前を入力してください", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
         Controls.Add(nameBox)
-        hyg.Text = "変更する"
+        btOK.Text = "変更する"
     End Sub
 
-    Public Sub gvy()
+    Public Sub StartRename()
         horseId = 0
-        grf()
-        grg(Game.Stable.GetHorseRows(), Game.Columns.aat(gqt))
+        ShowEmpty()
+        ShowRows(Game.Stable.GetHorseRows(), Game.Columns.GetLayout(LayoutName))
         nameBox.Visible = False
-        hyg.Visible = True
-        hyg.Enabled = False
+        btOK.Visible = True
+        btOK.Enabled = False
         Refresh()
     End Sub
 
-    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
-        If iov(index) Then
-            horseId = CInt(iov.ahr(index, "ID"))
-            nameBox.Text = iov.ahr(index, "名前")
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.RowClicked
+        If Table(index) Then
+            horseId = CInt(Table.CellText(index, "ID"))
+            nameBox.Text = Table.CellText(index, "名前")
             nameBox.Visible = True
             nameBox.Focus()
         Else
             horseId = 0
             nameBox.Visible = False
         End If
-        hyg.Enabled = horseId > 0
+        btOK.Enabled = horseId > 0
     End Sub
 
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         If nameBox.Text.Trim() = "" Then Return
         Game.Stable.Rename(horseId, nameBox.Text.Trim())
         ClosePanel()

@@ -195,10 +195,10 @@ Partial Public Class City
                 If GetBuildingYield(shisetsu.hzg, level) > 0 Then
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
-                        .hiu(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
-                        .hiu(1) = level
-                        .hiu(2) = GetDistrictName(f.Section) & "地区" & f.Plot & "番地"
-                        .hiu(3) = GetBuildingYield(shisetsu.hzg, level)
+                        .Cell(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
+                        .Cell(1) = level
+                        .Cell(2) = GetDistrictName(f.Section) & "地区" & f.Plot & "番地"
+                        .Cell(3) = GetBuildingYield(shisetsu.hzg, level)
                     End With
                     list.Add(gr)
                 End If
@@ -323,7 +323,7 @@ Partial Public Class City
             End With
         Next
 
-        If GetPlotRule.hyo = 0 Then Dice.xi(Index, zone, "", "", False, True)
+        If GetPlotRule.hyo = 0 Then Dice.ShowError(Index, zone, "", "", False, True)
     End Function
     '================================================================================
     '　説　明：土地データに空き地データを加える
@@ -576,22 +576,22 @@ Partial Public Class City
             Dim list As ListItem = New ListItem(5, False)
             Dim zone As Integer = GetCardId(i)
             With list
-                .hiu(0) = "0"
-                .hiu(1) = Game.Catalog.GetDistrict(i).hzm
+                .Cell(0) = "0"
+                .Cell(1) = Game.Catalog.GetDistrict(i).hzm
                 If IsCardActive(zone) Then
-                    .hiu(2) = "済み"
+                    .Cell(2) = "済み"
                 ElseIf CanUnlock(i) Then
-                    .hiu(2) = "可能"
+                    .Cell(2) = "可能"
                 Else
-                    .hiu(2) = "不可"
+                    .Cell(2) = "不可"
                 End If
                 '整備済みならば
                 If IsCardActive(zone) Then
                     Dim id As Integer = GetDistrictOf(i)
                     Dim chiku As Project = Game.Catalog.GetProject(id)
-                    .hiu(3) = chiku.igi
+                    .Cell(3) = chiku.igi
                 Else
-                    .hiu(3) = "未整備"
+                    .Cell(3) = "未整備"
                 End If
 
                 Dim itemId As Integer = 0
@@ -601,15 +601,15 @@ Partial Public Class City
                 If itemId <> 0 AndAlso IsCardActive(zone) = False Then
                     '足りない場合
                     If Game.TradeRoutes.GetStockCount(itemId) < ss_kosuu Then
-                        .hiv(4) = "ff0000"
+                        .CellColor(4) = "ff0000"
                     End If
-                    .hiu(4) = Game.TradeRoutes.ItemName(itemId) & ss_kosuu & "個"
+                    .Cell(4) = Game.TradeRoutes.ItemName(itemId) & ss_kosuu & "個"
                 ElseIf IsCardActive(zone) = False Then
-                    .hiu(4) = "なし"
+                    .Cell(4) = "なし"
                 Else
-                    .hiu(4) = ""
+                    .Cell(4) = ""
                 End If
-                .hiu(5) = i
+                .Cell(5) = i
             End With
             BuildStatusRows.Add(list)
         Next
@@ -731,7 +731,7 @@ Partial Public Class City
                     GetRequiredCount = b.hyr
                 End If
             Catch ex As Exception
-                Dice.xi(zone_id, ID, "", "", False, True)
+                Dice.ShowError(zone_id, ID, "", "", False, True)
             End Try
         End If
     End Function
@@ -747,21 +747,21 @@ Partial Public Class City
         For Each plan As Project In chiku_list
             Dim gr As ListItem = New ListItem(10, False)
             With gr
-                .hiu(0) = "0"
-                .hiu(1) = plan.igi
+                .Cell(0) = "0"
+                .Cell(1) = plan.igi
 
                 '所持資源が必要数より小さいならば
                 If Game.Ledger.Materials < plan.igj Then
-                    .hiv(2) = "ff0000"
+                    .CellColor(2) = "ff0000"
                 End If
-                .hiu(2) = plan.igj
-                .hiu(3) = plan.igk
+                .Cell(2) = plan.igj
+                .Cell(3) = plan.igk
                 If plan.igl > 0 Then
-                    .hiu(4) = GetProjectName(plan.igl)
+                    .Cell(4) = GetProjectName(plan.igl)
                 Else
-                    .hiu(4) = "なし"
+                    .Cell(4) = "なし"
                 End If
-                .hiu(5) = plan.igh
+                .Cell(5) = plan.igh
             End With
             BuildProjectRows.Add(gr)
         Next
@@ -920,11 +920,11 @@ Partial Public Class City
         For i As Integer = Game.ItemNames.FirstZoning To Game.ItemNames.LastZoning
             Dim gr As ListItem = New ListItem(10, False)
             With gr
-                .hiu(0) = 0
-                .hiu(1) = Game.ItemNames.ZoningName(i) '制限名
-                .hiu(2) = GetZoningDescription(i) '説明
-                .hiu(3) = CountZoneBuildings(i) '個数
-                .hiu(4) = i '列挙体
+                .Cell(0) = 0
+                .Cell(1) = Game.ItemNames.ZoningName(i) '制限名
+                .Cell(2) = GetZoningDescription(i) '説明
+                .Cell(3) = CountZoneBuildings(i) '個数
+                .Cell(4) = i '列挙体
             End With
             BuildZoningRows.Add(gr)
         Next
@@ -1066,8 +1066,8 @@ Partial Public Class City
     Private Sub AddAction(ByRef list As Collection, ByVal t As GameData.ActionKind)
         Dim gr As ListItem = New ListItem(1, False)
         With gr
-            .uy(0, list.Count)
-            .uy(1, t)
+            .SetValue(0, list.Count)
+            .SetValue(1, t)
         End With
         list.Add(gr)
     End Sub
@@ -1227,11 +1227,11 @@ Partial Public Class City
 
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
-                        .hiu(0) = Game.ItemNames.BuildingName(kind)
-                        .hiu(1) = cost
-                        .hiu(2) = chiku.hzm & "地区" & f.Plot & "番地"
-                        .hiu(3) = f.Sales
-                        .hiu(4) = f.Id
+                        .Cell(0) = Game.ItemNames.BuildingName(kind)
+                        .Cell(1) = cost
+                        .Cell(2) = chiku.hzm & "地区" & f.Plot & "番地"
+                        .Cell(3) = f.Sales
+                        .Cell(4) = f.Id
                     End With
                     BuildRenovationRows.Add(gr)
                 End If
@@ -1741,7 +1741,7 @@ Jump:
             Case GameData.BuildingKind.landmark
                 GetProduction = 18 * depth
             Case GameData.BuildingKind.casino
-                GetProduction = Dice.vv(4, 96) * depth
+                GetProduction = Dice.Roll(4, 96) * depth
             Case GameData.BuildingKind.arena
                 GetProduction = 32 * depth
             Case GameData.BuildingKind.museum
@@ -1886,7 +1886,7 @@ Jump:
         Next
 
         If list.Count > 0 Then
-            Dim t As Facility = list(Dice.vv(1, list.Count))
+            Dim t As Facility = list(Dice.Roll(1, list.Count))
             FindReplaceableFacility = t.Id
         End If
     End Function
@@ -1928,51 +1928,51 @@ Jump:
                 If ok = True Then
                     Dim gr As ListItem = New ListItem(15, False)
                     With gr
-                        .hiu(0) = "0"
-                        .hiu(1) = Game.ItemNames.BuildingName(shisetsu.hzg)
-                        .hiu(2) = Game.ItemNames.CategoryName(build.hzr)
-                        .hiu(3) = shisetsu.hze
+                        .Cell(0) = "0"
+                        .Cell(1) = Game.ItemNames.BuildingName(shisetsu.hzg)
+                        .Cell(2) = Game.ItemNames.CategoryName(build.hzr)
+                        .Cell(3) = shisetsu.hze
                         If Game.Ledger.Materials < shisetsu.hyx Then
-                            .hiv(4) = "ff0000"
+                            .CellColor(4) = "ff0000"
                         End If
-                        .hiu(4) = shisetsu.hyx
-                        .hiu(5) = shisetsu.hzf
+                        .Cell(4) = shisetsu.hyx
+                        .Cell(5) = shisetsu.hzf
                         If shisetsu.hyy > 0 Then
                             '必要数が持っているより大きい場合
                             If Game.TradeRoutes.GetStockCount(shisetsu.hyy) < shisetsu.hyz Then
-                                .hiv(6) = "ff0000"
+                                .CellColor(6) = "ff0000"
                             End If
-                            .hiu(6) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
+                            .Cell(6) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
                         Else
-                            .hiu(6) = "なし"
+                            .Cell(6) = "なし"
                         End If
                         If shisetsu.hza > 0 Then
                             '必要数が持っているより大きい場合
                             If Game.TradeRoutes.GetStockCount(shisetsu.hza) < shisetsu.hzb Then
-                                .hiv(7) = "ff0000"
+                                .CellColor(7) = "ff0000"
                             End If
-                            .hiu(7) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
+                            .Cell(7) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
                         Else
-                            .hiu(7) = "なし"
+                            .Cell(7) = "なし"
                         End If
                         If shisetsu.hzc > 0 Then
                             '必要数が持っているより大きい場合
                             If Game.TradeRoutes.GetStockCount(shisetsu.hzc) < shisetsu.hzd Then
-                                .hiv(8) = "ff0000"
+                                .CellColor(8) = "ff0000"
                             End If
-                            .hiu(8) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
+                            .Cell(8) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
                         Else
-                            .hiu(8) = "なし"
+                            .Cell(8) = "なし"
                         End If
-                        .hiu(9) = shisetsu.ActionBonus
-                        .hiu(10) = shisetsu.hzi
+                        .Cell(9) = shisetsu.ActionBonus
+                        .Cell(10) = shisetsu.hzi
                         If build.hzs Then
-                            .hiu(11) = "一つのみ"
+                            .Cell(11) = "一つのみ"
                         Else
-                            .hiu(11) = "なし"
+                            .Cell(11) = "なし"
                         End If
 
-                        .hiu(12) = shisetsu.hyv
+                        .Cell(12) = shisetsu.hyv
                     End With
                     BuildConstructionRows.Add(gr)
                 End If
@@ -1992,37 +1992,37 @@ Jump:
                 Dim gr As ListItem = New ListItem(20, False)
                 Dim build As BuildingType = Game.Catalog.GetBuildingType(shisetsu.hzg)
                 With gr
-                    .hiu(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
-                    .hiu(1) = shisetsu.hzj
-                    .hiu(2) = Game.ItemNames.CategoryName(build.hzr)
-                    .hiu(3) = shisetsu.hze
-                    .hiu(4) = shisetsu.hyx
-                    .hiu(5) = shisetsu.hzf
+                    .Cell(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
+                    .Cell(1) = shisetsu.hzj
+                    .Cell(2) = Game.ItemNames.CategoryName(build.hzr)
+                    .Cell(3) = shisetsu.hze
+                    .Cell(4) = shisetsu.hyx
+                    .Cell(5) = shisetsu.hzf
                     If build.hzs Then
-                        .hiu(6) = "一つのみ"
+                        .Cell(6) = "一つのみ"
                     Else
-                        .hiu(6) = "なし"
+                        .Cell(6) = "なし"
                     End If
 
                     If shisetsu.hyy > 0 Then
-                        .hiu(7) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
+                        .Cell(7) = Game.TradeRoutes.ItemName(shisetsu.hyy) & shisetsu.hyz & "個"
                     Else
-                        .hiu(7) = "なし"
+                        .Cell(7) = "なし"
                     End If
 
                     If shisetsu.hza > 0 Then
-                        .hiu(8) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
+                        .Cell(8) = Game.TradeRoutes.ItemName(shisetsu.hza) & shisetsu.hzb & "個"
                     Else
-                        .hiu(8) = "なし"
+                        .Cell(8) = "なし"
                     End If
                     If shisetsu.hzc > 0 Then
-                        .hiu(9) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
+                        .Cell(9) = Game.TradeRoutes.ItemName(shisetsu.hzc) & shisetsu.hzd & "個"
                     Else
-                        .hiu(9) = "なし"
+                        .Cell(9) = "なし"
                     End If
-                    .hiu(10) = shisetsu.ActionBonus
-                    .hiu(11) = shisetsu.hzi
-                    .hiu(12) = shisetsu.hyv
+                    .Cell(10) = shisetsu.ActionBonus
+                    .Cell(11) = shisetsu.hzi
+                    .Cell(12) = shisetsu.hyv
                 End With
                 BuildBuildingRows.Add(gr)
             End If
@@ -2084,22 +2084,22 @@ Jump:
             '所有資源が消費資源より少ないならば
             If .hyx > Game.Ledger.Materials Then
                 CheckBuildRequirements = False
-                Notifier.si(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(list, "資源がvalue必要です", .hyx, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hyy > 0 AndAlso Game.TradeRoutes.GetStockCount(.hyy) < .hyz Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.TradeRoutes.ItemName(.hyy) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(list, Game.TradeRoutes.ItemName(.hyy) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hyy) & "個)", .hyz, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hza > 0 AndAlso Game.TradeRoutes.GetStockCount(.hza) < .hzb Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.TradeRoutes.ItemName(.hza) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(list, Game.TradeRoutes.ItemName(.hza) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hza) & "個)", .hzb, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
             If .hzc > 0 AndAlso Game.TradeRoutes.GetStockCount(.hzc) < .hzd Then
                 CheckBuildRequirements = False
-                Notifier.si(list, Game.TradeRoutes.ItemName(.hzc) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(list, Game.TradeRoutes.ItemName(.hzc) & "がvalue個必要です(所有" & Game.TradeRoutes.GetStockCount(.hzc) & "個)", .hzd, "", "", 0, ku_x + ku_width * j, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 j += 1
             End If
         End With

@@ -93,20 +93,20 @@ Public Class CityScreen
     Private Disp_object_enabled As Boolean
 
     Private Sub _section_Pos(ByVal sectionNo As Integer, ByRef position_x As Integer, ByRef position_y As Integer)
-        Dim ax As Integer = sectionNo Mod 9
+        Dim column As Integer = sectionNo Mod 9
         Dim base_dispBgm_center_x As Integer = DISP_BGM_BITMAP.Width \ 2                        '地図の中央X座標
         Dim base_dispBgm_center_y As Integer = DISP_BGM_BITMAP.Height \ 2 + 50                  '地図の中央Y座標
 
-        Dim ay As Integer
+        Dim row As Integer
 
-        ay = sectionNo \ 9 '整数除算で下は消える
+        row = sectionNo \ 9 '整数除算で下は消える
 
-        If ax < 5 Then
-            position_y = base_dispBgm_center_y + (ay - 2) * 320
-            position_x = base_dispBgm_center_x + (ax - 2) * 640
+        If column < 5 Then
+            position_y = base_dispBgm_center_y + (row - 2) * 320
+            position_x = base_dispBgm_center_x + (column - 2) * 640
         Else
-            position_y = base_dispBgm_center_y + (ay - 2) * 320 + 160
-            position_x = base_dispBgm_center_x + (ax - 5 - 1) * 640 - 320
+            position_y = base_dispBgm_center_y + (row - 2) * 320 + 160
+            position_x = base_dispBgm_center_x + (column - 5 - 1) * 640 - 320
         End If
     End Sub
 
@@ -267,13 +267,13 @@ Public Class CityScreen
             Call Notifier.AddLine(_temp, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
 
             If preBlock.BuildingId > 0 Then
-                Dim ifw As Building = Game.Catalog.GetBuilding(preBlock.BuildingId)
-                Dim itg As BuildingType = Game.Catalog.GetBuildingType(ifw.hzg)
+                Dim blockBuilding As Building = Game.Catalog.GetBuilding(preBlock.BuildingId)
+                Dim kindRules As BuildingType = Game.Catalog.GetBuildingType(blockBuilding.hzg)
 
-                If itg.hzr = GameData.BuildingCategory.Unique Then
-                    tyoum = Game.ItemNames.BuildingName(itg.hzp)
+                If kindRules.hzr = GameData.BuildingCategory.Unique Then
+                    tyoum = Game.ItemNames.BuildingName(kindRules.hzp)
                 Else
-                    tyoum = Game.ItemNames.BuildingName(itg.hzp)
+                    tyoum = Game.ItemNames.BuildingName(kindRules.hzp)
                 End If
 
                 Dim lv As Integer = preBlock.Level
@@ -292,10 +292,10 @@ Public Class CityScreen
 
                 '-------------------------------------------
                 '領域研究値
-                If itg.hzt Then
+                If kindRules.hzt Then
 
                     tyoum = tyoum
-                    reflevel = "経験値 " & preBlock.Experience & "/" & Game.CityMap.GetCategoryCost(itg.hzr, preBlock.Level)
+                    reflevel = "経験値 " & preBlock.Experience & "/" & Game.CityMap.GetCategoryCost(kindRules.hzr, preBlock.Level)
 
                     Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.Section, preBlock.Plot)
 
@@ -307,56 +307,56 @@ Public Class CityScreen
                 '-------------------------------------
                 '売上
 
-                Select Case itg.hzr
+                Select Case kindRules.hzr
 
                     Case GameData.BuildingCategory.Shop, GameData.BuildingCategory.Tavern
                         sellCentertext = "客" & preBlock.Guests & "人"
                     Case GameData.BuildingCategory.Inn
-                        sellCentertext = "宿泊客" & preBlock.Guests & "/" & Game.CityMap.GetTourismValue(ifw.hzg, lv) & "人"
+                        sellCentertext = "宿泊客" & preBlock.Guests & "/" & Game.CityMap.GetTourismValue(blockBuilding.hzg, lv) & "人"
                 End Select
 
 
-                If ifw.hzi > 0 AndAlso lv > 0 Then
-                    Dim blockInfomation As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
-                    If ifw.hzg = GameData.ShopMode.Inn OrElse ifw.hzg = GameData.ShopMode.Lodge Then
+                If blockBuilding.hzi > 0 AndAlso lv > 0 Then
+                    Dim blockInfomation As Building = Game.CityMap.FindBuilding(blockBuilding.hzg, lv)
+                    If blockBuilding.hzg = GameData.ShopMode.Inn OrElse blockBuilding.hzg = GameData.ShopMode.Lodge Then
                         refpop = "居住者 " & Game.Populace.Residents(preBlock.Id) & " / " & blockInfomation.hzi & "人"
                     Else
                         refpop = "労働者 " & Game.Populace.Workers(preBlock.Id) & " / " & blockInfomation.hzi & "人"
                     End If
                 End If
 
-                Dim blockPlusPrice As Integer = Game.CityMap.GetBuildingScore(ifw.hzg, lv)
+                Dim blockPlusPrice As Integer = Game.CityMap.GetBuildingScore(blockBuilding.hzg, lv)
                 If blockPlusPrice > 0 Then
                     refInvest = "観光値" & blockPlusPrice
                 End If
 
                 Dim slotWidth As Integer = 220
-                Dim py As Integer = 240
+                Dim shelfHeight As Integer = 240
                 If lv > 0 Then
-                    Select Case ifw.hzg
+                    Select Case blockBuilding.hzg
                         Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
                             For iCount As Integer = 1 To 1 + (lv - 1) \ 2
                                 Call Dice.FillPanel(Dialoggrafic, _
-                                        New Point(240 + (iCount - 1) * slotWidth, 720 - py), _
-                                        New Size(slotWidth, py), _
+                                        New Point(240 + (iCount - 1) * slotWidth, 720 - shelfHeight), _
+                                        New Size(slotWidth, shelfHeight), _
                                         Color.Black, 50)
                             Next
                     End Select
 
                     Dim objPosX As Integer = 0
                     Dim objPosY As Integer = 0
-                    Select Case ifw.hzg
+                    Select Case blockBuilding.hzg
                         Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
 
                             salesText = "売上" & preBlock.Sales
 
 
                             Dim total As Integer = 0
-                            For objNum As Integer = 1 To Game.TradeRoutes.SlotCountAtLevel(ifw.hzg, lv)
+                            For objNum As Integer = 1 To Game.TradeRoutes.SlotCountAtLevel(blockBuilding.hzg, lv)
 
 
                                 objPosX = 240 + ((objNum - 1) \ 4) * slotWidth
-                                objPosY = 720 - py + ((objNum - 1) Mod 4) * 60
+                                objPosY = 720 - shelfHeight + ((objNum - 1) Mod 4) * 60
                                 Call Dialoggrafic.DrawImage(Game.Images.GetImage("枠船アイテム"), objPosX, objPosY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                                 Dim objPosSale As ShopEntry = Game.TradeRoutes.GetShopEntry(preBlock.Section, preBlock.Plot, objNum)
                                 If objPosSale.Number > 0 Then
@@ -368,7 +368,7 @@ Public Class CityScreen
                                     Dim wareCenterText As String = tr.Name
                                     Dim itemCount As Integer = objPosSale.Value
 
-                                    If ifw.hzg = GameData.ShopMode.Wholesaler Then
+                                    If blockBuilding.hzg = GameData.ShopMode.Wholesaler Then
                                         wareCenterText = Game.TradeRoutes.CustomerLabel(tr.Name, CType(tr.CharaType, GameData.CustomerType)) _
                                                         & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
@@ -376,12 +376,12 @@ Public Class CityScreen
 
                                         total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
 
-                                    ElseIf ifw.hzg = GameData.ShopMode.Workshop Then
+                                    ElseIf blockBuilding.hzg = GameData.ShopMode.Workshop Then
                                         itemCount = tr.CharaNumber
                                         wareCenterText = wareCenterText & "/原料費 " & Game.TradeRoutes.GetItemReqValue(tr.ID)
                                         total = total + Game.TradeRoutes.GetItemReqValue(tr.ID)
 
-                                    ElseIf ifw.hzg = GameData.ShopMode.GeneralStore Then
+                                    ElseIf blockBuilding.hzg = GameData.ShopMode.GeneralStore Then
                                         wareCenterText = wareCenterText & "/仕入値" & Game.TradeRoutes.GetPurchasePrice(tr.ID, True)
                                         If tr.IsBulk = False Then
                                             total = total + Game.TradeRoutes.GetPurchasePrice(tr.ID, True) * objPosSale.Sold
@@ -399,21 +399,21 @@ Public Class CityScreen
                                 End If
                             Next
 
-                            If ifw.hzg = GameData.ShopMode.Workshop Then
+                            If blockBuilding.hzg = GameData.ShopMode.Workshop Then
                                 salesText = salesText & "/原料費" & total
                             Else
                                 salesText = salesText & "/仕入値" & total
                             End If
 
                     End Select
-                    If itg.hzr = GameData.BuildingCategory.Tavern OrElse itg.hzr = GameData.BuildingCategory.Inn Then
+                    If kindRules.hzr = GameData.BuildingCategory.Tavern OrElse kindRules.hzr = GameData.BuildingCategory.Inn Then
                         salesText = "売上" & preBlock.Sales
                     End If
                 End If
 
                 If lv > 0 Then
-                    Dim rt As Building = Game.CityMap.FindBuilding(ifw.hzg, lv)
-                    OperCost = "維持費" & rt.hze
+                    Dim levelBuilding As Building = Game.CityMap.FindBuilding(blockBuilding.hzg, lv)
+                    OperCost = "維持費" & levelBuilding.hze
                 End If
 
             Else
@@ -446,11 +446,11 @@ Public Class CityScreen
             preBlock = Nothing
 
             If _temp.Count > 0 Then
-                For dlgi As Integer = 1 To _temp.Count
-                    Dim _classoblect As Notifier.Line = _temp.Item(dlgi)
+                For lineIndex As Integer = 1 To _temp.Count
+                    Dim _classoblect As Notifier.Line = _temp.Item(lineIndex)
                     Call Notifier.DrawLine(Dialoggrafic, _classoblect.Text(), UiTheme.SmallFont, _classoblect.Bounds( _
                                 5, _
-                                Me.Disp.Height - DIALOG_HEIGHT + (dlgi - 1) * 20 + 5, _
+                                Me.Disp.Height - DIALOG_HEIGHT + (lineIndex - 1) * 20 + 5, _
                                 DIALOG_WIDTH, 20), _
                                 _classoblect.TextColor(), _classoblect.Alignment, True)
 
@@ -548,15 +548,15 @@ Public Class CityScreen
         '表示物作成指定
         Me.Disp = New PictureBox
 
-        Dim preg As Bitmap = Dice.CreateBitmap(iForm.ClientSize)
-        Using gz As Graphics = Graphics.FromImage(preg)
-            gz.FillRectangle(Brushes.Black, New Rectangle(0, 0, preg.Width, preg.Height))
+        Dim blankImage As Bitmap = Dice.CreateBitmap(iForm.ClientSize)
+        Using gz As Graphics = Graphics.FromImage(blankImage)
+            gz.FillRectangle(Brushes.Black, New Rectangle(0, 0, blankImage.Width, blankImage.Height))
         End Using
 
         With Me.Disp
             .Location = New Point(0, 0)
-            .Size = New Size(preg.Width, preg.Height)
-            .Image = preg
+            .Size = New Size(blankImage.Width, blankImage.Height)
+            .Image = blankImage
         End With
 
         iForm.Controls.Add(Me.Disp)
@@ -715,22 +715,22 @@ Public Class CityScreen
 
         Call _section_Pos(bayori_col, positionx, positiony)
 
-        For scf As Integer = 0 To workshopList.Count - 1
+        For i As Integer = 0 To workshopList.Count - 1
 
-            Dim databox As ListItem = workshopList.Item(scf + 1)
-            areaLockNo(scf) = databox.Value(1)
+            Dim databox As ListItem = workshopList.Item(i + 1)
+            areaLockNo(i) = databox.Value(1)
             Dim obacPos As UpgradeRule = Game.CityMap.FindUpgradeRule(bayori_row, iSeclarocId)
 
-            Dim octable1Poscsuu_0 As Integer = 240 + (20 * obacPos.Column) - (obacPos.Row * 20) + positionx - 320 - Me.iDisplayPosX + 25 + (scf * 40)
+            Dim octable1Poscsuu_0 As Integer = 240 + (20 * obacPos.Column) - (obacPos.Row * 20) + positionx - 320 - Me.iDisplayPosX + 25 + (i * 40)
             Dim octable1Poscsuu_1 As Integer = ((obacPos.Column * 10) + (obacPos.Row * 10)) + positiony - 160 - Me.iDisplayPosY + 45
 
-            Using g As Graphics = Graphics.FromImage(Me.menuAreaLock(scf).Image)
+            Using g As Graphics = Graphics.FromImage(Me.menuAreaLock(i).Image)
 
-                g.DrawImage(Game.Images.GetImage("ブロック" & Game.ItemNames.ActionName(areaLockNo(scf))), 0, 0, _
+                g.DrawImage(Game.Images.GetImage("ブロック" & Game.ItemNames.ActionName(areaLockNo(i))), 0, 0, _
                             New Rectangle(0, 0, 30, 30), GraphicsUnit.Pixel)
 
             End Using
-            With Me.menuAreaLock(scf)
+            With Me.menuAreaLock(i)
                 .Refresh()
                 .Location = New Point(octable1Poscsuu_0, octable1Poscsuu_1)
 
@@ -852,12 +852,12 @@ Public Class CityScreen
 
     ' -- マウス関連
     Private Sub Frame_MouseDown(ByVal sender As Object, _
-         ByVal ee As MouseEventArgs) Handles Disp.MouseDown
+         ByVal e As MouseEventArgs) Handles Disp.MouseDown
 
-        fMouseDownDispBgmCursol = ee.Location
+        fMouseDownDispBgmCursol = e.Location
 
 
-        If ee.Button = MouseButtons.Left Then
+        If e.Button = MouseButtons.Left Then
             '移動管理
             bMove = True
             'マウス関連
@@ -1135,20 +1135,20 @@ Public Class CityScreen
     'エリアコマンドをクリック =========================================================================================
     Private Sub AreaGeneration(ByVal sender As Object, ByVal e As MouseEventArgs)
 
-        Dim ii As Integer = CInt(CType(sender, PictureBox).Tag)
+        Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
 
-        Dim cp As GameData.BlockAction = CType(areaLockNo(ii), GameData.BlockAction)     '選択したボタンの内容/ブロックの種類に対応している
+        Dim action As GameData.BlockAction = CType(areaLockNo(index), GameData.BlockAction)     '選択したボタンの内容/ブロックの種類に対応している
 
         Disp_object_enabled = False
 
         Dim cancelFalg As Boolean = False
 
-        Dim stateCenterText As String = Game.CityMap.GetActionMessage(cp, iSelectedSectionNumber, iSelectedBlockNum)
+        Dim stateCenterText As String = Game.CityMap.GetActionMessage(action, iSelectedSectionNumber, iSelectedBlockNum)
 
         ' コマンドの内容を見定める
 
         If stateCenterText = "" Then
-            Select Case cp
+            Select Case action
 
                 Case GameData.BlockAction.Build
                     Call fConstruct.Open(iSelectedSectionNumber, iSelectedBlockNum)
@@ -1300,9 +1300,9 @@ Public Class CityScreen
     End Function
 
     ''' <summary>終了させる事で結果を返す</summary>
-    Private Sub fin(ByVal pre As Windows.Forms.DialogResult, ByVal prest As String)
+    Private Sub fin(ByVal result As Windows.Forms.DialogResult, ByVal prest As String)
         dlgBool = False
-        DlgValueResult = pre
+        DlgValueResult = result
         DlgValueTag = prest
     End Sub
 
@@ -1444,9 +1444,9 @@ Public Class CityScreen
         Call ReturnToCity()
     End Sub
 
-    Private Sub Start_MenuCreated(ByVal pnum As Integer)
+    Private Sub Start_MenuCreated(ByVal scene As Integer)
         Disp_Mode = GameData.ScreenMode.Scene
-        fScene.Open(pnum)
+        fScene.Open(scene)
     End Sub
 
     Private Sub Scene_DialogOpening() Handles fScene.DialogOpening

@@ -52,7 +52,7 @@ Public Class ColumnLayouts
         current.Columns.Add(c)
     End Sub
     ' The layout declared under name, or Nothing.
-    Public Function aat(ByVal name As String) As Layout
+    Public Function GetLayout(ByVal name As String) As Layout
         Dim l As Layout = Nothing
         layouts.TryGetValue(name, l)
         Return l

@@ -8,7 +8,7 @@ Public Class ConstructPanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
-        gqt = "建物建設リスト"
+        LayoutName = "建物建設リスト"
         Notifier.AddLine(textList, "建物建設", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
         Notifier.AddLine(textList, "建てる建物を選んでください。建設には命令書を一枚消費します。右クリックで戻ります", -10000, "", "", 20, 660, 900, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
@@ -16,16 +16,16 @@ Public Class ConstructPanel
     Public Overloads Sub Open(ByVal section As Integer, ByVal block As Integer)
         Me.section = section
         Me.block = block
-        grf()
+        ShowEmpty()
         Notifier.AddLine(textList, Game.CityMap.GetDistrictName(section) & "地区" & block & "番地", -10000, "", "", 200, 20, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildConstructionRows(section), Game.Columns.aat(gqt))
+        ShowRows(Game.CityMap.BuildConstructionRows(section), Game.Columns.GetLayout(LayoutName))
         Refresh()
     End Sub
 
-    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.ioy
-        Dim id As Integer = CInt(iov.ahr(row, "ID"))
+    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.RowClicked
+        Dim id As Integer = CInt(Table.CellText(row, "ID"))
         Dim lines As Collection = Missing(id)
         If lines.Count > 0 Then
             ShowPopup(lines, False, "はい")

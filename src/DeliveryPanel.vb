@@ -3,7 +3,7 @@ Public Class DeliveryPanel
 	Private _requestId As Integer
 
 	Private Sub RedrawSummary(Optional ByVal mode As Integer = 0)
-		Using g As Graphics = dwx(True, 50)
+		Using g As Graphics = GetGraphics(True, 50)
 
 		End Using
 
@@ -11,52 +11,52 @@ Public Class DeliveryPanel
 	End Sub
 
 	Public Sub StartDelivery()
-		grf()
-		hyg.Enabled = False
+		ShowEmpty()
+		btOK.Enabled = False
 
 		RedrawSummary()
 
 		Dim clTitle As ArrayList = Game.TradeRoutes.BuildRequestRows()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, Game.Columns.aat(gqt))
+			ShowRows(clTitle, Game.Columns.GetLayout(LayoutName))
 		End If
 	End Sub
 
 	Public Sub New(ByVal picture As PictureBox)
 		MyBase.New(picture, "", "")
 
-		gqt = "納品依頼リスト"
+		LayoutName = "納品依頼リスト"
 
-		With hyg
+		With btOK
 			.Text = "納品する"
 			.Visible = True
 			.Enabled = False
 		End With
 
-		Notifier.si(dwc, "納品依頼", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-		Notifier.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Notifier.AddLine(textList, "納品依頼", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
+		Notifier.AddLine(textList, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
 	End Sub
 
-	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
+	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.CellClicked
 		_requestId = 0
 
-		hyg.Enabled = False
+		btOK.Enabled = False
 
-		If iov(index) Then
-			_requestId = CInt(iov.ahr(index, "ID"))
+		If Table(index) Then
+			_requestId = CInt(Table.CellText(index, "ID"))
 
-			hyg.Enabled = Game.TradeRoutes.CanDeliver(_requestId)
+			btOK.Enabled = Game.TradeRoutes.CanDeliver(_requestId)
 		End If
 	End Sub
 
-	Private Sub OnDeliver() Handles Me.hyk
+	Private Sub OnDeliver() Handles Me.OkClicked
 		Dim str As String = Game.TradeRoutes.Deliver(_requestId)
 
-		dxa(str, False, "はい", False)
+		ShowPopup(str, False, "はい", False)
 
 		ResetScreen()
 
-		dwt()
+		Refresh_Menu()
 	End Sub
 End Class

@@ -7,9 +7,6 @@ Partial Public Module Dice
         If hi < lo Then Return lo
         Return rng.Next(lo, hi + 1)
     End Function
-    Public Function vv(ByVal lo As Integer, ByVal hi As Integer) As Integer
-        Return Roll(lo, hi)
-    End Function
     ' Seeds the generator, so that what follows is the same for the same seed.
     Public Sub Reseed(ByVal mode As Integer, ByVal lo As Integer, ByVal hi As Integer, ByVal seed As Integer)
         rng = New Random(seed)
@@ -33,8 +30,5 @@ Partial Public Module Dice
     ' Reports a value the code did not expect.
     Public Sub ShowError(ByVal s1 As String, ByVal s2 As String, ByVal s3 As String, ByVal s4 As String, ByVal b1 As Boolean, ByVal b2 As Boolean)
         Console.Error.WriteLine("error: " & String.Join(" ", New String() {s1, s2, s3, s4}).Trim())
-    End Sub
-    Public Sub xi(ByVal s1 As String, ByVal s2 As String, ByVal s3 As String, ByVal s4 As String, ByVal b1 As Boolean, ByVal b2 As Boolean)
-        ShowError(s1, s2, s3, s4, b1, b2)
     End Sub
 End Module

@@ -8,17 +8,11 @@ Partial Public Module Dice
         If state <> 0 Then fore = hoverColor
         DrawText(g, text, font, New RectangleF(x, y, w, h), fore, hAlign, vAlign, False)
     End Sub
-    Public Sub wz(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal state As Integer, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal fore As Color, ByVal hoverColor As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment)
-        DrawString(g, text, font, state, x, y, w, h, fore, hoverColor, hAlign, vAlign)
-    End Sub
 
     ' Text in a rectangle, aligned; shadow draws a black copy one pixel down and right first.
     Public Sub DrawText(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal rect As RectangleF, ByVal fore As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment, ByVal shadow As Boolean)
         If shadow Then DrawParts(g, text, font, New RectangleF(rect.X + 1, rect.Y + 1, rect.Width, rect.Height), Color.Black, hAlign, vAlign, True)
         DrawParts(g, text, font, rect, fore, hAlign, vAlign, False)
-    End Sub
-    Public Sub xa(ByVal g As Graphics, ByVal text As String, ByVal font As Font, ByVal rect As RectangleF, ByVal fore As Color, ByVal hAlign As StringAlignment, ByVal vAlign As StringAlignment, ByVal shadow As Boolean)
-        DrawText(g, text, font, rect, fore, hAlign, vAlign, shadow)
     End Sub
 
     ' Draws text, each <color> part in its own colour (all in fore when oneColor).

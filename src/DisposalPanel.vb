@@ -3,26 +3,26 @@ Public Class DisposalPanel
 	Private _selectedRow As Integer
 
 	Private Sub RedrawSummary(Optional ByVal mode As Integer = 0)
-		Using g As Graphics = dwx(True, 50)
+		Using g As Graphics = GetGraphics(True, 50)
 			Dim total As Integer = 0
 			Dim count As Integer = 0
 			Dim row As Integer
 			Dim amount As Integer
 
-			For row = 0 To iov.hla
-				amount = CInt(iov.ahr(row, "処分数"))
+			For row = 0 To Table.LastRow
+				amount = CInt(Table.CellText(row, "処分数"))
 				If amount > 0 Then
 					count += amount
-					total += amount * CInt(iov.ahr(row, "値段"))
+					total += amount * CInt(Table.CellText(row, "値段"))
 				End If
 			Next
 
-			Dice.xa(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.tw, New RectangleF(CSng(iow), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+			Dice.DrawText(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.LabelFont, New RectangleF(CSng(TableLeft), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
 			If count > 0 Then
-				hyg.Enabled = True
+				btOK.Enabled = True
 			Else
-				hyg.Enabled = False
+				btOK.Enabled = False
 			End If
 		End Using
 
@@ -32,18 +32,18 @@ Public Class DisposalPanel
 	Public Sub StartDisposal()
 		_selectedRow = 0
 
-		grf()
+		ShowEmpty()
 
-		Using g As Graphics = dwx(True, 50)
+		Using g As Graphics = GetGraphics(True, 50)
 
 		End Using
 
 		Dim clTitle As ArrayList = Game.TradeRoutes.BuildStockRows()
 
 		If clTitle.Count > 0 Then
-			grg(clTitle, Game.Columns.aat(gqt))
+			ShowRows(clTitle, Game.Columns.GetLayout(LayoutName))
 		Else
-			Notifier.si(dwc, "処分できる商品がありません", -10000, "", "", iow, iox, 300, 20, StringAlignment.Near, UiTheme.ua, "")
+			Notifier.AddLine(textList, "処分できる商品がありません", -10000, "", "", TableLeft, TableTop, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
 		End If
 
 		RedrawSummary()
@@ -52,22 +52,22 @@ Public Class DisposalPanel
 	Public Sub New(ByVal picture As PictureBox)
 		MyBase.New(picture, "", "")
 
-		gqt = "在庫リスト"
+		LayoutName = "在庫リスト"
 
-		With hyg
+		With btOK
 			.Text = "売却する"
 			.Visible = True
 			.Enabled = False
 		End With
 
-		Notifier.si(dwc, "在庫調整", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-		Notifier.si(dwc, "在庫を価格の半分の値段で処分します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
-		Notifier.si(dwc, "命令書を一枚消費します", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiTheme.tx, "fix")
+		Notifier.AddLine(textList, "在庫調整", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
+		Notifier.AddLine(textList, "在庫を価格の半分の値段で処分します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
+		Notifier.AddLine(textList, "命令書を一枚消費します", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
 	End Sub
 
-	Private Sub OnDispose() Handles Me.hyk
+	Private Sub OnDispose() Handles Me.OkClicked
 		If Not Game.Ledger.CanHireWorker() Then
-			dxa("命令書が足りません", False, "はい", False)
+			ShowPopup("命令書が足りません", False, "はい", False)
 			Exit Sub
 		End If
 
@@ -77,11 +77,11 @@ Public Class DisposalPanel
 		Dim count As Integer
 		Dim str As String
 
-		For i As Integer = 0 To iov.hla
-			count = CInt(iov.ahr(i, "処分数"))
+		For i As Integer = 0 To Table.LastRow
+			count = CInt(Table.CellText(i, "処分数"))
 
 			If count > 0 Then
-				price = Game.TradeRoutes.DisposeStock(CInt(iov.ahr(i, "ID")), count)
+				price = Game.TradeRoutes.DisposeStock(CInt(Table.CellText(i, "ID")), count)
 
 				cash += price
 				num += count
@@ -90,23 +90,23 @@ Public Class DisposalPanel
 
 		str = num & "個を処分しました(売却価格" & cash & "エニス)"
 
-		dxa(str, False, "はい", False)
+		ShowPopup(str, False, "はい", False)
 
 		Game.Ledger.AddMoney(cash)
 		Game.Ledger.AddWorkers(1)
 
 		ResetScreen()
 
-		dwt()
+		Refresh_Menu()
 	End Sub
 
-	Private Sub OnRowEvent(ByVal index As Integer, ByVal button As Integer) Handles Me.ioy
+	Private Sub OnRowEvent(ByVal index As Integer, ByVal button As Integer) Handles Me.RowClicked
 	End Sub
 
-	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.ioz
+	Private Sub OnRowButton(ByVal index As Integer, ByVal button As Integer) Handles Me.CellClicked
 		Dim add As Integer = 0
-		Dim stockCount As Integer = CInt(iov.ahr(index, "在庫"))
-		Dim disposeCount As Integer = CInt(iov.ahr(index, "処分数"))
+		Dim stockCount As Integer = CInt(Table.CellText(index, "在庫"))
+		Dim disposeCount As Integer = CInt(Table.CellText(index, "処分数"))
 
 		Select Case button
 			Case 11, 12
@@ -121,11 +121,11 @@ Public Class DisposalPanel
 				End If
 
 				If add > 0 Then
-					iov.ahk()
+					Table.BeginUpdate()
 
-					iov.aho(index, "在庫", "処分数", add)
+					Table.MoveAmount(index, "在庫", "処分数", add)
 
-					iov.ahl()
+					Table.EndUpdate()
 
 					RedrawSummary()
 				End If
@@ -141,17 +141,17 @@ Public Class DisposalPanel
 				End If
 
 				If add > 0 Then
-					iov.ahk()
+					Table.BeginUpdate()
 
-					iov.aho(index, "処分数", "在庫", add)
+					Table.MoveAmount(index, "処分数", "在庫", add)
 
-					iov.ahl()
+					Table.EndUpdate()
 
 					RedrawSummary()
 				End If
 		End Select
 	End Sub
 
-	Private Sub OnListEvent() Handles Me.ipa
+	Private Sub OnListEvent() Handles Me.ChecksChanged
 	End Sub
 End Class

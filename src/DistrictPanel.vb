@@ -13,15 +13,15 @@ Public Class DistrictPanel
         MyBase.New(canvas, "", "")
         Notifier.AddLine(textList, "地区整備", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
         Notifier.AddLine(textList, "地区を選んでください。整備と拡張には命令書を一枚消費します。右クリックで戻ります", -10000, "", "", 20, 660, 900, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
-        hyg.Text = "整備する"
+        btOK.Text = "整備する"
     End Sub
 
     Public Overrides Sub Open()
         section = 0
         plan = 0
-        hyg.Visible = False
-        gqt = "地区リスト"
-        grf()
+        btOK.Visible = False
+        LayoutName = "地区リスト"
+        ShowEmpty()
         Dim y As Integer = 500
         For Each s As String In Game.CityMap.BuildWarnings(1).Replace(vbCrLf, vbLf).Split(CChar(vbLf))
             If s <> "" Then
@@ -31,12 +31,12 @@ Public Class DistrictPanel
         Next
         Using GetGraphics(True, 50)
         End Using
-        grg(Game.CityMap.BuildStatusRows(), Game.Columns.aat(gqt))
+        ShowRows(Game.CityMap.BuildStatusRows(), Game.Columns.GetLayout(LayoutName))
         Refresh()
     End Sub
 
-    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.ioy
-        Dim id As Integer = CInt(iov.ahr(row, "ID"))
+    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.RowClicked
+        Dim id As Integer = CInt(Table.CellText(row, "ID"))
         If section = 0 Then
             ChooseDistrict(id)
         ElseIf plan = 0 Then
@@ -44,7 +44,7 @@ Public Class DistrictPanel
         Else
             ' Step three: a zoning, checked for OK.
             zoning = id
-            hyg.Enabled = iov(row)
+            btOK.Enabled = Table(row)
         End If
     End Sub
 
@@ -71,12 +71,12 @@ Public Class DistrictPanel
             ShowPopup("隣の地区を先に整備してください", False, "はい", False)
         Else
             section = sec
-            gqt = "区画リスト"
-            grf()
+            LayoutName = "区画リスト"
+            ShowEmpty()
             Notifier.AddLine(textList, city.GetDistrictName(sec) & "地区を整備する区画を選んでください", -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "")
             Using GetGraphics(True, 50)
             End Using
-            grg(city.BuildProjectRows(), Game.Columns.aat(gqt))
+            ShowRows(city.BuildProjectRows(), Game.Columns.GetLayout(LayoutName))
             Refresh()
         End If
     End Sub
@@ -89,7 +89,7 @@ Public Class DistrictPanel
     End Sub
 
     ' OK: opens the district with the plan and the checked zoning.
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         Dim refusal As String = OpenDistrict(section, plan, zoning)
         If refusal <> "" Then
             ShowPopup(refusal, False, "はい", False)

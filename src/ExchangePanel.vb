@@ -9,38 +9,38 @@ Public Class ExchangePanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "交換", "")
-        gqt = "交換リスト"
-        With hyg
+        LayoutName = "交換リスト"
+        With btOK
             .Text = "交換する"
             .Visible = True
             .Enabled = False
         End With
-        Notifier.si(dwc, "王国ポイントで交換します。命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.AddLine(textList, "王国ポイントで交換します。命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
 
     Public Overrides Sub Open()
-        hyg.Enabled = False
-        grf()
-        Notifier.si(dwc, "王国ポイント " & Game.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
-        Using dwx(True, 50)
+        btOK.Enabled = False
+        ShowEmpty()
+        Notifier.AddLine(textList, "王国ポイント " & Game.Ledger.Knowledge, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
+        Using GetGraphics(True, 50)
         End Using
-        grg(Game.Ledger.GetAvailableOptions(), Game.Columns.aat(gqt))
+        ShowRows(Game.Ledger.GetAvailableOptions(), Game.Columns.GetLayout(LayoutName))
         Refresh()
     End Sub
 
-    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioz
-        hyg.Enabled = iov(index)
-        If iov(index) Then
-            _kind = CInt(iov.ahr(index, "ID"))
-            _level = CInt(iov.ahr(index, "SubID"))
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.CellClicked
+        btOK.Enabled = Table(index)
+        If Table(index) Then
+            _kind = CInt(Table.CellText(index, "ID"))
+            _level = CInt(Table.CellText(index, "SubID"))
         End If
     End Sub
 
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         Dim message As String = ""
         Dim bought As Boolean = Purchase(CType(_kind, GameData.OptionKind), _level, message)
-        dxa(message, False, "はい", False)
-        If bought Then dwt()
+        ShowPopup(message, False, "はい", False)
+        If bought Then Refresh_Menu()
     End Sub
 
     ' Buys option kind at level when the points reach its cost; message tells what happened.

@@ -10,7 +10,7 @@ Public Class FactoryOrderPanel
     Protected Sub New(ByVal canvas As PictureBox, ByVal title As String, ByVal maker As Integer)
         MyBase.New(canvas, title, "")
         _maker = maker
-        Notifier.si(dwc, "番号の順に、ターン終了時に生産力の分だけ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.AddLine(textList, "番号の順に、ターン終了時に生産力の分だけ生産します(原料費がかかります)", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
 
     Public Overrides Sub Open()
@@ -21,6 +21,6 @@ Public Class FactoryOrderPanel
 
     Private Sub OnReservationRequested(ByVal clReserve As Collection) Handles MyBase.ReservationRequested
         Game.TradeRoutes.SetQueue(_maker, clReserve)
-        dwt()
+        Refresh_Menu()
     End Sub
 End Class

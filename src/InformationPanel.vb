@@ -14,7 +14,7 @@ Public Class InformationPanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
-        Notifier.si(dwc, "情報", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
+        Notifier.AddLine(textList, "情報", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
         For i As Integer = 0 To Tables.Length - 1
             Dim b As New ActionButton
             With b
@@ -27,8 +27,8 @@ Public Class InformationPanel
             Controls.Add(b)
             tabs.Add(b)
         Next
-        iox = 110
-        iov.Top = iox
+        TableTop = 110
+        Table.Top = TableTop
     End Sub
 
     Public Overrides Sub Open()
@@ -37,7 +37,7 @@ Public Class InformationPanel
 
     ' Shows the table of Tables(index) with rows from the current game.
     Public Sub ShowTable(ByVal index As Integer)
-        grf()
+        ShowEmpty()
         For Each b As ActionButton In tabs
             If CInt(b.Tag) = index Then
                 b.ForeColor = Color.Yellow
@@ -45,7 +45,7 @@ Public Class InformationPanel
                 b.ForeColor = Color.White
             End If
         Next
-        grg(GetRows(Tables(index)), Game.Columns.aat(Tables(index)))
+        ShowRows(GetRows(Tables(index)), Game.Columns.GetLayout(Tables(index)))
         Refresh()
     End Sub
 
@@ -80,7 +80,7 @@ Public Class InformationPanel
                 For maker As Integer = 0 To 2
                     For Each p As ListItem In Game.TradeRoutes.BuildProductRows(maker, New Collection)
                         Dim row As ListItem = Pick(p, 1, 2, 6, 8, 4, 5, 3, Blank, 10, 12, 15)
-                        row.uy(7, TradeRoutes.MakerName(maker))
+                        row.SetValue(7, TradeRoutes.MakerName(maker))
                         rows.Add(row)
                     Next
                 Next
@@ -115,8 +115,8 @@ Public Class InformationPanel
     Private Shared Function Pick(ByVal src As ListItem, ByVal ParamArray cells() As Integer) As ListItem
         Dim item As New ListItem(cells.Length, False)
         For Each i As Integer In cells
-            item.Color = src.hiv(i)
-            item.Text = src.hiu(i)
+            item.Color = src.CellColor(i)
+            item.Text = src.Cell(i)
         Next
         Return item
     End Function

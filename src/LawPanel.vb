@@ -15,7 +15,7 @@ Public Class LawPanel
         ' lawCount can be below the ten slots; drawing and hit-testing use only the first
         ' lawCount, and zero shows the cannot-enact message instead.
         lawCount = Game.Ledger.Ordinances
-        dwu()
+        draw_init()
         For i As Integer = 0 To selectedLaws.Count - 1
             ' Ledger positions are 1-based while the arrays are 0-based. A value of 0 means the
             ' slot has no law.
@@ -26,7 +26,7 @@ Public Class LawPanel
         DrawLaws()
     End Sub
     Private Sub DrawLaws(Optional arg As Integer = 0)
-        Using g = dwx(True, 50)
+        Using g = GetGraphics(True, 50)
             If lawCount > 0 Then
                 For i As Integer = 0 To lawCount - 1
                     Dim p As System.Drawing.Pen
@@ -37,22 +37,22 @@ Public Class LawPanel
                     Else
                         p = New System.Drawing.Pen(System.Drawing.Color.White)
                     End If
-                    g.DrawRectangle(p, lawSlots(i).cmn)
+                    g.DrawRectangle(p, lawSlots(i).Bounds)
                     With lawSlots(i)
-                        Dice.wz(g, "条例" & (i + 1), UiTheme.tw, 0, .hrz + 0, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                        Dice.DrawString(g, "条例" & (i + 1), UiTheme.LabelFont, 0, .X + 0, .Y, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         If selectedLaws(i) > 0 Then
-                            Dice.wz(g, Game.ItemNames.ProjectName(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            Dice.wz(g, "費用 " & Game.Ledger.GetProjectCost(selectedLaws(i)), UiTheme.tu, 0, .hrz + 200, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
-                            Dice.wz(g, Game.Ledger.GetProjectText(selectedLaws(i)), UiTheme.tu, 0, .hrz + 60, .hsa + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.DrawString(g, Game.ItemNames.ProjectName(selectedLaws(i)), UiTheme.DetailFont, 0, .X + 60, .Y, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.DrawString(g, "費用 " & Game.Ledger.GetProjectCost(selectedLaws(i)), UiTheme.DetailFont, 0, .X + 200, .Y, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.DrawString(g, Game.Ledger.GetProjectText(selectedLaws(i)), UiTheme.DetailFont, 0, .X + 60, .Y + 20, 540, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         Else
-                            Dice.wz(g, "未制定", UiTheme.tu, 0, .hrz + 60, .hsa, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
+                            Dice.DrawString(g, "未制定", UiTheme.DetailFont, 0, .X + 60, .Y, 200, 20, System.Drawing.Color.White, System.Drawing.Color.Aqua, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Near)
                         End If
                     End With
                     ' A new pen is made for each slot, so it is disposed on every pass.
                     p.Dispose()
                 Next
             Else
-                Dice.xa(g, "条例を制定できません", UiTheme.tz, New System.Drawing.Rectangle(20, 60, 300, 20), System.Drawing.Color.White, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center, False)
+                Dice.DrawText(g, "条例を制定できません", UiTheme.SmallFont, New System.Drawing.Rectangle(20, 60, 300, 20), System.Drawing.Color.White, System.Drawing.StringAlignment.Near, System.Drawing.StringAlignment.Center, False)
             End If
         End Using
         Dim changed As Boolean = False
@@ -64,7 +64,7 @@ Public Class LawPanel
                 Exit For
             End If
         Next
-        hyg.Enabled = changed
+        btOK.Enabled = changed
         Me.Refresh()
     End Sub
 
@@ -81,27 +81,27 @@ Public Class LawPanel
         ReDim lawSlots(lawSlotCount - 1)
         ReDim selectedLaws(lawSlotCount - 1)
         ReDim initialLaws(lawSlotCount - 1)
-        dwg = False
+        CloseOnRightClick = False
 
         For i As Integer = 0 To lawSlots.Count - 1
             lawSlots(i) = New Slot
             With lawSlots(i)
                 ' Slots fill two columns, left then right, and each pair forms a row. For example,
                 ' i = 3 gives x = 20 + 640 = 660 and y = 60 + 70 = 130.
-                .hrz = MarginLeft + (GapX + SlotWidth) * (i Mod 2)
-                .hsb = SlotWidth
-                .hsc = SlotHeight
-                .hsa = MarginTop + (SlotHeight + GapY) * (i \ 2)
-                .hry = i + 1
+                .X = MarginLeft + (GapX + SlotWidth) * (i Mod 2)
+                .Width = SlotWidth
+                .Height = SlotHeight
+                .Y = MarginTop + (SlotHeight + GapY) * (i \ 2)
+                .Number = i + 1
             End With
         Next
-        With hyg
+        With btOK
             .Text = "制定する"
             .Visible = True
             .Enabled = False
         End With
-        Notifier.si(dwc, "条例制定", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.ua, "fix")
-        Notifier.si(dwc, "条例の制定、変更には命令書を一枚消費します", -10000, "", "", 20, 580, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.AddLine(textList, "条例制定", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.TitleFont, "fix")
+        Notifier.AddLine(textList, "条例の制定、変更には命令書を一枚消費します", -10000, "", "", 20, 580, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.ItemFont, "fix")
         fRegulationlist = New LawDialog(Me)
     End Sub
 
@@ -109,8 +109,8 @@ Public Class LawPanel
         If lawCount <> 0 Then
             Dim hovered As Integer = 0
             For i As Integer = 0 To lawCount - 1
-                If lawSlots(i).cmm(e) Then
-                    hovered = lawSlots(i).hry
+                If lawSlots(i).Contains(e) Then
+                    hovered = lawSlots(i).Number
                     Exit For
                 End If
             Next
@@ -135,12 +135,12 @@ Public Class LawPanel
             If selectedLaws(hoverIndex - 1) > 0 Then
                 ' リセット
                 Dim message As String = Game.ItemNames.ProjectName(selectedLaws(hoverIndex - 1)) & "をやめますか?"
-                dwd.Clear()
-                Notifier.si(dwd, message, -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                popupList.Clear()
+                Notifier.AddLine(popupList, message, -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
                 ' The slot number is copied before the confirmation dialog so the reset lands on
                 ' the slot that was clicked even if hoverIndex changes meanwhile.
                 Dim index = hoverIndex
-                If dxa(dwd, True, "はい") = Windows.Forms.DialogResult.OK Then
+                If ShowPopup(popupList, True, "はい") = Windows.Forms.DialogResult.OK Then
                     selectedLaws(index - 1) = 0
                     ' 描画
                     DrawLaws()
@@ -148,17 +148,17 @@ Public Class LawPanel
             Else
                 'メニュー表示
                 editingIndex = hoverIndex
-                fRegulationlist.heo(selectedLaws)
+                fRegulationlist.ShowLaws(selectedLaws)
             End If
         End If
     End Sub
 
-    Private Sub OnLawSelected(lawId As Integer) Handles fRegulationlist.ire
+    Private Sub OnLawSelected(lawId As Integer) Handles fRegulationlist.LawChosen
         selectedLaws(editingIndex - 1) = lawId
         DrawLaws()
     End Sub
 
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         ' Nothing is written unless esp is true; otherwise only the no-order-document message is
         ' shown.
         If Game.Ledger.CanHireWorker() Then
@@ -169,11 +169,11 @@ Public Class LawPanel
                 Game.Ledger.AddProject(i + 1, selectedLaws(i))
             Next
             Game.Ledger.AddWorkers(1)
-            dwt()
+            Refresh_Menu()
         Else
-            dwd.Clear()
-            Notifier.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
-            dxa(dwd, False, "はい")
+            popupList.Clear()
+            Notifier.AddLine(popupList, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+            ShowPopup(popupList, False, "はい")
         End If
     End Sub
 
@@ -201,8 +201,8 @@ Partial Public Class HorseCommandPanel
 
     Public Sub RebuildSlots()
         hoverIndex = 0
-        dwu()
-        dep(0)
+        draw_init()
+        DrawCommands(0)
     End Sub
     Private Sub HorseCommandPanel_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         ' Only the left button acts here, while the law screen reacts to any button.
@@ -213,52 +213,52 @@ Partial Public Class HorseCommandPanel
             Select Case selectedIndex
                 Case 1 'ChangeName
                     ' Renaming is the only command that does not check esp first.
-                    fChangeName.gvy()
+                    fChangeName.StartRename()
                 Case 2 'HorseRemove
                     If Game.Ledger.CanHireWorker() Then
-                        fHorseRemove.gxm()
+                        fHorseRemove.StartRemove()
                     Else
-                        dxa("命令書がありません", False, "はい", False)
+                        ShowPopup("命令書がありません", False, "はい", False)
                     End If
                 Case 3 'Mating
                     If Game.Ledger.CanHireWorker() Then
-                        fMating.dbb()
+                        fMating.StartMating()
                     Else
-                        dwd.Clear()
-                        Notifier.si(dwd, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
-                        dxa(dwd, False, "はい")
+                        popupList.Clear()
+                        Notifier.AddLine(popupList, "命令書がありません", -10000, "", "", 0, 0, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
+                        ShowPopup(popupList, False, "はい")
                     End If
                 Case 4 'Trade
                     ' Trade needs both esp and HasFreeRoute; when either is false, esp is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
                     If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
-                        fSellTrade.gyx()
+                        fSellTrade.StartSale()
                     Else
                         If Not Game.Ledger.CanHireWorker() Then
-                            dxa("命令書がありません", False, "はい", False)
+                            ShowPopup("命令書がありません", False, "はい", False)
                         ElseIf Game.TradeRoutes.HasFreeRoute Then
 
                         Else
-                            dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
+                            ShowPopup("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     End If
                 Case 5 'Transport
                     If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
-                        fTransport.haj()
+                        fTransport.StartTransport()
                     Else
                         If Not Game.Ledger.CanHireWorker() Then
-                            dxa("命令書がありません", False, "はい", False)
+                            ShowPopup("命令書がありません", False, "はい", False)
                         ElseIf Game.TradeRoutes.HasFreeRoute Then
 
                         Else
-                            dxa("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
+                            ShowPopup("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     End If
                 Case 6 'TradeAbort
                     If Game.Ledger.CanHireWorker() Then
-                        fAbort.gqk()
+                        fAbort.StartAbort()
                     Else
-                        dxa("命令書がありません", False, "はい", False)
+                        ShowPopup("命令書がありません", False, "はい", False)
                     End If
             End Select
         End If
@@ -266,44 +266,44 @@ Partial Public Class HorseCommandPanel
     Private Sub HorseCommandPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Dim hovered As Integer = 0
         For i As Integer = 0 To commandSlots.Count - 1
-            If commandSlots(i).cmm(e) Then
-                hovered = commandSlots(i).hry
+            If commandSlots(i).Contains(e) Then
+                hovered = commandSlots(i).Number
                 Exit For
             End If
         Next
         If hovered > 0 Then
             If hovered <> hoverIndex Then
                 hoverIndex = hovered
-                dep(0)
+                DrawCommands(0)
             End If
         ElseIf hovered = 0 AndAlso hoverIndex > 0 Then
             hoverIndex = 0
-            dep(0)
+            DrawCommands(0)
         End If
     End Sub
 
-    Private Sub OnChangeNameClosed() Handles fChangeName.hyh
+    Private Sub OnChangeNameClosed() Handles fChangeName.PanelClosed
         RebuildSlots()
     End Sub
-    Private Sub OnHorseRemoveClosed() Handles fHorseRemove.hyh
-        ' Every dialog except the rename one calls et before the slots are rebuilt.
-        MyBase.et()
+    Private Sub OnHorseRemoveClosed() Handles fHorseRemove.PanelClosed
+        ' Every dialog except the rename one calls RaiseChanged before the slots are rebuilt.
+        MyBase.RaiseChanged()
         RebuildSlots()
     End Sub
-    Private Sub OnTransportClosed() Handles fTransport.hyh
-        MyBase.et()
+    Private Sub OnTransportClosed() Handles fTransport.PanelClosed
+        MyBase.RaiseChanged()
         RebuildSlots()
     End Sub
-    Private Sub OnSellTradeClosed() Handles fSellTrade.hyh
-        MyBase.et()
+    Private Sub OnSellTradeClosed() Handles fSellTrade.PanelClosed
+        MyBase.RaiseChanged()
         RebuildSlots()
     End Sub
-    Private Sub OnAbortClosed() Handles fAbort.hyh
-        MyBase.et()
+    Private Sub OnAbortClosed() Handles fAbort.PanelClosed
+        MyBase.RaiseChanged()
         RebuildSlots()
     End Sub
-    Private Sub OnMatingClosed() Handles fMating.hyh
-        MyBase.et()
+    Private Sub OnMatingClosed() Handles fMating.PanelClosed
+        MyBase.RaiseChanged()
         RebuildSlots()
     End Sub
 
@@ -322,15 +322,15 @@ Partial Public Class HorseCommandPanel
             With commandSlots(i)
                 ' This uses the same two-column layout as the law screen, giving three rows for
                 ' six commands.
-                .hrz = MarginLeft + (GapX + SlotWidth) * (i Mod 2)
-                .hsb = SlotWidth
-                .hsc = SlotHeight
-                .hsa = MarginTop + (SlotHeight + GapY) * (i \ 2)
-                .hry = i + 1
+                .X = MarginLeft + (GapX + SlotWidth) * (i Mod 2)
+                .Width = SlotWidth
+                .Height = SlotHeight
+                .Y = MarginTop + (SlotHeight + GapY) * (i \ 2)
+                .Number = i + 1
             End With
         Next
-        hyg.Visible = False
-        Notifier.si(dwc, "馬車馬", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.ua, "fix")
+        btOK.Visible = False
+        Notifier.AddLine(textList, "馬車馬", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiTheme.TitleFont, "fix")
 
         fChangeName = New ChangeNameDialog(Me)
         fMating = New MatingPanel(Me)

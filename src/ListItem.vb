@@ -9,8 +9,8 @@ Public Class ListItem
         cells.Capacity = Math.Max(columns, 1)
     End Sub
 
-    ' hiu = x appends the next cell; hiu(i) = x sets cell i.
-    Public Property hiu(Optional ByVal index As Integer = -1) As String
+    ' Cell = x appends the next cell; Cell(i) = x sets cell i.
+    Public Property Cell(Optional ByVal index As Integer = -1) As String
         Get
             If index < 0 Then index = cells.Count - 1
             If index >= 0 AndAlso index < cells.Count Then Return cells(index)
@@ -27,8 +27,8 @@ Public Class ListItem
             nextColor = ""
         End Set
     End Property
-    ' hiv = c colours the next cell appended; hiv(i) = c colours cell i.
-    Public Property hiv(Optional ByVal index As Integer = -1) As String
+    ' CellColor = c colours the next cell appended; CellColor(i) = c colours cell i.
+    Public Property CellColor(Optional ByVal index As Integer = -1) As String
         Get
             If index >= 0 AndAlso index < colors.Count Then Return colors(index)
             Return nextColor
@@ -43,25 +43,25 @@ Public Class ListItem
     End Property
     Public Property Text As String
         Get
-            Return hiu()
+            Return Cell()
         End Get
         Set(ByVal v As String)
-            hiu() = v
+            Cell() = v
         End Set
     End Property
     Public Property Color As String
         Get
-            Return hiv()
+            Return CellColor()
         End Get
         Set(ByVal v As String)
-            hiv() = v
+            CellColor() = v
         End Set
     End Property
-    Public Sub uy(ByVal index As Integer, ByVal v As Object)
-        hiu(index) = CStr(v)
+    Public Sub SetValue(ByVal index As Integer, ByVal v As Object)
+        Cell(index) = CStr(v)
     End Sub
     Public Function Value(ByVal index As Integer) As String
-        Return hiu(index)
+        Return Cell(index)
     End Function
     Public ReadOnly Property Count As Integer
         Get

@@ -1,76 +1,76 @@
-' A panel with a table (iov) of ListItem rows under a column layout (ColumnLayouts.Layout).
-' gqt names the layout; grf resets the panel, grg fills the table, ResetScreen empties it.
-' Events: ioz(row, column) for a click on a cell button and for a click on a row, ioy(row, column)
-' for a click on a row, ipa when the checked row changed. column counts the layout's columns
+' A panel with a table (Table) of ListItem rows under a column layout (ColumnLayouts.Layout).
+' LayoutName names the layout; ShowEmpty resets the panel, ShowRows fills the table, ResetScreen empties it.
+' Events: CellClicked(row, column) for a click on a cell button and for a click on a row, RowClicked(row, column)
+' for a click on a row, ChecksChanged when the checked row changed. column counts the layout's columns
 ' without the check column; a click on the check column itself gives -1.
 Public Class ListPanelBase
     Inherits ScreenBase
 
-    Public Event ioz(ByVal row As Integer, ByVal column As Integer)
-    Public Event ioy(ByVal row As Integer, ByVal column As Integer)
-    Public Event ipa()
+    Public Event CellClicked(ByVal row As Integer, ByVal column As Integer)
+    Public Event RowClicked(ByVal row As Integer, ByVal column As Integer)
+    Public Event ChecksChanged()
 
-    Public gqt As String = ""
+    Public LayoutName As String = ""
     ' Where the table sits on the panel.
-    Public iow As Integer = 20
-    Public iox As Integer = 60
-    Public WithEvents iov As ListTable
+    Public TableLeft As Integer = 20
+    Public TableTop As Integer = 60
+    Public WithEvents Table As ListTable
 
     Public Sub New(ByVal parent As PictureBox, ByVal caption As String, ByVal note As String)
         MyBase.New(parent, caption, note)
-        iov = New ListTable
-        With iov
-            .Location = New Point(iow, iox)
-            .Size = New Size(Width - iow * 2, 420)
+        Table = New ListTable
+        With Table
+            .Location = New Point(TableLeft, TableTop)
+            .Size = New Size(Width - TableLeft * 2, 420)
             .Visible = False
         End With
-        Controls.Add(iov)
+        Controls.Add(Table)
     End Sub
 
     ' Shows the panel afresh with an empty table.
-    Public Sub grf()
-        iov.Clear()
-        iov.Visible = False
-        dwu()
+    Public Sub ShowEmpty()
+        Table.Clear()
+        Table.Visible = False
+        draw_init()
     End Sub
 
     ' Fills the table with rows (ListItem) under layout.
-    Public Sub grg(ByVal rows As ArrayList, ByVal layout As ColumnLayouts.Layout)
-        iov.SetRows(rows, layout)
-        iov.Visible = True
+    Public Sub ShowRows(ByVal rows As ArrayList, ByVal layout As ColumnLayouts.Layout)
+        Table.SetRows(rows, layout)
+        Table.Visible = True
     End Sub
 
     ' Shows rows under a layout with a prompt, or the line none when there is nothing to choose;
     ' the OK button waits for a choice.
     Protected Overloads Sub ShowStep(ByVal layout As String, ByVal rows As ArrayList, ByVal prompt As String, ByVal none As String)
-        gqt = layout
-        grf()
+        LayoutName = layout
+        ShowEmpty()
         If rows.Count = 0 Then prompt = none
-        Notifier.si(dwc, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.tw, "")
-        Using dwx(True, 50)
+        Notifier.AddLine(textList, prompt, -10000, "", "", 20, 500, 600, 20, StringAlignment.Near, UiTheme.LabelFont, "")
+        Using GetGraphics(True, 50)
         End Using
-        If rows.Count > 0 Then grg(rows, Game.Columns.aat(gqt))
-        hyg.Visible = True
-        hyg.Enabled = False
+        If rows.Count > 0 Then ShowRows(rows, Game.Columns.GetLayout(LayoutName))
+        btOK.Visible = True
+        btOK.Enabled = False
         Refresh()
     End Sub
 
     ' Empties the table (after a committed action).
     Public Sub ResetScreen()
-        iov.Clear()
+        Table.Clear()
     End Sub
 
-    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles iov.RowClicked
-        RaiseEvent ioy(row, column)
-        RaiseEvent ioz(row, column)
+    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Table.RowClicked
+        RaiseEvent RowClicked(row, column)
+        RaiseEvent CellClicked(row, column)
     End Sub
-    Private Sub OnButtonClicked(ByVal row As Integer, ByVal column As Integer) Handles iov.ButtonClicked
-        RaiseEvent ioz(row, column)
+    Private Sub OnButtonClicked(ByVal row As Integer, ByVal column As Integer) Handles Table.ButtonClicked
+        RaiseEvent CellClicked(row, column)
     End Sub
-    Private Sub OnChecksChanged() Handles iov.ChecksChanged
-        RaiseEvent ipa()
+    Private Sub OnChecksChanged() Handles Table.ChecksChanged
+        RaiseEvent ChecksChanged()
     End Sub
-    Private Sub OnTableRightClick() Handles iov.RightClicked
+    Private Sub OnTableRightClick() Handles Table.RightClicked
         ClosePanel()
     End Sub
 End Class
@@ -78,7 +78,7 @@ End Class
 ' The table of a list panel: a header of the layout's titles, then one row per ListItem (cell i under
 ' column i; hidden columns are not drawn). A check column shows Game.Columns.CheckImage where the cell
 ' is "1"; a click on a row checks it and unchecks the others (a second click unchecks it). Columns
-' titled "<<…" or ">>…" are buttons. Cell colours come from ListItem.hiv ("rrggbb").
+' titled "<<…" or ">>…" are buttons. Cell colours come from ListItem.CellColor ("rrggbb").
 ' Rows past the bottom scroll with the mouse wheel or the ▲/▼ strip at the right.
 Public Class ListTable
     Inherits PictureBox
@@ -103,40 +103,40 @@ Public Class ListTable
     ' True when row is checked.
     Default Public ReadOnly Property RowChecked(ByVal row As Integer) As Boolean
         Get
-            Return HasCheck() AndAlso rows(row).hiu(0) = "1"
+            Return HasCheck() AndAlso rows(row).Cell(0) = "1"
         End Get
     End Property
 
     ' The text of row's cell under the column titled name.
-    Public Function ahr(ByVal row As Integer, ByVal name As String) As String
-        Return rows(row).hiu(layout.IndexOf(name))
+    Public Function CellText(ByVal row As Integer, ByVal name As String) As String
+        Return rows(row).Cell(layout.IndexOf(name))
     End Function
 
     ' The index of the last row (-1 when empty).
-    Public ReadOnly Property hla As Integer
+    Public ReadOnly Property LastRow As Integer
         Get
             Return rows.Count - 1
         End Get
     End Property
 
     ' Begin / end a batch of changes: the table redraws once at the end.
-    Public Sub ahk()
+    Public Sub BeginUpdate()
         updating = True
     End Sub
-    Public Sub ahl()
+    Public Sub EndUpdate()
         updating = False
         Redraw()
     End Sub
 
     ' Moves n (at most what fromCol holds) from the number in fromCol to the number in toCol.
-    Public Sub aho(ByVal row As Integer, ByVal fromCol As String, ByVal toCol As String, ByVal n As Integer)
+    Public Sub MoveAmount(ByVal row As Integer, ByVal fromCol As String, ByVal toCol As String, ByVal n As Integer)
         Dim item As ListItem = rows(row)
         Dim a As Integer = layout.IndexOf(fromCol)
         Dim b As Integer = layout.IndexOf(toCol)
-        Dim have As Integer = CInt(Val(item.hiu(a)))
+        Dim have As Integer = CInt(Val(item.Cell(a)))
         If n > have Then n = have
         SetCell(item, a, CStr(have - n))
-        SetCell(item, b, CStr(CInt(Val(item.hiu(b))) + n))
+        SetCell(item, b, CStr(CInt(Val(item.Cell(b))) + n))
         If Not updating Then Redraw()
     End Sub
 
@@ -175,9 +175,9 @@ Public Class ListTable
     End Property
     ' Sets a cell and keeps its colour.
     Private Shared Sub SetCell(ByVal item As ListItem, ByVal i As Integer, ByVal v As String)
-        Dim c As String = item.hiv(i)
-        item.hiu(i) = v
-        item.hiv(i) = c
+        Dim c As String = item.CellColor(i)
+        item.Cell(i) = v
+        item.CellColor(i) = c
     End Sub
     Private Shared Function CellColor(ByVal rgb As String) As Color
         If String.IsNullOrEmpty(rgb) Then Return Color.White
@@ -211,12 +211,12 @@ Public Class ListTable
                 If c.Hidden Then Continue For
                 If c.IsCheck Then
                     g.DrawRectangle(Pens.White, cx + (c.Width - 16) \ 2, y + 2, 15, 15)
-                    If rows(r).hiu(i) = "1" Then g.DrawImage(Game.Columns.CheckImage, New Rectangle(cx + (c.Width - 16) \ 2, y + 2, 16, 16))
+                    If rows(r).Cell(i) = "1" Then g.DrawImage(Game.Columns.CheckImage, New Rectangle(cx + (c.Width - 16) \ 2, y + 2, 16, 16))
                 ElseIf IsButton(c) Then
                     g.DrawRectangle(Pens.White, cx + 2, y + 2, c.Width - 5, RowHeight - 5)
                     Dice.DrawText(g, c.Title, UiTheme.SmallFont, New RectangleF(cx, y, c.Width, RowHeight), Color.White, StringAlignment.Center, StringAlignment.Center, False)
                 Else
-                    Dice.DrawText(g, rows(r).hiu(i), UiTheme.SmallFont, New RectangleF(cx, y, c.Width, RowHeight), CellColor(rows(r).hiv(i)), c.Align, StringAlignment.Center, False)
+                    Dice.DrawText(g, rows(r).Cell(i), UiTheme.SmallFont, New RectangleF(cx, y, c.Width, RowHeight), CellColor(rows(r).CellColor(i)), c.Align, StringAlignment.Center, False)
                 End If
                 cx += c.Width
             Next

@@ -6,13 +6,13 @@ Public Class MatingPanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "", "")
-        gqt = "交配リスト"
-        Notifier.si(dwc, "交配", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.ua, "fix")
-        Notifier.si(dwc, "交配には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
-        hyg.Text = "交配する"
+        LayoutName = "交配リスト"
+        Notifier.AddLine(textList, "交配", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "fix")
+        Notifier.AddLine(textList, "交配には命令書を一枚消費します", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
+        btOK.Text = "交配する"
     End Sub
 
-    Public Sub dbb()
+    Public Sub StartMating()
         sireId = 0
         damId = 0
         ShowStep(Stable.Stallion, "牡馬を選んでください")
@@ -25,24 +25,24 @@ Public Class MatingPanel
         MyBase.ShowStep("交配リスト", Game.Stable.GetMatingRows(sex), prompt, "交配できる" & sexName & "がいません")
     End Sub
 
-    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.RowClicked
         If sireId = 0 Then
-            If Not iov(index) Then Return
-            sireId = CInt(iov.ahr(index, "ID"))
+            If Not Table(index) Then Return
+            sireId = CInt(Table.CellText(index, "ID"))
             ShowStep(Stable.Mare, Game.Stable.GetHorse(sireId).Name & "と交配する牝馬を選んでください")
         Else
             damId = 0
-            If iov(index) Then damId = CInt(iov.ahr(index, "ID"))
-            hyg.Enabled = damId > 0
+            If Table(index) Then damId = CInt(Table.CellText(index, "ID"))
+            btOK.Enabled = damId > 0
         End If
     End Sub
 
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         Dim foal As Horse = Game.Stable.Breed(sireId, damId)
         Game.Ledger.AddWorkers(1)
         Dim sexName As String = "牝"
         If foal.Sex = Stable.Stallion Then sexName = "牡"
-        dxa(foal.Name & "(" & sexName & ")が生まれました", False, "はい", False)
-        dwt()
+        ShowPopup(foal.Name & "(" & sexName & ")が生まれました", False, "はい", False)
+        Refresh_Menu()
     End Sub
 End Class

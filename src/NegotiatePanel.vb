@@ -18,11 +18,11 @@ Public Class NegotiatePanel
         For i As Integer = 0 To commandSlots.Count - 1
             commandSlots(i) = New Slot
             With commandSlots(i)
-                .hrz = 20 + 640 * (i Mod 2)
-                .hsb = 600
-                .hsc = 50
-                .hsa = 60 + 70 * (i \ 2)
-                .hry = i + 1
+                .X = 20 + 640 * (i Mod 2)
+                .Width = 600
+                .Height = 50
+                .Y = 60 + 70 * (i \ 2)
+                .Number = i + 1
             End With
         Next
         fAdvertise = New AdvertisePanel(Me)
@@ -32,20 +32,20 @@ Public Class NegotiatePanel
 
     Public Overrides Sub Open()
         hoverIndex = 0
-        dwu()
+        draw_init()
         DrawCommands()
     End Sub
 
     Private Sub DrawCommands()
-        Using g As Graphics = dwx(True, 50)
+        Using g As Graphics = GetGraphics(True, 50)
             For Each s As Slot In commandSlots
                 Dim c As Color = Color.White
-                If s.hry = hoverIndex Then c = Color.Aqua
+                If s.Number = hoverIndex Then c = Color.Aqua
                 Using p As New Pen(c)
-                    g.DrawRectangle(p, s.cmn)
+                    g.DrawRectangle(p, s.Bounds)
                 End Using
-                Dice.wz(g, commandNames(s.hry - 1), UiTheme.tw, 0, s.hrz + 10, s.hsa + 5, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                Dice.wz(g, commandNotes(s.hry - 1), UiTheme.tu, 0, s.hrz + 10, s.hsa + 27, 580, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                Dice.DrawString(g, commandNames(s.Number - 1), UiTheme.LabelFont, 0, s.X + 10, s.Y + 5, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                Dice.DrawString(g, commandNotes(s.Number - 1), UiTheme.DetailFont, 0, s.X + 10, s.Y + 27, 580, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Next
         End Using
         Refresh()
@@ -54,7 +54,7 @@ Public Class NegotiatePanel
     Private Sub NegotiatePanel_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
         Dim hovered As Integer = 0
         For Each s As Slot In commandSlots
-            If s.cmm(e) Then hovered = s.hry
+            If s.Contains(e) Then hovered = s.Number
         Next
         If hovered <> hoverIndex Then
             hoverIndex = hovered
@@ -76,11 +76,11 @@ Public Class NegotiatePanel
     End Sub
 
     Private Sub OnAdvertised() Handles fAdvertise.Changed
-        et()
+        RaiseChanged()
     End Sub
 
-    Private Sub OnCommandClosed() Handles fAdvertise.hyh, fDelivery.hyh, fDisposal.hyh
-        et()
+    Private Sub OnCommandClosed() Handles fAdvertise.PanelClosed, fDelivery.PanelClosed, fDisposal.PanelClosed
+        RaiseChanged()
         Open()
     End Sub
 End Class
@@ -95,35 +95,35 @@ Public Class AdvertisePanel
 
     Public Sub New(ByVal canvas As PictureBox)
         MyBase.New(canvas, "宣伝", "")
-        gqt = "宣伝リスト"
-        With hyg
+        LayoutName = "宣伝リスト"
+        With btOK
             .Text = "宣伝する"
             .Visible = True
             .Enabled = False
         End With
-        Notifier.si(dwc, "宣伝費を払うと、ターン終了時にその都市での知名度が上がります", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.tx, "fix")
+        Notifier.AddLine(textList, "宣伝費を払うと、ターン終了時にその都市での知名度が上がります", -10000, "", "", 20, 580, 600, 20, StringAlignment.Near, UiTheme.ItemFont, "fix")
     End Sub
 
     Public Sub StartAdvertise()
         _cityId = 0
-        hyg.Enabled = False
-        grf()
-        Notifier.si(dwc, "所持金 " & Game.Ledger.Money & "エニス", -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.tw, "")
-        Using dwx(True, 50)
+        btOK.Enabled = False
+        ShowEmpty()
+        Notifier.AddLine(textList, "所持金 " & Game.Ledger.Money & "エニス", -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
+        Using GetGraphics(True, 50)
         End Using
-        grg(Game.Ledger.GetCityInfoList(), Game.Columns.aat(gqt))
+        ShowRows(Game.Ledger.GetCityInfoList(), Game.Columns.GetLayout(LayoutName))
         Refresh()
     End Sub
 
-    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioz
-        hyg.Enabled = iov(index)
-        If iov(index) Then _cityId = CInt(iov.ahr(index, "ID"))
+    Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.CellClicked
+        btOK.Enabled = Table(index)
+        If Table(index) Then _cityId = CInt(Table.CellText(index, "ID"))
     End Sub
 
-    Private Sub OnCommit() Handles Me.hyk
+    Private Sub OnCommit() Handles Me.OkClicked
         Dim message As String = ""
-        If Advertise(_cityId, message) Then et()
-        dxa(message, False, "はい", False)
+        If Advertise(_cityId, message) Then RaiseChanged()
+        ShowPopup(message, False, "はい", False)
         StartAdvertise()
     End Sub
 

@@ -41,9 +41,6 @@ Partial Public Module Notifier
         End With
         list.Add(l)
     End Sub
-    Public Sub si(ByVal list As Collection, ByVal text As String, ByVal value As Integer, ByVal s1 As String, ByVal s2 As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal align As StringAlignment, ByVal font As Font, ByVal tag As String)
-        AddLine(list, text, value, s1, s2, x, y, w, h, align, font, tag)
-    End Sub
     ' Queues a popup notice.
     Public Sub Push(ByVal popups As Collection, ByVal text As String, ByVal kind As Integer, ByVal count As Integer)
         For i As Integer = 1 To count

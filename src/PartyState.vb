@@ -558,7 +558,7 @@ Public Class PartyState
                 Dim leaving As Boolean = False
                 If state = 2 Then
                     leaving = True
-                ElseIf p.hov > 0 AndAlso p.hov >= Dice.vv(0, 12) Then
+                ElseIf p.hov > 0 AndAlso p.hov >= Dice.Roll(0, 12) Then
                     leaving = True
                 End If
 
@@ -959,7 +959,7 @@ Public Class PartyState
             ' Only allies below their site's ifg gain strength. The roll of 1 to 5 can take
             ' Strength past ifg.
             If p.Strength < siteInfo.ifg Then
-                p.Strength += Dice.vv(1, 5)
+                p.Strength += Dice.Roll(1, 5)
             End If
         Next
     End Sub
@@ -1082,14 +1082,14 @@ Public Class PartyState
     End Function
     ''' <summary>
     ''' Items are removed before the unit. If the unit key is missing, the items are still gone by
-    ''' the time Dice.xi is called with the id.
+    ''' the time Dice.ShowError is called with the id.
     ''' </summary>
     Public Sub RemoveUnit(id As Integer)
         Try
             RemoveItemsOwnedBy(id)
             units.Remove("ID" & id)
         Catch ex As Exception
-            Dice.xi(CStr(id), "", "", "", False, True)
+            Dice.ShowError(CStr(id), "", "", "", False, True)
         End Try
     End Sub
 
@@ -1184,23 +1184,23 @@ Public Class PartyState
 
             If level > 0 Then
                 ' Only for level above 0. baseRate is level / 10 * rank / 5, and each bonus rolls
-                ' Dice.vv(10 + level, 40 + level) / 20 on top of it. Example: level 5, rank 3
+                ' Dice.Roll(10 + level, 40 + level) / 20 on top of it. Example: level 5, rank 3
                 ' gives baseRate 0.3. A roll of 30 makes a rate of 0.45, so power 40 gains Fix(18)
                 ' = 18.
                 Dim baseRate As Double = level / 10 * (unitDef.iky / 5)
-                Dim rate As Double = baseRate * (Dice.vv(10 + level, 40 + level) / 20)
+                Dim rate As Double = baseRate * (Dice.Roll(10 + level, 40 + level) / 20)
 
                 Dim powerBonus As Integer = Fix(power * rate)
 
                 newItem(0) += powerBonus
 
-                rate = baseRate * (Dice.vv(10 + level, 40 + level) / 20)
+                rate = baseRate * (Dice.Roll(10 + level, 40 + level) / 20)
 
                 Dim guardBonus As Integer = Fix(power * rate)
 
                 newItem(1) += guardBonus
 
-                rate = baseRate * (Dice.vv(10 + level, 40 + level) / 20)
+                rate = baseRate * (Dice.Roll(10 + level, 40 + level) / 20)
 
                 Dim skillBonus As Integer = Fix(power * rate)
 
@@ -1453,62 +1453,62 @@ Public Class PartyState
                     ' Mode 0 starts with a 0 column and has no rank column. Mode 1 writes the rank
                     ' just before the id. Both end with the definition id.
                     If mode = 0 Then
-                        row.hiu = 0
-                        row.hiu = p.iki
-                        row.hiu = p.ikj
+                        row.Cell = 0
+                        row.Cell = p.iki
+                        row.Cell = p.ikj
 
                         ' Marks the row in "ff0000" when the cost is above Game.Ledger.Money. The
                         ' stamina check below uses the same color for stamina above Game.Ledger.Food.
-                        If p.iks > Game.Ledger.Money Then row.hiv = "ff0000"
-                        row.hiu = p.iks
+                        If p.iks > Game.Ledger.Money Then row.CellColor = "ff0000"
+                        row.Cell = p.iks
 
-                        row.hiu = GetLevelOfUnit(p.ikh)
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
+                        row.Cell = GetLevelOfUnit(p.ikh)
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
 
                         If CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) > Game.Ledger.Food Then
-                            row.hiv = "ff0000"
+                            row.CellColor = "ff0000"
                         End If
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Exploration, level) & "(" & p.ikq & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Agility, level) & "(" & p.ikr & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Exploration, level) & "(" & p.ikq & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Agility, level) & "(" & p.ikr & ")"
 
                         ' Stamina over ikj + 1, matching the base upkeep in ProcessTurnEnd.
                         ' Example: stamina 30 with ikj 2 gives 10.
-                        row.hiu = Fix(CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) / (p.ikj + 1))
-                        row.hiu = p.ikz
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
+                        row.Cell = Fix(CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) / (p.ikj + 1))
+                        row.Cell = p.ikz
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
 
                         If p.ikx > 0 Then
-                            row.hiu = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
+                            row.Cell = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
                         Else
-                            row.hiu = ""
+                            row.Cell = ""
                         End If
 
-                        row.hiu = p.ikh
+                        row.Cell = p.ikh
                     ElseIf mode = 1 Then
-                        row.hiu = p.iki
-                        row.hiu = p.ikj
-                        row.hiu = p.iks
-                        row.hiu = GetLevelOfUnit(p.ikh)
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Exploration, level) & "(" & p.ikq & ")"
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Agility, level) & "(" & p.ikr & ")"
+                        row.Cell = p.iki
+                        row.Cell = p.ikj
+                        row.Cell = p.iks
+                        row.Cell = GetLevelOfUnit(p.ikh)
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Hp, level) & "(" & p.ikn & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Attack, level) & "(" & p.ikp & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) & "(" & p.iko & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Exploration, level) & "(" & p.ikq & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Agility, level) & "(" & p.ikr & ")"
 
-                        row.hiu = Fix(CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) / (p.ikj + 1))
-                        row.hiu = p.ikz
+                        row.Cell = Fix(CalculateStat(p.ikh, GameData.UnitStatKind.Stamina, level) / (p.ikj + 1))
+                        row.Cell = p.ikz
 
-                        row.hiu = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
+                        row.Cell = CalculateStat(p.ikh, GameData.UnitStatKind.Special, level) & "(" & p.ila & ")"
                         If p.ikx > 0 Then
-                            row.hiu = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
+                            row.Cell = Game.ItemNames.BuildingName(p.ikx) & "のLv*" & p.iky
                         Else
-                            row.hiu = ""
+                            row.Cell = ""
                         End If
-                        row.hiu = p.iky
+                        row.Cell = p.iky
 
-                        row.hiu = p.ikh
+                        row.Cell = p.ikh
                     End If
 
                     result.Add(row)
@@ -1878,7 +1878,7 @@ Public Class PartyState
 
                     ' Fails if the treasure is already held, or if a roll of 1-100 is above ClearCount *
                     ' 20 + Luck bonus * 5. Example: ClearCount 2 with Luck2 fails on rolls above 50.
-                    If IsTreasureAcquired(siteInfo.iff) OrElse Dice.vv(1, 100) > p.ClearCount * 20 + CalculatePerkBonus(unitId, GameData.PerkCategory.Luck) * 5 Then
+                    If IsTreasureAcquired(siteInfo.iff) OrElse Dice.Roll(1, 100) > p.ClearCount * 20 + CalculatePerkBonus(unitId, GameData.PerkCategory.Luck) * 5 Then
                         Exit For
                     End If
 
@@ -1957,22 +1957,22 @@ Public Class PartyState
 
                 Dim row As New ListItem(20, False)
 
-                row.hiu = siteInfo.ifc
-                row.hiu = Game.AreaMap.GetAreaName(p.Region)
-                row.hiu = p.Exploration
-                row.hiu = p.VisitCount
-                row.hiu = p.ClearCount
+                row.Cell = siteInfo.ifc
+                row.Cell = Game.AreaMap.GetAreaName(p.Region)
+                row.Cell = p.Exploration
+                row.Cell = p.VisitCount
+                row.Cell = p.ClearCount
 
                 If IsTreasureAcquired(siteInfo.iff) Then
-                    row.hiu = GetTreasureName(siteInfo.iff)
+                    row.Cell = GetTreasureName(siteInfo.iff)
                 Else
-                    row.hiu = "未発見"
+                    row.Cell = "未発見"
                 End If
 
-                row.hiu = p.HorsesFound
-                row.hiu = p.Strength
+                row.Cell = p.HorsesFound
+                row.Cell = p.Strength
 
-                row.hiu = p.SiteId
+                row.Cell = p.SiteId
 
                 result.Add(row)
             End If
@@ -2099,7 +2099,7 @@ Public Class PartyState
     ''' <summary>
     ''' Returns the combo id when this treasure completes a set, and 0 otherwise. The landmark check
     ''' means each combo completes once, so a Resources combo pays through Game.Ledger.AddPrestige only once. A
-    ''' treasure already held goes to Dice.xi and changes nothing.
+    ''' treasure already held goes to Dice.ShowError and changes nothing.
     ''' </summary>
     Public Function AcquireTreasure(treasureId As Integer) As Integer
         Dim result As Integer = 0
@@ -2131,7 +2131,7 @@ Public Class PartyState
                 End If
             End If
         Else
-            Dice.xi("財宝がかぶっている", CStr(treasureId), "", "", False, True)
+            Dice.ShowError("財宝がかぶっている", CStr(treasureId), "", "", False, True)
         End If
 
         Return result
@@ -2146,11 +2146,11 @@ Public Class PartyState
                 Dim row As New ListItem(20, False)
 
                 Dim treasureInfo As Treasure = Game.Catalog.GetTreasure(p.TreasureId)
-                row.hiu = treasureInfo.ilp
+                row.Cell = treasureInfo.ilp
 
                 For Each p2 As Site In sites
                     If p2.iff = p.TreasureId Then
-                        row.hiu = p2.ifc
+                        row.Cell = p2.ifc
                         Exit For
                     End If
                 Next
@@ -2158,14 +2158,14 @@ Public Class PartyState
                 If treasureInfo.ilq > 0 Then
                     Dim comboInfo As Combo = Game.Catalog.GetCombo(treasureInfo.ilq)
 
-                    row.hiu = comboInfo.ils & "(" & GetTreasureIndexInCombo(treasureInfo.ilo) & "/" & CountTreasuresInCombo(treasureInfo.ilq) & ")"
-                    row.hiu = Game.ItemNames.TreasureKindName(comboInfo.ilt) & comboInfo.ilu
+                    row.Cell = comboInfo.ils & "(" & GetTreasureIndexInCombo(treasureInfo.ilo) & "/" & CountTreasuresInCombo(treasureInfo.ilq) & ")"
+                    row.Cell = Game.ItemNames.TreasureKindName(comboInfo.ilt) & comboInfo.ilu
                 Else
-                    row.hiu = "なし"
-                    row.hiu = ""
+                    row.Cell = "なし"
+                    row.Cell = ""
                 End If
 
-                row.hiu = p.TreasureId
+                row.Cell = p.TreasureId
 
                 result.Add(row)
             End If
@@ -2257,26 +2257,26 @@ Public Class PartyState
 
             Dim info As UnitInfo = Game.Catalog.GetMonster(p.MonsterId)
 
-            row.hiu = info.hqh
-            row.hiu = Game.ItemNames.MonsterKindName(info.hqr)
-            row.hiu = p.DefeatCount
+            row.Cell = info.hqh
+            row.Cell = Game.ItemNames.MonsterKindName(info.hqr)
+            row.Cell = p.DefeatCount
 
             ' Details show only above level 10. Below that, every column reads as unknown.
             If p.DefeatCount > 10 Then
-                row.hiu = info.hqi
-                row.hiu = info.hqj
-                row.hiu = info.hqk
-                row.hiu = info.hql
-                row.hiu = info.hqm
+                row.Cell = info.hqi
+                row.Cell = info.hqj
+                row.Cell = info.hqk
+                row.Cell = info.hql
+                row.Cell = info.hqm
             Else
-                row.hiu = "不明"
-                row.hiu = "不明"
-                row.hiu = "不明"
-                row.hiu = "不明"
-                row.hiu = "不明"
+                row.Cell = "不明"
+                row.Cell = "不明"
+                row.Cell = "不明"
+                row.Cell = "不明"
+                row.Cell = "不明"
             End If
 
-            row.hiu = p.MonsterId
+            row.Cell = p.MonsterId
             result.Add(row)
         Next
 
@@ -2357,12 +2357,12 @@ Public Class PartyState
         For Each p As FormationSkill In skills
             If HasPerk(p.ilc) Then
                 Dim row As New ListItem(20, False)
-                row.hiu = 0
-                row.hiu = p.ilc
-                row.hiu = p.ild
-                row.hiu = p.ile
-                row.hiu = GetPerkCount(p.ilc)
-                row.hiu = p.ilc
+                row.Cell = 0
+                row.Cell = p.ilc
+                row.Cell = p.ild
+                row.Cell = p.ile
+                row.Cell = GetPerkCount(p.ilc)
+                row.Cell = p.ilc
                 result.Add(row)
             End If
         Next

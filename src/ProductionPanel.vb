@@ -23,7 +23,7 @@ Partial Public Class ProductionPanel
 	Public Sub New(ByVal picture As PictureBox, Optional ByVal caption As String = "", Optional ByVal note As String = "")
 		MyBase.New(picture, caption, note)
 
-		dwg = False
+		CloseOnRightClick = False
 
 		Dim i As Integer
 		For i = _slots.Count - 1 To 0 Step -1
@@ -40,7 +40,7 @@ Partial Public Class ProductionPanel
 				AddHandler .MoveForwardClicked, AddressOf OnSlotMoveForward
 				AddHandler .MoveBackwardClicked, AddressOf OnSlotMoveBackward
 				AddHandler .RemoveClicked, AddressOf OnSlotRemove
-				AddHandler .Hovered, AddressOf hdh
+				AddHandler .Hovered, AddressOf OnSlotActivate
 			End With
 		Next
 
@@ -50,10 +50,10 @@ Partial Public Class ProductionPanel
 
 		SubmitButton = New ActionButton
 		With SubmitButton
-			.Size = New Size(200, hyg.Height)
+			.Size = New Size(200, btOK.Height)
 			.Text = "生産登録"
-			.Location = New Point((ClientSize.Width - .Width) \ 2, hyg.Top)
-			.Font = UiTheme.tw
+			.Location = New Point((ClientSize.Width - .Width) \ 2, btOK.Top)
+			.Font = UiTheme.LabelFont
 			.TextAlign = ContentAlignment.TopLeft
 			.BackColor = Color.Transparent
 			.ForeColor = Color.White
@@ -129,7 +129,7 @@ Partial Public Class ProductionPanel
 	''' 上にあげる
 	''' </summary>
 	Private Sub MoveForward(ByVal Index As Integer, Optional ByVal alert_on As Boolean = False)
-		dwd.Clear()
+		popupList.Clear()
 
 		If Index < _reservations.Count - 1 Then
 			If _reservations(Index + 1).ItemId > 0 Then
@@ -140,16 +140,16 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotMovedForward(Index)
 			Else
 				If alert_on Then
-					Notifier.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+					Notifier.AddLine(popupList, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-					dxa(dwd, False, "はい")
+					ShowPopup(popupList, False, "はい")
 				End If
 			End If
 		Else
 			If alert_on Then
-				Notifier.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+				Notifier.AddLine(popupList, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-				dxa(dwd, False, "はい")
+				ShowPopup(popupList, False, "はい")
 			End If
 		End If
 	End Sub
@@ -167,7 +167,7 @@ Partial Public Class ProductionPanel
 	''' 下げる
 	''' </summary>
 	Private Sub MoveBackward(ByVal Index As Integer, Optional ByVal alert_on As Boolean = False)
-		dwd.Clear()
+		popupList.Clear()
 
 		If Index > 1 Then
 			If _reservations(Index - 1).ItemId > 0 AndAlso _reservations(Index).ItemId > 0 Then
@@ -178,16 +178,16 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotMovedBackward(Index)
 			Else
 				If alert_on Then
-					Notifier.si(dwd, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+					Notifier.AddLine(popupList, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-					dxa(dwd, False, "はい")
+					ShowPopup(popupList, False, "はい")
 				End If
 			End If
 		Else
 			If alert_on Then
-				Notifier.si(dwd, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+				Notifier.AddLine(popupList, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-				dxa(dwd, False, "はい")
+				ShowPopup(popupList, False, "はい")
 			End If
 		End If
 	End Sub
@@ -198,14 +198,14 @@ Partial Public Class ProductionPanel
 	Private Sub OnSlotRemove(ByVal e As Object)
 		Dim Index As Integer = CInt(e)
 
-		dwd.Clear()
+		popupList.Clear()
 
 		If _reservations(Index).ItemId > 0 Then
 			Dim str As String = Index & "を削除しますか(生産中の場合は破棄します)"
 
-			Notifier.si(dwd, str, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+			Notifier.AddLine(popupList, str, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-			If dxa(dwd, True, "はい") = DialogResult.OK Then
+			If ShowPopup(popupList, True, "はい") = DialogResult.OK Then
 				With _reservations(Index)
 					.iiw = 0
 					.OrderCount = 0
@@ -224,14 +224,14 @@ Partial Public Class ProductionPanel
 				RaiseEvent SlotRemoved(Index)
 			End If
 		Else
-			Notifier.si(dwd, "空欄は削除できません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+			Notifier.AddLine(popupList, "空欄は削除できません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-			dxa(dwd, False, "はい")
+			ShowPopup(popupList, False, "はい")
 		End If
 	End Sub
 
 	Public Sub ResetReservations()
-		dwu()
+		draw_init()
 	End Sub
 
 	''' <summary>
@@ -270,7 +270,7 @@ Partial Public Class ProductionPanel
 		Else
 			Dim str As String = "予約数がいっぱいです"
 
-			dxa(str, False, "はい", False)
+			ShowPopup(str, False, "はい", False)
 		End If
 	End Sub
 

@@ -3,7 +3,7 @@
 ' Row n (1..10) shows _reservations(n); the rows in number order are the queue, made one order a turn.
 ' A click on a row opens the maker's goods (生産物リスト): the one chosen fills the row (the first
 ' empty row, when the row clicked is empty), or adds one order to a row that holds it already.
-' 破棄 takes one order off a row. The pointer on a row (hdh) shows its details below the rows.
+' 破棄 takes one order off a row. The pointer on a row (OnSlotActivate) shows its details below the rows.
 Partial Public Class ProductionPanel
 	Protected _maker As Integer
 	Private _editIndex As Integer
@@ -40,33 +40,33 @@ Partial Public Class ProductionPanel
 
 	' Draws the rows' contents and the details of the row under the pointer.
 	Protected Sub DrawSlots()
-		Using g As Graphics = dwx(True, 50)
+		Using g As Graphics = GetGraphics(True, 50)
 			For Each s As ReservationSlot In _slots
 				Dim x As Integer = s.Left + 10
 				Dim y As Integer = s.Top + 5
-				Dice.wz(g, CStr(s.Number), UiTheme.tw, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				Dice.DrawString(g, CStr(s.Number), UiTheme.LabelFont, 0, x, y, 30, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 				With _reservations(s.Number)
 					If .ItemId > 0 Then
 						Dim it As StockItem = Game.Catalog.GetStockItem(.ItemId)
-						Dice.wz(g, it.Name, UiTheme.tw, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						Dice.wz(g, "生産数 " & it.iae * .OrderCount & "個(" & .OrderCount & "回分)", UiTheme.tu, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-						Dice.wz(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.ItemId) * it.iae * .OrderCount & "エニス", UiTheme.tu, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.DrawString(g, it.Name, UiTheme.LabelFont, 0, x + 40, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.DrawString(g, "生産数 " & it.iae * .OrderCount & "個(" & .OrderCount & "回分)", UiTheme.DetailFont, 0, x + 40, y + 25, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.DrawString(g, "原料費 " & Game.TradeRoutes.GetItemReqValue(.ItemId) * it.iae * .OrderCount & "エニス", UiTheme.DetailFont, 0, x + 40, y + 45, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					Else
-						Dice.wz(g, "空き(クリックで生産物を追加)", UiTheme.tu, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+						Dice.DrawString(g, "空き(クリックで生産物を追加)", UiTheme.DetailFont, 0, x + 40, y, 400, 20, Color.Gray, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 					End If
 				End With
 			Next
 			If _hoverIndex > 0 AndAlso _reservations(_hoverIndex).ItemId > 0 Then
 				Dim id As Integer = _reservations(_hoverIndex).ItemId
 				Dim it As StockItem = Game.Catalog.GetStockItem(id)
-				Dice.wz(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.GetStockCount(id) & "個", UiTheme.tw, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+				Dice.DrawString(g, it.Name & "  値段 " & it.Value & "  原料費 " & Game.TradeRoutes.GetItemReqValue(id) & "  在庫 " & Game.TradeRoutes.GetStockCount(id) & "個", UiTheme.LabelFont, 0, 20, 610, 800, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 			End If
 		End Using
 		Refresh()
 	End Sub
 
 	' The pointer came onto row e.
-	Private Sub hdh(ByVal e As Object)
+	Private Sub OnSlotActivate(ByVal e As Object)
 		Dim Index As Integer = CInt(e)
 
 		_hoverIndex = Index
@@ -126,17 +126,17 @@ Public Class ProductListPanel
 
 	Public Sub New(ByVal canvas As PictureBox)
 		MyBase.New(canvas, "生産物", "生産する商品を選んでください")
-		gqt = "生産物リスト"
+		LayoutName = "生産物リスト"
 	End Sub
 
 	Public Sub Start(ByVal maker As Integer, ByVal reserved As Collection)
-		grf()
-		grg(Game.TradeRoutes.BuildProductRows(maker, reserved), Game.Columns.aat(gqt))
+		ShowEmpty()
+		ShowRows(Game.TradeRoutes.BuildProductRows(maker, reserved), Game.Columns.GetLayout(LayoutName))
 		Refresh()
 	End Sub
 
-	Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.ioy
-		Dim itemId As Integer = CInt(iov.ahr(index, "ID"))
+	Private Sub OnRowClicked(ByVal index As Integer, ByVal column As Integer) Handles Me.RowClicked
+		Dim itemId As Integer = CInt(Table.CellText(index, "ID"))
 		ClosePanel()
 		RaiseEvent Picked(itemId)
 	End Sub

@@ -38,7 +38,7 @@ Public Class ResultPanel
             RaiseEvent GameOver()
             Exit Sub
         End If
-        et()
+        RaiseChanged()
         RaiseEvent AutoSaveRequested()
         page = 0
         draw_init()
@@ -48,41 +48,41 @@ Public Class ResultPanel
     ' One turn end through the model; False, with nothing done, when the upkeep can't be paid.
     Public Function ProcessTurn() As Boolean
         If Not Game.Ledger.CanAffordUpkeep() Then Return False
-        Dim eve As New Collection
+        Dim messages As New Collection
         Dim encounters As New Collection
         Notices = New Collection
         Before = Totals()
 
-        Game.Ledger.PayUpkeep(eve)
-        Game.Ledger.FeedPopulation(eve)
+        Game.Ledger.PayUpkeep(messages)
+        Game.Ledger.FeedPopulation(messages)
         Game.CityMap.AdvanceConstruction()
-        Game.CityMap.ApplyGrowthAndCrime(eve)
+        Game.CityMap.ApplyGrowthAndCrime(messages)
         Game.CityMap.UpdateSlotLevels()
         Game.CityMap.ApplyStorageBonuses()
-        Game.Populace.ProcessTurn(Game.Ledger.BuildEvents(), eve)
+        Game.Populace.ProcessTurn(Game.Ledger.BuildEvents(), messages)
         Game.Ledger.SpawnEncounters(encounters, Notices)
-        Game.TradeRoutes.ProcessRoutes(eve, encounters)
-        Game.TradeRoutes.SellToVisitors(encounters, eve)
-        Game.CityMap.LodgeVisitors(encounters, eve)
-        Game.TradeRoutes.ProcessProduction(eve)
-        Game.Stable.ProcessTurn(eve)
-        Game.Units.ProcessTurnEnd(eve)
-        Game.Units.RestoreUnits(eve)
-        Game.CityMap.ApplyPrisonBonus(eve)
+        Game.TradeRoutes.ProcessRoutes(messages, encounters)
+        Game.TradeRoutes.SellToVisitors(encounters, messages)
+        Game.CityMap.LodgeVisitors(encounters, messages)
+        Game.TradeRoutes.ProcessProduction(messages)
+        Game.Stable.ProcessTurn(messages)
+        Game.Units.ProcessTurnEnd(messages)
+        Game.Units.RestoreUnits(messages)
+        Game.CityMap.ApplyPrisonBonus(messages)
 
         ' The turn's change of each value goes to the turn, season, year and total stats.
         Dim current() As Integer = Totals()
         For s As Integer = 0 To Game.ItemNames.MaxStat()
             Game.Ledger.RecordStat(CType(s, GameData.StatType), current(s) - Before(s))
         Next
-        Game.Ledger.AdvanceTurn(eve)
+        Game.Ledger.AdvanceTurn(messages)
 
         After = Totals()
         ' What AdvanceTurn gave (the population bonus, the surplus sold) goes to the new turn's stats.
         For s As Integer = 0 To Game.ItemNames.MaxStat()
             Game.Ledger.RecordStat(CType(s, GameData.StatType), After(s) - current(s))
         Next
-        BuildLines(eve)
+        BuildLines(messages)
         Return True
     End Function
 
@@ -90,29 +90,29 @@ Public Class ResultPanel
         Return New Integer() {Game.Ledger.Money, Game.Ledger.Food, Game.Ledger.Materials, Game.Populace.Total(), Game.Ledger.GetTotalCitySize()}
     End Function
 
-    Private Sub BuildLines(ByVal eve As Collection)
+    Private Sub BuildLines(ByVal messages As Collection)
         Lines.Clear()
         details.Clear()
-        For Each l As ReportLine In eve
+        For Each l As ReportLine In messages
             If l.IsHeader Then
                 If l.Value > 0 Then
                     Lines.Add(l)
                     For i As Integer = 1 To l.Value
-                        If eve.Contains(l.Key & i) Then
-                            Lines.Add(CType(eve(l.Key & i), ReportLine))
-                            details.Add(CType(eve(l.Key & i), ReportLine))
+                        If messages.Contains(l.Key & i) Then
+                            Lines.Add(CType(messages(l.Key & i), ReportLine))
+                            details.Add(CType(messages(l.Key & i), ReportLine))
                         End If
                     Next
                 End If
-            ElseIf l.Value > 0 AndAlso Not IsDetail(eve, l.Key) Then
+            ElseIf l.Value > 0 AndAlso Not IsDetail(messages, l.Key) Then
                 Lines.Add(l)
             End If
         Next
     End Sub
     ' A line keyed header & n belongs to that header.
-    Private Shared Function IsDetail(ByVal eve As Collection, ByVal key As String) As Boolean
+    Private Shared Function IsDetail(ByVal messages As Collection, ByVal key As String) As Boolean
         Dim head As String = key.TrimEnd("0"c, "1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c)
-        Return head <> key AndAlso eve.Contains(head) AndAlso CType(eve(head), ReportLine).IsHeader
+        Return head <> key AndAlso messages.Contains(head) AndAlso CType(messages(head), ReportLine).IsHeader
     End Function
 
     Private Function PageCount() As Integer

@@ -21,7 +21,7 @@ Public Class SaveLoadPanel
 
     Public Sub New(ByVal canvas As PictureBox, ByVal slot As Integer)
         MyBase.New(canvas, "", "行を選んでボタンを押してください。右クリックで戻ります")
-        gqt = "ゲームデータ"
+        LayoutName = "ゲームデータ"
         Me.slot = slot
         btOK.Visible = True
     End Sub
@@ -37,7 +37,7 @@ Public Class SaveLoadPanel
         Dim caption As String = "ロード"
         If mode = "save" Then caption = "セーブ"
         btOK.Text = caption & "する"
-        grf()
+        ShowEmpty()
         Notifier.AddLine(textList, caption, -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiTheme.TitleFont, "")
         Using GetGraphics(True, 50)
         End Using
@@ -50,23 +50,23 @@ Public Class SaveLoadPanel
         For Each name As String In names
             Dim row As New ListItem(13, False)
             If name = CStr(slot) Then
-                row.hiu = "1"
+                row.Cell = "1"
             Else
-                row.hiu = "0"
+                row.Cell = "0"
             End If
-            row.hiu = name
+            row.Cell = name
             If IO.File.Exists(SlotPath(name)) Then
                 Dim f() As String = IO.File.ReadAllLines(SlotPath(name), System.Text.Encoding.UTF8)(0).Split("\"c)
-                row.hiu = Game.Ledger.FormatTurnLabel(f(0))
+                row.Cell = Game.Ledger.FormatTurnLabel(f(0))
                 For i As Integer = 1 To 11
-                    row.hiu = f(i)
+                    row.Cell = f(i)
                 Next
             Else
-                row.hiu = "データなし"
+                row.Cell = "データなし"
             End If
             rows.Add(row)
         Next
-        grg(rows, Game.Columns.aat(gqt))
+        ShowRows(rows, Game.Columns.GetLayout(LayoutName))
     End Sub
 
     Public Shared Function SlotPath(ByVal name As String) As String
@@ -103,9 +103,9 @@ Public Class SaveLoadPanel
     End Function
 
     ' A row was checked: numbered slots become the slot the list opens on.
-    Private Sub OnChecked() Handles Me.ipa
-        For r As Integer = 0 To iov.hla
-            If iov(r) AndAlso Not names(r).StartsWith("0") Then
+    Private Sub OnChecked() Handles Me.ChecksChanged
+        For r As Integer = 0 To Table.LastRow
+            If Table(r) AndAlso Not names(r).StartsWith("0") Then
                 slot = CInt(names(r))
                 RaiseEvent SlotChanged(slot)
             End If
@@ -116,8 +116,8 @@ Public Class SaveLoadPanel
         ' Mono keeps the mouse on the button through its Click: free it, or the message box gets no clicks.
         btOK.Capture = False
         Dim name As String = ""
-        For r As Integer = 0 To iov.hla
-            If iov(r) Then name = names(r)
+        For r As Integer = 0 To Table.LastRow
+            If Table(r) Then name = names(r)
         Next
         If name = "" Then Return
         If mode = "save" Then

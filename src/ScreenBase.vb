@@ -1,16 +1,15 @@
 ' A panel over the town (or over another panel): a picture the size of its parent, hidden until it is
 ' opened. It draws on its own image (GetGraphics: the parent as it was when opened, dimmed, with the
 ' lines of textList), has an OK button (btOK, raising Commit) and shows modal messages (ShowPopup).
-' When it closes it raises Closed (and hyh, the same for the panels that listen under that name);
+' When it closes it raises Closed (and PanelClosed, the same for the panels that listen under that name);
 ' after a committed action (Refresh_Menu) it raises Changed too. A right-click closes it.
-' The short names the panels use (hyg, hyk, dwx, dwc, dwd, dxa, dwu, dwt, et) reach the readable ones.
 Public Class ScreenBase
     Inherits PictureBox
 
     Public Event Commit()
-    Public Event hyk()
+    Public Event OkClicked()
     Public Event Closed()
-    Public Event hyh()
+    Public Event PanelClosed()
     Public Event Changed()
     Public Event DialogOpening()
     Public Event DialogClosing()
@@ -23,7 +22,7 @@ Public Class ScreenBase
     ' True: a right-click closes the panel at once and the panel's own mouse handlers never see it.
     ' False: the panel's handlers see right-clicks first, and the panel closes only when they
     ' showed no message and opened no child panel.
-    Protected dwg As Boolean = True
+    Protected CloseOnRightClick As Boolean = True
 
     Private ReadOnly host As PictureBox
     Private background As Bitmap
@@ -49,22 +48,6 @@ Public Class ScreenBase
         parent.Controls.Add(Me)
     End Sub
 
-    Public ReadOnly Property hyg As ActionButton
-        Get
-            Return btOK
-        End Get
-    End Property
-    Public ReadOnly Property dwc As Collection
-        Get
-            Return textList
-        End Get
-    End Property
-    Public ReadOnly Property dwd As Collection
-        Get
-            Return popupList
-        End Get
-    End Property
-
     ' Shows the panel: drops the lines not tagged "fix", takes the parent's picture as background and
     ' draws the panel afresh.
     Public Sub draw_init()
@@ -78,9 +61,6 @@ Public Class ScreenBase
         End Using
         Visible = True
         BringToFront()
-    End Sub
-    Public Sub dwu()
-        draw_init()
     End Sub
 
     ' Opens the panel (panels with work to do on opening override or overload this).
@@ -102,9 +82,6 @@ Public Class ScreenBase
             Next
         End If
         Return g
-    End Function
-    Public Function dwx(ByVal clear As Boolean, ByVal alpha As Integer) As Graphics
-        Return GetGraphics(clear, alpha)
     End Function
 
     ' A modal message of the lines in list: OK only, or OK and Cancel when okCancel.
@@ -144,39 +121,30 @@ Public Class ScreenBase
         Next
         Return ShowPopup(list, okCancel, okText)
     End Function
-    Public Function dxa(ByVal list As Collection, ByVal okCancel As Boolean, ByVal okText As String) As DialogResult
-        Return ShowPopup(list, okCancel, okText)
-    End Function
-    Public Function dxa(ByVal text As String, ByVal okCancel As Boolean, ByVal okText As String, ByVal append As Boolean) As DialogResult
-        Return ShowPopup(text, okCancel, okText, append)
-    End Function
 
-    ' Hides the panel and tells its owner (Closed, hyh).
+    ' Hides the panel and tells its owner (Closed, PanelClosed).
     Public Sub ClosePanel()
         Visible = False
         RaiseEvent Closed()
-        RaiseEvent hyh()
+        RaiseEvent PanelClosed()
     End Sub
 
-    ' A committed action is done: the panel closes and its owner redraws (Changed, Closed, hyh).
+    ' A committed action is done: the panel closes and its owner redraws (Changed, Closed, PanelClosed).
     Public Sub Refresh_Menu()
         Visible = False
         RaiseEvent Changed()
         RaiseEvent Closed()
-        RaiseEvent hyh()
-    End Sub
-    Public Sub dwt()
-        Refresh_Menu()
+        RaiseEvent PanelClosed()
     End Sub
 
     ' Tells the owner to redraw (Changed) while the panel stays open.
-    Public Sub et()
+    Public Sub RaiseChanged()
         RaiseEvent Changed()
     End Sub
 
     Private Sub btOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btOK.Click
         RaiseEvent Commit()
-        RaiseEvent hyk()
+        RaiseEvent OkClicked()
     End Sub
 
     Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
@@ -190,7 +158,7 @@ Public Class ScreenBase
             Exit Sub
         ElseIf e.Button <> MouseButtons.Right Then
             MyBase.OnMouseClick(e)
-        ElseIf dwg Then
+        ElseIf CloseOnRightClick Then
             ClosePanel()
         Else
             Dim shown As Integer = popupCount

@@ -22,13 +22,13 @@ Public Class ShopListView
         Me.budget = budget
         Select Case mode
             Case GameData.ShopMode.店の状態_売却
-                gqt = "酒場リスト"
+                LayoutName = "酒場リスト"
             Case GameData.ShopMode.店の状態_原料
-                gqt = "食堂リスト"
+                LayoutName = "食堂リスト"
             Case Else
-                gqt = "商店リスト"
+                LayoutName = "商店リスト"
         End Select
-        grf()
+        ShowEmpty()
         Notifier.AddLine(textList, Game.ItemNames.GetModeName(mode) & " " & slotNo & "番", -10000, "", "", 20, 20, 400, 20, StringAlignment.Near, UiTheme.TitleFont, "")
         Notifier.AddLine(textList, "残りコスト " & budget, -10000, "", "", 20, 500, 300, 20, StringAlignment.Near, UiTheme.LabelFont, "")
         Using GetGraphics(True, 50)
@@ -76,7 +76,7 @@ Public Class ShopListView
             row.Text = CStr(it.ID)
             rows.Add(row)
         Next
-        grg(rows, Game.Columns.aat(gqt))
+        ShowRows(rows, Game.Columns.GetLayout(LayoutName))
         Refresh()
     End Sub
 
@@ -102,8 +102,8 @@ Public Class ShopListView
         Return ""
     End Function
 
-    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.ioy
-        Dim refusal As String = Choose(CInt(iov.ahr(row, "ID")))
+    Private Sub OnRowClicked(ByVal row As Integer, ByVal column As Integer) Handles Me.RowClicked
+        Dim refusal As String = Choose(CInt(Table.CellText(row, "ID")))
         If refusal <> "" Then ShowPopup(refusal, False, "はい", False)
     End Sub
 End Class

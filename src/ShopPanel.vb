@@ -22,26 +22,26 @@ Public Class ShopPanel
             ' The grid has 4 rows of 80 pixels, so 320 plus a 20 pixel gap puts this line just
             ' below the grid. The right-click hint uses the same row.
             Dim t_Fix As Integer = cPanel.Top + 320 + 20
-            Dim num3 As Integer = 0
+            Dim supplyCost As Integer = 0
             ' The cost rule depends on the mode. In sale mode each filled slot costs 1. In
             ' raw-material mode a slot costs ItemInfo.ReqFood. In purchase mode it costs Food
             ' times the quantity, so Food 2 with Value 3 costs 6. Slots with Number 0 or less
             ' count nothing.
-            For Each cp As ShopEntry In currentlist
-                If cp.Number > 0 Then
-                    Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
+            For Each entry As ShopEntry In currentlist
+                If entry.Number > 0 Then
+                    Dim it As ItemInfo = Game.Catalog.GetItem(entry.Number)
                     Select Case currentCategory
                         Case GameData.ShopMode.店の状態_売却
-                            If cp.Number > 0 Then
+                            If entry.Number > 0 Then
                                 x += 1
-                                num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True)
+                                supplyCost += Game.TradeRoutes.GetPurchasePrice(entry.Number, True)
                             End If
                         Case GameData.ShopMode.店の状態_原料
                             x += it.ReqFood '総食料
-                            num3 += Game.TradeRoutes.GetItemReqValue(cp.Number)
+                            supplyCost += Game.TradeRoutes.GetItemReqValue(entry.Number)
                         Case GameData.ShopMode.店の状態_仕入
-                            x += it.Food * cp.Value '総食料
-                            num3 += Game.TradeRoutes.GetPurchasePrice(cp.Number, True) * cp.Value
+                            x += it.Food * entry.Value '総食料
+                            supplyCost += Game.TradeRoutes.GetPurchasePrice(entry.Number, True) * entry.Value
                         ' In any other mode nothing is added, so the total stays 0 and the
                         ' empty-shop branch below disables OK.
                         Case Else
@@ -52,9 +52,9 @@ Public Class ShopPanel
             Dim s As String = "コスト　" & x & "/" & max
             Dice.DrawString(g2, s, UiTheme.LabelFont, 0, l_Fix, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             If currentCategory = GameData.ShopMode.店の状態_原料 Then
-                Dice.DrawString(g2, "原料費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g2, "原料費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             Else
-                Dice.DrawString(g2, "仕入費 " & num3, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g2, "仕入費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             End If
 
             ' OK is disabled when the total is over the limit or is zero. It is enabled only after
@@ -101,8 +101,8 @@ Public Class ShopPanel
         Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentshopkey.Section, currentshopkey.Plot)
         ' Slots are numbered from 1. When max is 0 the array is empty, no slots are shown and
         ' drawInfo is skipped.
-        Dim ls4(max - 1) As Integer
-        Dim ls5(ls4.Count - 1) As Integer
+        Dim slotNumbers(max - 1) As Integer
+        Dim ls5(slotNumbers.Count - 1) As Integer
         For i As Integer = 1 To max
             Dim k_work2 As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, i)
             ' Each stored entry is copied into a new ShopEntry, so picks and removals edit only
@@ -112,10 +112,10 @@ Public Class ShopPanel
             k_work3.Number = k_work2.Number
             k_work3.Value = k_work2.Value
             currentlist.Add(k_work3)
-            ls4(i - 1) = i
+            slotNumbers(i - 1) = i
             ls5(i - 1) = i
         Next
-        cPanel.SetItem(ls4)
+        cPanel.SetItem(slotNumbers)
         If currentlist.Count > 0 Then
             drawInfo()
         End If
@@ -170,13 +170,13 @@ Public Class ShopPanel
     ''' </summary>
     Private Sub draw_Panel(ByRef g As Graphics, ByVal n As Integer, ByVal pic As Integer, ByVal selected As Boolean, ByVal left As Integer, ByVal top As Integer, ByVal width As Integer, ByVal height As Integer) Handles cPanel.DrawSlot
         g.DrawImage(Game.Pictures.GetPictureCache("枠船アイテム"), left, top, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-        For Each cp As ShopEntry In currentlist
-            If cp.ShopNumber = n Then
-                If cp.Number <= 0 Then
+        For Each entry As ShopEntry In currentlist
+            If entry.ShopNumber = n Then
+                If entry.Number <= 0 Then
                     Return
                 End If
-                Dim item As ItemInfo = Game.Catalog.GetItem(cp.Number)
-                g.DrawImage(Game.Pictures.GetPictureCache(Game.TradeRoutes.GetPicFileName(cp.Number)), left + 3, top + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                Dim item As ItemInfo = Game.Catalog.GetItem(entry.Number)
+                g.DrawImage(Game.Pictures.GetPictureCache(Game.TradeRoutes.GetPicFileName(entry.Number)), left + 3, top + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 Dice.DrawString(g, item.Name, UiTheme.ItemFont, 0, left + 60, top + 1, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dim price As String = ""
                 Select Case currentCategory
@@ -198,7 +198,7 @@ Public Class ShopPanel
                     Case GameData.ShopMode.店の状態_原料
                         price2 = "コスト" & item.ReqFood
                     Case GameData.ShopMode.店の状態_仕入
-                        price2 = "コスト" & item.Food & "*" & cp.Value
+                        price2 = "コスト" & item.Food & "*" & entry.Value
                 End Select
                 Dice.DrawString(g, price2, UiTheme.DetailFont, 0, left + 60, top + 41, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
 
@@ -243,10 +243,10 @@ Public Class ShopPanel
     ''' click having come first.
     ''' </summary>
     Private Sub panel_change(ByVal new_item As Integer, ByVal new_value As Integer) Handles fShopList.ApplyChange
-        For Each cp As ShopEntry In currentlist
-            If cp.ShopNumber = clickedID Then
-                cp.Number = new_item
-                cp.Value = new_value
+        For Each entry As ShopEntry In currentlist
+            If entry.ShopNumber = clickedID Then
+                entry.Number = new_item
+                entry.Value = new_value
                 Me.changed = True
                 Exit For
             End If
@@ -263,18 +263,18 @@ Public Class ShopPanel
         ' is replaced. Example: max 10 and the other slots cost 3 and 4, so 3 is offered.
         Dim max As Integer = Game.TradeRoutes.GetMaxCost(currentCategory, currentlist_maxnum)
         Dim num As Integer = 0
-        For Each cp As ShopEntry In currentlist
-            If cp.Number > 0 AndAlso cp.ShopNumber <> n Then
-                Dim it As ItemInfo = Game.Catalog.GetItem(cp.Number)
+        For Each entry As ShopEntry In currentlist
+            If entry.Number > 0 AndAlso entry.ShopNumber <> n Then
+                Dim it As ItemInfo = Game.Catalog.GetItem(entry.Number)
                 Select Case currentCategory
                     Case GameData.ShopMode.店の状態_売却
-                        If cp.Number > 0 Then
+                        If entry.Number > 0 Then
                             num += 1
                         End If
                     Case GameData.ShopMode.店の状態_原料
                         num += it.ReqFood
                     Case GameData.ShopMode.店の状態_仕入
-                        num += it.Food * cp.Value
+                        num += it.Food * entry.Value
                     Case Else
 
                 End Select
@@ -314,19 +314,19 @@ Public Class ShopPanel
     End Sub
 
     Private Sub Refresh_ExecuteButtonClick() Handles MyBase.Commit
-        For Each cp As ShopEntry In Me.currentlist
-            Dim kp As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, cp.ShopNumber)
+        For Each entry As ShopEntry In Me.currentlist
+            Dim stored As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, entry.ShopNumber)
             ' The item number is compared before being overwritten. SellType is reset to 0 only
             ' where the slot now holds a different item than the stored entry, so slots whose item
             ' stays the same keep their SellType.
             Dim changed As Boolean = False
-            If kp.Number = cp.Number Then
+            If stored.Number = entry.Number Then
                 changed = True
             End If
-            kp.Number = cp.Number
-            kp.Value = cp.Value
+            stored.Number = entry.Number
+            stored.Value = entry.Value
             If changed = False Then
-                kp.SellType = 0
+                stored.SellType = 0
             End If
         Next
         Game.Ledger.AddWorkers(1)
@@ -343,10 +343,10 @@ Public Class ShopPanel
     ''' </summary>
     Private Sub lbAllDelete_Click(sender As Object, e As EventArgs) Handles lbAllDelete.Click
         ' Every slot is emptied and unchecked. The total then becomes 0, so drawInfo disables OK.
-        For Each cp As ShopEntry In Me.currentlist
-            cp.Number = 0
-            cp.Value = 0
-            cPanel.UnCheck(cp.ShopNumber, 0)
+        For Each entry As ShopEntry In Me.currentlist
+            entry.Number = 0
+            entry.Value = 0
+            cPanel.UnCheck(entry.ShopNumber, 0)
         Next
         Me.changed = True
 

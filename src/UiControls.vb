@@ -47,17 +47,17 @@ Public Class ActionButton
     End Sub
 End Class
 
-' A rectangle on a panel that the pointer can be over: hrz X, hsa Y, hsb width, hsc height, hry its number.
+' A rectangle on a panel that the pointer can be over (X, Y, Width, Height), with its Number.
 Public Class Slot
-    Public hrz, hsa, hsb, hsc, hry As Integer
+    Public X, Y, Width, Height, Number As Integer
 
-    Public ReadOnly Property cmn As Rectangle
+    Public ReadOnly Property Bounds As Rectangle
         Get
-            Return New Rectangle(hrz, hsa, hsb, hsc)
+            Return New Rectangle(X, Y, Width, Height)
         End Get
     End Property
-    Public Function cmm(ByVal e As MouseEventArgs) As Boolean
-        Return cmn.Contains(e.Location)
+    Public Function Contains(ByVal e As MouseEventArgs) As Boolean
+        Return Bounds.Contains(e.Location)
     End Function
 End Class
 

@@ -1,5 +1,4 @@
-' The fonts of the screens. Resources is another name for this module (an alias in App.vbproj);
-' the panels use the short names (ua, tw, tx, tu, tz), which forward to the readable ones.
+' The fonts of the screens.
 ' The family has Japanese glyphs on Linux (Debian package fonts-droid-fallback); where it is missing,
 ' the system's default family is used.
 Public Module UiTheme
@@ -15,10 +14,4 @@ Public Module UiTheme
     Public ReadOnly DetailFont As New Font(Family, 13, FontStyle.Regular, GraphicsUnit.Pixel)
     ' Table cells and the town's info box.
     Public ReadOnly SmallFont As New Font(Family, 12, FontStyle.Regular, GraphicsUnit.Pixel)
-
-    Public ReadOnly Property ua As Font = TitleFont
-    Public ReadOnly Property tw As Font = LabelFont
-    Public ReadOnly Property tx As Font = ItemFont
-    Public ReadOnly Property tu As Font = DetailFont
-    Public ReadOnly Property tz As Font = SmallFont
 End Module

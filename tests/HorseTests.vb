@@ -29,12 +29,12 @@ Public Class HorseTests
     Public Sub BreedTwoHorses_AddsAFoalFromItsParentsAndSpendsTheOnlyOrder()
         Dim m As New MatingPanel(NewGame())
         Dim boxes As New Messages
-        m.dbb()
-        Assert.Equal("1", m.iov.ahr(0, "ID"))                       ' the only stallion: アルテ
-        User.ClickAt(m.iov, 60, 30)
-        Assert.Equal("2", m.iov.ahr(0, "ID"))                       ' the mares: ベルン first
-        User.ClickAt(m.iov, 60, 30)
-        User.Click(m.hyg)
+        m.StartMating()
+        Assert.Equal("1", m.Table.CellText(0, "ID"))                       ' the only stallion: アルテ
+        User.ClickAt(m.Table, 60, 30)
+        Assert.Equal("2", m.Table.CellText(0, "ID"))                       ' the mares: ベルン first
+        User.ClickAt(m.Table, 60, 30)
+        User.Click(m.btOK)
         boxes.Stop()
 
         Dim foal As Horse = Game.Stable.GetHorse(4)
@@ -122,7 +122,7 @@ Public Class HorseTests
         boxes.Stop()
 
         Assert.Equal({2, 1, 1}, boxes.Lines.ToArray())
-        Assert.Equal("命令書がありません", CType(p.dwd(1), Notifier.Line).Text())
+        Assert.Equal("命令書がありません", CType(p.popupList(1), Notifier.Line).Text())
         Assert.Null(Opened(p))
     End Sub
 
@@ -131,8 +131,8 @@ Public Class HorseTests
         NewGame()
         Dim h As Horse = Game.Stable.GetHorse(3)                      ' クロエ, ST15: distance 1
         Dim rows As ArrayList = Game.Ledger.GetCityRows(0, Game.Stable.Reach(h), Game.TradeRoutes.MaxRank())
-        Assert.Equal("", CType(rows(0), ListItem).hiv(3))
-        Assert.Equal("ff0000", CType(rows(1), ListItem).hiv(3))
+        Assert.Equal("", CType(rows(0), ListItem).CellColor(3))
+        Assert.Equal("ff0000", CType(rows(1), ListItem).CellColor(3))
         Assert.True(Game.TradeRoutes.CanReach(3, 1))
         Assert.False(Game.TradeRoutes.CanReach(3, 2))
         ' ベルン (ST30) reaches アウルム (distance 3), but its 馬車馬制限 三級 needs the licence.

@@ -4,8 +4,8 @@ Public Class LawInfoTests
 
     ' Picks row of the law list (opened by a click on an empty slot); returns the law's id.
     Private Shared Function PickRow(ByVal p As LawPanel, ByVal row As Integer) As Integer
-        Dim list As ListTable = CType(Opened(p), LawDialog).iov
-        Dim id As Integer = CInt(list.ahr(row, "ID"))
+        Dim list As ListTable = CType(Opened(p), LawDialog).Table
+        Dim id As Integer = CInt(list.CellText(row, "ID"))
         User.ClickAt(list, 50, 30 + 20 * row)
         Return id
     End Function
@@ -23,7 +23,7 @@ Public Class LawInfoTests
         Dim a As Integer = PickRow(p, 0)
         Assert.Null(Opened(p))
         User.ClickAt(p, 670, 70)
-        Assert.NotEqual(a.ToString(), CType(Opened(p), LawDialog).iov.ahr(0, "ID")) ' the chosen law is not offered again
+        Assert.NotEqual(a.ToString(), CType(Opened(p), LawDialog).Table.CellText(0, "ID")) ' the chosen law is not offered again
         Dim b As Integer = PickRow(p, 0)
         User.Click(p.btOK)
 
@@ -97,8 +97,8 @@ Public Class LawInfoTests
         For i As Integer = 0 To p.Tables.Length - 1
             p.ShowTable(i)
             Dim rows As ArrayList = p.GetRows(p.Tables(i))
-            Dim layout As ColumnLayouts.Layout = Game.Columns.aat(p.Tables(i))
-            Assert.Equal(rows.Count - 1, p.iov.hla)
+            Dim layout As ColumnLayouts.Layout = Game.Columns.GetLayout(p.Tables(i))
+            Assert.Equal(rows.Count - 1, p.Table.LastRow)
             For Each r As ListItem In rows
                 Assert.Equal(layout.Columns.Count, r.Count)
             Next
@@ -107,25 +107,25 @@ Public Class LawInfoTests
 
         Assert.Equal({"都市", "建物", "建物売上", "維持費", "陣形", "財宝", "モンスター", "馬車馬", "商品", "交易", "商品売上"}, filled.ToArray())
         p.ShowTable(0)
-        Assert.Equal(CType(Game.World.GetCities()(1), CityData).Name, p.iov.ahr(0, "都市"))
+        Assert.Equal(CType(Game.World.GetCities()(1), CityData).Name, p.Table.CellText(0, "都市"))
         p.ShowTable(5) ' 迷宮: no ally explored yet
-        Assert.Equal(-1, p.iov.hla)
+        Assert.Equal(-1, p.Table.LastRow)
         p.ShowTable(8)
-        Assert.Equal(2, p.iov.hla)
+        Assert.Equal(2, p.Table.LastRow)
         Assert.Equal({"アルテ", "牡", "交易中", Game.Ledger.GetCityName(1), "", "1代", "96", "1"},
-                     {p.iov.ahr(0, "名前"), p.iov.ahr(0, "性別"), p.iov.ahr(0, "状態1"), p.iov.ahr(0, "状態2"), p.iov.ahr(0, "状態3"), p.iov.ahr(0, "世代"), p.iov.ahr(0, "引退"), p.iov.ahr(0, "ID")})
+                     {p.Table.CellText(0, "名前"), p.Table.CellText(0, "性別"), p.Table.CellText(0, "状態1"), p.Table.CellText(0, "状態2"), p.Table.CellText(0, "状態3"), p.Table.CellText(0, "世代"), p.Table.CellText(0, "引退"), p.Table.CellText(0, "ID")})
         p.ShowTable(12)
         Assert.Equal({"観光客", Game.Ledger.GetCityName(1), "アルテ", "小型客車 10人", "1", "2"},
-                     {p.iov.ahr(0, "種類"), p.iov.ahr(0, "都市"), p.iov.ahr(0, "馬車馬名"), p.iov.ahr(0, "備考"), p.iov.ahr(0, "ID"), p.iov.ahr(0, "CarryType")})
+                     {p.Table.CellText(0, "種類"), p.Table.CellText(0, "都市"), p.Table.CellText(0, "馬車馬名"), p.Table.CellText(0, "備考"), p.Table.CellText(0, "ID"), p.Table.CellText(0, "CarryType")})
         p.ShowTable(10)
         Assert.Equal({"パン", "食品", "10", "20", "工場", "4", "0", "2"},
-                     {p.iov.ahr(1, "商品名"), p.iov.ahr(1, "種類"), p.iov.ahr(1, "在庫"), p.iov.ahr(1, "値段"), p.iov.ahr(1, "レシピ"), p.iov.ahr(1, "生産コスト"), p.iov.ahr(1, "売却数"), p.iov.ahr(1, "ID")})
+                     {p.Table.CellText(1, "商品名"), p.Table.CellText(1, "種類"), p.Table.CellText(1, "在庫"), p.Table.CellText(1, "値段"), p.Table.CellText(1, "レシピ"), p.Table.CellText(1, "生産コスト"), p.Table.CellText(1, "売却数"), p.Table.CellText(1, "ID")})
         p.ShowTable(2)
-        Dim address As String = p.iov.ahr(0, "住所")
-        Assert.Equal("60", p.iov.ahr(0, "売上"))
+        Dim address As String = p.Table.CellText(0, "住所")
+        Assert.Equal("60", p.Table.CellText(0, "売上"))
         p.ShowTable(13)
-        Assert.Equal(0, p.iov.hla) ' slot 2 is empty
+        Assert.Equal(0, p.Table.LastRow) ' slot 2 is empty
         Assert.Equal({"パン", address, "3", "60", "2"},
-                     {p.iov.ahr(0, "商品名"), p.iov.ahr(0, "住所"), p.iov.ahr(0, "販売数"), p.iov.ahr(0, "売上"), p.iov.ahr(0, "ID")})
+                     {p.Table.CellText(0, "商品名"), p.Table.CellText(0, "住所"), p.Table.CellText(0, "販売数"), p.Table.CellText(0, "売上"), p.Table.CellText(0, "ID")})
     End Sub
 End Class

@@ -43,12 +43,12 @@ Public Class SaveLoadTests
         Assert.Equal(4321, Game.Ledger.Money)
         Assert.Equal(turn, Game.Ledger.Turn)
         panel.Open("load")
-        Assert.Equal("1年目春1turn", panel.iov.ahr(1, "赴任暦"))
-        Assert.Equal("10", panel.iov.ahr(1, "人口"))
-        Assert.Equal("4321", panel.iov.ahr(1, "金"))
-        Assert.Equal("0:00:00", panel.iov.ahr(1, "プレイ時間"))
-        Assert.StartsWith(Now.ToString("yyyy/MM/dd"), panel.iov.ahr(1, "セーブ日時"))
-        Assert.Equal("データなし", panel.iov.ahr(0, "赴任暦"))
+        Assert.Equal("1年目春1turn", panel.Table.CellText(1, "赴任暦"))
+        Assert.Equal("10", panel.Table.CellText(1, "人口"))
+        Assert.Equal("4321", panel.Table.CellText(1, "金"))
+        Assert.Equal("0:00:00", panel.Table.CellText(1, "プレイ時間"))
+        Assert.StartsWith(Now.ToString("yyyy/MM/dd"), panel.Table.CellText(1, "セーブ日時"))
+        Assert.Equal("データなし", panel.Table.CellText(0, "赴任暦"))
     End Sub
 
     ' Every part, changed from a new game, is read back as it was saved.
@@ -94,7 +94,7 @@ Public Class SaveLoadTests
         AddHandler panel.Closed, AddressOf closed.Add
 
         panel.Open("title")
-        Assert.Equal(13, panel.iov.hla + 1)
+        Assert.Equal(13, panel.Table.LastRow + 1)
         panel.ClosePanel()
         Assert.Equal({0, 1, 0}, {loaded.Count, cancelled.Count, closed.Count})
 
@@ -106,7 +106,7 @@ Public Class SaveLoadTests
         Assert.Equal(5000, Game.Ledger.Money)
 
         panel.Open("save")
-        Assert.Equal(10, panel.iov.hla + 1)
+        Assert.Equal(10, panel.Table.LastRow + 1)
         panel.ClosePanel()
         Assert.Equal({1, 1, 1}, {loaded.Count, cancelled.Count, closed.Count})
     End Sub
@@ -141,9 +141,9 @@ Public Class SaveLoadTests
 
         Dim panel As New SaveLoadPanel(canvas, 1)
         panel.Open("load")
-        Assert.Equal("5000", panel.iov.ahr(10, "金"))
-        Assert.Equal("777", panel.iov.ahr(11, "金"))
-        Assert.Equal("777", panel.iov.ahr(12, "金"))
+        Assert.Equal("5000", panel.Table.CellText(10, "金"))
+        Assert.Equal("777", panel.Table.CellText(11, "金"))
+        Assert.Equal("777", panel.Table.CellText(12, "金"))
     End Sub
 
     <Fact>

@@ -99,10 +99,10 @@ Public Class ScreenTests
         Next
         ' Z saves (the ten slots), X loads (with the three autosave slots).
         User.Press(window, Keys.Z)
-        Assert.Equal(9, CType(Shown(), SaveLoadPanel).iov.hla)
+        Assert.Equal(9, CType(Shown(), SaveLoadPanel).Table.LastRow)
         Shown().ClosePanel()
         User.Press(window, Keys.X)
-        Assert.Equal(12, CType(Shown(), SaveLoadPanel).iov.hla)
+        Assert.Equal(12, CType(Shown(), SaveLoadPanel).Table.LastRow)
     End Sub
 
     ' M, H, J and N/Space open the area on the next buildable, idle, damaged and unit plot.

@@ -17,10 +17,10 @@ Public Class TownBuildingTests
         Dim panel As New DistrictPanel(NewGame())
         Game.Ledger.Materials = 30
 
-        Assert.Equal("可能", Game.CityMap.BuildStatusRows()(1).hiu(2))
+        Assert.Equal("可能", Game.CityMap.BuildStatusRows()(1).Cell(2))
         Assert.Equal("", panel.OpenDistrict(2, 16, 0))
         Assert.True(Game.CityMap.IsCardActive(16))
-        Assert.Equal("済み", Game.CityMap.BuildStatusRows()(1).hiu(2))
+        Assert.Equal("済み", Game.CityMap.BuildStatusRows()(1).Cell(2))
         Assert.Equal(3, Game.CityMap.CountDistrictPlots(Game.CityMap.GetDistrictOf(2)))
         Assert.Equal(2, Game.CityMap.GetFacilityAt(2, 1).DevelopmentTurnsLeft)
         Assert.Equal(20, Game.Ledger.Materials)
@@ -41,9 +41,9 @@ Public Class TownBuildingTests
         Dim panel As New DistrictPanel(NewGame())
         Game.Ledger.Materials = 10
         panel.Open()
-        User.ClickAt(panel.iov, 50, 50) ' 森 (section 2)
-        User.ClickAt(panel.iov, 50, 30) ' 基本区画
-        User.ClickAt(panel.iov, 50, 50) ' 貴族特区
+        User.ClickAt(panel.Table, 50, 50) ' 森 (section 2)
+        User.ClickAt(panel.Table, 50, 30) ' 基本区画
+        User.ClickAt(panel.Table, 50, 50) ' 貴族特区
         User.Click(panel.btOK)
 
         Assert.Equal(GameData.ZoningRule.to_noble, Game.CityMap.GetZoning(2))
@@ -64,7 +64,7 @@ Public Class TownBuildingTests
         Game.Ledger.Materials = 10
         Dim boxes As New Messages
         panel.Open(5, 3)
-        User.ClickAt(panel.iov, 60, 30 + 20 * ids.IndexOf("30"))
+        User.ClickAt(panel.Table, 60, 30 + 20 * ids.IndexOf("30"))
         boxes.Stop()
         Assert.False(panel.Visible)
         Assert.Equal(30, Game.CityMap.GetFacilityAt(5, 3).BuildingId)
@@ -155,11 +155,11 @@ Public Class TownBuildingTests
         current.Add(entry)
         list.Start(GameData.ShopMode.店の状態_仕入, 5, current, 5, 3, 2)
         Dim ids As New List(Of String)
-        For r As Integer = 0 To list.iov.hla
-            ids.Add(list.iov.ahr(r, "ID"))
+        For r As Integer = 0 To list.Table.LastRow
+            ids.Add(list.Table.CellText(r, "ID"))
         Next
         Assert.Equal({"2", "3", "4"}, ids.ToArray())
-        Assert.Equal("5", list.iov.ahr(0, "コスト"))
-        Assert.Equal("10", list.iov.ahr(1, "コスト"))
+        Assert.Equal("5", list.Table.CellText(0, "コスト"))
+        Assert.Equal("10", list.Table.CellText(1, "コスト"))
     End Sub
 End Class

@@ -106,9 +106,9 @@ Public Class TradeTests
         Dim count As Integer = CInt(Cell(row, 2))
 
         d.StartDelivery()
-        User.ClickAt(d.iov, 60, 30)
-        Assert.True(d.iov(0))
-        Assert.False(d.hyg.Enabled)
+        User.ClickAt(d.Table, 60, 30)
+        Assert.True(d.Table(0))
+        Assert.False(d.btOK.Enabled)
 
         Dim orders As New Collection
         Notifier.AddPair(orders, it.ID, count)
@@ -117,12 +117,12 @@ Public Class TradeTests
             Game.TradeRoutes.ProcessProduction(New Collection)
         Next
         d.StartDelivery()
-        User.ClickAt(d.iov, 60, 30)
-        Assert.True(d.hyg.Enabled)
+        User.ClickAt(d.Table, 60, 30)
+        Assert.True(d.btOK.Enabled)
 
         Dim money As Integer = Game.Ledger.Money
         Dim boxes As New Messages
-        User.Click(d.hyg)
+        User.Click(d.btOK)
         boxes.Stop()
         Assert.False(d.Visible)
         Assert.Equal(money + CInt(Cell(row, 5)), Game.Ledger.Money)     ' the row's 報酬 and 王国ポイント
@@ -147,20 +147,20 @@ Public Class TradeTests
         Dim boxes As New Messages
 
         d.StartDisposal()
-        User.ClickAt(d.iov, 850, 30)
-        User.ClickAt(d.iov, 790, 30)
-        User.ClickAt(d.iov, 790, 30)
-        User.ClickAt(d.iov, 730, 30)
-        Assert.Equal("9", d.iov.ahr(0, "在庫"))
-        Assert.Equal("11", d.iov.ahr(0, "処分数"))
-        User.Click(d.hyg)
+        User.ClickAt(d.Table, 850, 30)
+        User.ClickAt(d.Table, 790, 30)
+        User.ClickAt(d.Table, 790, 30)
+        User.ClickAt(d.Table, 730, 30)
+        Assert.Equal("9", d.Table.CellText(0, "在庫"))
+        Assert.Equal("11", d.Table.CellText(0, "処分数"))
+        User.Click(d.btOK)
         Assert.Equal(money + 110, Game.Ledger.Money)
         Assert.Equal(9, Game.TradeRoutes.GetStockCount(2))
         Assert.False(d.Visible)
 
         d.StartDisposal()
-        User.ClickAt(d.iov, 790, 30)
-        User.Click(d.hyg)
+        User.ClickAt(d.Table, 790, 30)
+        User.Click(d.btOK)
         boxes.Stop()
         Assert.Equal(9, Game.TradeRoutes.GetStockCount(2))
         Assert.Equal(money + 110, Game.Ledger.Money)
@@ -190,8 +190,8 @@ Public Class TradeTests
         User.ClickAt(w, 100, 100)
         For Each c As Control In w.Controls
             If TypeOf c Is ProductListPanel Then
-                Assert.Equal("4", CType(c, ProductListPanel).iov.ahr(0, "ID"))
-                User.ClickAt(CType(c, ProductListPanel).iov, 60, 30)
+                Assert.Equal("4", CType(c, ProductListPanel).Table.CellText(0, "ID"))
+                User.ClickAt(CType(c, ProductListPanel).Table, 60, 30)
             End If
         Next
         User.ClickButton(w, "生産登録")

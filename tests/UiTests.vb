@@ -21,7 +21,7 @@ Public Class UiTests
     <Fact>
     Public Sub ColumnLayouts_AreFoundByNameWithTheirColumnsInOrder()
         Call New ColumnLayoutBuilder().BuildAllColumns()
-        Dim l As ColumnLayouts.Layout = Game.Columns.aat("地区リスト")
+        Dim l As ColumnLayouts.Layout = Game.Columns.GetLayout("地区リスト")
         Dim titles As New List(Of String)
         For Each c As ColumnLayouts.Column In l.Columns
             titles.Add(c.Title)
@@ -29,8 +29,8 @@ Public Class UiTests
         Assert.Equal({"", "地区名", "開発", "区画", "必要アイテム", "ID"}, titles.ToArray())
         Assert.True(l.Columns(0).IsCheck)
         Assert.True(l.Columns(5).Hidden)
-        Assert.False(Game.Columns.aat("在庫リスト").Columns(0).IsCheck)
-        Assert.Null(Game.Columns.aat("ないリスト"))
+        Assert.False(Game.Columns.GetLayout("在庫リスト").Columns(0).IsCheck)
+        Assert.Null(Game.Columns.GetLayout("ないリスト"))
     End Sub
 
     ' The town view: the pointer over a plot brings its action icons, but not while a panel the menu
