@@ -86,7 +86,7 @@ Public Class AreaPanel
                 Dim f As Facility = Game.CityMap.GetFacilityAt(section, Selected)
                 Dim lines As New List(Of String)
                 lines.Add(Selected & "番地 " & PlotText(f))
-                lines.Add("最大Lv" & Game.CityMap.GetRequiredCount(section, Selected))
+                lines.Add("最大Lv" & Game.CityMap.GetPlotMaxLevel(section, Selected))
                 lines.Add("犯罪発生率" & f.CrimeRate)
                 If f.BuildingId > 0 AndAlso f.BuildTurnsLeft > 0 Then
                     If f.Level = 1 Then

@@ -128,18 +128,18 @@ Partial Public Class City
         Points = CalculateScore()
     End Sub
     '================================================================================
-    '　説　明：住民の市民になれる可能性
+    '　説　明：施設の維持費の合計
     '　引　数：なし()
-    '　戻り値：住民の市民になれる可能性(Integer)
+    '　戻り値：維持費の合計(Integer)
     '--------------------------------------------------------------------------------
-    Public Function TotalProduction() As Integer
+    Public Function BuildingUpkeep() As Integer
         For Each f As Facility In facilityList
             If f.BuildingId > 0 Then
                 Dim level As Integer = f.Level
                 If f.BuildTurnsLeft > 0 Then level -= 1
 
                 Dim shisetsu As Building = Game.Catalog.GetBuilding(f.BuildingId)
-                TotalProduction += GetBuildingYield(shisetsu.hzg, level)
+                BuildingUpkeep += GetBuildingUpkeep(shisetsu.hzg, level)
             End If
         Next
     End Function
@@ -166,15 +166,15 @@ Partial Public Class City
         GetCitizenChance = kakuritsu
     End Function
     '================================================================================
-    '　説　明：住民の市民になれる可能率を取得
+    '　説　明：施設の維持費を取得
     '　引　数：施設種類(BuildingKind),レベル(Integer)
-    '　戻り値：市民になれる可能率(Integer)
+    '　戻り値：維持費(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetBuildingYield(ByVal type As GameData.BuildingKind, ByVal level As Integer) As Integer
-        GetBuildingYield = 0
+    Public Function GetBuildingUpkeep(ByVal type As GameData.BuildingKind, ByVal level As Integer) As Integer
+        GetBuildingUpkeep = 0
         For Each shisetsu As Building In Game.Catalog.Buildings
             If shisetsu.hzg = type AndAlso shisetsu.hzj = level Then
-                GetBuildingYield = shisetsu.hze
+                GetBuildingUpkeep = shisetsu.hze
                 Exit For
             End If
         Next
@@ -184,7 +184,7 @@ Partial Public Class City
     '　引　数：リスト(ArrayList)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub FillFacilityRows(ByRef list As ArrayList)
+    Public Sub FillUpkeepRows(ByRef list As ArrayList)
         For Each f As Facility In facilityList
             If f.BuildingId > 0 Then
                 Dim level As Integer = f.Level
@@ -192,13 +192,13 @@ Partial Public Class City
 
                 '文字化
                 Dim shisetsu As Building = Game.Catalog.GetBuilding(f.BuildingId)
-                If GetBuildingYield(shisetsu.hzg, level) > 0 Then
+                If GetBuildingUpkeep(shisetsu.hzg, level) > 0 Then
                     Dim gr As ListItem = New ListItem(20, False)
                     With gr
                         .Cell(0) = Game.ItemNames.BuildingName(shisetsu.hzg)
                         .Cell(1) = level
                         .Cell(2) = GetDistrictName(f.Section) & "地区" & f.Plot & "番地"
-                        .Cell(3) = GetBuildingYield(shisetsu.hzg, level)
+                        .Cell(3) = GetBuildingUpkeep(shisetsu.hzg, level)
                     End With
                     list.Add(gr)
                 End If
@@ -516,7 +516,7 @@ Partial Public Class City
             '必要な資源と時間を取得
             GetProjectCostDelta(sisetsu_id, zen_kosuu, gen_kosuu)
 
-            Dim c_id As Integer = GetProjectTurns(sisetsu_id) '次の計画を指定
+            Dim c_id As Integer = GetNextProjectId(sisetsu_id) '次の計画を指定
             Dim c_bango As Integer = CountDistrictPlots(sisetsu_id) '現在の番地数を指定
             Dim last_bango As Integer = CountDistrictPlots(c_id) '最後の番地を指定
 
@@ -716,8 +716,8 @@ Partial Public Class City
     '　引　数：施設ID(Integer),番地(Integer)
     '　戻り値：改修上限(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetRequiredCount(ByVal zone_id As Integer, ByVal ID As Integer) As Integer
-        GetRequiredCount = 0
+    Public Function GetPlotMaxLevel(ByVal zone_id As Integer, ByVal ID As Integer) As Integer
+        GetPlotMaxLevel = 0
         If zone_id > 0 AndAlso ID > 0 Then
             Try
                 '計画IDを取得
@@ -726,9 +726,9 @@ Partial Public Class City
                 '設定されていなかった場合
                 If b.hyr = 0 Then
                     '4に
-                    GetRequiredCount = 4
+                    GetPlotMaxLevel = 4
                 Else
-                    GetRequiredCount = b.hyr
+                    GetPlotMaxLevel = b.hyr
                 End If
             Catch ex As Exception
                 Dice.ShowError(zone_id, ID, "", "", False, True)
@@ -863,13 +863,13 @@ Partial Public Class City
     '　引　数：計画ID(Integer)
     '　戻り値：次の計画ID(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetProjectTurns(ByVal ID As Integer) As Integer
-        GetProjectTurns = 0
+    Public Function GetNextProjectId(ByVal ID As Integer) As Integer
+        GetNextProjectId = 0
         '計画を探す
         For Each plan As Project In Game.Catalog.Projects
             '同じならば
             If plan.igl = ID Then
-                GetProjectTurns = plan.igh
+                GetNextProjectId = plan.igh
                 Exit For
             End If
         Next
@@ -899,13 +899,13 @@ Partial Public Class City
     '　引　数：制限タイプ(ZoningRule)
     '　戻り値：制限タイプの個数(Integer)
     '--------------------------------------------------------------------------------
-    Public Function CountZoneBuildings(ByVal zoning As GameData.ZoningRule) As Integer
-        CountZoneBuildings = 0
+    Public Function CountZonedDistricts(ByVal zoning As GameData.ZoningRule) As Integer
+        CountZonedDistricts = 0
         For Each b As Card In cardList
             If b.Section > 0 AndAlso b.ProjectId > 0 AndAlso b.Active Then
                 Dim districtZoning As GameData.ZoningRule = b.Zoning
                 If zoning = districtZoning Then
-                    CountZoneBuildings += 1
+                    CountZonedDistricts += 1
                 End If
             End If
         Next
@@ -923,7 +923,7 @@ Partial Public Class City
                 .Cell(0) = 0
                 .Cell(1) = Game.ItemNames.ZoningName(i) '制限名
                 .Cell(2) = GetZoningDescription(i) '説明
-                .Cell(3) = CountZoneBuildings(i) '個数
+                .Cell(3) = CountZonedDistricts(i) '個数
                 .Cell(4) = i '列挙体
             End With
             BuildZoningRows.Add(gr)
@@ -983,14 +983,14 @@ Partial Public Class City
     '　引　数：施設ID(Integer),計画ID(Integer),番地(Integer),残りターン(Integer)
     '　戻り値：なし()
     '--------------------------------------------------------------------------------
-    Public Sub AddFacility(ByVal zone As Integer, ByVal planId As Integer, ByVal plot As Integer, ByVal point As Integer)
+    Public Sub AddFacility(ByVal zone As Integer, ByVal planId As Integer, ByVal plot As Integer, ByVal developmentTurns As Integer)
         Dim f As Facility = New Facility("僕は王国行政官")
         Dim rule As UpgradeRule = FindUpgradeRule(planId, plot)
         With f
             .Section = zone
             .Plot = plot
             .PlotLevel = rule.hyu
-            .DevelopmentTurnsLeft = point
+            .DevelopmentTurnsLeft = developmentTurns
             .Id = NextFacilityId()
             facilityList.Add(f, "ID" & .Id)
         End With
@@ -1625,8 +1625,8 @@ Jump:
     '　引　数：なし()
     '　戻り値：数(Integer)
     '--------------------------------------------------------------------------------
-    Public Function CountWorkers() As Integer
-        CountWorkers = 0
+    Public Function CountTourismBuildings() As Integer
+        CountTourismBuildings = 0
         For Each f As Facility In facilityList
             If f.BuildingId > 0 Then
                 If f.BuildTurnsLeft = 0 OrElse f.Level > 1 Then
@@ -1636,7 +1636,7 @@ Jump:
                         Case Else
                             GoTo Jump
                     End Select
-                    CountWorkers += 1
+                    CountTourismBuildings += 1
                 End If
             End If
 Jump:
@@ -1671,41 +1671,41 @@ Jump:
     '　引　数：施設タイプ(BuildingKind),レベル(Integer)
     '　戻り値：数値(Integer)
     '--------------------------------------------------------------------------------
-    Public Function GetBuildingScore(ByVal kind As GameData.BuildingKind, ByVal way As Integer) As Integer
+    Public Function GetBuildingScore(ByVal kind As GameData.BuildingKind, ByVal level As Integer) As Integer
         GetBuildingScore = 0
         Select Case kind
             '社交場ならば
             Case GameData.BuildingKind.shakou_a, GameData.BuildingKind.shakou_b, GameData.BuildingKind.shakou_c, GameData.BuildingKind.shakou_d
-                GetBuildingScore = way * 3
+                GetBuildingScore = level * 3
             Case GameData.BuildingKind.workshop_guild, GameData.BuildingKind.food_guild, GameData.BuildingKind.fertile_land
-                If way = 4 Then GetBuildingScore = 1
+                If level = 4 Then GetBuildingScore = 1
             Case GameData.BuildingKind.shop, GameData.BuildingKind.restaurant, GameData.BuildingKind.bar
-                If way = 3 Then
+                If level = 3 Then
                     GetBuildingScore = 1
-                ElseIf way = 4 Then
+                ElseIf level = 4 Then
                     GetBuildingScore = 2
                 End If
             Case GameData.BuildingKind.guard_branch, GameData.BuildingKind.guard_tower, GameData.BuildingKind.guard_gate
-                If way >= 3 Then
+                If level >= 3 Then
                     GetBuildingScore = 2
                 End If
             Case GameData.BuildingKind.farm_bureau, GameData.BuildingKind.paper_work, GameData.BuildingKind.sign
-                If way >= 2 Then
+                If level >= 2 Then
                     GetBuildingScore = 1
                 End If
             Case GameData.BuildingKind.casino, GameData.BuildingKind.arena
-                GetBuildingScore = way * 4
+                GetBuildingScore = level * 4
             Case GameData.BuildingKind.landmark, GameData.BuildingKind.garden
-                GetBuildingScore = way * 2
+                GetBuildingScore = level * 2
             Case GameData.BuildingKind.museum
-                GetBuildingScore = way * 3
+                GetBuildingScore = level * 3
             Case GameData.BuildingKind.lodge
-                If way > 2 Then
-                    GetBuildingScore = way - 2
+                If level > 2 Then
+                    GetBuildingScore = level - 2
                 End If
             Case GameData.BuildingKind.hotel
-                If way > 1 Then
-                    GetBuildingScore = way - 1
+                If level > 1 Then
+                    GetBuildingScore = level - 1
                 End If
         End Select
     End Function

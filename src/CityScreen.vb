@@ -282,7 +282,7 @@ Public Class CityScreen
                 End If
 
                 tyoum = tyoum
-                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
+                stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
 
                 If preBlock.BuildTurnsLeft > 0 AndAlso preBlock.Level = 1 Then
                     stateCenterText = stateCenterText & " 建設中" & preBlock.BuildTurnsLeft & "Turn"
@@ -420,9 +420,9 @@ Public Class CityScreen
 
                 If preBlock.DevelopmentTurnsLeft > 0 Then
                     tyoum = "造成中 あと" & preBlock.DevelopmentTurnsLeft & "turn"
-                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
+                    stateCenterText = "最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
                 Else
-                    stateCenterText = "最大Lv" & Game.CityMap.GetRequiredCount(preBlock.Section, preBlock.Plot)
+                    stateCenterText = "最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
 
                     Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.Section, preBlock.Plot)
 

@@ -60,7 +60,7 @@ Public Class DistrictPanel
             Dim materials As Integer = 0
             Dim turns As Integer = 0
             city.GetProjectCostDelta(plan, materials, turns)
-            If ShowPopup(city.GetDistrictName(sec) & "地区を" & city.GetProjectName(city.GetProjectTurns(plan)) & "に拡張しますか?" & vbCrLf & "資源" & materials & "と命令書を一枚消費します", True, "はい", False) <> DialogResult.OK Then Exit Sub
+            If ShowPopup(city.GetDistrictName(sec) & "地区を" & city.GetProjectName(city.GetNextProjectId(plan)) & "に拡張しますか?" & vbCrLf & "資源" & materials & "と命令書を一枚消費します", True, "はい", False) <> DialogResult.OK Then Exit Sub
             Dim refusal As String = ExpandDistrict(sec)
             If refusal <> "" Then
                 ShowPopup(refusal, False, "はい", False)

@@ -246,7 +246,7 @@ Partial Public Class GameState
     End Sub
 
     Public Function TotalUpkeep() As Integer
-        Return Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.CityMap.TotalProduction() + Game.TradeRoutes.Upkeep()
+        Return Game.Staff.Upkeep() + Game.Land.Upkeep() + ProjectUpkeepTotal() + Game.Populace.Upkeep() + Game.CityMap.BuildingUpkeep() + Game.TradeRoutes.Upkeep()
     End Function
 
     Public Function BaseUpkeep() As Integer
@@ -576,7 +576,7 @@ Partial Public Class GameState
             Case GameData.ItemKind.CraftGuild
                 value = Game.CityMap.CountOccupiedFacilities() * 5
             Case GameData.ItemKind.NobleSupport
-                value = Game.CityMap.CountZoneBuildings(GameData.ZoningRule.Noble) * 500
+                value = Game.CityMap.CountZonedDistricts(GameData.ZoningRule.Noble) * 500
             Case GameData.ItemKind.Reclamation
                 value = Game.Land.ImprovementCount() * 2
             Case GameData.ItemKind.CasinoBan
@@ -659,7 +659,7 @@ Partial Public Class GameState
         Dim available As Boolean = True
         Select Case kind
             Case GameData.ItemKind.NobleSupport
-                If Game.CityMap.CountZoneBuildings(GameData.ZoningRule.Noble) = 0 Then available = False
+                If Game.CityMap.CountZonedDistricts(GameData.ZoningRule.Noble) = 0 Then available = False
             Case GameData.ItemKind.CasinoBan
                 If Game.CityMap.CountBuildingsOfKind(GameData.BuildingKind.Casino, True) > 0 Then available = False
             Case GameData.ItemKind.Festival
@@ -690,14 +690,14 @@ Partial Public Class GameState
         a_projects.Clear()
     End Sub
 
-    Public Sub AddProject(ByVal ar As Integer, ByVal kind As Integer)
+    Public Sub AddProject(ByVal slot As Integer, ByVal kind As Integer)
         Dim p As New ProjectEntry("僕は王国行政官")
-        p.Slot = ar
+        p.Slot = slot
         p.Kind = kind
         a_projects.Add(p, "ID" + CStr(p.Slot))
     End Sub
 
-    Public Function GetProjectLevel(ByVal slot As Integer) As Integer
+    Public Function GetProjectInSlot(ByVal slot As Integer) As Integer
         Dim value As Integer = 0
         For Each c As ProjectEntry In a_projects
             If c.Slot = slot Then

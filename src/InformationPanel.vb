@@ -59,7 +59,7 @@ Public Class InformationPanel
             Case "情報建物売上"
                 rows = Game.CityMap.BuildRenovationRows()
             Case "情報維持費"
-                Game.CityMap.FillFacilityRows(rows)
+                Game.CityMap.FillUpkeepRows(rows)
             Case "情報陣形"
                 rows = Game.Units.BuildUnitList(1)
             Case "情報迷宮"

@@ -19,7 +19,7 @@ Public Class LawPanel
         For i As Integer = 0 To selectedLaws.Count - 1
             ' Ledger positions are 1-based while the arrays are 0-based. A value of 0 means the
             ' slot has no law.
-            selectedLaws(i) = Game.Ledger.GetProjectLevel(i + 1)
+            selectedLaws(i) = Game.Ledger.GetProjectInSlot(i + 1)
             ' The starting values are kept so DrawLaws can tell whether anything changed.
             initialLaws(i) = selectedLaws(i)
         Next

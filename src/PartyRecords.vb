@@ -71,13 +71,13 @@ Public Class Unit
     End Function
 End Class
 
-' One member of a unit, standing on the unit's 5x5 grid. Hp/Durability are its current/full HP;
+' One member of a unit, standing on the unit's 5x5 grid. Hp/MaxHp are its current/full HP;
 ' the default property holds its combat values by GameData.SkillTier.
 Public Class Item
     Private ReadOnly key As String
     Public Id As Integer
     Public Hp As Integer
-    Public Durability As Integer
+    Public MaxHp As Integer
     Public hpd As Integer
     Public GridOrder As Integer
     Public Column As Integer
@@ -94,7 +94,7 @@ Public Class Item
         Dim f() As String = saveString.Split(","c)
         Id = CInt(f(0))
         Hp = CInt(f(1))
-        Durability = CInt(f(2))
+        MaxHp = CInt(f(2))
         hpd = CInt(f(3))
         GridOrder = CInt(f(4))
         Column = CInt(f(5))
@@ -121,7 +121,7 @@ Public Class Item
     End Sub
 
     Public Function ToSaveString() As String
-        Return String.Join(",", New String() {Id, Hp, Durability, hpd, GridOrder, Column, Row, OwnerId, Slot}) & "," & String.Join(",", values)
+        Return String.Join(",", New String() {Id, Hp, MaxHp, hpd, GridOrder, Column, Row, OwnerId, Slot}) & "," & String.Join(",", values)
     End Function
 End Class
 
@@ -157,7 +157,7 @@ Public Class LevelRecord
 End Class
 
 ' The state of one site (迷宮), keyed by SiteId: its Region and place (X, Y), ClearCount (踏破数),
-' Exploration (探索値), VisitCount (回数), monster rate Strength, Kind and HorsesFound (馬車馬発見数).
+' Exploration (探索値), VisitCount (回数), monster rate MonsterRate, Kind and HorsesFound (馬車馬発見数).
 Public Class Ally
     Private ReadOnly key As String
     Public SiteId As Integer
@@ -167,7 +167,7 @@ Public Class Ally
     Public ClearCount As Integer
     Public Exploration As Integer
     Public VisitCount As Integer
-    Public Strength As Integer
+    Public MonsterRate As Integer
     Public Kind As GameData.AllyKind
     Public HorsesFound As Integer
 
@@ -184,7 +184,7 @@ Public Class Ally
         ClearCount = CInt(f(4))
         Exploration = CInt(f(5))
         VisitCount = CInt(f(6))
-        Strength = CInt(f(7))
+        MonsterRate = CInt(f(7))
         Kind = CInt(f(8))
         HorsesFound = CInt(f(9))
     End Sub
@@ -204,7 +204,7 @@ Public Class Ally
         HorsesFound += n
     End Sub
     Public Function ToSaveString() As String
-        Return String.Join(",", New String() {SiteId, Region, X, Y, ClearCount, Exploration, VisitCount, Strength, CInt(Kind), HorsesFound})
+        Return String.Join(",", New String() {SiteId, Region, X, Y, ClearCount, Exploration, VisitCount, MonsterRate, CInt(Kind), HorsesFound})
     End Function
 End Class
 

@@ -499,7 +499,7 @@ Public Class PartyState
             newAlly = New Ally("僕は王国行政官")
             newAlly.SiteId = p.ifb
             newAlly.Region = p.ife
-            newAlly.Strength = p.ifg
+            newAlly.MonsterRate = p.ifg
 
             allies.Add(newAlly, "ID" & p.ifb)
         Next
@@ -614,14 +614,14 @@ Public Class PartyState
             End If
 
             ' Every item owned by the unit gets the full heal. Hp is then held at or below
-            ' Durability, the same bound CreateItem sets.
+            ' MaxHp, the same bound CreateItem sets.
             For Each u As Item In items
                 If u.OwnerId = p.Id Then
                     u.Heal(heal)
 
 
-                    If u.Durability < u.Hp Then
-                        u.Hp = u.Durability
+                    If u.MaxHp < u.Hp Then
+                        u.Hp = u.MaxHp
                     End If
                 End If
             Next
@@ -774,11 +774,11 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.MazeSearch1
-                        If CountAcquiredTreasures() >= 3 AndAlso SumAllyLevels() >= 20 Then
+                        If CountAcquiredTreasures() >= 3 AndAlso SumClearCounts() >= 20 Then
                             earned = True
                         End If
                     Case GameData.PerkId.MazeSearch2
-                        If GetPerkCount(GameData.PerkId.MazeSearch1) >= 100 AndAlso CountAcquiredTreasures() >= 10 AndAlso SumAllyLevels() >= 100 Then
+                        If GetPerkCount(GameData.PerkId.MazeSearch1) >= 100 AndAlso CountAcquiredTreasures() >= 10 AndAlso SumClearCounts() >= 100 Then
                             earned = True
                         End If
                     Case GameData.PerkId.FormationExp2
@@ -866,15 +866,15 @@ Public Class PartyState
                             earned = True
                         End If
                     Case GameData.PerkId.Encounter1
-                        If SumTrialLevels() >= 100 Then
+                        If SumDefeatCounts() >= 100 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Encounter2
-                        If SumTrialLevels() >= 500 AndAlso GetPerkCount(GameData.PerkId.Encounter1) >= 50 Then
+                        If SumDefeatCounts() >= 500 AndAlso GetPerkCount(GameData.PerkId.Encounter1) >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.Encounter3
-                        If SumTrialLevels() >= 5000 AndAlso GetPerkCount(GameData.PerkId.Encounter2) >= 50 Then
+                        If SumDefeatCounts() >= 5000 AndAlso GetPerkCount(GameData.PerkId.Encounter2) >= 50 Then
                             earned = True
                         End If
                     Case GameData.PerkId.BattleFood20
@@ -957,9 +957,9 @@ Public Class PartyState
         For Each p As Ally In allies
             Dim siteInfo As Site = Game.Catalog.GetSite(p.SiteId)
             ' Only allies below their site's ifg gain strength. The roll of 1 to 5 can take
-            ' Strength past ifg.
-            If p.Strength < siteInfo.ifg Then
-                p.Strength += Dice.Roll(1, 5)
+            ' MonsterRate past ifg.
+            If p.MonsterRate < siteInfo.ifg Then
+                p.MonsterRate += Dice.Roll(1, 5)
             End If
         Next
     End Sub
@@ -1152,7 +1152,7 @@ Public Class PartyState
         Dim level As Integer = GetLevelOfUnit(defId)
         Dim unitDef As UnitDefinition = Game.Catalog.GetUnitDefinition(defId)
 
-        ' power is the Attack stat at the definition's level plus Game.Ledger.GetLevelFromElapsed(). Durability is power
+        ' power is the Attack stat at the definition's level plus Game.Ledger.GetLevelFromElapsed(). MaxHp is power
         ' * 10. Every indexed value from 0 to Game.ItemNames.LastSkillTier() starts at power, and then index 4 is
         ' set to 80.
         Dim power As Integer = CalculateStat(defId, GameData.UnitStatKind.Attack, level) + Game.Ledger.GetLevelFromElapsed()
@@ -1167,8 +1167,8 @@ Public Class PartyState
             .hpd = slot
             .Slot = slot
 
-            .Durability = power * 10
-            .Hp = .Durability
+            .MaxHp = power * 10
+            .Hp = .MaxHp
 
             .OwnerId = ownerId
 
@@ -1734,19 +1734,19 @@ Public Class PartyState
         Return result
     End Function
 
-    Public Function GetAllyStatus(id As Integer) As Integer
+    Public Function GetMonsterRate(id As Integer) As Integer
         Dim result As Integer = 0
 
         For Each p As Ally In allies
             If p.SiteId = id Then
-                result = p.Strength
+                result = p.MonsterRate
                 Exit For
             End If
         Next
         Return result
     End Function
 
-    Public Sub SetAllyStatus(id As Integer, value As Integer)
+    Public Sub AddHorsesFound(id As Integer, value As Integer)
         For Each p As Ally In allies
             If p.SiteId = id Then
                 p.AddHorsesFound(value)
@@ -1758,11 +1758,11 @@ Public Class PartyState
     Public Sub RefreshAllies()
         For Each p As Ally In allies
             Dim siteInfo As Site = Game.Catalog.GetSite(p.SiteId)
-            p.Strength = siteInfo.ifg
+            p.MonsterRate = siteInfo.ifg
         Next
     End Sub
 
-    Public Sub IncrementAllyCounter(id As Integer)
+    Public Sub IncreaseKind(id As Integer)
         For Each p As Ally In allies
             If p.SiteId = id Then
                 p.IncreaseKind(1)
@@ -1771,7 +1771,7 @@ Public Class PartyState
         Next
     End Sub
 
-    Public Function GetAllyRank(id As Integer) As Integer
+    Public Function GetHorsesFound(id As Integer) As Integer
         Dim result As Integer = 0
 
         For Each p As Ally In allies
@@ -1900,7 +1900,7 @@ Public Class PartyState
         Next
     End Sub
 
-    Public Function CountAwakenedAllies() As Integer
+    Public Function CountClearedSites() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
             If p.ClearCount > 0 Then
@@ -1910,7 +1910,7 @@ Public Class PartyState
         Return result
     End Function
 
-    Public Function SumAllyLevels() As Integer
+    Public Function SumClearCounts() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
             result += p.ClearCount
@@ -1919,7 +1919,7 @@ Public Class PartyState
     End Function
 
 
-    Public Function GetAllyEventCount(id As Integer) As Integer
+    Public Function GetExploration(id As Integer) As Integer
         Dim result As Integer = 0
 
         For Each p As Ally In allies
@@ -1932,7 +1932,7 @@ Public Class PartyState
         Return result
     End Function
 
-    Public Function GetAllyMood(id As Integer) As Integer
+    Public Function GetClearCount(id As Integer) As Integer
         Dim result As Integer = 0
 
         For Each p As Ally In allies
@@ -1970,7 +1970,7 @@ Public Class PartyState
                 End If
 
                 row.Cell = p.HorsesFound
-                row.Cell = p.Strength
+                row.Cell = p.MonsterRate
 
                 row.Cell = p.SiteId
 
@@ -1981,7 +1981,7 @@ Public Class PartyState
         Return result
     End Function
 
-    Public Function SumAllyScore() As Integer
+    Public Function SumVisitCounts() As Integer
         Dim result As Integer = 0
         For Each p As Ally In allies
             result += p.VisitCount
@@ -2283,7 +2283,7 @@ Public Class PartyState
         Return result
     End Function
 
-    Public Function SumTrialLevels() As Integer
+    Public Function SumDefeatCounts() As Integer
         Dim result As Integer = 0
 
         For Each p As Trial In trials

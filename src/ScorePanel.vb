@@ -33,9 +33,9 @@ Public Class ScorePanel
         For i As Integer = 0 To Game.ItemNames.MaxStat()
             lines.Add("累計" & Game.ItemNames.StatName(CType(i, GameData.StatType)) & "　" & total(i))
         Next
-        lines.Add("迷宮探索回数　" & Game.Units.SumAllyScore())
-        lines.Add("迷宮踏破数　" & Game.Units.SumAllyLevels())
-        lines.Add("モンスター撃破数　" & Game.Units.SumTrialLevels())
+        lines.Add("迷宮探索回数　" & Game.Units.SumVisitCounts())
+        lines.Add("迷宮踏破数　" & Game.Units.SumClearCounts())
+        lines.Add("モンスター撃破数　" & Game.Units.SumDefeatCounts())
         lines.Add("財宝発見数　" & Game.Units.CountAcquiredTreasures())
         Return lines
     End Function

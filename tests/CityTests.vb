@@ -158,7 +158,7 @@ Public Class CityTests
         Dim plot4 As Facility = city.GetFacilityAt(5, 4)
         plot4.DevelopmentTurnsLeft = 0
         BuildFinished(5, 4, 90)
-        Assert.Equal(1, city.GetRequiredCount(5, 4))
+        Assert.Equal(1, city.GetPlotMaxLevel(5, 4))
         Assert.False(city.CanUpgradeFacility(plot4))
     End Sub
 

@@ -125,7 +125,7 @@ Public Class GameStateTests
 
         Game.Ledger.AddProject(1, GameData.ItemKind.Patrol)
         Assert.True(Game.Ledger.HasProject(GameData.ItemKind.Patrol))
-        Assert.Equal(GameData.ItemKind.Patrol, CType(Game.Ledger.GetProjectLevel(1), GameData.ItemKind))
+        Assert.Equal(GameData.ItemKind.Patrol, CType(Game.Ledger.GetProjectInSlot(1), GameData.ItemKind))
         Assert.Equal(10, Game.Ledger.ProjectUpkeepTotal())
         Assert.StartsWith("費用　一般住宅地*10", Game.Ledger.GetProjectText(GameData.ItemKind.Patrol))
 

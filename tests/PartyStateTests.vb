@@ -23,7 +23,7 @@ Public Class PartyStateTests
         Assert.Equal(2, Game.Units.Rations)
         Assert.Equal("経験値 0/10", Game.Units.DescribeExperience(1))
         Assert.Equal("経験値 0/20", Game.Units.DescribeExperience(2))
-        Assert.Equal(10, Game.Units.GetAllyStatus(1))
+        Assert.Equal(10, Game.Units.GetMonsterRate(1))
         Assert.Equal(1, Game.Units.GetRegionStageLimit(1))
     End Sub
 
@@ -115,7 +115,7 @@ Public Class PartyStateTests
         Assert.Equal(2, Game.Units.GetUnitPopulation(id))
         Assert.Equal(1, Game.Units.GetStat(GameData.StatKind.UnitsRecruited))
         Dim members As Collection = Game.Units.GetItemsForUnit(id)
-        Assert.Equal(150, CType(members("ID1"), Item).Durability)
+        Assert.Equal(150, CType(members("ID1"), Item).MaxHp)
         Assert.Equal(1, CType(members("ID2"), Item).GridOrder)
 
         Game.Units.RemoveUnit(id)
@@ -186,14 +186,14 @@ Public Class PartyStateTests
         Assert.True(ok)
         Assert.Equal(1, found)
         Assert.True(Game.Units.IsTreasureAcquired(1))
-        Assert.Equal(1, Game.Units.CountAwakenedAllies())
+        Assert.Equal(1, Game.Units.CountClearedSites())
         Assert.Equal(0, Game.Units.TryDiscoverTreasure(1, 100, ok, 0))
 
         Game.Units.IncrementAllyTally(1)
-        Game.Units.SetAllyStatus(1, 2)
+        Game.Units.AddHorsesFound(1, 2)
         Game.Units.SetAllyDetails(1, 1, 2, 3)
-        Assert.Equal(1, Game.Units.SumAllyScore())
-        Assert.Equal(2, Game.Units.GetAllyRank(1))
+        Assert.Equal(1, Game.Units.SumVisitCounts())
+        Assert.Equal(2, Game.Units.GetHorsesFound(1))
         Assert.Equal(1, Game.Units.FindAllyByDetails(1, 2, 3))
         Assert.Empty(Game.Units.BuildAllyReport())
 
@@ -238,14 +238,14 @@ Public Class PartyStateTests
         Game.Units.IncrementTrial(1)
         Game.Units.IncrementTrial(1)
 
-        Assert.Equal(2, Game.Units.SumTrialLevels())
+        Assert.Equal(2, Game.Units.SumDefeatCounts())
         Assert.Equal("スライム", Game.Units.GetTrialName(1))
         Dim row As ListItem = Game.Units.BuildTrialReport()(0)
         Assert.Equal("魔物", row.Value(1))
         Assert.Equal("不明", row.Value(3))
 
         Game.Units.AddTrial(2, 50)
-        Assert.Equal(52, Game.Units.SumTrialLevels())
+        Assert.Equal(52, Game.Units.SumDefeatCounts())
     End Sub
 
     <Fact>
