@@ -245,16 +245,16 @@ Public Class CityScreen
         End If
 
         'BLOCK内の存在する建物の頂点座標を求めて線で描く＝＝＝＝
-        Using Dialoggrafic As Graphics = Graphics.FromImage(Disp.Image)
+        Using g As Graphics = Graphics.FromImage(Disp.Image)
 
-            Dice.FillPanel(Dialoggrafic, New Point(0, Disp.Height - DIALOG_HEIGHT), New Size(DIALOG_WIDTH, DIALOG_HEIGHT), Color.Black, 50)
+            Dice.FillPanel(g, New Point(0, Disp.Height - DIALOG_HEIGHT), New Size(DIALOG_WIDTH, DIALOG_HEIGHT), Color.Black, 50)
 
             Dim preBlock As Facility = Game.CityMap.GetFacilityAt(iSelectedSectionNumber, iSelectedBlockNum)
             Dim preFactory As District = Game.Catalog.GetDistrict(iSelectedSectionNumber)
 
-            Dim _temp As Collection = New Collection
+            Dim lines As Collection = New Collection
 
-            Dim tyoum As String = "空地"
+            Dim landText As String = "空地"
             Dim stateCenterText As String = ""
             Dim sellCentertext As String = ""
 
@@ -264,16 +264,16 @@ Public Class CityScreen
             Dim salesText As String = ""
             Dim OperCost As String = ""
 
-            Call Notifier.AddLine(_temp, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
+            Call Notifier.AddLine(lines, preFactory.hzm & "地区" & iSelectedBlockNum & "番地", -10000, "", "", 0, 0, 300, 20, StringAlignment.Center, Nothing, "")
 
             If preBlock.BuildingId > 0 Then
                 Dim blockBuilding As Building = Game.Catalog.GetBuilding(preBlock.BuildingId)
                 Dim kindRules As BuildingType = Game.Catalog.GetBuildingType(blockBuilding.hzg)
 
                 If kindRules.hzr = GameData.BuildingCategory.Unique Then
-                    tyoum = Game.ItemNames.BuildingName(kindRules.hzp)
+                    landText = Game.ItemNames.BuildingName(kindRules.hzp)
                 Else
-                    tyoum = Game.ItemNames.BuildingName(kindRules.hzp)
+                    landText = Game.ItemNames.BuildingName(kindRules.hzp)
                 End If
 
                 Dim lv As Integer = preBlock.Level
@@ -281,7 +281,6 @@ Public Class CityScreen
                     lv = lv - 1
                 End If
 
-                tyoum = tyoum
                 stateCenterText = "Lv" & lv & " /最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
 
                 If preBlock.BuildTurnsLeft > 0 AndAlso preBlock.Level = 1 Then
@@ -294,7 +293,6 @@ Public Class CityScreen
                 '領域研究値
                 If kindRules.hzt Then
 
-                    tyoum = tyoum
                     reflevel = "経験値 " & preBlock.Experience & "/" & Game.CityMap.GetCategoryCost(kindRules.hzr, preBlock.Level)
 
                     Dim grouth As Integer = Game.CityMap.GetSupply(preBlock.Section, preBlock.Plot)
@@ -336,7 +334,7 @@ Public Class CityScreen
                     Select Case blockBuilding.hzg
                         Case GameData.ShopMode.GeneralStore, GameData.ShopMode.Workshop, GameData.ShopMode.Wholesaler
                             For iCount As Integer = 1 To 1 + (lv - 1) \ 2
-                                Call Dice.FillPanel(Dialoggrafic, _
+                                Call Dice.FillPanel(g, _
                                         New Point(240 + (iCount - 1) * slotWidth, 720 - shelfHeight), _
                                         New Size(slotWidth, shelfHeight), _
                                         Color.Black, 50)
@@ -357,11 +355,11 @@ Public Class CityScreen
 
                                 objPosX = 240 + ((objNum - 1) \ 4) * slotWidth
                                 objPosY = 720 - shelfHeight + ((objNum - 1) Mod 4) * 60
-                                Call Dialoggrafic.DrawImage(Game.Images.GetImage("枠船アイテム"), objPosX, objPosY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                                Call g.DrawImage(Game.Images.GetImage("枠船アイテム"), objPosX, objPosY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                                 Dim objPosSale As ShopEntry = Game.TradeRoutes.GetShopEntry(preBlock.Section, preBlock.Plot, objNum)
                                 If objPosSale.Number > 0 Then
 
-                                    Call Dialoggrafic.DrawImage( _
+                                    Call g.DrawImage( _
                                         Game.Images.GetImage("t" & objPosSale.Number.ToString("000")), objPosX + 3, objPosY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
                                     Dim tr As ItemInfo = Game.Catalog.GetItem(objPosSale.Number)
@@ -390,11 +388,11 @@ Public Class CityScreen
                                         End If
                                     End If
 
-                                    Call Dice.DrawText(Dialoggrafic, tr.Label, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 1, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                                    Call Dice.DrawText(g, tr.Label, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 1, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-                                    Call Dice.DrawText(Dialoggrafic, "価格" & wareCenterText, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 21, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                                    Call Dice.DrawText(g, "価格" & wareCenterText, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 21, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-                                    Call Dice.DrawText(Dialoggrafic, "販売数 " & objPosSale.Sold & "/" & itemCount, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 41, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                                    Call Dice.DrawText(g, "販売数 " & objPosSale.Sold & "/" & itemCount, UiTheme.SmallFont, New RectangleF(objPosX + 60, objPosY + 41, slotWidth - 60, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
                                 End If
                             Next
@@ -419,7 +417,7 @@ Public Class CityScreen
             Else
 
                 If preBlock.DevelopmentTurnsLeft > 0 Then
-                    tyoum = "造成中 あと" & preBlock.DevelopmentTurnsLeft & "turn"
+                    landText = "造成中 あと" & preBlock.DevelopmentTurnsLeft & "turn"
                     stateCenterText = "最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
                 Else
                     stateCenterText = "最大Lv" & Game.CityMap.GetPlotMaxLevel(preBlock.Section, preBlock.Plot)
@@ -430,31 +428,31 @@ Public Class CityScreen
                 End If
             End If
 
-            tyoum = tyoum & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.Section)) & ")"
+            landText = landText & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.Section)) & ")"
 
-            Call Notifier.AddLine(_temp, tyoum, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            Call Notifier.AddLine(_temp, "犯罪発生率" & preBlock.CrimeRate, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If stateCenterText <> "" Then Call Notifier.AddLine(_temp, stateCenterText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If reflevel <> "" Then Call Notifier.AddLine(_temp, reflevel, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If sellCentertext <> "" Then Call Notifier.AddLine(_temp, sellCentertext, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If refpop <> "" Then Call Notifier.AddLine(_temp, refpop, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If refInvest <> "" Then Call Notifier.AddLine(_temp, refInvest, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            If salesText <> "" Then Call Notifier.AddLine(_temp, salesText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            Call Notifier.AddLine(lines, landText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            Call Notifier.AddLine(lines, "犯罪発生率" & preBlock.CrimeRate, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If stateCenterText <> "" Then Call Notifier.AddLine(lines, stateCenterText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If reflevel <> "" Then Call Notifier.AddLine(lines, reflevel, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If sellCentertext <> "" Then Call Notifier.AddLine(lines, sellCentertext, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If refpop <> "" Then Call Notifier.AddLine(lines, refpop, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If refInvest <> "" Then Call Notifier.AddLine(lines, refInvest, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If salesText <> "" Then Call Notifier.AddLine(lines, salesText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
-            If OperCost <> "" Then Call Notifier.AddLine(_temp, OperCost, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+            If OperCost <> "" Then Call Notifier.AddLine(lines, OperCost, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
             preBlock = Nothing
 
-            If _temp.Count > 0 Then
-                For lineIndex As Integer = 1 To _temp.Count
-                    Dim _classoblect As Notifier.Line = _temp.Item(lineIndex)
-                    Call Notifier.DrawLine(Dialoggrafic, _classoblect.Text(), UiTheme.SmallFont, _classoblect.Bounds( _
+            If lines.Count > 0 Then
+                For lineIndex As Integer = 1 To lines.Count
+                    Dim line As Notifier.Line = lines.Item(lineIndex)
+                    Call Notifier.DrawLine(g, line.Text(), UiTheme.SmallFont, line.Bounds( _
                                 5, _
                                 Me.Disp.Height - DIALOG_HEIGHT + (lineIndex - 1) * 20 + 5, _
                                 DIALOG_WIDTH, 20), _
-                                _classoblect.TextColor(), _classoblect.Alignment, True)
+                                line.TextColor(), line.Alignment, True)
 
-                    _classoblect = Nothing
+                    line = Nothing
                 Next
             End If
 
@@ -549,8 +547,8 @@ Public Class CityScreen
         Me.Disp = New PictureBox
 
         Dim blankImage As Bitmap = Dice.CreateBitmap(iForm.ClientSize)
-        Using gz As Graphics = Graphics.FromImage(blankImage)
-            gz.FillRectangle(Brushes.Black, New Rectangle(0, 0, blankImage.Width, blankImage.Height))
+        Using g As Graphics = Graphics.FromImage(blankImage)
+            g.FillRectangle(Brushes.Black, New Rectangle(0, 0, blankImage.Width, blankImage.Height))
         End Using
 
         With Me.Disp
@@ -602,8 +600,8 @@ Public Class CityScreen
 
             menuADV(i) = New PictureBox
             fArrememu(i) = Dice.CreateBitmap(New Size(40, 40))
-            Using gz As Graphics = Graphics.FromImage(fArrememu(i))
-                gz.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(i, GameData.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+            Using g As Graphics = Graphics.FromImage(fArrememu(i))
+                g.DrawImage(Game.Images.GetImage("システム" & Game.ItemNames.CommandName(CType(i, GameData.MenuCommand))), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
             End Using
             Dim pgLink2 As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath
             pgLink2.AddEllipse(New Rectangle(0, 0, 40, 40))
@@ -634,8 +632,8 @@ Public Class CityScreen
 
             menuAreaLock(i) = New PictureBox
             fAreaCommandImage(i) = Dice.CreateBitmap(30, 30)
-            Using gz As Graphics = Graphics.FromImage(fAreaCommandImage(i))
-                gz.FillRectangle(Brushes.Black, New Rectangle(0, 0, iconSize, iconSize))
+            Using g As Graphics = Graphics.FromImage(fAreaCommandImage(i))
+                g.FillRectangle(Brushes.Black, New Rectangle(0, 0, iconSize, iconSize))
             End Using
             Dim pgLink2 As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath
             pgLink2.AddEllipse(New Rectangle(0, 0, 30, 30))

@@ -17,7 +17,7 @@ Public Class DisposalPanel
 				End If
 			Next
 
-			Dice.DrawText(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.LabelFont, New RectangleF(CSng(TableLeft), 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+			Dice.DrawText(g, "売却数 " & count & " 売却金額 " & total & "エニス", UiTheme.LabelFont, New RectangleF(TableLeft, 500, 500, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
 			If count > 0 Then
 				btOK.Enabled = True

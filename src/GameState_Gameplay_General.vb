@@ -260,7 +260,7 @@ Partial Public Class GameState
             With c
                 Dim encountercount As Integer = .Size \ 100
                 Dim rate As Integer = 4
-                rate = CInt(rate + Math.Ceiling(Math.Sqrt(CDbl(GetCitySize(.Id))) * 4))
+                rate = CInt(rate + Math.Ceiling(Math.Sqrt(GetCitySize(.Id)) * 4))
                 rate = rate + Game.CityMap.EncounterBonus
                 Dim kind As GameData.CustomerType = CType(c.Kind, GameData.CustomerType)
                 Select Case kind
@@ -731,7 +731,7 @@ Partial Public Class GameState
                 Next
                 If notused Then
                     Dim item As New ListItem(10, False)
-                    item.Text = CStr(0)
+                    item.Text = "0"
                     item.Text = Game.ItemNames.ProjectName(CType(i, GameData.ItemKind))
                     item.Text = GetProjectText(CType(i, GameData.ItemKind))
                     item.Text = CStr(GetProjectCost(CType(i, GameData.ItemKind)))
@@ -845,7 +845,7 @@ Partial Public Class GameState
             If Not c.Acted Then
                 Dim item As New ListItem(20, False)
                 Dim data As CityData = Game.World.GetCity(c.Id)
-                item.Text = CStr(0)
+                item.Text = "0"
                 item.Text = data.Name
                 item.Text = CStr(data.Size)
                 item.Text = CStr(GetUpgradeCost(data.Id))
@@ -897,9 +897,9 @@ Partial Public Class GameState
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
             If data.Id = selectedId Then
-                item.Text = CStr(1)
+                item.Text = "1"
             Else
-                item.Text = CStr(0)
+                item.Text = "0"
             End If
             item.Text = data.Name
             item.Text = CStr(data.Size)

@@ -4,18 +4,18 @@ Public Class ShopPanel
     Private WithEvents cPanel As SlotGrid
 
     Private WithEvents fShopList As ShopListView
-    Private currentshopkey As Facility
+    Private currentFacility As Facility
     Private currentCategory As GameData.ShopMode
     ''' <summary>
     ''' These are the slot width and height given to SlotGrid. The info row position assumes 80
     ''' pixel rows.
     ''' </summary>
-    Const cW As Integer = 260
-    Const cH As Integer = 80
+    Const SlotWidth As Integer = 260
+    Const SlotHeight As Integer = 80
 
 #Region "draw"
     Private Sub drawInfo(Optional ByVal n As Integer = 0)
-        Using g2 As Graphics = GetGraphics(True, 50)
+        Using g As Graphics = GetGraphics(True, 50)
             Dim max As Integer = Game.TradeRoutes.GetMaxCost(currentCategory, currentlist_maxnum)
             Dim x As Integer = 0
             Dim l_Fix As Integer = 250
@@ -50,21 +50,21 @@ Public Class ShopPanel
                 End If
             Next
             Dim s As String = "コスト　" & x & "/" & max
-            Dice.DrawString(g2, s, UiTheme.LabelFont, 0, l_Fix, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+            Dice.DrawString(g, s, UiTheme.LabelFont, 0, l_Fix, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             If currentCategory = GameData.ShopMode.店の状態_原料 Then
-                Dice.DrawString(g2, "原料費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "原料費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             Else
-                Dice.DrawString(g2, "仕入費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "仕入費 " & supplyCost, UiTheme.LabelFont, 0, l_Fix + 200, t_Fix, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             End If
 
             ' OK is disabled when the total is over the limit or is zero. It is enabled only after
             ' an edit. Within the limit with no edit, its state is left as it was.
             If x > max Then
 
-                Dice.DrawString(g2, "最大コストを超えています", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "最大コストを超えています", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Me.btOK.Enabled = False
             ElseIf x = 0 Then
-                Dice.DrawString(g2, "店に何もありません", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Dice.DrawString(g, "店に何もありません", UiTheme.LabelFont, 0, l_Fix, t_Fix + 20, 200, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Me.btOK.Enabled = False
             Else
                 If changed Then
@@ -81,15 +81,15 @@ Public Class ShopPanel
 
     '更新処理
     Public Sub LoadDay(ByVal shopid As Integer, ByVal facenumber As Integer)
-        currentshopkey = Game.CityMap.GetFacilityAt(shopid, facenumber)
+        currentFacility = Game.CityMap.GetFacilityAt(shopid, facenumber)
         changed = False
 
-        Dim k_data As Building = Game.Catalog.GetBuilding(currentshopkey.BuildingId)
+        Dim building As Building = Game.Catalog.GetBuilding(currentFacility.BuildingId)
 
-        currentCategory = CType(k_data.Category, GameData.ShopMode)
-        currentlist_maxnum = currentshopkey.Level
+        currentCategory = CType(building.Category, GameData.ShopMode)
+        currentlist_maxnum = currentFacility.Level
         ' When the facility has a Command, the count passed to GetMaxCost is one lower.
-        If currentshopkey.BuildTurnsLeft > 0 Then
+        If currentFacility.BuildTurnsLeft > 0 Then
             currentlist_maxnum -= 1
         End If
 
@@ -98,20 +98,20 @@ Public Class ShopPanel
         Using GetGraphics(True, 50)
         End Using
         currentlist.Clear()
-        Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentshopkey.Section, currentshopkey.Plot)
+        Dim max As Integer = Game.TradeRoutes.GetSlotCount(currentFacility.Section, currentFacility.Plot)
         ' Slots are numbered from 1. When max is 0 the array is empty, no slots are shown and
         ' drawInfo is skipped.
         Dim slotNumbers(max - 1) As Integer
         Dim ls5(slotNumbers.Count - 1) As Integer
         For i As Integer = 1 To max
-            Dim k_work2 As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, i)
+            Dim stored As ShopEntry = Game.TradeRoutes.GetShopEntry(currentFacility.Section, currentFacility.Plot, i)
             ' Each stored entry is copied into a new ShopEntry, so picks and removals edit only
             ' these copies until Commit writes them back.
-            Dim k_work3 As New ShopEntry("僕は王国行政官")
-            k_work3.ShopNumber = k_work2.ShopNumber
-            k_work3.Number = k_work2.Number
-            k_work3.Value = k_work2.Value
-            currentlist.Add(k_work3)
+            Dim copy As New ShopEntry("僕は王国行政官")
+            copy.ShopNumber = stored.ShopNumber
+            copy.Number = stored.Number
+            copy.Value = stored.Value
+            currentlist.Add(copy)
             slotNumbers(i - 1) = i
             ls5(i - 1) = i
         Next
@@ -139,8 +139,8 @@ Public Class ShopPanel
 
         fShopList = New ShopListView(Me)
 
-        ' This is a 4 by 4 grid of slots, each cW by cH (260 by 80).
-        cPanel = New SlotGrid(4, 4, cW, cH)
+        ' This is a 4 by 4 grid of slots, each SlotWidth by SlotHeight (260 by 80).
+        cPanel = New SlotGrid(4, 4, SlotWidth, SlotHeight)
         With cPanel
             .SlotSpacing = 0
             .Location = New Point(20, 80)
@@ -280,7 +280,7 @@ Public Class ShopPanel
                 End Select
             End If
         Next
-        fShopList.Start(currentCategory, max - num, currentlist, currentshopkey.Section, currentshopkey.Plot, clickedID)
+        fShopList.Start(currentCategory, max - num, currentlist, currentFacility.Section, currentFacility.Plot, clickedID)
 
     End Sub
 
@@ -289,21 +289,21 @@ Public Class ShopPanel
         ' A confirmation is queued only when the slot holds an item. An empty slot shows no popup
         ' and changes nothing.
         popupList.Clear()
-        For Each cp As ShopEntry In Me.currentlist
-            If cp.ShopNumber = n Then
-                If cp.Number <= 0 Then
+        For Each entry As ShopEntry In Me.currentlist
+            If entry.ShopNumber = n Then
+                If entry.Number <= 0 Then
                     Exit For
                 End If
-                Notifier.AddLine(popupList, Game.TradeRoutes.GetItemName(cp.Number) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(popupList, Game.TradeRoutes.GetItemName(entry.Number) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
                 Exit For
             End If
         Next
         ' The slot is cleared only when the player confirms.
         If popupList.Count > 0 AndAlso ShowPopup(popupList, True, "はい") = DialogResult.OK Then
-            For Each cp As ShopEntry In Me.currentlist
-                If cp.ShopNumber = n Then
-                    cp.Number = 0
-                    cp.Value = 0
+            For Each entry As ShopEntry In Me.currentlist
+                If entry.ShopNumber = n Then
+                    entry.Number = 0
+                    entry.Value = 0
                     Me.changed = True
                     Exit For
                 End If
@@ -315,7 +315,7 @@ Public Class ShopPanel
 
     Private Sub Refresh_ExecuteButtonClick() Handles MyBase.Commit
         For Each entry As ShopEntry In Me.currentlist
-            Dim stored As ShopEntry = Game.TradeRoutes.GetShopEntry(currentshopkey.Section, currentshopkey.Plot, entry.ShopNumber)
+            Dim stored As ShopEntry = Game.TradeRoutes.GetShopEntry(currentFacility.Section, currentFacility.Plot, entry.ShopNumber)
             ' The item number is compared before being overwritten. SellType is reset to 0 only
             ' where the slot now holds a different item than the stored entry, so slots whose item
             ' stays the same keep their SellType.

@@ -224,7 +224,7 @@ Public Class Stable
         horses.Clear()
         coachStock.Clear()
         If data = "" Then Return
-        Dim parts() As String = data.Split(CChar(vbTab))
+        Dim parts() As String = data.Split(ControlChars.Tab)
         nextId = CInt(parts(0))
         If parts(1) <> "" Then
             For Each e As String In parts(1).Split(";"c)
