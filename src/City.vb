@@ -43,21 +43,21 @@ Partial Public Class City
             parts(0) = parts(0) & c.SaveString & ":"
             c = Nothing
         Next
-        parts(0) = Dice.wd(parts(0))
+        parts(0) = Dice.CutLast(parts(0))
 
         '施設
         For Each f As Facility In facilityList
             parts(1) = parts(1) & f.Serialize() & ":"
             f = Nothing
         Next
-        parts(1) = Dice.wd(parts(1))
+        parts(1) = Dice.CutLast(parts(1))
 
         '施設:適用リスト(建設設定)
         For Each p As Policy In policyList
             parts(2) = parts(2) & p.Serialized & ":"
             p = Nothing
         Next
-        parts(2) = Dice.wd(parts(2))
+        parts(2) = Dice.CutLast(parts(2))
 
         'ポイント
         parts(3) = pointCounter.GetValue()
@@ -671,13 +671,13 @@ Partial Public Class City
 
         '改修項目があるならば
         If HasPendingUpgrade() Then
-            BuildWarnings = Dice.wf(BuildWarnings, "改修命令書が残っています")
+            BuildWarnings = Dice.AppendLine(BuildWarnings, "改修命令書が残っています")
         End If
         If Game.Ledger.CanHireWorker() = False Then
-            BuildWarnings = Dice.wf(BuildWarnings, "行動力が0です")
+            BuildWarnings = Dice.AppendLine(BuildWarnings, "行動力が0です")
         End If
         If type = Phase.Running AndAlso CountActiveCards() >= Game.Ledger(GameData.LimitKind.total_guard_branch) + 1 Then
-            BuildWarnings = Dice.wf(BuildWarnings, "駐在所の数が最大値に達しています")
+            BuildWarnings = Dice.AppendLine(BuildWarnings, "駐在所の数が最大値に達しています")
         End If
     End Function
     '================================================================================
@@ -1162,18 +1162,18 @@ Partial Public Class City
                         GetActionMessage = "改修に必要なものが足りません"
                         If d.hyx > Game.Ledger.Materials Then
                             '資源が足りないならば
-                            GetActionMessage = Dice.wf(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
+                            GetActionMessage = Dice.AppendLine(GetActionMessage, "資源 <color ff0000>" & d.hyx & "</color>")
                         Else
-                            GetActionMessage = Dice.wf(GetActionMessage, "資源 " & d.hyx)
+                            GetActionMessage = Dice.AppendLine(GetActionMessage, "資源 " & d.hyx)
                         End If
                         '全てのアイテムを照会
                         For j As Integer = 0 To 2
                             If find(j) Then
                                 If Game.TradeRoutes.GetStockCount(o(j)) < o2(j) Then
                                     '必要数が持っているより大きい場合
-                                    GetActionMessage = Dice.wf(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
+                                    GetActionMessage = Dice.AppendLine(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " <color ff0000>" & o2(j) & "個</color> 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
                                 Else
-                                    GetActionMessage = Dice.wf(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " " & o2(j) & "個 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
+                                    GetActionMessage = Dice.AppendLine(GetActionMessage, Game.TradeRoutes.ItemName(o(j)) & " " & o2(j) & "個 所持" & Game.TradeRoutes.GetStockCount(o(j)) & "個")
                                 End If
                             End If
                         Next j
@@ -1194,7 +1194,7 @@ Partial Public Class City
                     If ok Then
                         Exit Function
                     Else
-                        GetActionMessage = Dice.wf(GetActionMessage, "修理にはお金" & gold & "と資源" & honkin & "が必要です")
+                        GetActionMessage = Dice.AppendLine(GetActionMessage, "修理にはお金" & gold & "と資源" & honkin & "が必要です")
                     End If
             End Select
         Else
@@ -1445,16 +1445,16 @@ Jump:
         '改修後の建物を取得
         Dim d As Building = FindBuilding(f.hzg, cc.Level + 1)
 
-        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "改修には" & d.hzf & "ターンかかります")
-        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "維持費 " & f.hze & " ⇒ " & d.hze)
-        BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, "資源" & d.hyx)
+        BuildUpgradeMessage = Dice.AppendLine(BuildUpgradeMessage, "改修には" & d.hzf & "ターンかかります")
+        BuildUpgradeMessage = Dice.AppendLine(BuildUpgradeMessage, "維持費 " & f.hze & " ⇒ " & d.hze)
+        BuildUpgradeMessage = Dice.AppendLine(BuildUpgradeMessage, "資源" & d.hyx)
 
         Dim fuyo_id As Integer = 0
         Dim f_kosuu As Integer = 0
         '改修に使うアイテムを取得
         For i As Integer = 0 To 2
             If GetRequirementSlot(d.hyv, i + 1, fuyo_id, f_kosuu) Then
-                BuildUpgradeMessage = Dice.wf(BuildUpgradeMessage, Game.TradeRoutes.ItemName(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.TradeRoutes.GetStockCount(fuyo_id) & "個")
+                BuildUpgradeMessage = Dice.AppendLine(BuildUpgradeMessage, Game.TradeRoutes.ItemName(fuyo_id) & "を" & f_kosuu & "個 所持" & Game.TradeRoutes.GetStockCount(fuyo_id) & "個")
             End If
         Next
     End Function

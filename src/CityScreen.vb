@@ -520,7 +520,7 @@ Public Class CityScreen
         Me.SceneEscape = False
 
         '初期設定
-        If dlg("", True, 0) = Windows.Forms.DialogResult.OK Then
+        If ShowMessage("", True, 0) = Windows.Forms.DialogResult.OK Then
             Call Start_MenuCreated(1)
         End If
     End Sub
@@ -804,37 +804,37 @@ Public Class CityScreen
                             '移動した数値を返す
                             Call FarmTownDispPosMove(controlbgmSectionNum, controlbgmBlockNum)
                         Case Keys.Q
-                            Call fr(GameData.MenuCommand.Area)
+                            Call OpenMenu(GameData.MenuCommand.Area)
 
                         Case Keys.W
-                            Call fr(GameData.MenuCommand.District)
+                            Call OpenMenu(GameData.MenuCommand.District)
                         Case Keys.E
 
-                            Call fr(GameData.MenuCommand.Workshop)
+                            Call OpenMenu(GameData.MenuCommand.Workshop)
                         Case Keys.R
-                            Call fr(GameData.MenuCommand.Factory)
+                            Call OpenMenu(GameData.MenuCommand.Factory)
                         Case Keys.T
-                            Call fr(GameData.MenuCommand.Horse)
+                            Call OpenMenu(GameData.MenuCommand.Horse)
                         Case Keys.A
-                            Call fr(GameData.MenuCommand.Negotiate)
+                            Call OpenMenu(GameData.MenuCommand.Negotiate)
 
 
                         Case Keys.S
-                            Call fr(GameData.MenuCommand.Regulation)
+                            Call OpenMenu(GameData.MenuCommand.Regulation)
 
                         Case Keys.D
-                            Call fr(GameData.MenuCommand.Exchange)
+                            Call OpenMenu(GameData.MenuCommand.Exchange)
                         Case Keys.F
-                            Call fr(GameData.MenuCommand.Information)
+                            Call OpenMenu(GameData.MenuCommand.Information)
 
                         Case Keys.G
-                            Call fr(GameData.MenuCommand.EndTurn)
+                            Call OpenMenu(GameData.MenuCommand.EndTurn)
                         Case Keys.Z
-                            Call fr(GameData.MenuCommand.Save)
+                            Call OpenMenu(GameData.MenuCommand.Save)
                         Case Keys.X
-                            Call fr(GameData.MenuCommand.Load)
+                            Call OpenMenu(GameData.MenuCommand.Load)
                         Case Keys.C
-                            Call fr(GameData.MenuCommand.Setting)
+                            Call OpenMenu(GameData.MenuCommand.Setting)
                     End Select
                 End If
 
@@ -971,7 +971,7 @@ Public Class CityScreen
         End If
     End Sub
 
-    Private Sub fr(ByVal IDItem As GameData.MenuCommand)
+    Private Sub OpenMenu(ByVal IDItem As GameData.MenuCommand)
         Application.DoEvents()
         Disp_object_enabled = False
 
@@ -1026,7 +1026,7 @@ Public Class CityScreen
                     AlertMessage = Dice.AppendLine(AlertMessage, "")
                     If CBool(Game.Settings("movecursol")) Then Cursor.Position = New Point(0, 0)
                 End If
-                If AlertMessage = "" OrElse dlg(AlertMessage, True, 0) = Windows.Forms.DialogResult.OK Then
+                If AlertMessage = "" OrElse ShowMessage(AlertMessage, True, 0) = Windows.Forms.DialogResult.OK Then
                     Call fResult.Open()
                 Else
                     checkFlag = True
@@ -1037,7 +1037,7 @@ Public Class CityScreen
                 If Game.Ledger.CanHireWorker() Then
                     Call fExchange.Open()
                 Else
-                    Call dlg("", False, 0)
+                    Call ShowMessage("", False, 0)
                     checkFlag = True
                 End If
             Case GameData.MenuCommand.Factory
@@ -1076,7 +1076,7 @@ Public Class CityScreen
 
         Dim iVal As Integer = CInt(CType(sender, PictureBox).Tag)
 
-        Call fr(CType(iVal, GameData.MenuCommand))
+        Call OpenMenu(CType(iVal, GameData.MenuCommand))
     End Sub
 
 
@@ -1160,7 +1160,7 @@ Public Class CityScreen
                     Dim comand As String
 
                     comand = Game.CityMap.GetBuildingName(fbgInt.BuildingId) & " Lv" & fbgInt.Level & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
-                    If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
+                    If ShowMessage(comand, True, 0) = Windows.Forms.DialogResult.OK Then
                         Call Game.CityMap.DemolishFacility(iSelectedSectionNumber, iSelectedBlockNum, False)
 
                         Call Disp_BgmSectionCreate()
@@ -1173,7 +1173,7 @@ Public Class CityScreen
                     '造成中　ブロック作成
                     Dim comand As String = Game.CityMap.BuildUpgradeMessage(iSelectedSectionNumber, iSelectedBlockNum)
 
-                    If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
+                    If ShowMessage(comand, True, 0) = Windows.Forms.DialogResult.OK Then
                         Call Game.CityMap.UpgradeFacilityLevel(iSelectedSectionNumber, iSelectedBlockNum)
 
                         Call Game.Sound.Play("建設")
@@ -1191,7 +1191,7 @@ Public Class CityScreen
 
                     Dim comand As String = "お金" & _small & "と資源" & _big & "を消費して修理しますか?" & vbCrLf & "実行には命令書を一枚消費します"
 
-                    If dlg(comand, True, 0) = Windows.Forms.DialogResult.OK Then
+                    If ShowMessage(comand, True, 0) = Windows.Forms.DialogResult.OK Then
                         Call Game.CityMap.RepairFacility(iSelectedSectionNumber, iSelectedBlockNum)
                         Call ReturnToCity()
                     Else
@@ -1200,7 +1200,7 @@ Public Class CityScreen
 
             End Select
         Else
-            Call dlg(stateCenterText, False, 0)
+            Call ShowMessage(stateCenterText, False, 0)
             cancelFalg = True
         End If
 
@@ -1252,7 +1252,7 @@ Public Class CityScreen
     ''' Windowサイズ表示の場合
     ''' モード作成・表示
     ''' </summary>
-    Private Function dlg(ByVal pMSG As String, ByVal Buttonmode As Boolean, Optional ByVal Ok_Cance_mode As Integer = 0) As DialogResult
+    Private Function ShowMessage(ByVal pMSG As String, ByVal Buttonmode As Boolean, Optional ByVal Ok_Cance_mode As Integer = 0) As DialogResult
 
         '呼び出し
         RaiseEvent DialogOpening()
@@ -1286,7 +1286,7 @@ Public Class CityScreen
             .MoveCursor = CBool(Game.Settings("movecursol"))
 
             .SetItems(sw)
-            dlg = .Result
+            ShowMessage = .Result
             .Close()
         End With
 
@@ -1298,7 +1298,7 @@ Public Class CityScreen
     End Function
 
     ''' <summary>終了させる事で結果を返す</summary>
-    Private Sub fin(ByVal result As Windows.Forms.DialogResult, ByVal prest As String)
+    Private Sub FinishDialog(ByVal result As Windows.Forms.DialogResult, ByVal prest As String)
         dlgBool = False
         DlgValueResult = result
         DlgValueTag = prest

@@ -16,16 +16,10 @@ Partial Public Module Dice
         If String.IsNullOrEmpty(s) Then Return ""
         Return s.Substring(0, s.Length - 1)
     End Function
-    Public Function wd(ByVal s As String) As String
-        Return CutLast(s)
-    End Function
     ' Adds a line to a text, with a line break where the text is not empty.
     Public Function AppendLine(ByVal text As String, ByVal line As String) As String
         If String.IsNullOrEmpty(text) Then Return line
         Return text & vbCrLf & line
-    End Function
-    Public Function wf(ByVal text As String, ByVal line As String) As String
-        Return AppendLine(text, line)
     End Function
     ' Reports a value the code did not expect.
     Public Sub ShowError(ByVal s1 As String, ByVal s2 As String, ByVal s3 As String, ByVal s4 As String, ByVal b1 As Boolean, ByVal b2 As Boolean)

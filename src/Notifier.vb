@@ -48,13 +48,13 @@ Partial Public Module Notifier
         Next
     End Sub
     ' value raised by lo% to hi% at random (at least 1 when atLeastOne).
-    Public Function se(ByVal value As Integer, ByVal lo As Integer, ByVal hi As Integer, ByVal atLeastOne As Boolean) As Integer
+    Public Function RaiseByPercent(ByVal value As Integer, ByVal lo As Integer, ByVal hi As Integer, ByVal atLeastOne As Boolean) As Integer
         Dim d As Integer = CInt(Math.Floor(value * Dice.Roll(lo, hi) / 100.0))
         If atLeastOne AndAlso d < 1 Then d = 1
         Return value + d
     End Function
     ' value lowered by lo% to hi% at random (at least 1 when atLeastOne).
-    Public Function sd(ByVal value As Integer, ByVal lo As Integer, ByVal hi As Integer, ByVal atLeastOne As Boolean) As Integer
+    Public Function LowerByPercent(ByVal value As Integer, ByVal lo As Integer, ByVal hi As Integer, ByVal atLeastOne As Boolean) As Integer
         Dim d As Integer = CInt(Math.Floor(value * Dice.Roll(lo, hi) / 100.0))
         If atLeastOne AndAlso d < 1 Then d = 1
         Return value - d

@@ -17,7 +17,7 @@ Public Class Unit
     Public hoo As Boolean
     Public State As Integer
     Public Materials As Integer
-    Public hov As Integer
+    Public Shortfall As Integer
     Private ReadOnly perks(5) As Integer
 
     Public Sub New(ByVal key As String)
@@ -38,7 +38,7 @@ Public Class Unit
         hoo = CBool(f(9))
         State = CInt(f(10))
         Materials = CInt(f(11))
-        hov = CInt(f(12))
+        Shortfall = CInt(f(12))
         For i As Integer = 0 To 5
             perks(i) = CInt(f(13 + i))
         Next
@@ -67,7 +67,7 @@ Public Class Unit
     End Sub
 
     Public Function ToSaveString() As String
-        Return String.Join(",", New String() {Id, UnitDefId, Level, ActionPoints, MaxActionPoints, Food, MaxFood, Exploration, Stealth, hoo, State, Materials, hov}) & "," & String.Join(",", perks)
+        Return String.Join(",", New String() {Id, UnitDefId, Level, ActionPoints, MaxActionPoints, Food, MaxFood, Exploration, Stealth, hoo, State, Materials, Shortfall}) & "," & String.Join(",", perks)
     End Function
 End Class
 

@@ -140,27 +140,27 @@ Public Class PartyState
     Public Function Serialize() As String
         Dim Condition(29) As String
 
-        ' Each list entry ends with ":" and the whole field goes through Dice.wd. Deserialize
+        ' Each list entry ends with ":" and the whole field goes through Dice.CutLast. Deserialize
         ' splits on ":" and then on "/", so the entry strings must not contain either character.
         For Each p As Unit In units
             Condition(0) &= p.ToSaveString & ":"
         Next
-        Condition(0) = Dice.wd(Condition(0))
+        Condition(0) = Dice.CutLast(Condition(0))
 
         For Each p As LevelRecord In levelRecords
             Condition(1) &= p.ToSaveString & ":"
         Next
-        Condition(1) = Dice.wd(Condition(1))
+        Condition(1) = Dice.CutLast(Condition(1))
 
         For Each p As Ally In allies
             Condition(2) &= p.ToSaveString & ":"
         Next
-        Condition(2) = Dice.wd(Condition(2))
+        Condition(2) = Dice.CutLast(Condition(2))
 
         For Each p As Item In items
             Condition(3) &= p.ToSaveString & ":"
         Next
-        Condition(3) = Dice.wd(Condition(3))
+        Condition(3) = Dice.CutLast(Condition(3))
 
         Condition(4) = rationsCounter.GetValue
         Condition(5) = suppliesCounter.GetValue
@@ -168,22 +168,22 @@ Public Class PartyState
         For Each p As TreasureState In treasures
             Condition(6) &= p.ToSaveString & ":"
         Next
-        Condition(6) = Dice.wd(Condition(6))
+        Condition(6) = Dice.CutLast(Condition(6))
 
         For Each p As Landmark In landmarks
             Condition(7) &= p.ToSaveString & ":"
         Next
-        Condition(7) = Dice.wd(Condition(7))
+        Condition(7) = Dice.CutLast(Condition(7))
 
         For Each p As Trial In trials
             Condition(8) &= p.ToSaveString & ":"
         Next
-        Condition(8) = Dice.wd(Condition(8))
+        Condition(8) = Dice.CutLast(Condition(8))
 
         For Each p As PerkRecord In perks
             Condition(9) &= p.ToSaveString & ":"
         Next
-        Condition(9) = Dice.wd(Condition(9))
+        Condition(9) = Dice.CutLast(Condition(9))
 
         Condition(10) = stats(0).GetValue
         Condition(11) = stats(1).GetValue
@@ -385,7 +385,7 @@ Public Class PartyState
 
         Dim firstId As Integer = 0
         For Each p As Unit In units
-            If p.State = 1 Then
+            If p.State = GameData.UnitState.Ready Then
                 If p.ActionPoints > 0 Then
                     readyCount += 1
 
@@ -401,7 +401,7 @@ Public Class PartyState
 
             Dim nextId As Integer = 0
             For Each p As Unit In units
-                If p.State = 1 Then
+                If p.State = GameData.UnitState.Ready Then
                     If p.ActionPoints > 0 Then
                         If _currentFormationId = 0 Then
                             nextId = p.Id
@@ -461,7 +461,7 @@ Public Class PartyState
         Dim slot As Integer = 0
 
         For Each p As Unit In units
-            If p.State = 1 Then
+            If p.State = GameData.UnitState.Ready Then
                 If p.ActionPoints > 0 Then
                     Game.AreaMap.GetUnitPosition(p.Id, formation, slot)
 
@@ -507,7 +507,7 @@ Public Class PartyState
     End Sub
 
     ''' <summary>
-    ''' Turn-end order matters. Upkeep runs first and sets hov. Leaving units are removed next, and
+    ''' Turn-end order matters. Upkeep runs first and sets Shortfall. Leaving units are removed next, and
     ''' their items go with them. Healing runs only over the units that stay. Level-ups and perk
     ''' unlocks read totals as they stand after those steps.
     ''' </summary>
@@ -529,20 +529,20 @@ Public Class PartyState
             Dim consumption As Integer = unitDef.ikj + 1 - CalculatePerkBonus(p.Id, GameData.PerkCategory.FoodSaving)
             If consumption < 1 Then consumption = 1
 
-            If state <> 2 Then
-                ' A unit short of Food adds the shortfall to hov and drops Food to 0. A unit that
-                ' can pay clears hov. Example: Food 1 against consumption 3 adds 2 to hov. State 2
-                ' always goes through ConsumeFood and clears hov, even when it runs short.
+            If state <> GameData.UnitState.Leaving Then
+                ' A unit short of Food adds the shortfall to Shortfall and drops Food to 0. A unit that
+                ' can pay clears Shortfall. Example: Food 1 against consumption 3 adds 2 to Shortfall. State 2
+                ' always goes through ConsumeFood and clears Shortfall, even when it runs short.
                 If p.Food < consumption Then
-                    p.hov += consumption - p.Food
+                    p.Shortfall += consumption - p.Food
                     p.Food = 0
                 Else
                     p.ConsumeFood(consumption)
-                    p.hov = 0
+                    p.Shortfall = 0
                 End If
             Else
                 p.ConsumeFood(consumption)
-                p.hov = 0
+                p.Shortfall = 0
             End If
         Next
 
@@ -556,9 +556,9 @@ Public Class PartyState
 
                 Dim state As Integer = p.State
                 Dim leaving As Boolean = False
-                If state = 2 Then
+                If state = GameData.UnitState.Leaving Then
                     leaving = True
-                ElseIf p.hov > 0 AndAlso p.hov >= Dice.Roll(0, 12) Then
+                ElseIf p.Shortfall > 0 AndAlso p.Shortfall >= Dice.Roll(0, 12) Then
                     leaving = True
                 End If
 
@@ -596,7 +596,7 @@ Public Class PartyState
             Dim heal As Integer = p.ActionPoints * 2
             Dim state As Integer = p.State
 
-            If state = 3 Then
+            If state = GameData.UnitState.Resting Then
                 heal = p.ActionPoints * 6
 
                 Dim rate As Double = 1 + CalculatePerkBonus(p.Id, GameData.PerkCategory.Rest) / 10
@@ -609,7 +609,7 @@ Public Class PartyState
             End If
 
             ' Any unit still short of upkeep heals nothing this turn, even when resting.
-            If p.hov > 0 Then
+            If p.Shortfall > 0 Then
                 heal = 0
             End If
 
@@ -940,10 +940,10 @@ Public Class PartyState
         ' on each level record of their definition.
         For Each p As Unit In units
             p.hoo = False
-            p.State = 1
+            p.State = GameData.UnitState.Ready
             p.ActionPoints = p.MaxActionPoints
 
-            If p.hov > 0 Then
+            If p.Shortfall > 0 Then
                 p.ActionPoints = p.MaxActionPoints \ 2
             Else
                 For Each u As LevelRecord In levelRecords
@@ -1041,7 +1041,7 @@ Public Class PartyState
             .Exploration = CalculateStat(defId, GameData.UnitStatKind.Exploration, level) + SumPerkBonus(GameData.TreasureKind.Exploration)
             .Stealth = CalculateStat(defId, GameData.UnitStatKind.Agility, level)
 
-            .State = 1
+            .State = GameData.UnitState.Ready
 
             Call SetStat(GameData.StatKind.Exploration, .Exploration)
         End With
@@ -1178,7 +1178,7 @@ Public Class PartyState
                 newItem(i) = power
             Next
 
-            newItem(4) = 80
+            newItem(GameData.SkillTier.Accuracy) = 80
 
             'Passive
 
@@ -1192,19 +1192,19 @@ Public Class PartyState
 
                 Dim powerBonus As Integer = Fix(power * rate)
 
-                newItem(0) += powerBonus
+                newItem(GameData.SkillTier.Power) += powerBonus
 
                 rate = baseRate * (Dice.Roll(10 + level, 40 + level) / 20)
 
                 Dim guardBonus As Integer = Fix(power * rate)
 
-                newItem(1) += guardBonus
+                newItem(GameData.SkillTier.Guard) += guardBonus
 
                 rate = baseRate * (Dice.Roll(10 + level, 40 + level) / 20)
 
                 Dim skillBonus As Integer = Fix(power * rate)
 
-                newItem(3) += skillBonus
+                newItem(GameData.SkillTier.Skill) += skillBonus
             End If
 
             ' Grid position comes from the SlotAssignment for this definition and slot. If several
@@ -1259,16 +1259,16 @@ Public Class PartyState
                         End Select
 
                         If raise Then
-                            newItem(tier) = Notifier.se(newItem(tier), lowPercent, highPercent, True)
+                            newItem(tier) = Notifier.RaiseByPercent(newItem(tier), lowPercent, highPercent, True)
                         Else
-                            newItem(tier) = Notifier.sd(newItem(tier), lowPercent, highPercent, True)
+                            newItem(tier) = Notifier.LowerByPercent(newItem(tier), lowPercent, highPercent, True)
                         End If
                     End If
                 End If
             Next
 
-            newItem(0) += SumPerkBonus(GameData.TreasureKind.Power)
-            newItem(1) += SumPerkBonus(GameData.TreasureKind.Guard)
+            newItem(GameData.SkillTier.Power) += SumPerkBonus(GameData.TreasureKind.Power)
+            newItem(GameData.SkillTier.Guard) += SumPerkBonus(GameData.TreasureKind.Guard)
 
         End With
 
@@ -1305,7 +1305,7 @@ Public Class PartyState
     Public Function CountActiveUnits() As Integer
         Dim result As Integer = 0
         For Each u As Unit In units
-            If u.State <> 2 Then
+            If u.State <> GameData.UnitState.Leaving Then
                 result += 1
             End If
         Next
@@ -1315,7 +1315,7 @@ Public Class PartyState
     Public Function CountAvailableUnits() As Integer
         Dim result As Integer = 0
         For Each u As Unit In units
-            If u.State = 1 Then
+            If u.State = GameData.UnitState.Ready Then
                 If u.ActionPoints > 0 Then
                     result += 1
                 End If
@@ -1546,7 +1546,7 @@ Public Class PartyState
 
         ' True for a unit with a shortfall whose ActionPoints is at least half of MaxActionPoints. Example: MaxActionPoints 15
         ' gives a bar of 7. This is the same half RestoreUnits gives such units.
-        If target.hov > 0 AndAlso target.ActionPoints >= target.MaxActionPoints \ 2 Then
+        If target.Shortfall > 0 AndAlso target.ActionPoints >= target.MaxActionPoints \ 2 Then
             result = True
         End If
 

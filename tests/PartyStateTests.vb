@@ -90,7 +90,7 @@ Public Class PartyStateTests
         Game.Units.SetUnitHp(id, 8)
         Game.Units.MarkAsDamaged(id)
         Game.Units.SetUnitState(id, GameData.UnitState.Resting)
-        Game.Units.FindUnit(shortId).hov = 1
+        Game.Units.FindUnit(shortId).Shortfall = 1
 
         Game.Units.RestoreUnits(New Collection)
 

@@ -54,7 +54,7 @@ Public Class UiTests
         hover.Invoke(screen, New Object() {disp, plot3})
         Assert.True(icon.Visible)
         hover.Invoke(screen, New Object() {disp, New MouseEventArgs(MouseButtons.None, 0, 5, 5, 0)})
-        t.GetMethod("fr", f).Invoke(screen, New Object() {GameData.MenuCommand.Information})
+        t.GetMethod("OpenMenu", f).Invoke(screen, New Object() {GameData.MenuCommand.Information})
         hover.Invoke(screen, New Object() {disp, plot3})
         Assert.False(icon.Visible)
         form.Close()
