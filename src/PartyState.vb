@@ -563,15 +563,12 @@ Public Class PartyState
                 End If
 
                 If leaving Then
-                    Dim cost As Integer
-                    cost = p.Materials
-
                     ' The unit's Materials is handed to Game.Ledger.AddMaterials and Game.Ledger.AddRenown. Its formation slot
                     ' is then set to 0 and its items are removed before the unit itself. This
                     ' keeps items from pointing at an owner id that FindFreeUnitId may later
                     ' reuse.
-                    Game.Ledger.AddMaterials(cost)
-                    Game.Ledger.AddRenown(cost)
+                    Game.Ledger.AddMaterials(p.Materials)
+                    Game.Ledger.AddRenown(p.Materials)
 
                     Dim formation As Integer
                     Dim slot As Integer
@@ -965,9 +962,7 @@ Public Class PartyState
     End Sub
 
     Public Function GetBaseCount() As Integer
-        Dim result As Integer = 0
-
-        Return result
+        Return 0
     End Function
     ''' <summary>
     ''' Returns the smallest id from 1 to 1000 that no unit holds, or 0 when all are in use. Ids of
@@ -1592,8 +1587,7 @@ Public Class PartyState
 
         For Each p As LevelRecord In levelRecords
             If p.UnitDefId = defId Then
-                Dim record As LevelRecord = p
-                result = record.Level
+                result = p.Level
                 Exit For
             End If
         Next
