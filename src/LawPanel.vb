@@ -159,7 +159,7 @@ Public Class LawPanel
     End Sub
 
     Private Sub OnCommit() Handles Me.OkClicked
-        ' Nothing is written unless esp is true; otherwise only the no-order-document message is
+        ' Nothing is written unless CanHireWorker is true; otherwise only the no-order-document message is
         ' shown.
         If Game.Ledger.CanHireWorker() Then
             Game.Ledger.ClearProjects()
@@ -212,7 +212,7 @@ Partial Public Class HorseCommandPanel
             ' changes which dialog each slot opens.
             Select Case selectedIndex
                 Case 1 'ChangeName
-                    ' Renaming is the only command that does not check esp first.
+                    ' Renaming is the only command that does not check CanHireWorker first.
                     fChangeName.StartRename()
                 Case 2 'HorseRemove
                     If Game.Ledger.CanHireWorker() Then
@@ -229,7 +229,7 @@ Partial Public Class HorseCommandPanel
                         ShowPopup(popupList, False, "はい")
                     End If
                 Case 4 'Trade
-                    ' Trade needs both esp and HasFreeRoute; when either is false, esp is checked first, so
+                    ' Trade needs both CanHireWorker and HasFreeRoute; when either is false, CanHireWorker is checked first, so
                     ' the missing-order-document message wins over the missing-route one.
                     If Game.Ledger.CanHireWorker() AndAlso Game.TradeRoutes.HasFreeRoute Then
                         fSellTrade.StartSale()
