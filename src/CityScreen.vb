@@ -716,7 +716,7 @@ Public Class CityScreen
         For i As Integer = 0 To workshopList.Count - 1
 
             Dim databox As ListItem = workshopList.Item(i + 1)
-            areaLockNo(i) = databox.Value(1)
+            areaLockNo(i) = databox.Cell(1)
             Dim obacPos As UpgradeRule = Game.CityMap.FindUpgradeRule(bayori_row, iSeclarocId)
 
             Dim octable1Poscsuu_0 As Integer = 240 + (20 * obacPos.Column) - (obacPos.Row * 20) + positionx - 320 - Me.iDisplayPosX + 25 + (i * 40)

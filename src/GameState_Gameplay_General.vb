@@ -485,15 +485,15 @@ Partial Public Class GameState
     Private Function MakeOptionItem(ByVal kind As GameData.OptionKind, Optional ByVal level As Integer = 0) As ListItem
         Dim item As New ListItem(8, False)
         With item
-            .Text = "0"
-            .Text = GetDescription(kind, level)
+            .Cell = "0"
+            .Cell = GetDescription(kind, level)
             Dim cost As Integer = GetCost(kind, level)
             If Knowledge < cost Then
-                .Color = "ff0000"
+                .CellColor = "ff0000"
             End If
-            .Text = CStr(cost)
-            .Text = CStr(CInt(kind))
-            .Text = CStr(level)
+            .Cell = CStr(cost)
+            .Cell = CStr(CInt(kind))
+            .Cell = CStr(level)
         End With
         Return item
     End Function
@@ -731,11 +731,11 @@ Partial Public Class GameState
                 Next
                 If notused Then
                     Dim item As New ListItem(10, False)
-                    item.Text = "0"
-                    item.Text = Game.ItemNames.ProjectName(CType(i, GameData.ItemKind))
-                    item.Text = GetProjectText(CType(i, GameData.ItemKind))
-                    item.Text = CStr(GetProjectCost(CType(i, GameData.ItemKind)))
-                    item.Text = CStr(i)
+                    item.Cell = "0"
+                    item.Cell = Game.ItemNames.ProjectName(CType(i, GameData.ItemKind))
+                    item.Cell = GetProjectText(CType(i, GameData.ItemKind))
+                    item.Cell = CStr(GetProjectCost(CType(i, GameData.ItemKind)))
+                    item.Cell = CStr(i)
                     rows.Add(item)
                 End If
             End If
@@ -845,30 +845,30 @@ Partial Public Class GameState
             If Not c.Acted Then
                 Dim item As New ListItem(20, False)
                 Dim data As CityData = Game.World.GetCity(c.Id)
-                item.Text = "0"
-                item.Text = data.Name
-                item.Text = CStr(data.Size)
-                item.Text = CStr(GetUpgradeCost(data.Id))
-                item.Text = CStr(data.Level)
-                item.Text = CStr(GetGrowthFactor(data.Rank))
-                item.Text = CStr(GetCitySize(data.Id))
+                item.Cell = "0"
+                item.Cell = data.Name
+                item.Cell = CStr(data.Size)
+                item.Cell = CStr(GetUpgradeCost(data.Id))
+                item.Cell = CStr(data.Level)
+                item.Cell = CStr(GetGrowthFactor(data.Rank))
+                item.Cell = CStr(GetCitySize(data.Id))
                 If data.Rank = 1 Then
-                    item.Text = "なし"
+                    item.Cell = "なし"
                 Else
-                    item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank))
+                    item.Cell = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank))
                 End If
-                item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
-                item.Text = CStr(data.NobleRate) + "%"
-                item.Text = CStr(data.MerchantRate) + "%"
-                item.Text = CStr(data.ArtisanRate) + "%"
-                item.Text = CStr(data.FarmerRate) + "%"
-                item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-                item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
-                item.Text = CStr(GetCityIncome(data.Id))
-                item.Text = CStr(GetCityCapacity(data.Id))
-                item.Text = CStr(GetCityDefense(data.Id))
-                item.Text = CStr(GetCityWealth(data.Id))
-                item.Text = CStr(data.Id)
+                item.Cell = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
+                item.Cell = CStr(data.NobleRate) + "%"
+                item.Cell = CStr(data.MerchantRate) + "%"
+                item.Cell = CStr(data.ArtisanRate) + "%"
+                item.Cell = CStr(data.FarmerRate) + "%"
+                item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+                item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+                item.Cell = CStr(GetCityIncome(data.Id))
+                item.Cell = CStr(GetCityCapacity(data.Id))
+                item.Cell = CStr(GetCityDefense(data.Id))
+                item.Cell = CStr(GetCityWealth(data.Id))
+                item.Cell = CStr(data.Id)
                 rows.Add(item)
             End If
         Next
@@ -897,38 +897,38 @@ Partial Public Class GameState
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
             If data.Id = selectedId Then
-                item.Text = "1"
+                item.Cell = "1"
             Else
-                item.Text = "0"
+                item.Cell = "0"
             End If
-            item.Text = data.Name
-            item.Text = CStr(data.Size)
+            item.Cell = data.Name
+            item.Cell = CStr(data.Size)
             If maxLevel > 0 AndAlso data.Level > maxLevel Then
-                item.Color = "ff0000"
+                item.CellColor = "ff0000"
             End If
-            item.Text = CStr(data.Level)
-            item.Text = CStr(GetGrowthFactor(data.Rank))
-            item.Text = CStr(GetCitySize(data.Id))
+            item.Cell = CStr(data.Level)
+            item.Cell = CStr(GetGrowthFactor(data.Rank))
+            item.Cell = CStr(GetCitySize(data.Id))
             If maxRank > 0 AndAlso data.Rank > maxRank Then
-                item.Color = "ff0000"
+                item.CellColor = "ff0000"
             End If
             If data.Rank = 1 Then
-                item.Text = "なし"
+                item.Cell = "なし"
             Else
-                item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
+                item.Cell = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
             End If
-            item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
-            item.Text = CStr(data.NobleRate) + "%"
-            item.Text = CStr(data.MerchantRate) + "%"
-            item.Text = CStr(data.ArtisanRate) + "%"
-            item.Text = CStr(data.FarmerRate) + "%"
-            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
-            item.Text = CStr(GetCityIncome(data.Id))
-            item.Text = CStr(GetCityCapacity(data.Id))
-            item.Text = CStr(GetCityDefense(data.Id))
-            item.Text = CStr(GetCityWealth(data.Id))
-            item.Text = CStr(data.Id)
+            item.Cell = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
+            item.Cell = CStr(data.NobleRate) + "%"
+            item.Cell = CStr(data.MerchantRate) + "%"
+            item.Cell = CStr(data.ArtisanRate) + "%"
+            item.Cell = CStr(data.FarmerRate) + "%"
+            item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+            item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+            item.Cell = CStr(GetCityIncome(data.Id))
+            item.Cell = CStr(GetCityCapacity(data.Id))
+            item.Cell = CStr(GetCityDefense(data.Id))
+            item.Cell = CStr(GetCityWealth(data.Id))
+            item.Cell = CStr(data.Id)
             rows.Add(item)
         Next
         Return rows
@@ -939,28 +939,28 @@ Partial Public Class GameState
         Dim cities As Collection = Game.World.GetCities()
         For Each data As CityData In cities
             Dim item As New ListItem(20, False)
-            item.Text = data.Name
-            item.Text = CStr(data.Size)
-            item.Text = CStr(data.Level)
-            item.Text = CStr(GetGrowthFactor(data.Rank))
-            item.Text = CStr(GetCitySize(data.Id))
+            item.Cell = data.Name
+            item.Cell = CStr(data.Size)
+            item.Cell = CStr(data.Level)
+            item.Cell = CStr(GetGrowthFactor(data.Rank))
+            item.Cell = CStr(GetCitySize(data.Id))
             If data.Rank = 1 Then
-                item.Text = "なし"
+                item.Cell = "なし"
             Else
-                item.Text = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
+                item.Cell = Game.ItemNames.RankName(CType(data.Rank, GameData.CityRank)) + "(" + CStr(data.Rank) + ")"
             End If
-            item.Text = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
-            item.Text = CStr(data.NobleRate) + "%"
-            item.Text = CStr(data.MerchantRate) + "%"
-            item.Text = CStr(data.ArtisanRate) + "%"
-            item.Text = CStr(data.FarmerRate) + "%"
-            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
-            item.Text = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
-            item.Text = CStr(GetCityIncome(data.Id))
-            item.Text = CStr(GetCityCapacity(data.Id))
-            item.Text = CStr(GetCityDefense(data.Id))
-            item.Text = CStr(GetCityWealth(data.Id))
-            item.Text = CStr(data.Id)
+            item.Cell = Game.ItemNames.TypeName(CType(data.Kind, GameData.CustomerType))
+            item.Cell = CStr(data.NobleRate) + "%"
+            item.Cell = CStr(data.MerchantRate) + "%"
+            item.Cell = CStr(data.ArtisanRate) + "%"
+            item.Cell = CStr(data.FarmerRate) + "%"
+            item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Inbound))
+            item.Cell = CStr(Game.TradeRoutes.GetVolume(data.Id, GameData.RouteSide.Outbound))
+            item.Cell = CStr(GetCityIncome(data.Id))
+            item.Cell = CStr(GetCityCapacity(data.Id))
+            item.Cell = CStr(GetCityDefense(data.Id))
+            item.Cell = CStr(GetCityWealth(data.Id))
+            item.Cell = CStr(data.Id)
             rows.Add(item)
         Next
         Return rows

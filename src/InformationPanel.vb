@@ -90,18 +90,18 @@ Public Class InformationPanel
                 Dim goods As ArrayList = GetRows("情報商品")
                 Dim holds, price, cost As Integer
                 For Each shop As ListItem In Game.CityMap.BuildRenovationRows()
-                    Dim f As Facility = Game.CityMap.GetFacilityById(CInt(shop.Value(4)))
+                    Dim f As Facility = Game.CityMap.GetFacilityById(CInt(shop.Cell(4)))
                     For i As Integer = 1 To Game.TradeRoutes.GetSlotCount(f.Section, f.Plot)
                         Dim e As ShopEntry = Game.TradeRoutes.GetShopEntry(f.Section, f.Plot, i)
                         For Each g As ListItem In goods
-                            If g.Value(10) = CStr(e.Number) Then
+                            If g.Cell(10) = CStr(e.Number) Then
                                 Game.TradeRoutes.SlotTerms(Game.Catalog.GetBuilding(f.BuildingId).hzg, e, holds, price, cost)
                                 Dim row As ListItem = Pick(g, 0, 1, 3, 4)
-                                row.Text = shop.Value(0)
-                                row.Text = shop.Value(2)
-                                row.Text = CStr(e.Sold)
-                                row.Text = CStr(e.Sold * price)
-                                row.Text = CStr(e.Number)
+                                row.Cell = shop.Cell(0)
+                                row.Cell = shop.Cell(2)
+                                row.Cell = CStr(e.Sold)
+                                row.Cell = CStr(e.Sold * price)
+                                row.Cell = CStr(e.Number)
                                 rows.Add(row)
                             End If
                         Next
@@ -115,8 +115,8 @@ Public Class InformationPanel
     Private Shared Function Pick(ByVal src As ListItem, ByVal ParamArray cells() As Integer) As ListItem
         Dim item As New ListItem(cells.Length, False)
         For Each i As Integer In cells
-            item.Color = src.CellColor(i)
-            item.Text = src.Cell(i)
+            item.CellColor = src.CellColor(i)
+            item.Cell = src.Cell(i)
         Next
         Return item
     End Function

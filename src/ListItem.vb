@@ -41,28 +41,9 @@ Public Class ListItem
             End If
         End Set
     End Property
-    Public Property Text As String
-        Get
-            Return Cell()
-        End Get
-        Set(ByVal v As String)
-            Cell() = v
-        End Set
-    End Property
-    Public Property Color As String
-        Get
-            Return CellColor()
-        End Get
-        Set(ByVal v As String)
-            CellColor() = v
-        End Set
-    End Property
     Public Sub SetValue(ByVal index As Integer, ByVal v As Object)
         Cell(index) = CStr(v)
     End Sub
-    Public Function Value(ByVal index As Integer) As String
-        Return Cell(index)
-    End Function
     Public ReadOnly Property Count As Integer
         Get
             Return cells.Count

@@ -43,37 +43,37 @@ Public Class ShopListView
             If onShelf Then Continue For
             Dim type As GameData.CustomerType = CType(it.CharaType, GameData.CustomerType)
             Dim row As New ListItem(12, False)
-            row.Text = "0"
-            row.Text = it.Name
+            row.Cell = "0"
+            row.Cell = it.Name
             Select Case mode
                 Case GameData.ShopMode.店の状態_売却
-                    If Cost(it) > budget Then row.Color = "ff0000"
-                    row.Text = CStr(Cost(it))
-                    row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
-                    row.Text = Game.ItemNames.TypeName(type)
-                    row.Text = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
-                    row.Text = CStr(Game.TradeRoutes.GetCustomerCount(type))
+                    If Cost(it) > budget Then row.CellColor = "ff0000"
+                    row.Cell = CStr(Cost(it))
+                    row.Cell = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Cell = Game.ItemNames.TypeName(type)
+                    row.Cell = CStr(Game.TradeRoutes.GetSellPrice(it.Value, type))
+                    row.Cell = CStr(Game.TradeRoutes.GetCustomerCount(type))
                 Case GameData.ShopMode.店の状態_原料
-                    If Cost(it) > budget Then row.Color = "ff0000"
-                    row.Text = CStr(Cost(it))
-                    row.Text = CStr(it.Value)
-                    row.Text = Game.ItemNames.TypeName(type)
-                    row.Text = CStr(it.CharaNumber)
-                    row.Text = CStr(Game.TradeRoutes.GetItemReqValue(it.ID))
-                    row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
+                    If Cost(it) > budget Then row.CellColor = "ff0000"
+                    row.Cell = CStr(Cost(it))
+                    row.Cell = CStr(it.Value)
+                    row.Cell = Game.ItemNames.TypeName(type)
+                    row.Cell = CStr(it.CharaNumber)
+                    row.Cell = CStr(Game.TradeRoutes.GetItemReqValue(it.ID))
+                    row.Cell = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
                 Case Else
-                    row.Text = it.Label
-                    If Cost(it) > budget Then row.Color = "ff0000"
-                    row.Text = CStr(Cost(it))
-                    row.Text = CStr(it.Value)
-                    row.Text = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
-                    row.Text = CStr(it.Value - Game.TradeRoutes.GetPurchasePrice(it.ID, True))
-                    row.Text = Game.ItemNames.TypeName(type)
-                    row.Text = "-"
-                    row.Text = CStr(Game.TradeRoutes.GetPopularity(it.ID))
-                    row.Text = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
+                    row.Cell = it.Label
+                    If Cost(it) > budget Then row.CellColor = "ff0000"
+                    row.Cell = CStr(Cost(it))
+                    row.Cell = CStr(it.Value)
+                    row.Cell = CStr(Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Cell = CStr(it.Value - Game.TradeRoutes.GetPurchasePrice(it.ID, True))
+                    row.Cell = Game.ItemNames.TypeName(type)
+                    row.Cell = "-"
+                    row.Cell = CStr(Game.TradeRoutes.GetPopularity(it.ID))
+                    row.Cell = CStr(Game.TradeRoutes.GetSoldCount(it.ID))
             End Select
-            row.Text = CStr(it.ID)
+            row.Cell = CStr(it.ID)
             rows.Add(row)
         Next
         ShowRows(rows, Game.Columns.GetLayout(LayoutName))

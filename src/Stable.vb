@@ -119,43 +119,43 @@ Public Class Stable
             If readyOnly AndAlso Not IsReady(h) Then Continue For
             If homeOnly AndAlso h.Away > 0 Then Continue For
             Dim item As New ListItem(16, False)
-            item.Text = "0"
-            item.Text = h.Name
-            item.Text = h.Coat
+            item.Cell = "0"
+            item.Cell = h.Name
+            item.Cell = h.Coat
             If h.Sex = Stallion Then
-                item.Text = "牡"
+                item.Cell = "牡"
             Else
-                item.Text = "牝"
+                item.Cell = "牝"
             End If
-            item.Text = CStr(h.Sp)
-            item.Text = CStr(h.St)
-            item.Text = CStr(h.Pw)
-            item.Text = Stars(h.SpFactor)
-            item.Text = Stars(h.StFactor)
-            item.Text = Stars(h.PwFactor)
+            item.Cell = CStr(h.Sp)
+            item.Cell = CStr(h.St)
+            item.Cell = CStr(h.Pw)
+            item.Cell = Stars(h.SpFactor)
+            item.Cell = Stars(h.StFactor)
+            item.Cell = Stars(h.PwFactor)
             If h.Growth > 0 Then
-                item.Text = "残り" & h.Growth
+                item.Cell = "残り" & h.Growth
             Else
-                item.Text = "完了"
+                item.Cell = "完了"
             End If
             If h.Away > 0 Then
-                item.Text = "交易中"
-                item.Text = Game.Ledger.GetCityName(h.Away)
+                item.Cell = "交易中"
+                item.Cell = Game.Ledger.GetCityName(h.Away)
             ElseIf h.Tired > 0 Then
-                item.Color = "ff0000"
-                item.Text = "疲労"
-                item.Text = "休養" & h.Tired & "T"
+                item.CellColor = "ff0000"
+                item.Cell = "疲労"
+                item.Cell = "休養" & h.Tired & "T"
             Else
                 If h.Growth > 0 Then
-                    item.Text = "成長中"
+                    item.Cell = "成長中"
                 Else
-                    item.Text = "待機"
+                    item.Cell = "待機"
                 End If
-                item.Text = ""
+                item.Cell = ""
             End If
-            item.Text = h.Generation & "代"
-            item.Text = CStr(h.Retire)
-            item.Text = CStr(h.ID)
+            item.Cell = h.Generation & "代"
+            item.Cell = CStr(h.Retire)
+            item.Cell = CStr(h.ID)
             rows.Add(item)
         Next
         Return rows
@@ -166,17 +166,17 @@ Public Class Stable
         For Each h As Horse In horses
             If h.Sex <> sex OrElse h.Away > 0 OrElse h.Growth > 0 Then Continue For
             Dim item As New ListItem(11, False)
-            item.Text = "0"
-            item.Text = h.Name
-            item.Text = h.Coat
-            item.Text = CStr(h.Sp)
-            item.Text = CStr(h.St)
-            item.Text = CStr(h.Pw)
-            item.Text = Stars(h.SpFactor)
-            item.Text = Stars(h.StFactor)
-            item.Text = Stars(h.PwFactor)
-            item.Text = CStr(h.Retire)
-            item.Text = CStr(h.ID)
+            item.Cell = "0"
+            item.Cell = h.Name
+            item.Cell = h.Coat
+            item.Cell = CStr(h.Sp)
+            item.Cell = CStr(h.St)
+            item.Cell = CStr(h.Pw)
+            item.Cell = Stars(h.SpFactor)
+            item.Cell = Stars(h.StFactor)
+            item.Cell = Stars(h.PwFactor)
+            item.Cell = CStr(h.Retire)
+            item.Cell = CStr(h.ID)
             rows.Add(item)
         Next
         Return rows
@@ -186,13 +186,13 @@ Public Class Stable
         Dim rows As New ArrayList
         For Each c As Coach In Coaches()
             Dim item As New ListItem(6, False)
-            item.Text = "0"
-            If Not CanPull(c.ID, power) Then item.Color = "ff0000"
-            item.Text = c.Name
-            item.Text = CStr(CoachCount(c.ID))
-            item.Text = CStr(c.Seats)
-            item.Text = CStr(c.Power)
-            item.Text = CStr(c.ID)
+            item.Cell = "0"
+            If Not CanPull(c.ID, power) Then item.CellColor = "ff0000"
+            item.Cell = c.Name
+            item.Cell = CStr(CoachCount(c.ID))
+            item.Cell = CStr(c.Seats)
+            item.Cell = CStr(c.Power)
+            item.Cell = CStr(c.ID)
             rows.Add(item)
         Next
         Return rows

@@ -130,15 +130,15 @@ Partial Public Class TradeRoutes
         For Each it As ItemInfo In Game.Catalog.Items
             If GetStockCount(it.ID) <= 0 Then Continue For
             Dim item As New ListItem(9, False)
-            item.Text = "0"
-            item.Text = it.Name
-            item.Text = CStr(it.Value)
-            item.Text = CStr(GetStockCount(it.ID))
-            item.Text = CStr(it.Food)
-            item.Text = CStr(SalePrice(it.ID, cityId) * 100 \ Math.Max(1, it.Value)) & "%"
-            item.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
-            item.Text = CStr(GetPopularity(it.ID))
-            item.Text = CStr(it.ID)
+            item.Cell = "0"
+            item.Cell = it.Name
+            item.Cell = CStr(it.Value)
+            item.Cell = CStr(GetStockCount(it.ID))
+            item.Cell = CStr(it.Food)
+            item.Cell = CStr(SalePrice(it.ID, cityId) * 100 \ Math.Max(1, it.Value)) & "%"
+            item.Cell = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
+            item.Cell = CStr(GetPopularity(it.ID))
+            item.Cell = CStr(it.ID)
             rows.Add(item)
         Next
         Return rows
@@ -203,24 +203,24 @@ Partial Public Class TradeRoutes
         For Each r As TradeRun In runs
             Dim h As Horse = Game.Stable.GetHorse(r.HorseId)
             Dim item As New ListItem(9, False)
-            item.Text = "0"
-            item.Text = Game.Ledger.GetCityName(r.CityId)
-            item.Text = CStr(r.Turns)
+            item.Cell = "0"
+            item.Cell = Game.Ledger.GetCityName(r.CityId)
+            item.Cell = CStr(r.Turns)
             If r.Kind = SaleRun Then
-                item.Text = "売却"
+                item.Cell = "売却"
             Else
-                item.Text = "観光客"
+                item.Cell = "観光客"
             End If
-            item.Text = "出発済"
-            item.Text = h.Name
-            item.Text = "SP" & h.Sp & " ST" & h.St & " 力" & h.Pw
+            item.Cell = "出発済"
+            item.Cell = h.Name
+            item.Cell = "SP" & h.Sp & " ST" & h.St & " 力" & h.Pw
             If r.Kind = SaleRun Then
-                item.Text = ItemName(r.Goods) & " " & r.Count & "個"
+                item.Cell = ItemName(r.Goods) & " " & r.Count & "個"
             Else
-                item.Text = Catalog.Find(Of Coach)(Game.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
+                item.Cell = Catalog.Find(Of Coach)(Game.Stable.Coaches(), r.Goods).Name & " " & r.Count & "人"
             End If
-            item.Text = CStr(r.Id)
-            item.Text = CStr(r.Kind)
+            item.Cell = CStr(r.Id)
+            item.Cell = CStr(r.Kind)
             rows.Add(item)
         Next
         Return rows

@@ -174,22 +174,22 @@ Partial Public Class TradeRoutes
             Next
             Dim rawCost As Integer = GetItemReqValue(it.ID)
             Dim row As New ListItem(16, False)
-            row.Text = "0"
-            row.Text = it.Name
-            row.Text = KindName(maker)
-            row.Text = "なし"
-            row.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
-            row.Text = CStr(it.Food)
-            row.Text = CStr(GetStockCount(it.ID))
-            row.Text = CStr(rawCost * it.iae)
-            row.Text = CStr(it.Value)
-            row.Text = CStr(it.iae)
-            row.Text = CStr(rawCost)
-            row.Text = CStr((it.Value - rawCost) * it.iae)
-            row.Text = CStr(GetSoldCount(it.ID))
-            row.Text = "1"
-            row.Text = CStr(orders)
-            row.Text = CStr(it.ID)
+            row.Cell = "0"
+            row.Cell = it.Name
+            row.Cell = KindName(maker)
+            row.Cell = "なし"
+            row.Cell = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
+            row.Cell = CStr(it.Food)
+            row.Cell = CStr(GetStockCount(it.ID))
+            row.Cell = CStr(rawCost * it.iae)
+            row.Cell = CStr(it.Value)
+            row.Cell = CStr(it.iae)
+            row.Cell = CStr(rawCost)
+            row.Cell = CStr((it.Value - rawCost) * it.iae)
+            row.Cell = CStr(GetSoldCount(it.ID))
+            row.Cell = "1"
+            row.Cell = CStr(orders)
+            row.Cell = CStr(it.ID)
             rows.Add(row)
         Next
         Return rows
@@ -219,15 +219,15 @@ Partial Public Class TradeRoutes
         Dim rows As New ArrayList
         For Each r As DeliveryRequest In requests
             Dim row As New ListItem(8, False)
-            row.Text = "0"
-            row.Text = ItemName(r.Item)
-            row.Text = CStr(r.Count)
-            If GetStockCount(r.Item) < r.Count Then row.Color = "ff0000"
-            row.Text = CStr(GetStockCount(r.Item))
-            row.Text = CStr(r.Deadline)
-            row.Text = CStr(r.Reward)
-            row.Text = CStr(r.Points)
-            row.Text = CStr(r.Id)
+            row.Cell = "0"
+            row.Cell = ItemName(r.Item)
+            row.Cell = CStr(r.Count)
+            If GetStockCount(r.Item) < r.Count Then row.CellColor = "ff0000"
+            row.Cell = CStr(GetStockCount(r.Item))
+            row.Cell = CStr(r.Deadline)
+            row.Cell = CStr(r.Reward)
+            row.Cell = CStr(r.Points)
+            row.Cell = CStr(r.Id)
             rows.Add(row)
         Next
         Return rows
@@ -263,20 +263,20 @@ Partial Public Class TradeRoutes
         For Each it As StockItem In Game.Catalog.Items
             If GetStockCount(it.ID) <= 0 Then Continue For
             Dim row As New ListItem(15, False)
-            row.Text = it.Name
-            row.Text = CStr(it.Value \ 2)
-            row.Text = KindName(it.Maker)
-            row.Text = CStr(it.Food)
-            row.Text = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
-            row.Text = CStr(GetSoldCount(it.ID))
-            row.Text = "なし"
-            row.Text = MakerName(it.Maker)
-            row.Text = CStr(GetStockCount(it.ID))
+            row.Cell = it.Name
+            row.Cell = CStr(it.Value \ 2)
+            row.Cell = KindName(it.Maker)
+            row.Cell = CStr(it.Food)
+            row.Cell = Game.ItemNames.TypeName(CType(it.CharaType, GameData.CustomerType))
+            row.Cell = CStr(GetSoldCount(it.ID))
+            row.Cell = "なし"
+            row.Cell = MakerName(it.Maker)
+            row.Cell = CStr(GetStockCount(it.ID))
             For b As Integer = 1 To 4
-                row.Text = ""
+                row.Cell = ""
             Next
-            row.Text = "0"
-            row.Text = CStr(it.ID)
+            row.Cell = "0"
+            row.Cell = CStr(it.ID)
             rows.Add(row)
         Next
         Return rows

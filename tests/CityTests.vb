@@ -6,7 +6,7 @@ Public Class CityTests
     Private Shared Function Actions(ByVal sec As Integer, ByVal plot As Integer) As List(Of GameData.ActionKind)
         Dim result As New List(Of GameData.ActionKind)
         For Each row As ListItem In Game.CityMap.GetAvailableActions(sec, plot)
-            result.Add(CType(CInt(row.Value(1)), GameData.ActionKind))
+            result.Add(CType(CInt(row.Cell(1)), GameData.ActionKind))
         Next
         Return result
     End Function

@@ -199,8 +199,8 @@ Public Class PartyStateTests
 
         Game.AreaMap.GetCell(1, 3, 2).Exploration = 20
         Dim row As ListItem = Game.Units.BuildAllyReport()(0)
-        Assert.Equal("古代の迷宮", row.Value(0))
-        Assert.Equal("黄金の剣", row.Value(5))
+        Assert.Equal("古代の迷宮", row.Cell(0))
+        Assert.Equal("黄金の剣", row.Cell(5))
     End Sub
 
     <Fact>
@@ -213,8 +213,8 @@ Public Class PartyStateTests
         Assert.Equal(5, Game.Units.SumPerkBonus(GameData.TreasureKind.Power))
         Assert.Equal(0, Game.Units.SumPerkBonus(GameData.TreasureKind.Guard))
         Dim row As ListItem = Game.Units.BuildTreasureReport()(0)
-        Assert.Equal("英雄の武具(1/1)", row.Value(2))
-        Assert.Equal("戦闘5", row.Value(3))
+        Assert.Equal("英雄の武具(1/1)", row.Cell(2))
+        Assert.Equal("戦闘5", row.Cell(3))
     End Sub
 
     <Fact>
@@ -241,8 +241,8 @@ Public Class PartyStateTests
         Assert.Equal(2, Game.Units.SumDefeatCounts())
         Assert.Equal("スライム", Game.Units.GetTrialName(1))
         Dim row As ListItem = Game.Units.BuildTrialReport()(0)
-        Assert.Equal("魔物", row.Value(1))
-        Assert.Equal("不明", row.Value(3))
+        Assert.Equal("魔物", row.Cell(1))
+        Assert.Equal("不明", row.Cell(3))
 
         Game.Units.AddTrial(2, 50)
         Assert.Equal(52, Game.Units.SumDefeatCounts())
@@ -266,7 +266,7 @@ Public Class PartyStateTests
         Game.Units.SetStat(GameData.StatKind.DamageTaken, 5000)
         Game.Units.ProcessTurnEnd(New Collection)
         Dim row As ListItem = Game.Units.BuildPerkReport()(0)
-        Assert.Equal("鉄壁", row.Value(2))
+        Assert.Equal("鉄壁", row.Cell(2))
     End Sub
 
     ' What ExportRosterText puts on the clipboard, read on an STA thread as the clipboard wants.

@@ -104,7 +104,7 @@ Public Module TestSetup
     End Function
 
     Public Function Cell(ByVal row As Object, ByVal i As Integer) As String
-        Return CType(row, ListItem).Value(i)
+        Return CType(row, ListItem).Cell(i)
     End Function
 
     ' Cell i of each row of a list.
