@@ -428,7 +428,7 @@ Public Class CityScreen
                 End If
             End If
 
-            landText = landText & "(" & Game.ItemNames.TerrainName(Game.CityMap.GetZoning(preBlock.Section)) & ")"
+            landText = landText & "(" & Game.ItemNames.ZoningName(Game.CityMap.GetZoning(preBlock.Section)) & ")"
 
             Call Notifier.AddLine(lines, landText, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
             Call Notifier.AddLine(lines, "犯罪発生率" & preBlock.CrimeRate, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")

@@ -9,9 +9,6 @@ Partial Public Class ItemNames
     Public Function ActionName(ByVal action As Integer) As String
         Return {"", "建設", "解体", "陳列", "修理", "改修"}(action)
     End Function
-    Public Function TerrainName(ByVal zoning As Integer) As String
-        Return ZoningName(zoning)
-    End Function
     Public Function GetModeName(ByVal mode As GameData.ShopMode) As String
         Select Case mode
             Case GameData.ShopMode.店の状態_仕入

@@ -294,7 +294,7 @@ Public Class ShopPanel
                 If entry.Number <= 0 Then
                     Exit For
                 End If
-                Notifier.AddLine(popupList, Game.TradeRoutes.GetItemName(entry.Number) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+                Notifier.AddLine(popupList, Game.TradeRoutes.ItemName(entry.Number) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
                 Exit For
             End If
         Next

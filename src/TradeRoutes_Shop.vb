@@ -63,9 +63,6 @@ Partial Public Class TradeRoutes
     Public Function GetPicFileName(ByVal item As Integer) As String
         Return "t" & item.ToString("000")
     End Function
-    Public Function GetItemName(ByVal item As Integer) As String
-        Return ItemName(item)
-    End Function
     Public Function GetSoldCount(ByVal item As Integer) As Integer
         Dim n As Integer = 0
         sold.TryGetValue(item, n)
