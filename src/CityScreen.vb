@@ -1017,7 +1017,7 @@ Public Class CityScreen
                     End If
                 End If
                 If Game.Settings("alertfood") = "0" Then
-                    If Game.Ledger.Food < Game.Populace.FoodNeeded() Then
+                    If Game.Ledger.Food < Game.Populace.FoodNeed() Then
                         AlertMessage = Dice.AppendLine(AlertMessage, "食料がありません")
                     End If
                 End If

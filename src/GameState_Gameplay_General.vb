@@ -78,7 +78,7 @@ Partial Public Class GameState
     Public Sub AdvanceTurn(ByRef messages As Collection)
         a_turn.Plus(1)
         a_workers.SetValue(0)
-        If Game.CityMap.HasExtraWorker() Then
+        If Game.CityMap.HasPendingUpgrade() Then
             a_workers.Plus(1)
         End If
 

@@ -2,7 +2,6 @@
 Partial Public Module Game
     Public Columns As New ColumnLayouts
     Public Images As New ImageStore
-    Public ReadOnly Property Pictures As ImageStore = Images
     Public Settings As New SettingsFile(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings.txt"))
     Public Sound As New SoundPlayer
     Public MainCanvas As Control
@@ -50,9 +49,6 @@ Public Class ImageStore
         End If
         cache(name) = bmp
         Return bmp
-    End Function
-    Public Function GetPictureCache(ByVal name As String) As Image
-        Return GetImage(name)
     End Function
 
     Private Function MakePlaceholder(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As Bitmap

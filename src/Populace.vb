@@ -93,9 +93,6 @@ Public Class Populace
     Public Function FoodNeed() As Integer
         Return Total()
     End Function
-    Public Function FoodNeeded() As Integer
-        Return FoodNeed()
-    End Function
     ' Money paid per turn: one for each resident.
     Public Function Upkeep() As Integer
         Return Total()

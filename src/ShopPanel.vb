@@ -169,14 +169,14 @@ Public Class ShopPanel
     ''' The frame is always drawn. An empty slot (Number 0 or less) gets only the frame.
     ''' </summary>
     Private Sub draw_Panel(ByRef g As Graphics, ByVal n As Integer, ByVal pic As Integer, ByVal selected As Boolean, ByVal left As Integer, ByVal top As Integer, ByVal width As Integer, ByVal height As Integer) Handles cPanel.DrawSlot
-        g.DrawImage(Game.Pictures.GetPictureCache("枠船アイテム"), left, top, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+        g.DrawImage(Game.Images.GetImage("枠船アイテム"), left, top, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
         For Each entry As ShopEntry In currentlist
             If entry.ShopNumber = n Then
                 If entry.Number <= 0 Then
                     Return
                 End If
                 Dim item As ItemInfo = Game.Catalog.GetItem(entry.Number)
-                g.DrawImage(Game.Pictures.GetPictureCache(Game.TradeRoutes.GetPicFileName(entry.Number)), left + 3, top + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                g.DrawImage(Game.Images.GetImage(Game.TradeRoutes.GetPicFileName(entry.Number)), left + 3, top + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 Dice.DrawString(g, item.Name, UiTheme.ItemFont, 0, left + 60, top + 1, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Dim price As String = ""
                 Select Case currentCategory

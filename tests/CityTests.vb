@@ -29,7 +29,7 @@ Public Class CityTests
         Assert.Equal(1, city.GetFacilityAt(5, 3).CrimeRate)
         Assert.Equal(0, Game.Ledger.Materials)
         Assert.Equal(1, city.Points)
-        Assert.False(city.HasExtraWorker())
+        Assert.False(city.HasPendingUpgrade())
         Assert.Equal(500, city.MaxFoodStock())
         Assert.Equal(500, city.MaxMaterialStock())
     End Sub

@@ -71,7 +71,7 @@ Public Class TurnTests
     Public Sub TooLittleFood_ShowsHungerAndHungerRises()
         Dim p As ResultPanel = NewTurn()
         Game.Ledger.Food = 5
-        Assert.True(Game.Ledger.Food < Game.Populace.FoodNeeded())
+        Assert.True(Game.Ledger.Food < Game.Populace.FoodNeed())
 
         Assert.True(p.ProcessTurn())
 
